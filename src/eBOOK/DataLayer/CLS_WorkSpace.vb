@@ -1,0 +1,105 @@
+Imports LORVAVEX.PROCNASA
+Imports System.Data.SqlClient
+Imports System.Text
+
+Namespace eBOOK.DataLayer
+''' <summary>
+''' Clase para el manejo de Workspaces
+''' </summary>
+Public Class CLS_WorkSpace
+    Inherits CLS_CONF_REPORTES
+
+
+    ''' <summary>Recrea la tabla dada</summary>
+    ''' <param name="SqlStatement"></param>
+    ''' <param name="TableName"></param>
+    Public Shared Sub ReBuildTable(ByVal SqlStatement As String, ByVal TableName As String)
+
+        Try
+            BuildTable(SqlStatement, TableName)
+
+            ' Obtener la Estructura Físicas antes de modificar
+            DataAccess.SqlHelper.ExecuteNonQuery("EXEC SP_Table_Structure '" & Replace(TableName, "'", "''") & "'", [GLOBAL].CONFIG.SystemConnectionString, 90)
+            DataAccess.SqlHelper.ExecuteNonQuery("EXEC SP_Update_Structure '" & Replace(TableName, "'", "''") & "', N'" & Replace([GLOBAL].gUsuario.Iniciales, "'", "''") & "'", [GLOBAL].CONFIG.SystemConnectionString, 90)
+
+        Catch ex As Exception
+            Dim strMsg As String
+            strMsg = "Ocurrió el siguiente error: " & ex.Message
+            Console.WriteLine(strMsg)
+            Throw New Exception(strMsg)
+        End Try
+    End Sub
+
+    ''' <summary>Construye una tabla</summary>
+    ''' <param name="SqlStatement"></param>
+    ''' <param name="TableName"></param>
+    Public Shared Sub BuildTable(ByVal SqlStatement As String, ByVal TableName As String)
+        Dim SBuffer As StringBuilder
+        Dim drTable As SqlDataReader
+
+        Try
+            SBuffer = New StringBuilder()
+            ' Eliminar la tabla 
+            SBuffer.AppendLine("DROP TABLE " & TableName & ";")
+            ' Crear la tabla 
+            SBuffer.AppendLine("SELECT 0 AS Id INTO " & TableName & ";")
+            'Reemplaza "Select" por "Insert Into Tabla Select" pero elimina las primeras 
+            'n letras hasta el primer carácter
+            SBuffer.AppendLine(Mid(SqlStatement.Trim.ToUpper, 1, InStr(SqlStatement.Trim.ToUpper, "SELECT") - 1) & "INSERT INTO " & TableName & " " & Mid(SqlStatement.Trim.ToUpper, InStr(SqlStatement.Trim.ToUpper, "SELECT")) & ";")
+
+            DataAccess.SqlHelper.ExecuteNonQuery(SBuffer.ToString, [GLOBAL].CONFIG.SystemConnectionString, 90)
+
+            SBuffer = New StringBuilder("Select * FROM " & TableName & " ")
+            drTable = DataAccess.SqlHelper.ExecuteReader(SBuffer.ToString, [GLOBAL].CONFIG.SystemConnectionString)
+
+            If drTable.HasRows Then
+                DataAccess.SqlHelper.ExecuteNonQuery("EXEC SP_Table_Structure '" & Replace(TableName, "'", "''") & "', N'" & Replace(drTable.GetValue(0).ToString.Trim, "'", "''") & "'", [GLOBAL].CONFIG.SystemConnectionString)
+                DataAccess.SqlHelper.ExecuteNonQuery("EXEC SP_Update_Structure '" & Replace(TableName, "'", "''") & "' , '" & Replace(drTable.GetValue(0).ToString.Trim(), "'", "''") & "' update ConfigReportsColumns set format =  'S' where column_Name = '" & Replace(drTable.GetValue(0).ToString.Trim(), "'", "''") & "'", [GLOBAL].CONFIG.SystemConnectionString)
+                'Elimina la primera columna COLUMNA Id
+                DataAccess.SqlHelper.ExecuteNonQuery("alter table " & TableName & " drop column " & drTable.GetValue(0).ToString.Trim() & " delete ConfigReportsColumns where column_Name = '" & Replace(drTable.GetValue(0).ToString.Trim(), "'", "''") & "'", [GLOBAL].CONFIG.SystemConnectionString)
+            End If
+            drTable.Close()
+        Catch ex As Exception
+            Dim strMsg As String
+            strMsg = "Ocurrió el siguiente error: " & ex.Message
+            Console.WriteLine(strMsg)
+            Throw New Exception(strMsg)
+        End Try
+    End Sub
+
+
+    Public Shared Function GetSimpleHelpTable() As DataTable
+        Dim ltHelpTable As DataTable
+
+        Try
+            ltHelpTable = DataAccess.SqlHelper.ExecuteDatatable("select Descripción from Gen_Maestro where n in ('6','F')", [GLOBAL].CONFIG.SystemConnectionString)
+
+        Catch ex As Exception
+            Dim strMsg As String
+            strMsg = String.Format("Ocurrió el siguiente error: {0}", ex.Message)
+            Console.WriteLine(strMsg)
+            Throw New Exception(strMsg)
+        End Try
+
+        Return ltHelpTable
+    End Function
+
+    Public Shared Function GetWorkSpacesAvailable() As DataTable
+        Dim ltWorkspaces As DataTable
+
+        Try
+            ltWorkspaces = DataAccess.SqlHelper.ExecuteDatatable("Select ID,WorkSpaceName from gen_WS_Name", [GLOBAL].CONFIG.SystemConnectionString)
+
+        Catch ex As Exception
+            Dim strMsg As String
+            strMsg = String.Format("Ocurrió el siguiente error: {0}", ex.Message)
+            Console.WriteLine(strMsg)
+            Throw New Exception(strMsg)
+        End Try
+
+        Return ltWorkspaces
+    End Function
+
+End Class
+
+End Namespace
