@@ -85,7 +85,7 @@ Public Class SQLDisconectedSchema
                 ConnectionSQL = New SqlClient.SqlConnection(ConnectionString)
                 ConnectionSQL.Open()
 
-                SCMD = New SqlClient.SqlCommand("SELECT COUNT(*) FROM " & Mid(SelectStatement, InStr(SelectStatement.Trim.ToUpper, "FROM")), ConnectionSQL)
+                SCMD = New SqlClient.SqlCommand("SELECT COUNT(*) " & Mid(SelectStatement, InStr(SelectStatement.Trim.ToUpper, "FROM")), ConnectionSQL)
 
                 ProgressMaximum = CInt(SCMD.ExecuteScalar())
                 ProgressValue = 0

@@ -1,0 +1,1 @@
+-- Creates SP_CONSULTA_AYUDA (CLS_IDRELACIONAL.GUARDAR_); its body comes with the issue whose job runs it.

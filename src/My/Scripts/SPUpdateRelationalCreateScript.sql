@@ -1,0 +1,1 @@
+-- Creates SP_ACTUALIZAR_AYUDA (CLS_IDRELACIONAL.ACTUALIZAR_); its body comes with the issue whose job runs it.

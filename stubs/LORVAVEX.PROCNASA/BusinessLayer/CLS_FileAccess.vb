@@ -1,0 +1,26 @@
+' Stand-in for the maker's PROCNASA library: BusinessLayer.CLS_FileAccess, reading and writing local
+' files. A relative path is taken from the application's base directory.
+Imports System.IO
+
+Namespace BusinessLayer
+
+    Public NotInheritable Class CLS_FileAccess
+
+        Private Shared Function FullPath(ByVal FilePath As String) As String
+            If Path.IsPathRooted(FilePath) Then Return FilePath
+            Return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, FilePath)
+        End Function
+
+        ''' <summary>The whole content of a file.</summary>
+        Public Shared Function GetFileAsByteArray(ByVal FilePath As String) As Byte()
+            Return File.ReadAllBytes(FullPath(FilePath))
+        End Function
+
+        ''' <summary>Writes the text to the file, replacing what it held.</summary>
+        Public Shared Sub WriteTextFile(ByVal FilePath As String, ByVal Text As String)
+            File.WriteAllText(FullPath(FilePath), Text)
+        End Sub
+
+    End Class
+
+End Namespace
