@@ -13,12 +13,11 @@ Public Class CLS_LockTable
             Dim cn_pass = DB_Connection()
             If Not String.IsNullOrEmpty(cn_pass) Then
 
-                Dim sql As New System.Text.StringBuilder("select count(1) from user_objects ee")
+                Dim sql As New System.Text.StringBuilder("select count(1) from INFORMATION_SCHEMA.TABLES ee")
                 sql.AppendLine()
-                sql.AppendLine("where ee.object_type = 'TABLE'")
-                sql.AppendLine("and ee.OBJECT_NAME='LOCKED_MAC'")
-                ' user_objects only lists objects owned by the connected schema. CBool turns a
-                ' count of 0 into False and any other count into True.
+                sql.AppendLine("where ee.TABLE_TYPE = 'BASE TABLE'")
+                sql.AppendLine("and ee.TABLE_NAME='LOCKED_MAC'")
+                ' CBool turns a count of 0 into False and any other count into True.
                 Return CBool(DataAccess.SqlHelper.ExecuteScalar(sql.ToString(), cn_pass))
             Else
                 Throw New Exception("Cadena de conexión inexistente.")
@@ -67,7 +66,7 @@ Public Class CLS_LockTable
                 Throw New Exception("Cadena de conexión inexistente.")
             End If
         Catch ex As Exception
-            Throw New Exception("Ocurrió un error al obtener retries de MAC:" & ex.Message)
+            Throw New Exception("Ocurrió un error al verificar MAC:" & ex.Message)
         End Try
 
     End Function

@@ -18,7 +18,7 @@ Namespace ABCP.DataLayer
 
         Public Function GetNewMessageCount(ByVal UserId As Integer) As Integer
             Try
-                Dim result = SqlHelper.ExecuteScalar(String.Format("SELECT count(cn.messageid) FROM CONSFND_message cn where cn.status=1 and cn.destinationid={0}", _
+                Dim result = SqlHelper.ExecuteScalar(String.Format("SELECT count(cn.messageid) FROM CONSFND_message cn where cn.status=0 and cn.werecip_id={0}", _
                                                                    UserId), ConnectionString)
                 Return result
             Catch ex As Exception
@@ -31,12 +31,12 @@ Namespace ABCP.DataLayer
             Try
 
                 Dim strTime As String = String.Format("{0}:{1}:{2}", Format(Date.Now.TimeOfDay.Hours, "00"), Format(Date.Now.TimeOfDay.Minutes, "00"), Format(Date.Now.TimeOfDay.Seconds, "00"))
-                Dim result = SqlHelper.ExecuteScalar(String.Format("SELECT COUNT(CC.CITAAGENDAID) FROM CONSFND_CITASAGENDA CC INNER JOIN CONSFND_CRONOSGROUP CS on   (CC.cronoid = CS.cronoid and cc.codigo=cs.cronogroupid) where CC.USUARIOCITAID = {0} AND CC.ESTADOID = 1 AND CC.FLAGGED = 1 AND (((CC.ANOINICIO||'-'||CC.MESINICIO||'-'||CC.DIAINICIO) >= '{1}') OR ((CC.ANOINICIO||'-'||CC.MESINICIO||'-'||CC.DIAINICIO) = '{1}' AND cc.initialhour>='{2}'))", _
+                Dim result = SqlHelper.ExecuteScalar(String.Format("SELECT COUNT(CC.CITAAGENDAID) FROM CONSFND_CITASAGENDA CC INNER JOIN CONSFND_CRONOSGROUP CS on   (CC.cronoid = CS.cronoid and cc.codigo=cs.cronogroupid) where CC.USUARIOCITAID = {0} AND CC.ESTADOID = 1 AND CC.FLAGGED = 1 AND (((CC.ANOINICIO+'-'+CC.MESINICIO+'-'+CC.DIAINICIO) > '{1}') OR ((CC.ANOINICIO+'-'+CC.MESINICIO+'-'+CC.DIAINICIO) = '{1}' AND cc.initialhour>='{2}'))", _
                                                                    UserId, Format(Date.Now, "yyyy-MM-dd"), _
                                                                    strTime), ConnectionString)
                 Return result
             Catch ex As Exception
-                Dim message As String = String.Format("Error en CLS_Message(GetNewMessageCount): {0}", ex.Message)
+                Dim message As String = String.Format("Error en CLS_Message(GetNewFlagsCount): {0}", ex.Message)
                 Console.WriteLine(message)
                 Throw New Exception(message)
             End Try
@@ -44,7 +44,7 @@ Namespace ABCP.DataLayer
         Public Function GetNewFlags(ByVal UserId As Integer) As List(Of EntityObjects.CLS_MessageInfo)
             Try
                 Dim dt As DataTable
-                dt = SqlHelper.ExecuteDatatable(String.Format("SELECT CS.CITAAGENDAID,(cs.anoinicio||'-'||cs.mesinicio||'-'||cs.diainicio) as fecha FROM CONSFND_CITASAGENDA CS INNER JOIN CONSFND_CRONOSGROUP CGS on CS.CRONOID= CGS.CODIGO where CS.USUARIOCITAID = {0} AND CS.ESTADOID = 1 AND CS.FLAGGED = 1 AND (((cs.anoinicio||'-'||cs.mesinicio||'-'||cs.diainicio)>='{1}')) ORDER BY fecha", _
+                dt = SqlHelper.ExecuteDatatable(String.Format("SELECT CS.*,(cs.anoinicio+'-'+cs.mesinicio+'-'+cs.diainicio) as fecha FROM CONSFND_CITASAGENDA CS INNER JOIN CONSFND_CRONOSGROUP CGS on CS.CRONOID= CGS.CODIGO where CS.USUARIOCITAID = {0} AND CS.ESTADOID = 1 AND CS.FLAGGED = 1 AND (((cs.anoinicio+'-'+cs.mesinicio+'-'+cs.diainicio)>='{1}')) ORDER BY fecha", _
                                                               UserId, Format(Date.Now, "yyyy-MM-dd")), ConnectionString)
                 Dim result As New List(Of EntityObjects.CLS_MessageInfo)
                 If dt IsNot Nothing Then
@@ -57,7 +57,7 @@ Namespace ABCP.DataLayer
                 End If
                 Return result
             Catch ex As Exception
-                Dim message As String = String.Format("Error en CLS_Message(GetNewMessageCount): {0}", ex.Message)
+                Dim message As String = String.Format("Error en CLS_Message(GetNewFlags): {0}", ex.Message)
                 Console.WriteLine(message)
                 Throw New Exception(message)
             End Try
@@ -67,7 +67,7 @@ Namespace ABCP.DataLayer
             Dim result As EntityObjects.CLS_MessageInfo = Nothing
             Try
                 Dim dt As DataTable
-                dt = SqlHelper.ExecuteDatatable(String.Format("SELECT cn.messageid,cn.werecip_id,cn.sendercomp_id,cn.sender_id,cn.messagedate,cn.messagehour,cn.lastupdate,cn.needreadconfirmation,cn.text1,cn.text2,cn.text3,cn.finaldate,cn.initialdate,cn.asunto,cn.ubicacion,cn.status,cn.scheduleCode,cn.activityid,cn.htmlfield,cn.idconfirmationmessage,cn.initialhour,cn.IdMensajeElementos FROM consfnd_message cn where cn.messageid={0}", _
+                dt = SqlHelper.ExecuteDatatable(String.Format("SELECT cn.messageid,cn.werecip_id,cn.sendercomp_id,cn.sender_id,cn.messagedate,cn.messagehour,cn.lastupdate,cn.needreadconfirmation,cn.text1,cn.text2,cn.text3,cn.finaldate,cn.initialdate,cn.asunto,cn.ubicacion,cn.status,cn.scheduleCode,cn.activityid,cn.htmlfield,cn.idconfirmationmessage,cn.initialhour,cn.IdMensajeElementos,cn.destinomails,cn.messagetypeid FROM consfnd_message cn where cn.messageid={0}", _
                                                                        Id), ConnectionString)
                 If dt IsNot Nothing Then
                     If dt.Rows.Count > 0 Then
@@ -87,20 +87,20 @@ Namespace ABCP.DataLayer
                 If drRow IsNot Nothing Then
                     Dim Obj As New EntityObjects.CLS_MessageInfo
                     With Obj
-                        If Not IsDBNull(drRow("finaldate")) Then .CreationDate = drRow("finaldate")
+                        If Not IsDBNull(drRow("messagedate")) Then .CreationDate = drRow("messagedate")
                         .CreationHour = drRow("messagehour").ToString.Trim
                         If Not IsDBNull(drRow("werecip_id")) Then .DestinationId = drRow("werecip_id")
                         If Not IsDBNull(drRow("finaldate")) Then .FinalDate = drRow("finaldate")
                         If Not IsDBNull(drRow("initialdate")) Then .InitialDate = drRow("initialdate")
                         If Not IsDBNull(drRow("messageid")) Then .Id = drRow("messageid")
-                        .Message = String.Format("{0}", drRow("text1"))
-                        .MessageType = MapStringMessageType(drRow("status").ToString)
+                        .Message = String.Format("{0}{1}{2}", drRow("text1"), drRow("text2"), drRow("text3"))
+                        .MessageType = MapStringMessageType(drRow("messagetypeid").ToString)
                         If Not IsDBNull(drRow("needreadconfirmation")) Then .NeedReadConfirmation = drRow("needreadconfirmation")
                         If Not IsDBNull(drRow("sender_id")) Then .SenderId = drRow("sender_id")
                         .SenderName = drRow("sendercomp_id").ToString
                         .Status = MapStringStatus(drRow("status").ToString)
-                        .Asunto = drRow("asunto") + drRow("text2").ToString()
-                        .Ubicacion = drRow("ubicacion") + drRow("text3").ToString()
+                        .Asunto = drRow("asunto").ToString()
+                        .Ubicacion = drRow("ubicacion").ToString()
                         .ScheduleCode = drRow("scheduleCode").ToString()
                         If Not IsDBNull(drRow("htmlfield")) Then .HTMLField = drRow("htmlfield")
                         If Not IsDBNull(drRow("activityid")) Then .ActivityId = drRow("activityid")
@@ -141,14 +141,14 @@ Namespace ABCP.DataLayer
                         wxFilters &= String.Format(" AND ""Consfnd_message"".""{0}""='{1}' ", "text1", sqlEscape(.Message))
                     End If
                     If .MessageType <> defaultObject.MessageType Then
-                        wxFilters &= String.Format(" AND ""Consfnd_message"".""{0}""={1} ", "status", .MessageType)
+                        wxFilters &= String.Format(" AND ""Consfnd_message"".""{0}""={1} ", "messagetypeid", MapStatusMessage2Int(.MessageType))
                     End If
                     If .SenderId <> defaultObject.SenderId Then
                         wxFilters &= String.Format(" AND ""Consfnd_message"".""{0}""={1} ", "sender_id", .SenderId)
                     End If
 
                     If .Status <> defaultObject.Status Then
-                        wxFilters &= String.Format(" AND ""Consfnd_message"".""{0}""={1} ", "status", .Status)
+                        wxFilters &= String.Format(" AND ""Consfnd_message"".""{0}""={1} ", "status", MapStatusMessage2Int(.Status))
                     End If
                     If String.Compare(.ScheduleCode, defaultObject.ScheduleCode, True) <> 0 Then
                         wxFilters &= String.Format(" AND ""Consfnd_message"".""{0}""='{1}' ", "scheduleCode", sqlEscape(.ScheduleCode))
@@ -185,7 +185,7 @@ Namespace ABCP.DataLayer
                 dt.Columns.Add(colFlag)
                 dt.Columns.Add(colMensaje)
                 For Each vRow As DataRow In dt.Rows
-                    If vRow("status") = "0" Then
+                    If vRow("status") = "1" Then
                         vRow("Readed") = 1
                     Else
                         vRow("Readed") = 0
@@ -220,7 +220,7 @@ Namespace ABCP.DataLayer
                 End If
                 Result = dt
             Catch ex As Exception
-                Dim message As String = String.Format("Error en CLS_Message(GetAllMessageByUser): {0}", ex.Message)
+                Dim message As String = String.Format("Error en CLS_Message(GetAllSendedMessageByUser): {0}", ex.Message)
                 Console.WriteLine(message)
                 Throw New Exception(message)
             End Try
@@ -230,7 +230,7 @@ Namespace ABCP.DataLayer
             Dim result As DataTable = Nothing
             Try
                 Dim dt As DataTable
-                dt = SqlHelper.ExecuteDatatable(String.Format("SELECT CS.CITAAGENDAID,(cs.anoinicio||'-'||cs.mesinicio||'-'||cs.diainicio) as fecha FROM CONSFND_CITASAGENDA CS INNER JOIN CONSFND_CRONOSGROUP CGS on CS.CRONOID= CGS.CODIGO where CS.USUARIOCITAID = {0} AND CS.ESTADOID = 1 AND CS.FLAGGED = 1 ORDER BY fecha", _
+                dt = SqlHelper.ExecuteDatatable(String.Format("SELECT CS.*,(cs.anoinicio+'-'+cs.mesinicio+'-'+cs.diainicio) as fecha FROM CONSFND_CITASAGENDA CS INNER JOIN CONSFND_CRONOSGROUP CGS on CS.CRONOID= CGS.CODIGO where CS.USUARIOCITAID = {0} AND CS.ESTADOID = 1 AND CS.FLAGGED = 1 ORDER BY fecha", _
                                                               UserId), ConnectionString)
 
                 result = dt
@@ -262,7 +262,7 @@ Namespace ABCP.DataLayer
                     With MessageInfo
                         Dim StrScript As New StringBuilder("INSERT INTO Consfnd_message (""MESSAGETYPEID"",""WERECIP_ID"",""SENDERCOMP_ID"",""MESSAGEDATE"",""MESSAGEHOUR"",""SENDER_ID"",""NEEDREADCONFIRMATION"",""TEXT1"",""TEXT2"",""TEXT3"",""INITIALDATE"",""FINALDATE"",""ASUNTO"",""UBICACION"",""SCHEDULECODE"",""ACTIVITYID"",""HTMLFIELD"",""IDCONFIRMATIONMESSAGE"",""DESTINOMAILS"",""AYUDA1ID"",""AYUDA2ID"",""AYUDA3ID"",""AYUDA1"",""AYUDA2"",""AYUDA3"",""STATUS"",""LASTUPDATE"",""CREATIONHOUR"",""IDMENSAJEELEMENTOS"") ")
                         StrScript.AppendLine()
-                        StrScript.AppendLine(String.Format("VALUES ({0},{1},'{2}','{3}',{4},{5},{6},'{7}','{8}','{9}',{10},{11},'{12}','{13}','{14}',{15},'{16}',{17},'{18}',{19},{20},{21},'{22}','{23}','{24}',{25},'{26}',{27})", _
+                        StrScript.AppendLine(String.Format("VALUES ({0},{1},'{2}',GETDATE(),'{3}',{4},{5},'{6}','{7}','{8}',{9},{10},'{11}','{12}','{13}',{14},'{15}',{16},'{17}',{18},{19},{20},'{21}','{22}','{23}',0,GETDATE(),'{24}',NULL)", _
                                                             MapStatusMessage2Int(.MessageType), _
                                                             .DestinationId, _
                                                             sqlEscape(.SenderName), _
@@ -272,8 +272,8 @@ Namespace ABCP.DataLayer
                                                              sqlEscape(Mid(.Message, 1, 80)), _
                                                              sqlEscape(Mid(.Message, 81, 80)), _
                                                              sqlEscape(Mid(.Message, 161, 80)), _
-                                                             IIf(.InitialDate > New Date(1950, 1, 1), String.Format("to_date('{0}','yyyy-mm-dd')", Format(.InitialDate, "yyyy-MM-dd")), "null"), _
-                                                             IIf(.FinalDate > New Date(1950, 1, 1), String.Format("to_date('{0}','yyyy-mm-dd')", Format(.FinalDate, "yyyy-MM-dd")), "null"), _
+                                                             IIf(.InitialDate > New Date(1950, 1, 1), String.Format("convert(date,'{0}')", Format(.InitialDate, "yyyy-MM-dd")), "null"), _
+                                                             IIf(.FinalDate > New Date(1950, 1, 1), String.Format("convert(date,'{0}')", Format(.FinalDate, "yyyy-MM-dd")), "null"), _
                                                               sqlEscape(.Asunto), _
                                                              sqlEscape(.Ubicacion), _
                                                              sqlEscape(.ScheduleCode), _
@@ -301,7 +301,7 @@ Namespace ABCP.DataLayer
 
         Public Function Insert(ByVal MessageInfo As EntityObjects.CLS_MessageInfo) As Integer
             Try
-                Dim Result As Integer = SqlHelper.ExecuteScalar(GetInsertScript(MessageInfo) & " returning messageid into :messageid", ConnectionString)
+                Dim Result As Integer = SqlHelper.ExecuteScalar(GetInsertScript(MessageInfo) & "; SELECT SCOPE_IDENTITY()", ConnectionString)
                 Return Result
             Catch ex As Exception
                 Dim message As String = String.Format("Error en CLS_Message(Insert): {0}", ex.Message)
@@ -320,12 +320,12 @@ Namespace ABCP.DataLayer
                         StrScript.AppendLine(String.Format("""{0}""='{1}',", "text1", sqlEscape(Mid(.Message, 1, 80))))
                         StrScript.AppendLine(String.Format("""{0}""='{1}',", "text2", sqlEscape(Mid(.Message, 81, 80))))
                         StrScript.AppendLine(String.Format("""{0}""='{1}',", "text3", sqlEscape(Mid(.Message, 161, 80))))
-                        StrScript.AppendLine(String.Format("""{0}""={1},", "initialdate", IIf(.InitialDate > New Date(1950, 1, 1), String.Format("to_date('{0}','yyyy-mm-dd')", Format(.InitialDate, "yyyy-MM-dd")), "null")))
+                        StrScript.AppendLine(String.Format("""{0}""={1},", "initialdate", IIf(.InitialDate > New Date(1950, 1, 1), String.Format("convert(date,'{0}')", Format(.InitialDate, "yyyy-MM-dd")), "null")))
                         StrScript.AppendLine(String.Format("""{0}""='{1}',", "asunto", sqlEscape(.Asunto)))
                         StrScript.AppendLine(String.Format("""{0}""='{1}',", "ubicacion", sqlEscape(.Ubicacion)))
                         StrScript.AppendLine(String.Format("""{0}""='{1}',", "scheduleCode", sqlEscape(.ScheduleCode)))
                         StrScript.AppendLine(String.Format("""{0}""='{1}',", "activityid", sqlEscape(.ActivityId)))
-                        StrScript.AppendLine(String.Format("""{0}""={1},", "finaldate", IIf(.FinalDate > New Date(1950, 1, 1), String.Format("to_date('{0}','yyyy-mm-dd')", Format(.FinalDate, "yyyy-MM-dd")), "null")))
+                        StrScript.AppendLine(String.Format("""{0}""={1},", "finaldate", IIf(.FinalDate > New Date(1950, 1, 1), String.Format("convert(date,'{0}')", Format(.FinalDate, "yyyy-MM-dd")), "null")))
                         StrScript.AppendLine(String.Format("""{0}""='{1}',", "htmlfield", sqlEscape(.HTMLField)))
                         StrScript.AppendLine(String.Format("""{0}""='{1}',", "needreadconfirmation", sqlEscape(.NeedReadConfirmation)))
                         StrScript.AppendLine(String.Format("""{0}""='{1}'", "idconfirmationmessage", sqlEscape(.IdConfirmationMessage)))
@@ -342,7 +342,7 @@ Namespace ABCP.DataLayer
         End Function
         Public Function Update(ByVal MessageInfo As EntityObjects.CLS_MessageInfo) As Integer
             Try
-                Dim Result As Integer = SqlHelper.ExecuteScalar(GetUpdateString(MessageInfo) & " returning messageid into :messageid", ConnectionString)
+                Dim Result As Integer = SqlHelper.ExecuteScalar(GetUpdateString(MessageInfo) & "; SELECT @@ROWCOUNT", ConnectionString)
                 Return Result
             Catch ex As Exception
                 Dim message As String = String.Format("Error en CLS_Message(Update): {0}", ex.Message)
@@ -353,7 +353,7 @@ Namespace ABCP.DataLayer
 
         Public Function Delete(ByVal MessageId As Integer) As Integer
             Try
-                Dim Result As Integer = SqlHelper.ExecuteScalar(String.Format("Delete  From fnd.Consfnd_message Where messageid={0}", MessageId), ConnectionString)
+                Dim Result As Integer = SqlHelper.ExecuteScalar(String.Format("Delete  From Consfnd_message Where messageid={0}", MessageId), ConnectionString)
                 Return Result
             Catch ex As Exception
                 Dim message As String = String.Format("Error en CLS_Message(Delete): {0}", ex.Message)
@@ -454,7 +454,7 @@ Namespace ABCP.DataLayer
                                                                    "status", Id), ConnectionString)
                 Return Result
             Catch ex As Exception
-                Dim message As String = String.Format("Error en CLS_Message(Update): {0}", ex.Message)
+                Dim message As String = String.Format("Error en CLS_Message(SetNotReaded): {0}", ex.Message)
                 Console.WriteLine(message)
                 Throw New Exception(message)
             End Try

@@ -18,14 +18,14 @@ Public Class CLS_ProjectPermit
         Dim ProjectPermitions As New Hashtable
         Dim Data As DataTable
 
-        Data = DataAccess.SqlHelper.ExecuteDatatable(String.Format("select Activo, Permiso_Custom from tca_Permiso_Project where Iniciales = '{0}'", Replace(Iniciales, "'", "''")), ConnectionString)
+        Data = DataAccess.SqlHelper.ExecuteDatatable(String.Format("select Activo, Indice_Custom from tca_Permiso_Project where Iniciales = '{0}'", Replace(Iniciales, "'", "''")), ConnectionString)
 
         If Data IsNot Nothing Then
             If Data.Rows.Count > 0 Then
                 For Each dr As DataRow In Data.Rows
-                    ' Entries are keyed by Permiso_Custom, and a repeated value makes
+                    ' Entries are keyed by Indice_Custom, and a repeated value makes
                     ' Hashtable.Add throw. A NULL Activo is stored as False.
-                    ProjectPermitions.Add(dr("Permiso_Custom"), IIf(Not IsDBNull(dr("Activo")), dr("Activo"), False))
+                    ProjectPermitions.Add(dr("Indice_Custom"), IIf(Not IsDBNull(dr("Activo")), dr("Activo"), False))
                 Next
             End If
         End If
@@ -37,7 +37,7 @@ Public Class CLS_ProjectPermit
         Dim ProjectPermitions As New List(Of (permiso As String, activo As Boolean, indice As Integer))
         Dim Data As DataTable
 
-        Data = DataAccess.SqlHelper.ExecuteDatatable(String.Format("select Activo, Permiso_Custom from tca_Permiso_Project where Iniciales = '{0}'", Replace(Iniciales, "'", "''")), ConnectionString)
+        Data = DataAccess.SqlHelper.ExecuteDatatable(String.Format("select Activo, Permiso, Indice from tca_Permiso_Project where Iniciales = '{0}'", Replace(Iniciales, "'", "''")), ConnectionString)
 
         If Data IsNot Nothing Then
             If Data.Rows.Count > 0 Then
@@ -59,7 +59,7 @@ Public Class CLS_ProjectPermit
             Query.AppendLine(String.Format("delete from tca_Permiso_Project where Iniciales ='{0}' and Indice_Custom = {1}", Replace(Iniciales, "'", "''"), Index))
             Query.AppendLine(String.Format("insert into tca_Permiso_Project(Activo, Iniciales, Indice_custom) values ({0}, '{1}', {2})", IIf(ProjectPermitions.Item(Index), 1, 0), Replace(Iniciales, "'", "''"), Index))
             Query.AppendLine(String.Format(""))
-            Query.AppendLine(String.Format("insert into tca_Permiso_Auditoria(Tipo_Objeto, Id_Objeto, Nivel, Significado, Usuario) values (4,{0},{1},'{2}',1)", Replace(Iniciales, "'", "''"), Index, IIf(ProjectPermitions.Item(Index), 1, 0)))
+            Query.AppendLine(String.Format("insert into tca_Permiso_Auditoria(Tipo_Objeto, Id_Objeto, Nivel, Significado, Usuario) values (4,'{0}',{1},'{2}',1)", Replace(Iniciales, "'", "''"), Index, IIf(ProjectPermitions.Item(Index), 1, 0)))
         Next
 
         ' All statements go in one call, and any failure propagates as an exception.

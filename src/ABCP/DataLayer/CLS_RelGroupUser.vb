@@ -86,7 +86,7 @@ Public Class CLS_RelGroupUser
                 InsertString.Append(String.Format("{0}, {1}) ", "STATUS", "USERID"))
                 ' Single quotes in CreateUser are doubled so the value stays inside its SQL
                 ' literal, for example a'b becomes a''b. GroupId is quoted as text.
-                InsertString.Append(String.Format("VALUES ('{0}', '{1}', '{2}', ", Format(RelGroupUser.CreateDate, "dd/MM/yyyy hh:mm:ss"), Replace(RelGroupUser.CreateUser, "'", "''"), RelGroupUser.GroupId))
+                InsertString.Append(String.Format("VALUES ('{0}', '{1}', '{2}', ", Format(RelGroupUser.CreateDate, "yyyyMMdd HH:mm:ss"), Replace(RelGroupUser.CreateUser, "'", "''"), RelGroupUser.GroupId))
                 ' CInt writes the numeric value of the enum. Status and UserId go in unquoted in
                 ' this variant.
                 InsertString.Append(String.Format("{0}, {1}) ", CInt(RelGroupUser.Status), RelGroupUser.UserId))
@@ -103,10 +103,10 @@ Public Class CLS_RelGroupUser
     Public Function GetUpdateScript(ByVal RelGroupUser As CLS_RelGroupUserInfo) As String
         Try
             Dim UpdateString As StringBuilder = New StringBuilder()
-            UpdateString.Append(String.Format("UPDATE ABCP_RELGROUPUSER SET {0} = '{1}'", "CREATEDATE", Format(RelGroupUser.CreateDate, "dd/MM/yyyy hh:mm:ss")))
+            UpdateString.Append(String.Format("UPDATE ABCP_RELGROUPUSER SET {0} = '{1}'", "CREATEDATE", Format(RelGroupUser.CreateDate, "yyyyMMdd HH:mm:ss")))
             UpdateString.Append(String.Format(", {0} = '{1}'", "CREATEUSER", Replace(RelGroupUser.CreateUser, "'", "''")))
             UpdateString.Append(String.Format(", {0} = '{1}'", "GROUPID", RelGroupUser.GroupId))
-            UpdateString.Append(String.Format(", {0} = '{1}'", "STATUS", RelGroupUser.Status))
+            UpdateString.Append(String.Format(", {0} = '{1}'", "STATUS", CInt(RelGroupUser.Status)))
             UpdateString.Append(String.Format(", {0} = '{1}'", "USERID", RelGroupUser.UserId))
             ' Every listed column is overwritten for the row with this ID, including CREATEDATE
             ' and CREATEUSER.
@@ -155,7 +155,7 @@ Public Class CLS_RelGroupUser
                 InsertString.Append(String.Format("INSERT INTO ABCP_RELGROUPUSER ({0}, {1}, {2}, ", "CREATEDATE", "CREATEUSER", "GROUPID"))
                 ' This variant also fills MODEL_LICENCE.
                 InsertString.Append(String.Format("{0}, {1}, MODEL_LICENCE) ", "STATUS", "USERID"))
-                InsertString.Append(String.Format("VALUES ('{0}', '{1}', '{2}', ", Format(RelGroupUser.CreateDate, "dd/MM/yyyy hh:mm:ss"), Replace(RelGroupUser.CreateUser, "'", "''"), RelGroupUser.GroupId))
+                InsertString.Append(String.Format("VALUES ('{0}', '{1}', '{2}', ", Format(RelGroupUser.CreateDate, "yyyyMMdd HH:mm:ss"), Replace(RelGroupUser.CreateUser, "'", "''"), RelGroupUser.GroupId))
                 ' Single quotes in License are doubled, the same way as CreateUser. Here Status
                 ' and UserId are written as quoted literals.
                 InsertString.Append(String.Format("'{0}', '{1}', '{2}')", CInt(RelGroupUser.Status), RelGroupUser.UserId, Replace(License, "'", "''")))
@@ -222,7 +222,7 @@ Public Class CLS_RelGroupUser
                         If where.ToString().Trim() <> String.Empty Then
                             where.Append(" and ")
                         End If
-                        where.Append(String.Format("{0} = '{1}'", "STATUS", .Status))
+                        where.Append(String.Format("{0} = '{1}'", "STATUS", CInt(.Status)))
                     End If
 
                     If .UserId <> objRelGroupUserInfo.UserId Then

@@ -1,5 +1,5 @@
 Imports LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.DataAccess
-Imports LORVAVEX.PROCNASA.[GLOBAL].CONFIG
+Imports LORVAVEX.PROCNASA.[GLOBAL]
 Imports System.Text
 Imports LORVAVEX.MINETRA.CoreFoundation.ABCP.EntityObjects
 

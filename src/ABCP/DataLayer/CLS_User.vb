@@ -110,7 +110,7 @@ Namespace ABCP.DataLayer
                         If Not IsDBNull(Row(FieldPositionId)) Then
                             .PositionId = CType(Row(FieldPositionId), Integer)
                         End If
-                        If Not IsDBNull(Row(FieldUseMail)) AndAlso Row(FieldPositionId) = 1 Then
+                        If Not IsDBNull(Row(FieldUseMail)) AndAlso Row(FieldUseMail) = 1 Then
                             .UseMail = True
                         End If
                     End With
@@ -141,10 +141,10 @@ Namespace ABCP.DataLayer
                     objStringBuilder.Append(String.Format(Insert_p3, FieldPassword, FieldPositionId, FieldUseMail))
 
                     objStringBuilder.Append(String.Format(Insert_v1, User.ChiefId, sqlEscape(User.Code), sqlEscape(User.Days)))
-                    objStringBuilder.Append(String.Format(Insert_v2, sqlEscape(User.Email), User.FinalDay, Format(User.FinalHour, "dd/MM/yyyy")))
-                    objStringBuilder.Append(String.Format(Insert_v3, User.InitialDay, Format(User.InitialHour, "dd/MM/yyyy"), sqlEscape(User.Initials)))
+                    objStringBuilder.Append(String.Format(Insert_v2, sqlEscape(User.Email), User.FinalDay, Format(User.FinalHour, "yyyyMMdd HH:mm:ss")))
+                    objStringBuilder.Append(String.Format(Insert_v3, User.InitialDay, Format(User.InitialHour, "yyyyMMdd HH:mm:ss"), sqlEscape(User.Initials)))
                     objStringBuilder.Append(String.Format(Insert_v3, User.Level, sqlEscape(User.Login), sqlEscape(User.Name)))
-                    objStringBuilder.Append(String.Format(Insert_v4, Codifica_(sqlEscape(User.Password)), User.PositionId, IIf(User.UseMail, 1, 0)))
+                    objStringBuilder.Append(String.Format(Insert_v4, sqlEscape(Codifica_(User.Password)), User.PositionId, IIf(User.UseMail, 1, 0)))
 
                     Return objStringBuilder.ToString
                 Else
@@ -170,14 +170,14 @@ Namespace ABCP.DataLayer
                 objStringBuilder.Append(String.Format(Update_t, FieldDays, sqlEscape(User.Days)))
                 objStringBuilder.Append(String.Format(Update_t, FieldEmail, sqlEscape(User.Email)))
                 objStringBuilder.Append(String.Format(Update_n, FieldFinalDay, User.FinalDay))
-                objStringBuilder.Append(String.Format(Update_t, FieldFinalHour, Format(User.FinalHour, "dd/MM/yyyy")))
+                objStringBuilder.Append(String.Format(Update_t, FieldFinalHour, Format(User.FinalHour, "yyyyMMdd HH:mm:ss")))
                 objStringBuilder.Append(String.Format(Update_n, FieldInitialDay, User.InitialDay))
-                objStringBuilder.Append(String.Format(Update_t, FieldInitialHour, Format(User.InitialHour, "dd/MM/yyyy")))
+                objStringBuilder.Append(String.Format(Update_t, FieldInitialHour, Format(User.InitialHour, "yyyyMMdd HH:mm:ss")))
                 objStringBuilder.Append(String.Format(Update_t, FieldInitials, sqlEscape(User.Initials)))
                 objStringBuilder.Append(String.Format(Update_n, FieldLevel, User.Level))
                 objStringBuilder.Append(String.Format(Update_t, FieldLogin, sqlEscape(User.Login)))
                 objStringBuilder.Append(String.Format(Update_t, FieldName, sqlEscape(User.Name)))
-                objStringBuilder.Append(String.Format(Update_t, FieldPassword, Codifica_(sqlEscape(User.Password))))
+                objStringBuilder.Append(String.Format(Update_t, FieldPassword, sqlEscape(Codifica_(User.Password))))
                 objStringBuilder.Append(String.Format(Update_n, FieldPositionId, User.PositionId))
                 objStringBuilder.Append(String.Format(Update_l, FieldUseMail, IIf(User.UseMail, 1, 0)))
                 objStringBuilder.Append(String.Format(Update_w, FieldId, User.Id))
@@ -292,7 +292,7 @@ Namespace ABCP.DataLayer
                         End If
                         If .Password.Trim.ToUpper <> objVarios.Password.Trim.ToUpper Then
                             If strWhere.ToString.Trim <> String.Empty Then strWhere.Append(opAnd)
-                            strWhere.Append(String.Format(Find, FieldPassword, CLS_Encryption.Encrypt(sqlEscape(.Password))))
+                            strWhere.Append(String.Format(Find, FieldPassword, sqlEscape(Codifica_(.Password))))
                         End If
                         If .PositionId <> objVarios.PositionId Then
                             If strWhere.ToString.Trim <> String.Empty Then strWhere.Append(opAnd)

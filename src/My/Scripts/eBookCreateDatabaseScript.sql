@@ -1,5 +1,128 @@
 -- System (eBook) database: the book catalogue and the tables of the registered books.
+-- Book registry read by CLS_MAESTRA and eBOOK.DataLayer.Functions: one row per book, Cve_bloq its id,
+-- NOMBRE_ALT its header table, NOMBRE_DET its detail table.
 CREATE TABLE p_Bloques (
-    ID INT NOT NULL PRIMARY KEY
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    Cve_bloq INT NOT NULL,
+    Nombre_bloq NVARCHAR(100) NOT NULL,
+    NOMBRE_ALT NVARCHAR(128) NULL,
+    NOMBRE_DET NVARCHAR(128) NULL
 )
+GO
+-- Book configuration (CLS_Conf_Bloq). Id is the same number as ID_BLOQ.
+CREATE TABLE CONF_BLOQ (
+    ID_BLOQ INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    Id AS (ID_BLOQ),
+    Name NVARCHAR(100) NOT NULL,
+    Description NVARCHAR(255) NULL,
+    TemplateId INT NULL,
+    CreateDate DATETIME NULL,
+    CloseDate DATETIME NULL,
+    InitialFolio INT NULL,
+    ActualFolio INT NULL,
+    Status VARCHAR(10) NULL,
+    LastUser NVARCHAR(50) NULL,
+    LastModification DATETIME NULL,
+    Report1 NVARCHAR(255) NULL,
+    Report2 NVARCHAR(255) NULL,
+    Position INT NULL,
+    IsMonthlyBook VARCHAR(5) NULL,
+    OptionalProcess NVARCHAR(255) NULL,
+    OptionalParameters NVARCHAR(255) NULL,
+    MandatoryProcess NVARCHAR(255) NULL,
+    MandatoryParameters NVARCHAR(255) NULL,
+    IsVirtualBook BIT NULL,
+    IsWorkSpace BIT NULL,
+    IsInternalBook BIT NULL,
+    IsExcelBook BIT NULL,
+    PartialName1 NVARCHAR(100) NULL,
+    PartialName2 NVARCHAR(100) NULL,
+    PartialName3 NVARCHAR(100) NULL,
+    PartialName4 NVARCHAR(100) NULL,
+    PartialName5 NVARCHAR(100) NULL,
+    TaskList1 INT NULL,
+    TaskList2 INT NULL,
+    Folder NVARCHAR(255) NULL,
+    IsForModule BIT NULL,
+    ModuleName NVARCHAR(100) NULL,
+    ModuleId INT NULL,
+    IdObjetoObligatorio INT NULL,
+    HeaderTableName NVARCHAR(128) NULL,
+    DetailTableName NVARCHAR(128) NULL,
+    undidad_industrial NVARCHAR(50) NULL
+)
+GO
+CREATE TABLE CONF_MODULOS (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    NAME NVARCHAR(100) NULL
+)
+GO
+-- Accounts of a book (human, mechanical and partner codes with their validity periods).
+CREATE TABLE CONF_CUENTAS (
+    ID_BLOQ INT NULL,
+    ORDEN INT NULL,
+    humano NVARCHAR(50) NULL,
+    mecanico NVARCHAR(50) NULL,
+    socc NVARCHAR(50) NULL,
+    inicio DATE NULL,
+    final DATE NULL,
+    minicio DATE NULL,
+    mfinal DATE NULL,
+    sinicio DATE NULL,
+    sfinal DATE NULL
+)
+GO
+CREATE TABLE BLM_BAJA_INACTIVO_CUENTA (
+    humano NVARCHAR(50) NULL,
+    mecanico NVARCHAR(50) NULL,
+    socc NVARCHAR(50) NULL
+)
+GO
+CREATE TABLE CONF_BLOQ_CONCEPTOS (
+    BOOKID INT NULL
+)
+GO
+CREATE TABLE LAYOUT_BLOQ (
+    ID_BLOQ INT NULL
+)
+GO
+CREATE TABLE SYSTEM_EVENTS (
+    ACTIVE BIT NULL,
+    ENTITY_REFERENCE INT NULL
+)
+GO
+-- Id of a book by its name (CLS_Conf_Bloq.GetBookId); NULL when there is none.
+CREATE FUNCTION dbo.GetBookId (@BookName NVARCHAR(100))
+RETURNS INT
+AS
+BEGIN
+    RETURN (SELECT TOP 1 ID_BLOQ FROM CONF_BLOQ WHERE Name = @BookName ORDER BY ID_BLOQ)
+END
+GO
+-- Internal book iSpecialEvent_Sist (InternalBooks/CLS_BookSpecialEvent): catalogue rows and tables.
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('iSpecialEvent_Sist', 'Eventos especiales de los libros', 'ENABLED', 'False', 0, 0, 1, 0, 0, 'iSpecialEvent_Sist_Enc', 'iSpecialEvent_Sist_Det', GETDATE(), GETDATE())
+GO
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'iSpecialEvent_Sist'
+GO
+CREATE TABLE iSpecialEvent_Sist_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1) )
+GO
+ALTER TABLE iSpecialEvent_Sist_Enc ADD Concatenado varchar(1000) NULL
+GO
+ALTER TABLE iSpecialEvent_Sist_Enc ADD BookId numeric(9) NULL
+GO
+ALTER TABLE iSpecialEvent_Sist_Enc ADD ViewId numeric(9) NULL
+GO
+ALTER TABLE iSpecialEvent_Sist_Enc ADD EventTypeId numeric(9) NULL
+GO
+ALTER TABLE iSpecialEvent_Sist_Enc ADD xBookDelegateName nvarchar(MAX) NULL
+GO
+ALTER TABLE iSpecialEvent_Sist_Enc ADD InParameters nvarchar(MAX) NULL
+GO
+ALTER TABLE iSpecialEvent_Sist_Enc ADD OutParameters nvarchar(MAX) NULL
+GO
+CREATE TABLE iSpecialEvent_Sist_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1))
+GO
+ALTER TABLE iSpecialEvent_Sist_Det ADD Concatenado varchar(1000) NULL
 GO

@@ -5,6 +5,7 @@ Imports LORVAVEX.PROCNASA.Funciones
 Namespace eBOOK.DataLayer
 
     Public Class CLS_Conf_Bloq
+        Private Shared ReadOnly sqlEscape As Func(Of Object, String) = AddressOf SqlQuote ' bare sqlEscape in this class gives a quoted literal
 
 #Region "Properties"
 
@@ -46,13 +47,13 @@ Namespace eBOOK.DataLayer
                         script = "Insert Into CONF_BLOQ (Name, Description, TemplateId, InitialFolio, ActualFolio, Status, LastUser, Report1" & _
                                 ", Position, IsMonthlyBook, Report2, OptionalProcess, OptionalParameters, MandatoryProcess, MandatoryParameters" & _
                                 ", IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, PartialName1, PartialName2, PartialName3, PartialName4" & _
-                                ", PartialName5, TaskList1, TaskList2, Folder, IsForModule, ModuleName, IdObjetoObligatorio, HeaderTableName, DetailTableName" & _
+                                ", PartialName5, TaskList1, TaskList2, Folder, IsForModule, ModuleName, IdObjetoObligatorio, CreateDate, CloseDate, HeaderTableName, DetailTableName" & _
                                 ", LastModification) values " & _
                                 "(" & sqlEscape(.Name) & ", " & sqlEscape(.Description) & ", " & .TemplateId & ", " & .InitialFolio & ", " & .ActualFolio & "," & _
                                 IIf(.Status = 0, "'ENABLED'", "'DISABLED'") & ", " & sqlEscape(.LastUser) & ", " & sqlEscape(.Report1) & ", " & .Position & ", " & IIf(.isMonthlyBook = True, "'TRUE'", "'False'") & ", " & sqlEscape(.Report2) & _
                                 ", " & sqlEscape(.OptionalProcess) & ", " & sqlEscape(.OptionalParameters) & ", " & sqlEscape(.MandatoryProcess) & ", " & sqlEscape(.MandatoryParameters) & "," & IIf(.IsVirtualBook = True, "1", "0") & "," & IIf(.IsWorkSpace = True, 1, 0) & "," & IIf(.IsInternalBook = True, 1, 0) & "," & IIf(.IsExcelBook, 1, 0) & ", " & _
                                 sqlEscape(.PartialName1) & ", " & sqlEscape(.PartialName2) & ", " & sqlEscape(.PartialName3) & ", " & sqlEscape(.PartialName4) & ", " & sqlEscape(.PartialName5) & ", " & .TaskList1 & ", " & .TaskList2 & ", " & sqlEscape(.Folder) & ", " & IIf(.IsForModule, 1, 0) & ", " & sqlEscape(If(.ModuleName, String.Empty)) & ", " & .IdObjetoObligatorio & ", " & _
-                                "getdate(), getdate(), " & .TemplateId & ", " & headerTableName & ", " & detailTableName & ", getDate()); " & _
+                                "getdate(), getdate(), " & headerTableName & ", " & detailTableName & ", getDate()); " & _
                                 "SELECT SCOPE_IDENTITY()"
                     End With
                 Else
@@ -148,7 +149,7 @@ Namespace eBOOK.DataLayer
                 sql.AppendLine("DELETE FROM LAYOUT_BLOQ WHERE ID_BLOQ = " & BookId & ";")
                 sql.AppendLine("UPDATE SYSTEM_EVENTS SET ACTIVE = 0 WHERE ENTITY_REFERENCE = " & BookId & ";")
 
-                Dim headerTableName As String = Functions.GetHeaderTableName("ID_BLOQ = ")
+                Dim headerTableName As String = Functions.GetHeaderTableName(BookId)
                 Dim detailTableName As String = Functions.GetDetailTableName("ID_BLOQ = ")
                 sql.AppendLine(String.Format("Update {0} Set ID_BLOQ = null where ID_BLOQ = {1};", headerTableName, BookId))
 
@@ -579,9 +580,9 @@ Namespace eBOOK.DataLayer
 
                     If Book.Id <> DefaultBook.Id Then
                         If filters.Trim() = String.Empty Then
-                            filters = filters & " Id = " & Book.Id
+                            filters = filters & " B.Id = " & Book.Id
                         Else
-                            filters = filters & " and Id = " & Book.Id
+                            filters = filters & " and B.Id = " & Book.Id
                         End If
                     End If
 
@@ -595,9 +596,9 @@ Namespace eBOOK.DataLayer
 
                     If String.Compare(Book.Name, DefaultBook.Name, True) <> 0 Then
                         If filters.Trim() = String.Empty Then
-                            filters = filters & " Name = " & sqlEscape(Book.Name) & ""
+                            filters = filters & " B.Name = " & sqlEscape(Book.Name) & ""
                         Else
-                            filters = filters & " and Name = " & sqlEscape(Book.Name) & ""
+                            filters = filters & " and B.Name = " & sqlEscape(Book.Name) & ""
                         End If
                     End If
 

@@ -1,0 +1,194 @@
+Imports System.Data.SqlClient
+Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer
+Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.EntityObjects
+Imports CLS_FieldValues = LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.CLS_FieldValues
+Imports LORVAVEX.PROCNASA
+Imports Xunit
+
+''' <summary>eBOOK/DataLayer: the book catalogue (CLS_Conf_Bloq), the book tables (CLS_MAESTRA) and the book engine (Functions).</summary>
+<Collection("StandIn")>
+Public Class eBOOKTests
+
+    Private ReadOnly Fixture As StandInFixture
+
+    Public Sub New(ByVal Fixture As StandInFixture)
+        Me.Fixture = Fixture
+    End Sub
+
+    Private ReadOnly Property SystemDb As String
+        Get
+            Return [GLOBAL].CONFIG.SystemConnectionString
+        End Get
+    End Property
+
+    ''' <summary>Runs one statement on the System database with @p0, @p1... bound to the values.</summary>
+    Private Function Exec(ByVal sql As String, ByVal ParamArray values() As Object) As Object
+        Using connection As New SqlConnection(SystemDb), command As New SqlCommand(sql, connection)
+            For i As Integer = 0 To values.Length - 1
+                command.Parameters.AddWithValue("@p" & i, If(values(i), DBNull.Value))
+            Next
+            connection.Open()
+            Return command.ExecuteScalar()
+        End Using
+    End Function
+
+    ''' <summary>Registers a book in p_Bloques, as a configured system has it.</summary>
+    Private Sub Register(ByVal bookId As Integer, ByVal bookName As String, ByVal headerTable As String, ByVal detailTable As String)
+        Exec("INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET) VALUES (@p0, @p1, @p2, @p3)", bookId, bookName, headerTable, detailTable)
+    End Sub
+
+    ' J59
+    <Fact>
+    Public Sub ConfBloq_RegistersReadsUpdatesAndSearchesABook()
+        Dim confBloq As New CLS_Conf_Bloq()
+        Dim id As Integer = confBloq.Insert(New CLS_BookInfo With {.Name = "eO'Higgins", .Description = "Libro de O'Higgins", .TemplateId = 7, .HeaderTableName = "TC_PA_BLOQ_OH"})
+
+        Dim byId As CLS_BookInfo = confBloq.GetBook(id)
+        Assert.Equal("eO'Higgins", byId.Name)
+        Assert.Equal("Libro de O'Higgins", byId.Description)
+        Assert.Equal(7, byId.TemplateId)
+        Assert.Equal(CLS_BookInfo.eStatus.Enabled, byId.Status)
+        Assert.Equal("TC_PA_BLOQ_OH", byId.HeaderTableName)
+        Assert.True(Math.Abs((Now - byId.CreateDate).TotalHours) < 24)
+        Assert.Equal(id, confBloq.GetBook("EO'HIGGINS").Id)
+        Assert.Equal(id, confBloq.GetBookId("eO'Higgins"))
+        Assert.Equal(id + 1, confBloq.GetNextAvailableBookId())
+
+        byId.Description = "Cambiado"
+        byId.Position = 3
+        confBloq.Update(byId)
+        Assert.Equal("Cambiado", confBloq.GetBook(id).Description)
+
+        Dim found As List(Of CLS_BookInfo) = confBloq.FindBy(New CLS_BookInfo With {.Name = "eO'Higgins", .Position = 3})
+        Assert.Equal(id, Assert.Single(found).Id)
+    End Sub
+
+    <Fact>
+    Public Sub ConfBloq_DeleteLogic_UnlinksTheBookFromItsAccountsConceptsLayoutsEventsAndHeaderRows()
+        Dim confBloq As New CLS_Conf_Bloq()
+        Dim id As Integer = confBloq.Insert(New CLS_BookInfo With {.Name = "eDeleteLogic", .HeaderTableName = "TC_PA_BLOQ_DL"})
+        Exec("CREATE TABLE TC_PA_BLOQ_DL (ID_DOC INT, ID_BLOQ INT)")
+        Register(id, "eDeleteLogic", "TC_PA_BLOQ_DL", Nothing)
+        Exec("INSERT INTO TC_PA_BLOQ_DL (ID_DOC, ID_BLOQ) VALUES (1, @p0)", id)
+        Exec("INSERT INTO CONF_CUENTAS (ID_BLOQ, ORDEN, humano) VALUES (@p0, 4, 'DL')", id)
+        Exec("INSERT INTO CONF_BLOQ_CONCEPTOS (BOOKID) VALUES (@p0)", id)
+        Exec("INSERT INTO LAYOUT_BLOQ (ID_BLOQ) VALUES (@p0)", id)
+        Exec("INSERT INTO SYSTEM_EVENTS (ACTIVE, ENTITY_REFERENCE) VALUES (1, @p0)", id)
+
+        confBloq.DeleteLogic(id)
+
+        Assert.Equal(0, CInt(Exec("SELECT COUNT(*) FROM TC_PA_BLOQ_DL WHERE ID_BLOQ IS NOT NULL")))
+        Assert.Equal(1, CInt(Exec("SELECT COUNT(*) FROM CONF_CUENTAS WHERE humano = 'DL' AND ID_BLOQ IS NULL AND ORDEN = 0")))
+        Assert.Equal(0, CInt(Exec("SELECT COUNT(*) FROM CONF_BLOQ_CONCEPTOS WHERE BOOKID = @p0", id)))
+        Assert.Equal(0, CInt(Exec("SELECT COUNT(*) FROM LAYOUT_BLOQ WHERE ID_BLOQ = @p0", id)))
+        Assert.Equal(0, CInt(Exec("SELECT COUNT(*) FROM SYSTEM_EVENTS WHERE ENTITY_REFERENCE = @p0 AND ACTIVE = 1", id)))
+        Assert.NotNull(confBloq.GetBook(id))
+    End Sub
+
+    <Fact>
+    Public Sub ConfBloq_SimpleHelpFindBy_FiltersByTheBooksOwnIdAndName()
+        Dim confBloq As New CLS_Conf_Bloq()
+        Dim id As Integer = confBloq.Insert(New CLS_BookInfo With {.Name = "eSimpleHelp", .TemplateId = 2})
+        Exec("INSERT INTO CONF_CUENTAS (ID_BLOQ, ORDEN) VALUES (@p0, 1)", id)
+
+        Dim found As List(Of CLS_BookInfo) = confBloq.SimpleHelp_FindBy(New CLS_BookInfo With {.Id = id, .Name = "eSimpleHelp"})
+
+        Dim book As CLS_BookInfo = Assert.Single(found)
+        Assert.Equal(id, book.Id)
+        Assert.Equal(2, book.TemplateId)
+    End Sub
+
+    <Fact>
+    Public Sub ConfBloq_GetBookByName_SkipsADisabledBook_AndGetBookIdOfAnUnknownNameIsZero()
+        Dim confBloq As New CLS_Conf_Bloq()
+        Dim id As Integer = confBloq.Insert(New CLS_BookInfo With {.Name = "eDisabled", .Status = CLS_BookInfo.eStatus.Disabled})
+
+        Assert.Equal(CLS_BookInfo.eStatus.Disabled, confBloq.GetBook(id).Status)
+        Assert.Null(confBloq.GetBook("eDisabled"))
+        Assert.Equal(0, confBloq.GetBookId("eNoSuchBook"))
+    End Sub
+
+    ' J74
+    <Fact>
+    Public Sub Maestra_LooksUpABooksTablesByNameAndById()
+        Register(7401, "eLookup", "eLookup_Enc", "eLookup_Det")
+        Dim maestra As New CLS_MAESTRA()
+
+        Assert.Equal("eLookup_Enc", maestra.GetHeaderTableName("eLookup"))
+        Assert.Equal("eLookup_Enc", maestra.GetHeaderTableName(7401))
+        Assert.Equal("eLookup_Det", maestra.GetDetailTableName("eLookup"))
+        Assert.Equal("eLookup_Det", maestra.GetDetailTableName(7401))
+        Dim transaction As New DataAccess.CLS_SqlCommandWithTransaction(SystemDb)
+        Assert.Equal("eLookup_Enc", maestra.GetHeaderTableName("eLookup", transaction))
+        transaction.RollBackTransaction()
+        Assert.Null(maestra.GetHeaderTableName("eNoSuchBook"))
+    End Sub
+
+    ' J75
+    <Fact>
+    Public Sub Maestra_CreatesABooksTablesAndRenamesItsHeaderTable()
+        Dim maestra As New CLS_MAESTRA()
+        maestra.CreateTabEnc("eCreate_Enc", 7501)
+        maestra.CreateTabDet("eCreate_Det", 7501)
+        Register(7501, "eCreate", "eCreate_Enc", "eCreate_Det")
+
+        Dim header As DataTable = DataAccess.SqlHelper.ExecuteDatatable("SELECT * FROM eCreate_Enc WHERE 1 = 0", SystemDb)
+        Dim detail As DataTable = DataAccess.SqlHelper.ExecuteDatatable("SELECT * FROM eCreate_Det WHERE 1 = 0", SystemDb)
+        Assert.Equal({"CVE_ENC", "CVE_BLOQ", "NUM_DOC", "FHA_ALTA", "FHA_CAMBIO", "USUARIO", "ULTIMOUSR", "ACTUALIZADO", "NUMDOCPADRE", "BLQPADRE", "CONT_ENC", "Concatenado"},
+                     header.Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName).ToArray())
+        Assert.Equal({"idDet", "CVE_BLOQ", "CVE_ENC", "NUM_DOC", "FHA_ALTA", "FHA_CAMBIO", "ACTUALIZADO", "USUARIO", "CONT_DET", "Concatenado"},
+                     detail.Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName).ToArray())
+
+        Assert.True(maestra.ChangeBookHeaderTableName("eCreate", "eCreate_Hdr"))
+
+        Assert.Equal("eCreate_Hdr", maestra.GetHeaderTableName(7501))
+        Assert.Equal(0, CInt(Exec("SELECT COUNT(*) FROM eCreate_Hdr")))
+        Assert.True(IsDBNull(Exec("SELECT OBJECT_ID('eCreate_Enc')")))
+    End Sub
+
+    <Fact>
+    Public Sub Maestra_ChangeBookId_RekeysTheRegistryAndTheBooksRows()
+        Dim maestra As New CLS_MAESTRA()
+        maestra.CreateTabEnc("eRekey_Enc", 7502)
+        maestra.CreateTabDet("eRekey_Det", 7502)
+        Register(7502, "eRekey", "eRekey_Enc", "eRekey_Det")
+        Exec("INSERT INTO eRekey_Enc (CVE_BLOQ, NUM_DOC) VALUES (7502, 1)")
+
+        Assert.True(maestra.ChangeBookId("eRekey", 7503))
+
+        Assert.Equal("eRekey_Enc", maestra.GetHeaderTableName(7503))
+        Assert.Equal(7503, CInt(Exec("SELECT CVE_BLOQ FROM eRekey_Enc WHERE NUM_DOC = 1")))
+        Assert.Equal(0, CInt(Exec("SELECT COUNT(*) FROM p_Bloques WHERE Nombre_bloq = 'eRekey' AND Cve_bloq <> 7503")))
+    End Sub
+
+    ' The book engine (eBOOK.DataLayer.Functions)
+    <Fact>
+    Public Sub Functions_InsertinBook_FilesDetailRowsUnderTheDocument_AndUpdateinBookReplacesThem()
+        Dim header As New List(Of CLS_FieldValues) From {New CLS_FieldValues("BookId", 9001, ModEnums.FieldType.Numero)}
+        Dim details As New List(Of List(Of CLS_FieldValues)) From {
+            New List(Of CLS_FieldValues) From {New CLS_FieldValues("Concatenado", "uno")},
+            New List(Of CLS_FieldValues) From {New CLS_FieldValues("Concatenado", "dos")}}
+
+        Dim numDoc As Integer = Functions.InsertinBook("iSpecialEvent_Sist", header, details)
+
+        Dim cveEnc As Object = Exec("SELECT CVE_ENC FROM iSpecialEvent_Sist_Enc WHERE NUM_DOC = @p0 AND BookId = 9001", numDoc)
+        Assert.Equal(2, CInt(Exec("SELECT COUNT(*) FROM iSpecialEvent_Sist_Det WHERE NUM_DOC = @p0 AND CVE_ENC = @p1", numDoc, cveEnc)))
+
+        Dim replaced As New List(Of List(Of CLS_FieldValues)) From {New List(Of CLS_FieldValues) From {New CLS_FieldValues("Concatenado", "tres")}}
+        Assert.Equal(1, Functions.UpdateinBook("iSpecialEvent_Sist", New List(Of CLS_FieldValues) From {New CLS_FieldValues("BookId", 9002, ModEnums.FieldType.Numero)}, replaced, numDoc))
+        Assert.Equal("tres", Exec("SELECT Concatenado FROM iSpecialEvent_Sist_Det WHERE NUM_DOC = @p0", numDoc))
+        Assert.Equal(1, CInt(Exec("SELECT COUNT(*) FROM iSpecialEvent_Sist_Det WHERE NUM_DOC = @p0", numDoc)))
+    End Sub
+
+    <Fact>
+    Public Sub Functions_WritesBlankNumbersAndEmptyDatesAsNull_AndRefusesAnUnregisteredBook()
+        Dim numDoc As Integer = Functions.InsertinBook("iSpecialEvent_Sist", New List(Of CLS_FieldValues) From {
+            New CLS_FieldValues("BookId", "", ModEnums.FieldType.Numero),
+            New CLS_FieldValues("FHA_CAMBIO", Date.MinValue, ModEnums.FieldType.Fecha),
+            New CLS_FieldValues("ACTUALIZADO", "True", ModEnums.FieldType.SiNo)})
+
+        Assert.Equal(1, CInt(Exec("SELECT COUNT(*) FROM iSpecialEvent_Sist_Enc WHERE NUM_DOC = @p0 AND BookId IS NULL AND FHA_CAMBIO IS NULL AND ACTUALIZADO = 1", numDoc)))
+        Assert.Throws(Of Exception)(Sub() Functions.InsertinBook("eNoSuchBook", New List(Of CLS_FieldValues)))
+    End Sub
+
+End Class
