@@ -24,6 +24,7 @@ Namespace SqlServerStandIn
         VarBinary
         Image
         UniqueIdentifier
+        DateTime2
     End Enum
 
     Public Class ColumnInfo

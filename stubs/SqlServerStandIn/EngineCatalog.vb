@@ -775,6 +775,7 @@ Namespace SqlServerStandIn
                         If n.Equals(dbName, StringComparison.OrdinalIgnoreCase) Then Throw New TsqlError(3702, "Cannot drop database """ & n & """ because it is currently in use.")
                         If attached.ContainsKey(n) Then Exec("DETACH DATABASE " & attached(n)) : attached.Remove(n)
                         File.Delete(path)
+                        Threading.Interlocked.Increment(Engine.DropCount)
                     Next
                 Case "ALTER DATABASE", "ALTER INDEX", "CREATE SCHEMA", "CREATE USER", "CREATE LOGIN", "CREATE ROLE", "CREATE STATISTICS", "DROP STATISTICS", "CREATE SYNONYM", "DROP USER", "DROP LOGIN", "ALTER AUTHORIZATION", "CREATE FULLTEXT", "DROP SYNONYM"
                 Case "DROP TABLE", "DROP VIEW", "DROP PROCEDURE", "DROP FUNCTION", "DROP TRIGGER", "DROP INDEX", "DROP TYPE"

@@ -13,6 +13,8 @@ Namespace SqlServerStandIn
         Friend ReadOnly DataFolder As String
         Friend ReadOnly DefaultDateFormat As String
         Friend ReadOnly FileLock As New Object
+        ''' <summary>Counts DROP DATABASE statements, so that other sessions reopen their files.</summary>
+        Friend DropCount As Integer
 
         Public Sub New(dataFolder As String, defaultDateFormat As String)
             Me.DataFolder = Path.GetFullPath(dataFolder)
@@ -195,7 +197,8 @@ Namespace SqlServerStandIn
                 Case "money", "smallmoney" : Return TsqlType.Money
                 Case "float" : Return TsqlType.Float
                 Case "real" : Return TsqlType.Real
-                Case "datetime", "datetime2", "smalldatetime", "datetimeoffset" : Return TsqlType.DateTime
+                Case "datetime", "smalldatetime", "datetimeoffset" : Return TsqlType.DateTime
+                Case "datetime2" : Return TsqlType.DateTime2
                 Case "date" : Return TsqlType.Date
                 Case "varchar", "char" : Return TsqlType.VarChar
                 Case "text" : Return TsqlType.Text
@@ -219,6 +222,7 @@ Namespace SqlServerStandIn
                 Case TsqlType.Float : Return New TypeSpec("float")
                 Case TsqlType.Real : Return New TypeSpec("real")
                 Case TsqlType.DateTime : Return New TypeSpec("datetime")
+                Case TsqlType.DateTime2 : Return New TypeSpec("datetime2")
                 Case TsqlType.Date : Return New TypeSpec("date")
                 Case TsqlType.VarChar : Return New TypeSpec("varchar", -1)
                 Case TsqlType.Text : Return New TypeSpec("text")

@@ -260,6 +260,8 @@ Namespace SqlServerStandIn
             If t.Count < 2 Then Return
             Select Case t(1).U
                 Case "NOCOUNT" : NoCount = t(2).IsWord("ON")
+                Case "FMTONLY" : FmtOnly = t(2).IsWord("ON")
+                Case "XACT_ABORT" : XactAbort = t(2).IsWord("ON")
                 Case "DATEFORMAT"
                     Dim f = If(t(2).Kind = TK.Var, TextOf(VarValue(t(2).Text)), t(2).Text).ToLowerInvariant()
                     If Not {"mdy", "dmy", "ymd", "ydm", "myd", "dym"}.Contains(f) Then Throw New TsqlError(2741, "SET DATEFORMAT date order '" & f & "' is invalid.")
@@ -310,6 +312,7 @@ Namespace SqlServerStandIn
             End If
             Dim tr As New Translator(Me)
             Dim raw = RunQuery(tr.Query(toks), tr.Params)
+            If FmtOnly Then raw.Rows.Clear()
             If tr.AssignVars.Count > 0 Then
                 If raw.Rows.Count > 0 Then
                     Dim last = raw.Rows.Last()
@@ -334,6 +337,7 @@ Namespace SqlServerStandIn
         End Sub
 
         Private Sub DoDml(t As List(Of Token))
+            If FmtOnly Then Return
             Dim tr As New Translator(Me)
             Dim verb = t(0).U
             Dim plan = If(verb = "INSERT", tr.Insert(t), If(verb = "UPDATE", tr.Update(t), tr.Delete(t)))

@@ -47,6 +47,8 @@ Namespace SqlServerStandIn
         Private ReadOnly attached As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
         Friend DateFormat As String
         Friend NoCount As Boolean
+        Friend FmtOnly As Boolean
+        Friend XactAbort As Boolean
         Friend TranDepth As Integer
         Friend RowCount As Integer
         Friend LastIdentity As Object = DBNull.Value
@@ -94,9 +96,10 @@ Namespace SqlServerStandIn
         Public Sub UseDatabase(name As String) Implements ISqlSession.UseDatabase
             EngineFunctions.Current = Me
             If String.IsNullOrEmpty(name) Then name = "master"
+            If String.Equals(name, "master", StringComparison.OrdinalIgnoreCase) AndAlso Engine.DatabasePath(name) Is Nothing Then Engine.CreateDatabase(name)
             If Engine.DatabasePath(name) Is Nothing Then Engine.CreateDatabase(name)
             ' A login (or the pool's reset of a connection) starts from the server's defaults.
-            NoCount = False : DateFormat = Engine.DefaultDateFormat
+            NoCount = False : FmtOnly = False : XactAbort = False : DateFormat = Engine.DefaultDateFormat
             LastIdentity = DBNull.Value : RowCount = 0 : LastError = 0
             If TranDepth = 0 Then
                 Open(name)
@@ -113,12 +116,19 @@ Namespace SqlServerStandIn
             attached.Clear()
             Conn = New SqliteConnection("Data Source=" & p & ";Version=3")
             Conn.Open()
+            seenDrops = Engine.DropCount
             dbName = Path.GetFileNameWithoutExtension(p)
             Exec("PRAGMA busy_timeout = 30000; " & SideTablesSql("main") & SideTablesSql("temp"))
         End Sub
 
+        Private seenDrops As Integer
+
         Friend Sub EnsureOpen()
             If Conn Is Nothing Then UseDatabase("master")
+            If seenDrops <> Engine.DropCount AndAlso TranDepth = 0 Then
+                seenDrops = Engine.DropCount
+                Open(If(Engine.DatabasePath(dbName) Is Nothing, "master", dbName))
+            End If
         End Sub
 
         ''' <summary>The SQLite schema holding database db: main for the current one, else an ATTACHed als.</summary>
@@ -273,7 +283,7 @@ Namespace SqlServerStandIn
                 Dim decl = raw.Decl(i)
                 Dim t As TypeSpec = Nothing
                 If decl IsNot Nothing AndAlso decl.StartsWith("T_") Then t = TypeSpec.Parse(decl)
-                If t Is Nothing AndAlso String.Equals(decl, "INTEGER", StringComparison.OrdinalIgnoreCase) Then t = New TypeSpec("int")
+                If t Is Nothing AndAlso String.Equals(decl, "INTEGER", StringComparison.OrdinalIgnoreCase) Then t = If(hints IsNot Nothing AndAlso hints.ContainsKey(name), hints(name), New TypeSpec("int"))
                 If t Is Nothing AndAlso hints IsNot Nothing AndAlso hints.ContainsKey(name) Then t = hints(name)
                 Dim col = i
                 Dim values = raw.Rows.Select(Function(r) r(col))
@@ -373,6 +383,12 @@ Namespace SqlServerStandIn
 
         Friend Sub AddError(ex As TsqlError)
             LastError = ex.Number
+            If XactAbort AndAlso TranDepth > 0 Then
+                Try
+                    RollbackTransaction()
+                Catch ex2 As TsqlError
+                End Try
+            End If
             Output.Add(New ErrorResult With {.Number = ex.Number, .Severity = ex.Severity, .Message = ex.Message})
         End Sub
 

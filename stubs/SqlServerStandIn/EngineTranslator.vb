@@ -510,9 +510,10 @@ Namespace SqlServerStandIn
                     aliasName = "__c" & n
                     it = New List(Of Token)(it) From {New Token(TK.Word, "AS"), RawTok(Q(aliasName))}
                 End If
-                If aliasName IsNot Nothing Then
+                Dim hintName = If(aliasName, If(plain AndAlso body.Count = 1, NameText(body(0)), Nothing))
+                If hintName IsNot Nothing Then
                     Dim h = Hint(body)
-                    If h IsNot Nothing Then Hints(aliasName) = h
+                    If h IsNot Nothing Then Hints(hintName) = h
                 End If
                 If outItems.Count > 0 Then outItems.Add(New Token(TK.Op, ","))
                 outItems.AddRange(it)
@@ -696,7 +697,13 @@ Namespace SqlServerStandIn
             Dim r = ResolveNames(toks)
             CollectTables(r)
             ConvertLiterals(r)
-            Return Seq(r, True)
+            Dim sql = Seq(r, True)
+            For Each t In Tables
+                For Each c In If(Columns(t.Schema, t.Name), New List(Of ColDef)).Where(Function(x) x.IsIdentity AndAlso Not Hints.ContainsKey(x.Name))
+                    Hints(c.Name) = c.Type
+                Next
+            Next
+            Return sql
         End Function
 
         Private Function OutputList(toks As List(Of Token)) As String

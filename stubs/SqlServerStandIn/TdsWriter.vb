@@ -73,7 +73,7 @@ Namespace SqlServerStandIn
         Public ReadOnly Property Writable As Boolean
             Get
                 Select Case TdsType
-                    Case &H26, &H68, &H6D, &H6A, &H6C, &H6E, &H6F, &H28, &H24, &HE7, &HA7, &HA5
+                    Case &H26, &H68, &H6D, &H6A, &H6C, &H6E, &H6F, &H28, &H2A, &H24, &HE7, &HA7, &HA5
                         Return True
                 End Select
                 Return False
@@ -98,6 +98,7 @@ Namespace SqlServerStandIn
                 Case TsqlType.Money : w.TdsType = &H6E : w.MaxLen = 8
                 Case TsqlType.DateTime : w.TdsType = &H6F : w.MaxLen = 8
                 Case TsqlType.Date : w.TdsType = &H28 : w.MaxLen = 3
+                Case TsqlType.DateTime2 : w.TdsType = &H2A : w.MaxLen = 8 : w.Scale = 7
                 Case TsqlType.UniqueIdentifier : w.TdsType = &H24 : w.MaxLen = 16
                 Case TsqlType.NVarChar, TsqlType.NText
                     w.TdsType = &HE7
@@ -469,6 +470,8 @@ Namespace SqlServerStandIn
                     U8(17)
                     U8(wire.Precision)
                     U8(wire.Scale)
+                Case &H2A
+                    U8(7)
                 Case &HE7, &HA7
                     U16(If(wire.IsPlp, &HFFFF, wire.MaxLen))
                     Raw(TdsWireType.Collation)
@@ -544,6 +547,17 @@ Namespace SqlServerStandIn
                 Case &H28
                     Dim days = CInt((TdsConvert.ToDate(value).Date - Date.MinValue).TotalDays)
                     U8(3)
+                    U8(days)
+                    U8(days >> 8)
+                    U8(days >> 16)
+                Case &H2A ' datetime2(7): 100 ns units of the day in 5 bytes, then days since 0001-01-01 in 3
+                    Dim d = TdsConvert.ToDate(value)
+                    Dim ticks = d.TimeOfDay.Ticks
+                    Dim days = CInt((d.Date - Date.MinValue).TotalDays)
+                    U8(8)
+                    For i = 0 To 4
+                        U8(CInt((ticks >> (8 * i)) And &HFF))
+                    Next
                     U8(days)
                     U8(days >> 8)
                     U8(days >> 16)

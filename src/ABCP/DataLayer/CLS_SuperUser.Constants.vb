@@ -1,9 +1,9 @@
-Namespace Global.LORVAVEX.MINETRA.Services.DataUtility
+Namespace ABCP.DataLayer
     ''' <summary>
     ''' Table of the corporate super-users in the DbMinetra database: its name, column names and
-    ''' select list, which ABCP.DataLayer.CLS_SuperUser reaches through its import of this namespace.
+    ''' select list, which CLS_SuperUser reads unqualified.
     ''' </summary>
-    Public Module SuperUserData
+    Partial Public Class CLS_SuperUser
         Public Const TABLE_MinetraSuperUsers As String = "MINETRA_SUPERUSERS"
 
         Public Const SUPERUSER_Id As String = "ID"
@@ -33,5 +33,5 @@ Namespace Global.LORVAVEX.MINETRA.Services.DataUtility
 
         ''' <summary>The columns FindBy selects: every one GetEntityObject reads.</summary>
         Public Const FIELDS_SuperUsers As String = "ID, ID_JEFE, CODIGO, DIAS, EMAIL, DIA_INICIAL, DIA_FINAL, HORA_INICIAL, HORA_FINAL, INICIALES, NIVEL, LOGIN, NOMBRE, PASSWORD, ID_PUESTO, USA_CORREO, TELEFONO"
-    End Module
+    End Class
 End Namespace
