@@ -160,6 +160,10 @@ Namespace SqlServerStandIn
                     Catch ex As TsqlError When CLng(a(3)) = 1
                         Return DBNull.Value
                     End Try
+                Case "tsql_udf"
+                    Dim m = Current.FindModule(s(0), "FN")
+                    If m Is Nothing Then Throw New TsqlError(4121, "Cannot find the user-defined function 'dbo." & s(0) & "'.")
+                    Return Current.CallScalarFunction(m, a.Skip(1).ToList())
                 Case "tsql_like"
                     If nul() Then Return DBNull.Value
                     Return If(LikeRegex(s(1)).IsMatch(s(0)), 1L, 0L)
@@ -321,5 +325,6 @@ Namespace SqlServerStandIn
     <SqliteFunction(Name:="tsql_datediff", Arguments:=3, FuncType:=FunctionType.Scalar)> Public Class F40 : Inherits TFunc : End Class
     <SqliteFunction(Name:="tsql_datepart", Arguments:=2, FuncType:=FunctionType.Scalar)> Public Class F41 : Inherits TFunc : End Class
     <SqliteFunction(Name:="tsql_datename", Arguments:=2, FuncType:=FunctionType.Scalar)> Public Class F42 : Inherits TFunc : End Class
+    <SqliteFunction(Name:="tsql_udf", Arguments:=-1, FuncType:=FunctionType.Scalar)> Public Class F43 : Inherits TFunc : End Class
 
 End Namespace

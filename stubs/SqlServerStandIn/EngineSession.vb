@@ -96,7 +96,6 @@ Namespace SqlServerStandIn
         Public Sub UseDatabase(name As String) Implements ISqlSession.UseDatabase
             EngineFunctions.Current = Me
             If String.IsNullOrEmpty(name) Then name = "master"
-            If String.Equals(name, "master", StringComparison.OrdinalIgnoreCase) AndAlso Engine.DatabasePath(name) Is Nothing Then Engine.CreateDatabase(name)
             If Engine.DatabasePath(name) Is Nothing Then Engine.CreateDatabase(name)
             ' A login (or the pool's reset of a connection) starts from the server's defaults.
             NoCount = False : FmtOnly = False : XactAbort = False : DateFormat = Engine.DefaultDateFormat
@@ -127,7 +126,9 @@ Namespace SqlServerStandIn
             If Conn Is Nothing Then UseDatabase("master")
             If seenDrops <> Engine.DropCount AndAlso TranDepth = 0 Then
                 seenDrops = Engine.DropCount
-                Open(If(Engine.DatabasePath(dbName) Is Nothing, "master", dbName))
+                Dim target = If(Engine.DatabasePath(dbName) Is Nothing, "master", dbName)
+                If Engine.DatabasePath(target) Is Nothing Then Engine.CreateDatabase(target)
+                Open(target)
             End If
         End Sub
 

@@ -685,7 +685,8 @@ Namespace SqlServerStandIn
             Dim m = S.FindModule(fname, "FN", "TF", "IF")
             If m Is Nothing Then Throw New TsqlError(4121, "Cannot find either column ""dbo"" or the user-defined function or aggregate ""dbo." & fname & """, or the name is ambiguous.")
             Dim vals = ArgValues(args)
-            If vals Is Nothing Then Throw New TsqlError(50000, "The stand-in runs user-defined function '" & fname & "' only with constant or variable arguments.")
+            If vals Is Nothing AndAlso m.Type = "FN" Then Return "tsql_udf('" & m.Name.Replace("'", "''") & "'" & String.Concat(args.Select(Function(a) ", " & Seq(a))) & ")"
+            If vals Is Nothing Then Throw New TsqlError(50000, "The stand-in runs table-valued function '" & fname & "' only with constant or variable arguments.")
             If m.Type = "FN" Then Return AddParam(S.CallScalarFunction(m, vals))
             Return Q(S.MaterializeTableFunction(m, vals))
         End Function
