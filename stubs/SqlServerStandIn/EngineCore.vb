@@ -183,7 +183,7 @@ Namespace SqlServerStandIn
 
         ''' <summary>Column declaration in SQLite: T_ prefix keeps Mono.Data.Sqlite from converting values.</summary>
         Public Function SqliteDecl() As String
-            Return "T_" & Text().Replace("(max)", "(-1)") & If(IsString OrElse Name = "uniqueidentifier", " COLLATE NOCASE", "")
+            Return "T_" & Text().Replace("(max)", "(-1)") & If(IsString OrElse Name = "uniqueidentifier", " COLLATE TSQL", "")
         End Function
 
         Public Function WireType() As TsqlType
@@ -525,7 +525,9 @@ Namespace SqlServerStandIn
                     Case TsqlType.UniqueIdentifier : Return Guid.Parse(TextOf(v))
                     Case TsqlType.VarBinary, TsqlType.Image : Return If(TypeOf v Is Byte(), v, ConvertTo(v, t, -1, "mdy"))
                     Case Else
-                        Return TextOf(v)
+                        Dim s = TextOf(v)
+                        If (t.Name = "char" OrElse t.Name = "nchar") AndAlso t.Length > s.Length Then s = s.PadRight(t.Length)
+                        Return s
                 End Select
             Catch ex As Exception When Not TypeOf ex Is TsqlError
                 Throw New TsqlError(245, "Conversion failed when converting the value '" & TextOf(v) & "' to data type " & t.Name & ".")

@@ -20,7 +20,7 @@ Namespace SqlServerStandIn
             SyncLock GetType(EngineFunctions)
                 If registered Then Return
                 For Each t In GetType(EngineFunctions).Assembly.GetTypes()
-                    If t.IsSubclassOf(GetType(TFunc)) AndAlso Not t.IsAbstract Then SqliteFunction.RegisterFunction(t)
+                    If t.IsSubclassOf(GetType(SqliteFunction)) AndAlso Not t.IsAbstract AndAlso t.GetCustomAttributes(GetType(SqliteFunctionAttribute), False).Length > 0 Then SqliteFunction.RegisterFunction(t)
                 Next
                 registered = True
             End SyncLock
@@ -95,12 +95,18 @@ Namespace SqlServerStandIn
             End Select
         End Function
 
-        Private Function LikeRegex(pattern As String) As Regex
+        Private ReadOnly LikeCache As New Dictionary(Of String, Regex)
+
+        ''' <summary>A LIKE pattern (%, _, [set], [^set], ESCAPE) as a case-insensitive regular expression.</summary>
+        Private Function LikeRegex(pattern As String, Optional escape As String = Nothing) As Regex
             Dim sb As New StringBuilder("^")
             Dim i = 0
             While i < pattern.Length
                 Dim c = pattern(i)
-                If c = "%"c Then
+                If escape IsNot Nothing AndAlso escape.Length = 1 AndAlso c = escape(0) AndAlso i + 1 < pattern.Length Then
+                    i += 1
+                    sb.Append(Regex.Escape(pattern(i).ToString()))
+                ElseIf c = "%"c Then
                     sb.Append(".*")
                 ElseIf c = "_"c Then
                     sb.Append(".")
@@ -164,9 +170,18 @@ Namespace SqlServerStandIn
                     Dim m = Current.FindModule(s(0), "FN")
                     If m Is Nothing Then Throw New TsqlError(4121, "Cannot find the user-defined function 'dbo." & s(0) & "'.")
                     Return Current.CallScalarFunction(m, a.Skip(1).ToList())
-                Case "tsql_like"
+                Case "like"
                     If nul() Then Return DBNull.Value
-                    Return If(LikeRegex(s(1)).IsMatch(s(0)), 1L, 0L)
+                    Dim key = s(0) & If(a.Length > 2, ChrW(0) & s(2), "")
+                    Dim rx As Regex = Nothing
+                    SyncLock LikeCache
+                        If Not LikeCache.TryGetValue(key, rx) Then
+                            If LikeCache.Count > 1000 Then LikeCache.Clear()
+                            rx = LikeRegex(s(0), If(a.Length > 2, s(2), Nothing))
+                            LikeCache(key) = rx
+                        End If
+                    End SyncLock
+                    Return If(rx.IsMatch(s(1)), 1L, 0L)
             End Select
             If nul() AndAlso name <> "tsql_concat" AndAlso name <> "tsql_concat_ws" AndAlso name <> "tsql_pi" AndAlso name <> "tsql_rand" Then Return DBNull.Value
             Select Case name
@@ -288,7 +303,16 @@ Namespace SqlServerStandIn
     <SqliteFunction(Name:="tsql_getutcdate", Arguments:=0, FuncType:=FunctionType.Scalar)> Public Class F03 : Inherits TFunc : End Class
     <SqliteFunction(Name:="tsql_newid", Arguments:=0, FuncType:=FunctionType.Scalar)> Public Class F04 : Inherits TFunc : End Class
     <SqliteFunction(Name:="tsql_convert", Arguments:=4, FuncType:=FunctionType.Scalar)> Public Class F05 : Inherits TFunc : End Class
-    <SqliteFunction(Name:="tsql_like", Arguments:=2, FuncType:=FunctionType.Scalar)> Public Class F06 : Inherits TFunc : End Class
+    <SqliteFunction(Name:="like", Arguments:=2, FuncType:=FunctionType.Scalar)> Public Class F06 : Inherits TFunc : End Class
+    <SqliteFunction(Name:="like", Arguments:=3, FuncType:=FunctionType.Scalar)> Public Class F06b : Inherits TFunc : End Class
+
+    ''' <summary>The default collation: case-insensitive and blind to trailing spaces, as SQL_Latin1_General_CP1_CI_AS.</summary>
+    <SqliteFunction(Name:="TSQL", FuncType:=FunctionType.Collation)> Public Class TsqlCollation
+        Inherits SqliteFunction
+        Public Overrides Function Compare(param1 As String, param2 As String) As Integer
+            Return String.Compare(If(param1, "").TrimEnd(" "c), If(param2, "").TrimEnd(" "c), Globalization.CultureInfo.InvariantCulture, Globalization.CompareOptions.IgnoreCase)
+        End Function
+    End Class
     <SqliteFunction(Name:="tsql_len", Arguments:=1, FuncType:=FunctionType.Scalar)> Public Class F07 : Inherits TFunc : End Class
     <SqliteFunction(Name:="tsql_datalength", Arguments:=1, FuncType:=FunctionType.Scalar)> Public Class F08 : Inherits TFunc : End Class
     <SqliteFunction(Name:="tsql_left", Arguments:=2, FuncType:=FunctionType.Scalar)> Public Class F09 : Inherits TFunc : End Class

@@ -249,7 +249,6 @@ Namespace SqlServerStandIn
                     Select Case op
                         Case "+=" : v = Dispatch("tsql_add", {cur, v})
                         Case Else
-                            Dim tr As New Translator(Me)
                             v = Scalar("SELECT @a " & op(0) & " @b", New Dictionary(Of String, Object) From {{"@a", cur}, {"@b", v}})
                     End Select
                 End If

@@ -306,6 +306,7 @@ Namespace SqlServerStandIn
         Private Function ScanEnd(i As Integer, first As String) As Integer
             Dim depth = 0, caseDepth = 0
             Dim seenSet = False, seenBody = False, seenOn = False
+            Dim alterDb = first = "ALTER" AndAlso i < toks.Count AndAlso toks(i).IsWord("DATABASE")
             While i < toks.Count
                 Dim t = toks(i)
                 If t.IsOp("(") Then
@@ -345,7 +346,9 @@ Namespace SqlServerStandIn
                             cont = True
                         ElseIf (first = "GRANT" OrElse first = "REVOKE" OrElse first = "DENY") AndAlso Not seenOn Then
                             cont = True
-                        ElseIf first = "SET" AndAlso u = "SET" AndAlso prev IsNot Nothing AndAlso prev.IsWord("SET") Then
+                        ElseIf u = "IF" AndAlso prev IsNot Nothing AndAlso prev.IsWord("TABLE", "VIEW", "PROC", "PROCEDURE", "FUNCTION", "TRIGGER", "INDEX", "DATABASE", "COLUMN", "CONSTRAINT", "TYPE", "SCHEMA") Then
+                            cont = True
+                        ElseIf alterDb AndAlso (u = "SET" OrElse (u = "ROLLBACK" AndAlso prev IsNot Nothing AndAlso prev.IsWord("WITH"))) Then
                             cont = True
                         End If
                         If Not cont Then Return i

@@ -257,6 +257,10 @@ Namespace SqlServerStandIn
                 If c.Contains(".") Then Return New TsqlError(4104, "The multi-part identifier """ & c & """ could not be bound.")
                 Return New TsqlError(207, "Invalid column name '" & c & "'.")
             End If
+            m = Regex.Match(msg, "^table \S+ has no column named (.+)$")
+            If m.Success Then Return New TsqlError(207, "Invalid column name '" & m.Groups(1).Value & "'.")
+            m = Regex.Match(msg, "^(\d+) values for (\d+) columns")
+            If m.Success Then Return New TsqlError(If(CInt(m.Groups(1).Value) < CInt(m.Groups(2).Value), 213, 110), "Column name or number of supplied values does not match table definition.")
             m = Regex.Match(msg, "^(?:UNIQUE|PRIMARY KEY) constraint failed: (\w+)\.")
             If m.Success Then Return New TsqlError(2627, "Violation of PRIMARY KEY constraint 'PK_" & m.Groups(1).Value & "'. Cannot insert duplicate key in object 'dbo." & m.Groups(1).Value & "'.", 14)
             m = Regex.Match(msg, "^NOT NULL constraint failed: (\w+)\.(\w+)")

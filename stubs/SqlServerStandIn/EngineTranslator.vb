@@ -250,21 +250,51 @@ Namespace SqlServerStandIn
             Return t
         End Function
 
+        ''' <summary>The type of the operand ending (or, when forward, starting) at k: a column, or CONVERT/CAST/GETDATE/DATEADD(...).</summary>
+        Private Function OperandType(toks As List(Of Token), k As Integer, forward As Boolean) As TypeSpec
+            If k < 0 OrElse k >= toks.Count Then Return Nothing
+            If IsCol(toks, k) Then Return ColumnType(toks(k))
+            Dim fn = k, open = -1, close = -1
+            If forward AndAlso toks(k).Kind = TK.Word AndAlso k + 1 < toks.Count AndAlso toks(k + 1).IsOp("(") Then
+                open = k + 1 : close = Match(toks, open)
+            ElseIf Not forward AndAlso toks(k).IsOp(")") Then
+                close = k
+                Dim d = 0
+                For j = k To 0 Step -1
+                    If toks(j).IsOp(")") Then d += 1
+                    If toks(j).IsOp("(") Then d -= 1
+                    If d = 0 Then open = j : Exit For
+                Next
+                fn = open - 1
+            End If
+            If open < 1 OrElse fn < 0 OrElse toks(fn).Kind <> TK.Word Then Return Nothing
+            Select Case toks(fn).U
+                Case "GETDATE", "SYSDATETIME", "DATEADD", "GETUTCDATE" : Return New TypeSpec("datetime")
+                Case "CONVERT", "TRY_CONVERT"
+                    Dim comma = toks.FindIndex(open, Function(t) t.IsOp(","))
+                    If comma > open AndAlso comma < close Then Return TypeSpec.Parse(TokText(toks.GetRange(open + 1, comma - open - 1)))
+                Case "CAST", "TRY_CAST"
+                    Dim asAt = toks.FindLastIndex(close, close - open, Function(t) t.IsWord("AS"))
+                    If asAt > open Then Return TypeSpec.Parse(TokText(toks.GetRange(asAt + 1, close - asAt - 1)))
+            End Select
+            Return Nothing
+        End Function
+
         Public Sub ConvertLiterals(toks As List(Of Token))
             For k = 0 To toks.Count - 1
                 Dim t = toks(k)
                 If t.Kind <> TK.Str AndAlso t.Kind <> TK.Var Then Continue For
-                Dim p = -1
-                If k >= 2 AndAlso IsCmp(toks(k - 1)) AndAlso IsCol(toks, k - 2) Then
-                    p = k - 2
-                ElseIf k + 2 < toks.Count AndAlso IsCmp(toks(k + 1)) AndAlso IsCol(toks, k + 2) AndAlso Not (k + 3 < toks.Count AndAlso toks(k + 3).IsOp(".")) Then
-                    p = k + 2
+                Dim type As TypeSpec = Nothing
+                If k >= 2 AndAlso IsCmp(toks(k - 1)) Then
+                    type = OperandType(toks, k - 2, False)
+                ElseIf k + 2 < toks.Count AndAlso IsCmp(toks(k + 1)) AndAlso Not (k + 3 < toks.Count AndAlso toks(k + 3).IsOp(".")) Then
+                    type = OperandType(toks, k + 2, True)
                 ElseIf k >= 2 AndAlso toks(k - 1).IsWord("BETWEEN") Then
-                    p = If(toks(k - 2).IsWord("NOT"), k - 3, k - 2)
+                    type = OperandType(toks, If(toks(k - 2).IsWord("NOT"), k - 3, k - 2), False)
                 ElseIf k >= 4 AndAlso toks(k - 1).IsWord("AND") AndAlso toks(k - 3).IsWord("BETWEEN") Then
-                    p = If(toks(k - 4).IsWord("NOT"), k - 5, k - 4)
+                    type = OperandType(toks, If(toks(k - 4).IsWord("NOT"), k - 5, k - 4), False)
                 End If
-                If p >= 0 AndAlso IsCol(toks, p) Then toks(k) = ConvertFor(t, ColumnType(toks(p)))
+                If type IsNot Nothing Then toks(k) = ConvertFor(t, type)
             Next
         End Sub
 
@@ -400,16 +430,9 @@ Namespace SqlServerStandIn
                 End If
                 If t.IsWord("OPTION") AndAlso k2 + 1 < L.Count AndAlso L(k2 + 1).Kind = TK.Raw Then L.RemoveRange(k2, 2) : Continue While
                 If t.IsWord("COLLATE") AndAlso k2 + 1 < L.Count Then
-                    L(k2 + 1) = RawTok(If(L(k2 + 1).Text.IndexOf("_CS", StringComparison.OrdinalIgnoreCase) >= 0 OrElse L(k2 + 1).Text.IndexOf("BIN", StringComparison.OrdinalIgnoreCase) >= 0, "BINARY", "NOCASE"))
+                    L(k2 + 1) = RawTok(If(L(k2 + 1).Text.IndexOf("_CS", StringComparison.OrdinalIgnoreCase) >= 0 OrElse L(k2 + 1).Text.IndexOf("BIN", StringComparison.OrdinalIgnoreCase) >= 0, "BINARY", "TSQL"))
                 End If
                 If t.Kind = TK.Str AndAlso k2 > 0 AndAlso L(k2 - 1).IsWord("AS") Then L(k2) = RawTok(Q(t.Text))
-                If t.IsWord("LIKE") AndAlso k2 + 1 < L.Count AndAlso L(k2 + 1).Kind = TK.Str AndAlso L(k2 + 1).Text.Contains("[") AndAlso k2 > 0 Then
-                    Dim ls = LeftStart(L, k2 - 1)
-                    Dim sql = "tsql_like(" & Emit(L.GetRange(ls, k2 - ls)) & ", " & TokSql(L(k2 + 1)) & ")"
-                    L.RemoveRange(ls, k2 + 2 - ls)
-                    L.Insert(ls, RawTok(sql))
-                    k2 = ls
-                End If
                 k2 += 1
             End While
             Do
@@ -557,6 +580,7 @@ Namespace SqlServerStandIn
                         Case "COUNT", "LEN", "CHARINDEX", "DATEDIFF", "DATEPART", "YEAR", "MONTH", "DAY", "OBJECT_ID", "DB_ID", "COL_LENGTH", "PATINDEX", "UNICODE", "ASCII", "ISDATE", "ISNUMERIC", "DATALENGTH"
                             Return New TypeSpec("int")
                         Case "COUNT_BIG" : Return New TypeSpec("bigint")
+                        Case "DB_NAME", "OBJECT_NAME", "SUSER_SNAME", "SUSER_NAME", "USER_NAME", "HOST_NAME", "APP_NAME", "SCHEMA_NAME" : Return New TypeSpec("nvarchar", 128)
                         Case "SCOPE_IDENTITY", "IDENT_CURRENT" : Return New TypeSpec("numeric", , 38, 0)
                         Case "NEWID" : Return New TypeSpec("uniqueidentifier")
                         Case "ISNULL", "COALESCE", "MAX", "MIN", "SUM", "AVG", "ABS", "ROUND", "IFNULL"
@@ -653,8 +677,14 @@ Namespace SqlServerStandIn
             Return tok
         End Function
 
+        ''' <summary>No column references: literals, variables, operators, function calls, keywords, type names.</summary>
         Private Shared Function IsConstant(arg As List(Of Token)) As Boolean
-            Return arg.All(Function(t) t.Kind = TK.Str OrElse t.Kind = TK.Num OrElse t.Kind = TK.Var OrElse t.Kind = TK.Op OrElse (t.Kind = TK.Word AndAlso t.IsWord("NULL")))
+            For i = 0 To arg.Count - 1
+                Dim t = arg(i)
+                If t.Kind = TK.Name OrElse t.Kind = TK.QIdent Then Return False
+                If t.Kind = TK.Word AndAlso Not Token.Keywords.Contains(t.Text) AndAlso Not (i + 1 < arg.Count AndAlso arg(i + 1).IsOp("(")) AndAlso TypeSpec.Parse(t.Text) Is Nothing Then Return False
+            Next
+            Return True
         End Function
 
         Private Function ArgValues(args As List(Of List(Of Token))) As List(Of Object)
@@ -774,11 +804,12 @@ Namespace SqlServerStandIn
                     If rest(k).IsOp("(") Then
                         Dim j = Match(rest, k)
                         Dim vals = SplitTop(rest.GetRange(k + 1, j - k - 1))
-                        If vals.Count <> cols.Count Then Throw New TsqlError(110, "There are fewer columns in the INSERT statement than values specified in the VALUES clause. The number of values in the VALUES clause must match the number of columns specified in the INSERT statement.")
+                        If vals.Count <> cols.Count Then Throw New TsqlError(If(vals.Count < cols.Count, 109, 110), "There are " & If(vals.Count < cols.Count, "more", "fewer") & " columns in the INSERT statement than values specified in the VALUES clause. The number of values in the VALUES clause must match the number of columns specified in the INSERT statement.", 15)
                         Dim pos = k + 1
                         For c = 0 To vals.Count - 1
                             If vals(c).Count = 1 Then
-                                Dim ct = tcols.FirstOrDefault(Function(x) x.Name.Equals(cols(c), StringComparison.OrdinalIgnoreCase))
+                                Dim cn = cols(c)
+                                Dim ct = tcols.FirstOrDefault(Function(x) x.Name.Equals(cn, StringComparison.OrdinalIgnoreCase))
                                 If ct IsNot Nothing Then rest(pos) = ConvertFor(rest(pos), ct.Type)
                             End If
                             pos += vals(c).Count + 1
@@ -795,12 +826,15 @@ Namespace SqlServerStandIn
             Return plan
         End Function
 
-        Private Sub SkipTop(toks As List(Of Token), i As Integer)
-            If i < toks.Count AndAlso toks(i).IsWord("TOP") Then
-                toks.RemoveRange(i, If(i + 1 < toks.Count AndAlso toks(i + 1).IsOp("("), Match(toks, i + 1) + 1 - i, 2))
-                If i < toks.Count AndAlso toks(i).IsWord("PERCENT") Then toks.RemoveAt(i)
-            End If
-        End Sub
+        ''' <summary>Removes UPDATE/DELETE TOP (n); returns " LIMIT n" or an empty string.</summary>
+        Private Function SkipTop(toks As List(Of Token), i As Integer) As String
+            If i >= toks.Count OrElse Not toks(i).IsWord("TOP") Then Return ""
+            Dim e = If(i + 1 < toks.Count AndAlso toks(i + 1).IsOp("("), Match(toks, i + 1) + 1, i + 2)
+            Dim n = " LIMIT " & Seq(toks.GetRange(i + 1, e - i - 1))
+            toks.RemoveRange(i, e - i)
+            If i < toks.Count AndAlso toks(i).IsWord("PERCENT") Then toks.RemoveAt(i)
+            Return n
+        End Function
 
         ''' <summary>Removes the target table from a T-SQL FROM list; its join condition is returned for WHERE.</summary>
         Private Function CutTarget(from As List(Of Token), target As String, ByRef table As Token, ByRef als As String) As List(Of Token)
@@ -859,7 +893,7 @@ Namespace SqlServerStandIn
 
         Public Function Update(toks0 As List(Of Token)) As DmlPlan
             Dim toks = ResolveNames(toks0)
-            SkipTop(toks, 1)
+            Dim limit = SkipTop(toks, 1)
             Dim plan As New DmlPlan
             Dim target = toks(1)
             Dim setAt = FindTop(toks, 2, "SET")
@@ -905,14 +939,16 @@ Namespace SqlServerStandIn
             End If
             plan.Schema = If(tableTok.Kind = TK.Name, tableTok.Schema, Nothing)
             plan.Table = NameOf2(tableTok)
+            Dim whereSql = If(where.Count > 0, " WHERE " & Seq(where), "")
+            If limit <> "" AndAlso fromSql = "" Then whereSql = " WHERE rowid IN (SELECT rowid FROM " & TokSql(tableTok) & whereSql & limit & ")"
             plan.Sql = "UPDATE " & TokSql(tableTok) & If(als Is Nothing, "", " AS " & Q(als)) & " SET " & String.Join(", ", sets) & fromSql &
-                If(where.Count > 0, " WHERE " & Seq(where), "") & If(returning Is Nothing, "", " RETURNING " & returning)
+                whereSql & If(returning Is Nothing, "", " RETURNING " & returning)
             Return plan
         End Function
 
         Public Function Delete(toks0 As List(Of Token)) As DmlPlan
             Dim toks = ResolveNames(toks0)
-            SkipTop(toks, 1)
+            Dim limit = SkipTop(toks, 1)
             Dim plan As New DmlPlan
             Dim i = 1
             If i < toks.Count AndAlso toks(i).IsWord("FROM") Then i += 1
@@ -934,10 +970,10 @@ Namespace SqlServerStandIn
                 Dim fromOnly = If(whereAt >= 0, from.GetRange(0, whereAt), from)
                 Dim als As String = Nothing
                 CutTarget(New List(Of Token)(fromOnly), qual, tableTok, als)
-                plan.Sql = "DELETE FROM " & TokSql(tableTok) & " WHERE rowid IN (SELECT " & Q(qual) & ".rowid FROM " & Seq(from) & ")"
+                plan.Sql = "DELETE FROM " & TokSql(tableTok) & " WHERE rowid IN (SELECT " & Q(qual) & ".rowid FROM " & Seq(from) & limit & ")"
             Else
                 Dim rest = toks.GetRange(i + 1, toks.Count - i - 1)
-                plan.Sql = "DELETE FROM " & TokSql(tableTok) & " " & Seq(rest)
+                plan.Sql = "DELETE FROM " & TokSql(tableTok) & If(limit = "", " " & Seq(rest), " WHERE rowid IN (SELECT rowid FROM " & TokSql(tableTok) & " " & Seq(rest) & limit & ")")
             End If
             If returning IsNot Nothing Then plan.Sql &= " RETURNING " & returning
             plan.Schema = If(tableTok.Kind = TK.Name, tableTok.Schema, Nothing)

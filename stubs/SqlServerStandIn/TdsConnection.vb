@@ -184,12 +184,8 @@ Namespace SqlServerStandIn
             Return If(String.IsNullOrEmpty(name), _loginDatabase, name)
         End Function
 
-        ''' <summary>sp_reset_connection as the pool asks for it: roll back, SET options back to their defaults, back to the login's database.</summary>
+        ''' <summary>sp_reset_connection as the pool asks for it: roll back, then a clean session (SET options, temp tables) in the login's database.</summary>
         Private Sub ResetSession(keepTransaction As Boolean)
-            Try
-                _session.ExecuteBatch("SET NOCOUNT OFF", Nothing)
-            Catch ex As Exception
-            End Try
             If Not keepTransaction AndAlso _session.InTransaction Then
                 Try
                     _session.RollbackTransaction()
@@ -197,7 +193,7 @@ Namespace SqlServerStandIn
                 End Try
             End If
             If Not _session.InTransaction Then _transactionId = 0
-            If Not String.Equals(_session.CurrentDatabase, _loginDatabase, StringComparison.OrdinalIgnoreCase) Then
+            If Not keepTransaction OrElse Not String.Equals(_session.CurrentDatabase, _loginDatabase, StringComparison.OrdinalIgnoreCase) Then
                 Try
                     _session.UseDatabase(_loginDatabase)
                 Catch ex As Exception
