@@ -260,6 +260,7 @@ Namespace SqlServerStandIn
             Select Case t(1).U
                 Case "NOCOUNT" : NoCount = t(2).IsWord("ON")
                 Case "FMTONLY" : FmtOnly = t(2).IsWord("ON")
+                Case "NO_BROWSETABLE" : NoBrowseTable = t(2).IsWord("ON")
                 Case "XACT_ABORT" : XactAbort = t(2).IsWord("ON")
                 Case "DATEFORMAT"
                     Dim f = If(t(2).Kind = TK.Var, TextOf(VarValue(t(2).Text)), t(2).Text).ToLowerInvariant()
@@ -323,6 +324,7 @@ Namespace SqlServerStandIn
                 Return
             End If
             Dim rs = BuildResult(raw, tr.Hints)
+            If NoBrowseTable Then BrowseInfo(rs, tr, toks)
             RowCount = rs.Rows.Count
             If intoTok IsNot Nothing Then
                 Atomic(Function()
@@ -333,6 +335,27 @@ Namespace SqlServerStandIn
             Else
                 Output.Add(rs)
             End If
+        End Sub
+
+        ''' <summary>
+        ''' SET NO_BROWSETABLE ON (CommandBehavior.KeyInfo): the columns a query reads plainly from a single
+        ''' table get that table, their name in it, the key flag (the key the table is stored with: its
+        ''' identity column when it has one, else its primary key), identity and nullability.
+        ''' </summary>
+        Private Sub BrowseInfo(rs As ResultSet, tr As Translator, toks As List(Of Token))
+            Dim f = Translator.FindTop(toks, 1, "FROM")
+            If tr.Tables.Count <> 1 OrElse f < 0 OrElse f + 1 >= toks.Count OrElse Translator.FindTop(toks, f, "UNION", "EXCEPT", "INTERSECT") > 0 Then Return
+            Dim t = tr.Tables(0), n = toks(f + 1)
+            If Not If(n.Kind = TK.Name, n.Parts.Last(), n.Text).Equals(t.Name, StringComparison.OrdinalIgnoreCase) Then Return
+            Dim cols = tr.Columns(t.Schema, t.Name)
+            For Each rc In rs.Columns
+                Dim baseName As String = Nothing
+                If Not tr.BaseNames.TryGetValue(rc.Name, baseName) Then baseName = rc.Name
+                Dim c = cols.FirstOrDefault(Function(x) x.Name.Equals(baseName, StringComparison.OrdinalIgnoreCase))
+                If c Is Nothing Then Continue For
+                rc.BaseTable = t.Name : rc.IsKey = c.Pk : rc.IsIdentity = c.IsIdentity : rc.Nullable = Not (c.NotNull OrElse c.Pk)
+                If c.Name <> rc.Name Then rc.BaseColumn = c.Name
+            Next
         End Sub
 
         Private Sub DoDml(t As List(Of Token))

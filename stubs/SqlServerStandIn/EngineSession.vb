@@ -48,6 +48,7 @@ Namespace SqlServerStandIn
         Friend DateFormat As String
         Friend NoCount As Boolean
         Friend FmtOnly As Boolean
+        Friend NoBrowseTable As Boolean
         Friend XactAbort As Boolean
         Friend TranDepth As Integer
         Friend RowCount As Integer
@@ -98,7 +99,7 @@ Namespace SqlServerStandIn
             If String.IsNullOrEmpty(name) Then name = "master"
             If Engine.DatabasePath(name) Is Nothing Then Engine.CreateDatabase(name)
             ' A login (or the pool's reset of a connection) starts from the server's defaults.
-            NoCount = False : FmtOnly = False : XactAbort = False : DateFormat = Engine.DefaultDateFormat
+            NoCount = False : FmtOnly = False : NoBrowseTable = False : XactAbort = False : DateFormat = Engine.DefaultDateFormat
             LastIdentity = DBNull.Value : RowCount = 0 : LastError = 0
             If TranDepth = 0 Then
                 Open(name)

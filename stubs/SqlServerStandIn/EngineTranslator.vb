@@ -30,6 +30,8 @@ Namespace SqlServerStandIn
         Public ReadOnly Params As New Dictionary(Of String, Object)
         Public ReadOnly Hints As New Dictionary(Of String, TypeSpec)(StringComparer.OrdinalIgnoreCase)
         Public ReadOnly AssignVars As New List(Of String)
+        ''' <summary>Top-level select items by result name: the column they name, or Nothing for an expression.</summary>
+        Public ReadOnly BaseNames As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
         Public Tables As New List(Of TableRef)
         Private ReadOnly colCache As New Dictionary(Of String, List(Of ColDef))(StringComparer.OrdinalIgnoreCase)
         Private paramSeq As Integer
@@ -535,6 +537,7 @@ Namespace SqlServerStandIn
                 End If
                 Dim hintName = If(aliasName, If(plain AndAlso body.Count = 1, NameText(body(0)), Nothing))
                 If hintName IsNot Nothing Then
+                    BaseNames(hintName) = If(plain AndAlso body.Count = 1, NameText(body(0)), Nothing)
                     Dim h = Hint(body)
                     If h IsNot Nothing Then Hints(hintName) = h
                 End If
