@@ -529,7 +529,13 @@ Namespace SqlServerStandIn
             If c.Computed IsNot Nothing Then Return Q(c.Name) & If(c.Type Is Nothing, "", " " & c.Type.SqliteDecl()) & " GENERATED ALWAYS AS (" & c.Computed & ") VIRTUAL"
             If c.IsIdentity Then Return Q(c.Name) & " INTEGER PRIMARY KEY AUTOINCREMENT"
             Return Q(c.Name) & " " & c.Type.SqliteDecl() & If(c.NotNull, " NOT NULL", "") & If(c.DefaultSql IsNot Nothing, " DEFAULT " & If(Regex.IsMatch(c.DefaultSql, "^('(?:[^']|'')*'|-?[\d.]+|NULL|\(.*\))$", RegexOptions.Singleline), c.DefaultSql, "(" & c.DefaultSql & ")"), "") &
-                If(c.Pk AndAlso inlinePk, " PRIMARY KEY", If(c.Pk, " UNIQUE", "")) & extra
+                If(c.Pk AndAlso inlinePk, " PRIMARY KEY", If(c.Pk, " UNIQUE", "")) & extra & FitsCheck(c)
+        End Function
+
+        ''' <summary>A CHECK raising SQL Server's conversion (245) and truncation (8152) errors, which SQLite's type affinity lets through.</summary>
+        Private Shared Function FitsCheck(c As ColDef) As String
+            If Not (c.Type.IsString AndAlso c.Type.Length > 0 OrElse c.Type.Name.EndsWith("int")) Then Return ""
+            Return " CHECK (tsql_fits(" & Q(c.Name) & ", '" & c.Type.Text() & "'))"
         End Function
 
         ''' <summary>CREATE TABLE from the T-SQL element list inside its parentheses.</summary>

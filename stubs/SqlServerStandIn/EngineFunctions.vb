@@ -150,6 +150,17 @@ Namespace SqlServerStandIn
             Return r
         End Function
 
+        ''' <summary>SQL Server's error for a value that a column of type t can't hold: text in an integer column, text too long.</summary>
+        Private Function FitsError(v As Object, t As TypeSpec) As TsqlError
+            If NullOrDb(v) OrElse TypeOf v Is Byte() Then Return Nothing
+            If t.IsString Then
+                If TextOf(v).TrimEnd(" "c).Length > t.Length Then Return New TsqlError(8152, "String or binary data would be truncated.")
+            ElseIf TypeOf v Is String AndAlso CStr(v).Trim() <> "" Then
+                Return New TsqlError(245, "Conversion failed when converting the varchar value '" & CStr(v) & "' to data type " & t.Name & ".")
+            End If
+            Return Nothing
+        End Function
+
         ''' <summary>Runs the function called name on SQLite's arguments (Long, Double, String, Byte(), DBNull).</summary>
         Friend Function Dispatch(name As String, a As Object()) As Object
             Dim s = Function(k As Integer) TextOf(a(k))
@@ -170,6 +181,12 @@ Namespace SqlServerStandIn
                     Dim m = Current.FindModule(s(0), "FN")
                     If m Is Nothing Then Throw New TsqlError(4121, "Cannot find the user-defined function 'dbo." & s(0) & "'.")
                     Return Current.CallScalarFunction(m, a.Skip(1).ToList())
+                Case "tsql_fits"
+                    Dim e = FitsError(a(0), TypeSpec.Parse(s(1)))
+                    If e Is Nothing Then Return 1L
+                    If PendingError Is Nothing Then PendingError = e
+                    Return 0L
+                Case "tsql_many_rows" : Throw New TsqlError(512, "Subquery returned more than 1 value. This is not permitted when the subquery follows =, !=, <, <= , >, >= or when the subquery is used as an expression.")
                 Case "like"
                     If nul() Then Return DBNull.Value
                     Dim key = s(0) & If(a.Length > 2, ChrW(0) & s(2), "")
@@ -185,6 +202,9 @@ Namespace SqlServerStandIn
             End Select
             If nul() AndAlso name <> "tsql_concat" AndAlso name <> "tsql_concat_ws" AndAlso name <> "tsql_pi" AndAlso name <> "tsql_rand" Then Return DBNull.Value
             Select Case name
+                Case "tsql_divisor"
+                    If CDbl(Num(a(0))) = 0 Then Throw New TsqlError(8134, "Divide by zero error encountered.")
+                    Return a(0)
                 Case "tsql_len" : Return CLng(s(0).TrimEnd(" "c).Length)
                 Case "tsql_datalength" : Return CLng(If(TypeOf a(0) Is Byte(), CType(a(0), Byte()).Length, If(TypeOf a(0) Is String, s(0).Length, 8)))
                 Case "tsql_left"
@@ -350,5 +370,8 @@ Namespace SqlServerStandIn
     <SqliteFunction(Name:="tsql_datepart", Arguments:=2, FuncType:=FunctionType.Scalar)> Public Class F41 : Inherits TFunc : End Class
     <SqliteFunction(Name:="tsql_datename", Arguments:=2, FuncType:=FunctionType.Scalar)> Public Class F42 : Inherits TFunc : End Class
     <SqliteFunction(Name:="tsql_udf", Arguments:=-1, FuncType:=FunctionType.Scalar)> Public Class F43 : Inherits TFunc : End Class
+    <SqliteFunction(Name:="tsql_fits", Arguments:=2, FuncType:=FunctionType.Scalar)> Public Class F44 : Inherits TFunc : End Class
+    <SqliteFunction(Name:="tsql_many_rows", Arguments:=0, FuncType:=FunctionType.Scalar)> Public Class F45 : Inherits TFunc : End Class
+    <SqliteFunction(Name:="tsql_divisor", Arguments:=1, FuncType:=FunctionType.Scalar)> Public Class F46 : Inherits TFunc : End Class
 
 End Namespace

@@ -97,7 +97,7 @@ Namespace SqlServerStandIn
         Public Sub UseDatabase(name As String) Implements ISqlSession.UseDatabase
             EngineFunctions.Current = Me
             If String.IsNullOrEmpty(name) Then name = "master"
-            If Engine.DatabasePath(name) Is Nothing Then Engine.CreateDatabase(name)
+            If Engine.DatabasePath(name) Is Nothing AndAlso name.Equals("master", StringComparison.OrdinalIgnoreCase) Then Engine.CreateDatabase(name)
             ' A login (or the pool's reset of a connection) starts from the server's defaults.
             NoCount = False : FmtOnly = False : NoBrowseTable = False : XactAbort = False : DateFormat = Engine.DefaultDateFormat
             LastIdentity = DBNull.Value : RowCount = 0 : LastError = 0
@@ -247,6 +247,11 @@ Namespace SqlServerStandIn
         Private Shared ReadOnly Debug As Boolean = Environment.GetEnvironmentVariable("STANDIN_DEBUG") = "1"
 
         Friend Function MapError(ex As SqliteException, sql As String) As TsqlError
+            If EngineFunctions.PendingError IsNot Nothing Then
+                Dim e = EngineFunctions.PendingError
+                EngineFunctions.PendingError = Nothing
+                Return e
+            End If
             Dim msg = ex.Message.Replace(vbCr, "").Split({vbLf(0)}, StringSplitOptions.RemoveEmptyEntries).Last().Trim()
             If Debug Then Console.Error.WriteLine("SQLite: " & msg & " in: " & sql)
             Dim m As Match

@@ -342,7 +342,9 @@ Namespace SqlServerStandIn
                 If t.IsOp("(") Then
                     Dim j = Match(toks, i)
                     Dim inner = toks.GetRange(i + 1, j - i - 1)
-                    L.Add(New Token(TK.Raw, Nothing) With {.Sql = "(" & Seq(inner) & ")", .Inner = inner})
+                    Dim sql = Seq(inner)
+                    If ScalarSubquery(L, inner) Then sql = "CASE WHEN (SELECT COUNT(*) FROM (" & sql & ")) > 1 THEN tsql_many_rows() ELSE (" & sql & ") END"
+                    L.Add(New Token(TK.Raw, Nothing) With {.Sql = "(" & sql & ")", .Inner = inner})
                     i = j + 1 : Continue While
                 End If
                 Dim isCall = i + 1 < toks.Count AndAlso toks(i + 1).IsOp("(") AndAlso
@@ -359,6 +361,25 @@ Namespace SqlServerStandIn
             Rewrite(L)
             If top Then SelectList(L)
             Return Emit(L)
+        End Function
+
+        ''' <summary>A subquery used as an expression that may return more than one row (SQL Server's error 512 then).</summary>
+        Private Shared Function ScalarSubquery(L As List(Of Token), inner As List(Of Token)) As Boolean
+            If inner.Count < 2 OrElse Not inner(0).IsWord("SELECT") OrElse L.Count = 0 Then Return False
+            Dim prev = L(L.Count - 1)
+            If prev.IsOp(",") Then
+                For k = L.Count - 1 To 0 Step -1
+                    If L(k).IsWord("FROM", "JOIN", "APPLY") Then Return False
+                    If L(k).IsWord("SELECT", "WHERE", "SET", "VALUES", "ON", "HAVING", "BY", "WHEN", "THEN", "ELSE") Then Exit For
+                Next
+            ElseIf Not (prev.Kind = TK.Op AndAlso Not prev.IsOp(".") OrElse prev.IsWord("SELECT", "WHEN", "THEN", "ELSE", "AND", "OR", "RETURN", "BETWEEN", "LIKE")) Then
+                Return False
+            End If
+            ' At most one row anyway: TOP 1, no FROM, or an aggregate without GROUP BY or UNION.
+            If inner(1).IsWord("TOP") AndAlso inner.Count > 2 AndAlso inner(2).Text = "1" Then Return False
+            If FindTop(inner, 0, "FROM") < 0 Then Return False
+            Return Not (inner.Count > 2 AndAlso inner(2).IsOp("(") AndAlso New String() {"COUNT", "SUM", "MAX", "MIN", "AVG"}.Contains(inner(1).Text.ToUpperInvariant()) AndAlso
+                        FindTop(inner, 0, "GROUP", "UNION") < 0)
         End Function
 
         Private Function Emit(L As IEnumerable(Of Token)) As String
@@ -436,6 +457,16 @@ Namespace SqlServerStandIn
                 End If
                 If t.Kind = TK.Str AndAlso k2 > 0 AndAlso L(k2 - 1).IsWord("AS") Then L(k2) = RawTok(Q(t.Text))
                 k2 += 1
+            End While
+            Dim kd = 1
+            While kd < L.Count - 1
+                If L(kd).IsOp("/") AndAlso IsOperandEnd(L(kd - 1)) Then
+                    Dim re = OperandEnd(L, kd + 1)
+                    Dim span = L.GetRange(kd + 1, re - kd)
+                    L.RemoveRange(kd + 1, re - kd)
+                    L.Insert(kd + 1, New Token(TK.Raw, Nothing) With {.Sql = "tsql_divisor(" & Emit(span) & ")", .Inner = span})
+                End If
+                kd += 1
             End While
             Do
                 Dim idx = -1

@@ -154,7 +154,7 @@ Namespace SqlServerStandIn
             Return reply.ToArray()
         End Function
 
-        ''' <summary>LOGIN7: any SQL login is accepted; the database named in it is opened (else master).</summary>
+        ''' <summary>LOGIN7: any SQL login is accepted; the database named in it is opened (else master), and refused when it doesn't exist.</summary>
         Private Sub Login(message As Byte(), w As TdsWriter)
             Dim r As New TdsReader(message)
             Dim requested = BitConverter.ToInt32(message, 8)
@@ -165,7 +165,7 @@ Namespace SqlServerStandIn
                 _session.UseDatabase(database)
             Catch ex As Exception
                 _negotiatedPacketSize = _packetSize
-                w.Message(&HAA, 4060, 11, String.Format("Cannot open database ""{0}"" requested by the login. {1}", database, ex.Message), "")
+                w.Message(&HAA, 4060, 11, String.Format("Cannot open database ""{0}"" requested by the login. The login failed.", database), "")
                 w.Done(TdsWriter.TokenDone, TdsWriter.DoneError, 0, 0)
                 Return
             End Try

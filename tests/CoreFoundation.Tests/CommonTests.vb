@@ -159,6 +159,21 @@ Public Class CommonTests
     End Sub
 
     <Fact>
+    Public Sub WelraviaBitacora_WritesNothingWhenPassCantBeReached()
+        Dim log As New Welravia.DataLayer.CLS_Bitacora
+        Dim access = Welravia.EntityObjects.CLS_BitacoraInfo.eType.Access
+        Dim before = CInt(SQLDisconectedSchema.ExecuteScalar("SELECT COUNT(*) FROM tbl_BITACORA", [GLOBAL].CONFIG.WelraviaConnectionString))
+        Dim pass = [GLOBAL].CONFIG.PassConnectionString
+        [GLOBAL].CONFIG.PassConnectionString = New System.Data.SqlClient.SqlConnectionStringBuilder(pass) With {.InitialCatalog = "PassQueNoExiste", .ConnectRetryCount = 0}.ConnectionString
+        Try
+            Assert.Equal(0, log.PushBitacora(1, access, "Entrada", "CAJA-1"))
+        Finally
+            [GLOBAL].CONFIG.PassConnectionString = pass
+        End Try
+        Assert.Equal(before, CInt(SQLDisconectedSchema.ExecuteScalar("SELECT COUNT(*) FROM tbl_BITACORA", [GLOBAL].CONFIG.WelraviaConnectionString)))
+    End Sub
+
+    <Fact>
     Public Sub BaseDataObject_RunsParameterisedCommands()
         Dim data As New CLS_BaseDataObject With {.ConnectionString = NewDatabase("Base")}
         data.ExecuteNonQuery("CREATE TABLE MONEDAS (CLAVE NVARCHAR(3), NOMBRE NVARCHAR(30), TASA FLOAT)", Nothing, Nothing)
