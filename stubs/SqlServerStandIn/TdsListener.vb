@@ -36,7 +36,7 @@ Namespace SqlServerStandIn
             acceptor.Start()
         End Sub
 
-        ''' <summary>Stops listening, closes the connections and waits for their sessions to be disposed.</summary>
+        ''' <summary>Stops listening, closes the connections and waits for their sessions to be disposed (aborting any still busy).</summary>
         Public Sub [Stop]()
             If _listener IsNot Nothing Then _listener.Stop()
             Dim workers As List(Of Thread)
@@ -47,8 +47,9 @@ Namespace SqlServerStandIn
                 _clients.Clear()
                 workers = New List(Of Thread)(_workers)
             End SyncLock
+            ' A session still busy (a statement that runs on after its client gave up) is ended with the server.
             For Each worker In workers
-                worker.Join(5000)
+                If Not worker.Join(5000) Then worker.Abort()
             Next
         End Sub
 
