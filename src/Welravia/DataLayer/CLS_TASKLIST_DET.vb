@@ -2,6 +2,7 @@ Imports LORVAVEX.MINETRA.CoreFoundation.Welravia.EntityObjects
 Imports System.Data.SqlClient
 Imports LORVAVEX.PROCNASA.DataAccess
 Imports LORVAVEX.PROCNASA
+Imports LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.DataAccess
 
 Namespace Welravia.DataLayer
   ''' <summary>
