@@ -56,3 +56,35 @@ CREATE TABLE LOCKED_MAC (
     INFO_EQUIPO NVARCHAR(200) NULL
 )
 GO
+-- issue 9: the corporate copy of the Welravia configuration (CLS_CONFIG99.GetConfigDbMinetra)
+CREATE TABLE [Configuration] (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    ClientNme NVARCHAR(150) NULL,
+    ClientAddress NVARCHAR(150) NULL,
+    RazonSocial NVARCHAR(150) NULL,
+    ImageName NVARCHAR(150) NULL,
+    [Image] VARBINARY(MAX) NULL,
+    SmtpServer NVARCHAR(100) NULL,
+    SmtpPort INT NULL,
+    SmtpLogin NVARCHAR(50) NULL,
+    SmtpPass NVARCHAR(256) NULL,
+    SmtpSSL BIT NULL,
+    AdministratorEmail NVARCHAR(300) NULL,
+    BackupNotification INT NULL,
+    BackDayNotification INT NULL,
+    BackupDirectory NVARCHAR(100) NULL,
+    BackupFrecuency INT NULL,
+    LogoFileName NVARCHAR(500) NULL,
+    LogoFileData VARBINARY(MAX) NULL,
+    IsProxy BIT NULL,
+    ProxyServer NVARCHAR(100) NULL,
+    ProxyPort INT NULL,
+    ProxyDomain NVARCHAR(100) NULL,
+    ProxyLogin NVARCHAR(50) NULL,
+    ProxyPass NVARCHAR(256) NULL,
+    OptionTypeId INT NULL,
+    IsTraining BIT NULL,
+    LastProductionProjectId INT NULL,
+    UserName NVARCHAR(50) NULL
+)
+GO

@@ -10,3 +10,109 @@ CREATE TABLE tbl_BITACORA (
     USUARIO INT NULL
 )
 GO
+-- issue 9: Welravia configuration, product version, variables, option types, task lists
+CREATE TABLE welravia_version (
+    ID_product_info INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    welravia_version NVARCHAR(50) NULL
+)
+GO
+CREATE TABLE MODULE_VARIABLES (
+    MODULE_NAME NVARCHAR(100) NOT NULL,
+    VARIABLE_NAME NVARCHAR(100) NOT NULL,
+    DESCRIPTION NVARCHAR(500) NULL,
+    TYPE NVARCHAR(50) NULL,
+    CREATE_DATE DATETIME NULL,
+    MODE NVARCHAR(50) NULL,
+    PRIMARY KEY (MODULE_NAME, VARIABLE_NAME)
+)
+GO
+CREATE TABLE NA_SESS_VARS_CAT (
+    Module_Name NVARCHAR(100) NOT NULL,
+    Var_Name NVARCHAR(100) NOT NULL,
+    Var_Desc NVARCHAR(500) NULL,
+    Var_Type NVARCHAR(50) NULL,
+    Create_Date DATETIME NULL,
+    Var_Mode NVARCHAR(50) NULL,
+    PRIMARY KEY (Module_Name, Var_Name)
+)
+GO
+CREATE TABLE RE0040 (
+    ID_DE_OPCION INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    TIPO_DE_OPCION NVARCHAR(100) NULL,
+    RUTA_DEL_ARCHIVO NVARCHAR(500) NULL,
+    ICONO NVARCHAR(MAX) NULL
+)
+GO
+CREATE TABLE TASKLIST_HDR (
+    TaskList_id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    TaskList_Code NVARCHAR(50) NULL,
+    TaskList_Name NVARCHAR(100) NULL,
+    TaskList_Description NVARCHAR(500) NULL,
+    Enabled_Status INT NULL,
+    Creation_Date DATETIME NOT NULL DEFAULT (GETDATE()),
+    Creation_User NVARCHAR(50) NULL,
+    Current_Step INT NULL,
+    SilenceMode_Status INT NULL
+)
+GO
+CREATE TABLE TASKLIST_DET (
+    TaskList_id INT NOT NULL,
+    Item_id INT NOT NULL,
+    Item_description NVARCHAR(500) NULL,
+    Item_Type_Id INT NULL,
+    Item_param NVARCHAR(MAX) NULL,
+    Item_Order INT NOT NULL,
+    Next_Item_Succ INT NULL,
+    Next_Item_Fail INT NULL,
+    Enabled_Status INT NULL,
+    Execution_Status INT NULL,
+    Last_Execution DATETIME NULL,
+    Input_Variables NVARCHAR(MAX) NULL,
+    Output_Variables NVARCHAR(MAX) NULL,
+    PRIMARY KEY (TaskList_id, Item_Order)
+)
+GO
+CREATE TABLE TASKLIST_LOG (
+    TASKLIST_ID INT NULL,
+    TASKLIST_NAME NVARCHAR(100) NULL,
+    ITEM_ID INT NULL,
+    ITEM_DESC NVARCHAR(500) NULL,
+    ITEM_ORDER INT NULL,
+    EVENT_TYPE INT NULL,
+    EVENT_DATE DATETIME NULL,
+    EVENT_DESC NVARCHAR(1000) NULL,
+    EVENT_RESULT INT NULL,
+    EVENT_USER NVARCHAR(50) NULL
+)
+GO
+CREATE TABLE [Configuration] (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    ClientNme NVARCHAR(150) NULL,
+    ClientAddress NVARCHAR(150) NULL,
+    RazonSocial NVARCHAR(150) NULL,
+    ImageName NVARCHAR(150) NULL,
+    [Image] VARBINARY(MAX) NULL,
+    SmtpServer NVARCHAR(100) NULL,
+    SmtpPort INT NULL,
+    SmtpLogin NVARCHAR(50) NULL,
+    SmtpPass NVARCHAR(256) NULL,
+    SmtpSSL BIT NULL,
+    AdministratorEmail NVARCHAR(300) NULL,
+    BackupNotification INT NULL,
+    BackDayNotification INT NULL,
+    BackupDirectory NVARCHAR(100) NULL,
+    BackupFrecuency INT NULL,
+    LogoFileName NVARCHAR(500) NULL,
+    LogoFileData VARBINARY(MAX) NULL,
+    IsProxy BIT NULL,
+    ProxyServer NVARCHAR(100) NULL,
+    ProxyPort INT NULL,
+    ProxyDomain NVARCHAR(100) NULL,
+    ProxyLogin NVARCHAR(50) NULL,
+    ProxyPass NVARCHAR(256) NULL,
+    OptionTypeId INT NULL,
+    IsTraining BIT NULL,
+    LastProductionProjectId INT NULL,
+    UserName NVARCHAR(50) NULL
+)
+GO

@@ -152,9 +152,9 @@ Public Class CLS_CONFIG99
                     .SmtpPort = IIf(Not IsDBNull(Row("SmtpPort")), Row("SmtpPort"), 0)
                     .SmtpLogin = Row("SmtpLogin").ToString().Trim()
                     .SmtpPass = Row("SmtpPass").ToString().Trim()
-                    ' SmtpSSL is True only when the column equals "S". AndAlso skips the
+                    ' SmtpSSL is True only when the bit column is set. AndAlso skips the
                     ' comparison for DBNull, which would otherwise fail.
-                    .SmtpSSL = (Not IsDBNull(Row("SmtpSSL")) AndAlso Row("SmtpSSL") = "S")
+                    .SmtpSSL = (Not IsDBNull(Row("SmtpSSL")) AndAlso Row("SmtpSSL") = True)
                     .AdministratorEmail = Row("AdministratorEmail").ToString().Trim()
                     ' True only for the value 1. Insert and Update write 1 or 0, which matches
                     ' this test.
@@ -169,7 +169,7 @@ Public Class CLS_CONFIG99
                         .LogoFileName = Row("LogoFileName").ToString().Trim()
                     End If
 
-                    .IsProxy = (Not IsDBNull(Row("IsProxy"))) AndAlso (Row("IsProxy") = "S")
+                    .IsProxy = (Not IsDBNull(Row("IsProxy"))) AndAlso (Row("IsProxy") = True)
                     .ProxyServer = Row("ProxyServer").ToString().Trim()
                     ' A NULL proxy port defaults to 80, while a NULL SMTP port defaults to 0.
                     .ProxyPort = IIf(Not IsDBNull(Row("ProxyPort")), Row("ProxyPort"), 80)
@@ -178,9 +178,9 @@ Public Class CLS_CONFIG99
                     .ProxyPass = Row("ProxyPass").ToString().Trim()
                     .OptionTypeId = Row("OptionTypeId").ToString().Trim()
 
-                    ' Training mode is on only when the column is "S". UpdateTrainingProject
-                    ' writes 'N' to turn it off.
-                    .IsTraining = (Not IsDBNull(Row("IsTraining"))) AndAlso (Row("IsTraining") = "S")
+                    ' Training mode is on only when the bit column is set. UpdateTrainingProject
+                    ' writes 0 to turn it off.
+                    .IsTraining = (Not IsDBNull(Row("IsTraining"))) AndAlso (Row("IsTraining") = True)
                     ' A NULL LastProductionProjectId leaves the entity's default in place.
                     If Not IsDBNull(Row("LastProductionProjectId")) Then
                         .LastProductionProjectId = Row("LastProductionProjectId")
@@ -225,9 +225,9 @@ Public Class CLS_CONFIG99
                     If Not String.IsNullOrWhiteSpace(Row("SmtpPass").ToString()) Then
                         .SmtpPass = CLS_Encryption.AES256_Decrypt(Row("SmtpPass").ToString.Trim)
                     End If
-                    .SmtpSSL = (Not IsDBNull(Row("SmtpSSL")) AndAlso Row("SmtpSSL") = "S")
+                    .SmtpSSL = (Not IsDBNull(Row("SmtpSSL")) AndAlso Row("SmtpSSL") = True)
                     .AdministratorEmail = Row("AdministratorEmail").ToString().Trim()
-                    .IsProxy = (Not IsDBNull(Row("IsProxy"))) AndAlso (Row("IsProxy") = "S")
+                    .IsProxy = (Not IsDBNull(Row("IsProxy"))) AndAlso (Row("IsProxy") = True)
                     .ProxyServer = Row("ProxyServer").ToString().Trim()
                     .ProxyPort = IIf(Not IsDBNull(Row("ProxyPort")), Row("ProxyPort"), 80)
                     .ProxyDomain = Row("ProxyDomain").ToString().Trim()
@@ -388,7 +388,7 @@ Public Class CLS_CONFIG99
             If ConfigurationInfo.LogoFileData IsNot Nothing Then
                 cmd.Parameters(String.Format("@{0}", "LogoFileData")).Value = ConfigurationInfo.LogoFileData
             End If
-            cmd.ExecuteNonQuery()
+            Return cmd.ExecuteNonQuery()
 
         Catch ex As Exception
             Throw New Exception(String.Format("It was not possible to insert the configuration. Error detail: {0}", ex.Message))
@@ -513,7 +513,7 @@ Public Class CLS_CONFIG99
                 cmd.Parameters(String.Format("@{0}", "LogoFileData")).Value = ConfigurationInfo.LogoFileData
             End If
 
-            cmd.ExecuteNonQuery()
+            Return cmd.ExecuteNonQuery()
         Catch ex As Exception
             Throw New Exception(String.Format("It was not possible to update the configuration. Error detail: {0}", ex.Message))
         Finally
@@ -589,14 +589,15 @@ Public Class CLS_CONFIG99
 
     ''' <summary>
     ''' Ends training mode on every row of the table, since there is no WHERE clause. IsTraining
-    ''' becomes 'N', and the given project id is stored as LastProductionProjectId. The id is an
-    ''' Integer, so it is formatted into the SQL as a bare number.
+    ''' becomes 0, and the given project id is stored as LastProductionProjectId. The id is an
+    ''' Integer, so it is formatted into the SQL as a bare number. True when a row changed.
     ''' </summary>
     Public Function UpdateTrainingProject(LastProductionProjectId As Integer) As Boolean
 
-        Dim Query As String = "UPDATE [Configuration] SET IsTraining = 'N', LastProductionProjectId = {0}"
+        Dim Query As String = "UPDATE [Configuration] SET IsTraining = 0, LastProductionProjectId = {0}"
         Dim SqlQuery As String = String.Format(Query, LastProductionProjectId)
         Dim Resutlt As Integer = PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery(SqlQuery, ConnectionString)
+        Return Resutlt > 0
 
     End Function
 
@@ -629,7 +630,7 @@ Public Class CLS_CONFIG99
     Public Function UpdateOptionTypeId() As Integer
         Try
             ' Sets OptionTypeId to 2 on every row of the table.
-            Dim Result As Integer = PROCNASA.DataAccess.SqlHelper.ExecuteScalar("UPDATE [Configuration] SET OptionTypeId = 2", ConnectionString)
+            Dim Result As Integer = PROCNASA.DataAccess.SqlHelper.ExecuteScalar("UPDATE [Configuration] SET OptionTypeId = 2; SELECT @@ROWCOUNT", ConnectionString)
             Return Result
         Catch ex As Exception
             Dim Message As String = ex.Message

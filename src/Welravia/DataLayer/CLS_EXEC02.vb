@@ -24,7 +24,7 @@ Public Class CLS_EXEC02
                 With ExeConfig
                     ' SCOPE_IDENTITY returns the identity created by this INSERT in the same
                     ' batch, so the result is the new row's id.
-                    Return CInt(LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.DataAccess.SQL.SQLDisconectedSchema.ExecuteScalar("INSERT INTO [RE0040] ([TIPO_DE_OPCION], [RUTA_DEL_ARCHIVO], [ICONO]) VALUES (" & LORVAVEX.EVRERA.Funciones.sqlEscape(.OptionType) & "," & LORVAVEX.EVRERA.Funciones.sqlEscape(.Path) & "," & LORVAVEX.EVRERA.Funciones.sqlEscape(.Icon) & "); SELECT SCOPE_IDENTITY();", _ConnectionString))
+                    Return CInt(LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.DataAccess.SQL.SQLDisconectedSchema.ExecuteScalar("INSERT INTO [RE0040] ([TIPO_DE_OPCION], [RUTA_DEL_ARCHIVO], [ICONO]) VALUES (" & Quoted(LORVAVEX.EVRERA.Funciones.sqlEscape(.OptionType)) & "," & Quoted(LORVAVEX.EVRERA.Funciones.sqlEscape(.Path)) & "," & Quoted(LORVAVEX.EVRERA.Funciones.sqlEscape(.Icon)) & "); SELECT SCOPE_IDENTITY();", _ConnectionString))
                 End With
             Else
                 ' This is thrown inside the Try, so it is caught below and rewrapped, e.g. "No se
@@ -43,7 +43,7 @@ Public Class CLS_EXEC02
         Try
             If Not ExeConfig Is Nothing Then
                 With ExeConfig
-                    Return CInt(LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.DataAccess.SQL.SQLDisconectedSchema.ExecuteScalar(String.Format("UPDATE [RE0040] SET [TIPO_DE_OPCION]={0}, [RUTA_DEL_ARCHIVO]={1}, [ICONO]={2} WHERE [ID_DE_OPCION]={3}", LORVAVEX.EVRERA.Funciones.sqlEscape(.OptionType), LORVAVEX.EVRERA.Funciones.sqlEscape(.Path), LORVAVEX.EVRERA.Funciones.sqlEscape(.Icon), .Id), _ConnectionString))
+                    Return CInt(LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.DataAccess.SQL.SQLDisconectedSchema.ExecuteScalar(String.Format("UPDATE [RE0040] SET [TIPO_DE_OPCION]={0}, [RUTA_DEL_ARCHIVO]={1}, [ICONO]={2} WHERE [ID_DE_OPCION]={3}", Quoted(LORVAVEX.EVRERA.Funciones.sqlEscape(.OptionType)), Quoted(LORVAVEX.EVRERA.Funciones.sqlEscape(.Path)), Quoted(LORVAVEX.EVRERA.Funciones.sqlEscape(.Icon)), .Id), _ConnectionString))
                 End With
             Else
                 Throw New Exception("El Parametro ExeConfig no puede ser nulo.")
@@ -91,7 +91,7 @@ Public Class CLS_EXEC02
     Public Function GetEntityObject(ByVal OptionType As String) As EntityObjects.CLS_OptionTypeInfo
         Dim Result As EntityObjects.CLS_OptionTypeInfo = Nothing
         Try
-            Dim dt As DataTable = LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.DataAccess.SQL.SQLDisconectedSchema.ExecuteDatatable(String.Format("SELECT [ID_DE_OPCION], [TIPO_DE_OPCION], [RUTA_DEL_ARCHIVO], [ICONO] FROM [RE0040] WHERE [TIPO_DE_OPCION]={0}", LORVAVEX.EVRERA.Funciones.sqlEscape(OptionType)), _ConnectionString)
+            Dim dt As DataTable = LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.DataAccess.SQL.SQLDisconectedSchema.ExecuteDatatable(String.Format("SELECT [ID_DE_OPCION], [TIPO_DE_OPCION], [RUTA_DEL_ARCHIVO], [ICONO] FROM [RE0040] WHERE [TIPO_DE_OPCION]={0}", Quoted(LORVAVEX.EVRERA.Funciones.sqlEscape(OptionType))), _ConnectionString)
             If Not dt Is Nothing AndAlso dt.Rows.Count > 0 Then
                 Result = GetEntityObject(dt.Rows(0))
             Else
@@ -134,7 +134,7 @@ Public Class CLS_EXEC02
     End Function
 
     Public Function GetId(ByVal OptionType As String) As Integer
-        Return CInt(LORVAVEX.EVRERA.DataAccess.SqlHelper.ExecuteScalar(String.Format("SELECT [ID_DE_OPCION] FROM [RE0040] WHERE [TIPO_DE_OPCION]={0}", LORVAVEX.EVRERA.Funciones.sqlEscape(OptionType)), Me.ConnectionString))
+        Return CInt(LORVAVEX.EVRERA.DataAccess.SqlHelper.ExecuteScalar(String.Format("SELECT [ID_DE_OPCION] FROM [RE0040] WHERE [TIPO_DE_OPCION]={0}", Quoted(LORVAVEX.EVRERA.Funciones.sqlEscape(OptionType))), Me.ConnectionString))
     End Function
     Public Function GetOptionTypeTable() As DataTable
         Return LORVAVEX.EVRERA.DataAccess.SqlHelper.ExecuteDatatable("SELECT [ID_DE_OPCION], [TIPO_DE_OPCION], [RUTA_DEL_ARCHIVO], [ICONO] FROM [RE0040]", Me.ConnectionString)
@@ -188,7 +188,7 @@ Public Class CLS_EXEC02
         If Not String.IsNullOrEmpty(SQLWhereClause) Then
             myStringBuilder.Append(" AND ")
         End If
-        myStringBuilder.Append(String.Format("{0}={1}", ColumnName, LORVAVEX.EVRERA.Funciones.sqlEscape(Value)))
+        myStringBuilder.Append(String.Format("{0}={1}", ColumnName, Quoted(LORVAVEX.EVRERA.Funciones.sqlEscape(Value))))
         Return myStringBuilder.ToString
     End Function
 End Class

@@ -32,7 +32,7 @@ Namespace Welravia.DataLayer
 		Public Function Insert(ByVal ModuleVariablesInfo As CLS_ModuleVariablesInfo) As Integer
 			Dim Result As Integer
 			Try
-				Result = SqlHelper.ExecuteScalar("INSERT INTO MODULE_VARIABLES(MODULE_NAME,VARIABLE_NAME,DESCRIPTION,TYPE,CREATE_DATE,MODE) VALUES (" & Funciones.sqlEscape(ModuleVariablesInfo.ModuleName) & "," & Funciones.sqlEscape(ModuleVariablesInfo.VariableName) & "," & Funciones.sqlEscape(ModuleVariablesInfo.Description) & "," & Funciones.sqlEscape(ModuleVariablesInfo.Type) & "," & ModuleVariablesInfo.CreateDate & "," & Funciones.sqlEscape(ModuleVariablesInfo.Mode) & ")", [GLOBAL].CONFIG.WelraviaConnectionString)
+				Result = SqlHelper.ExecuteScalar("INSERT INTO MODULE_VARIABLES(MODULE_NAME,VARIABLE_NAME,DESCRIPTION,TYPE,CREATE_DATE,MODE) VALUES (" & Quoted(Funciones.sqlEscape(ModuleVariablesInfo.ModuleName)) & "," & Quoted(Funciones.sqlEscape(ModuleVariablesInfo.VariableName)) & "," & Quoted(Funciones.sqlEscape(ModuleVariablesInfo.Description)) & "," & Quoted(Funciones.sqlEscape(ModuleVariablesInfo.Type)) & "," & Quoted(ModuleVariablesInfo.CreateDate) & "," & Quoted(Funciones.sqlEscape(ModuleVariablesInfo.Mode)) & ")", [GLOBAL].CONFIG.WelraviaConnectionString)
 				Return Result
 			Catch ex As Exception
 				Console.WriteLine("Error on " & ex.TargetSite.Name & " => " & ex.Message)
@@ -47,7 +47,7 @@ Namespace Welravia.DataLayer
 		Public Function Update(ByVal ModuleVariablesInfo As CLS_ModuleVariablesInfo) As Integer
 			Dim Result As Integer
 			Try
-				Result = SqlHelper.ExecuteScalar("UPDATE MODULE_VARIABLES SET MODULE_NAME= " & Funciones.sqlEscape(ModuleVariablesInfo.ModuleName) & ",VARIABLE_NAME= " & Funciones.sqlEscape(ModuleVariablesInfo.VariableName) & ",DESCRIPTION= " & Funciones.sqlEscape(ModuleVariablesInfo.Description) & ",TYPE= " & Funciones.sqlEscape(ModuleVariablesInfo.Type) & ",CREATE_DATE= " & ModuleVariablesInfo.CreateDate & ", MODE=" & Funciones.sqlEscape(ModuleVariablesInfo.Mode) & " WHERE MODULE_NAME= " & Funciones.sqlEscape(ModuleVariablesInfo.ModuleName) & " AND VARIABLE_NAME= " & Funciones.sqlEscape(ModuleVariablesInfo.VariableName) & "", [GLOBAL].CONFIG.WelraviaConnectionString)
+				Result = SqlHelper.ExecuteScalar("UPDATE MODULE_VARIABLES SET MODULE_NAME= " & Quoted(Funciones.sqlEscape(ModuleVariablesInfo.ModuleName)) & ",VARIABLE_NAME= " & Quoted(Funciones.sqlEscape(ModuleVariablesInfo.VariableName)) & ",DESCRIPTION= " & Quoted(Funciones.sqlEscape(ModuleVariablesInfo.Description)) & ",TYPE= " & Quoted(Funciones.sqlEscape(ModuleVariablesInfo.Type)) & ",CREATE_DATE= " & Quoted(ModuleVariablesInfo.CreateDate) & ", MODE=" & Quoted(Funciones.sqlEscape(ModuleVariablesInfo.Mode)) & " WHERE MODULE_NAME= " & Quoted(Funciones.sqlEscape(ModuleVariablesInfo.ModuleName)) & " AND VARIABLE_NAME= " & Quoted(Funciones.sqlEscape(ModuleVariablesInfo.VariableName)) & "", [GLOBAL].CONFIG.WelraviaConnectionString)
 				Return Result
 			Catch ex As Exception
 				Console.WriteLine("Error on " & ex.TargetSite.Name & " => " & ex.Message)
@@ -61,7 +61,7 @@ Namespace Welravia.DataLayer
 		Public Function Delete(ByVal ModuleVarianlesInfo As CLS_ModuleVariablesInfo) As Integer
 			Dim Result As Integer
 			Try
-				Result = SqlHelper.ExecuteScalar("DELETE FROM MODULE_VARIABLES WHERE MODULE_NAME= " & Funciones.sqlEscape(ModuleVarianlesInfo.ModuleName) & " AND VARIABLE_NAME= " & Funciones.sqlEscape(ModuleVarianlesInfo.VariableName) & "", [GLOBAL].CONFIG.WelraviaConnectionString)
+				Result = SqlHelper.ExecuteScalar("DELETE FROM MODULE_VARIABLES WHERE MODULE_NAME= " & Quoted(Funciones.sqlEscape(ModuleVarianlesInfo.ModuleName)) & " AND VARIABLE_NAME= " & Quoted(Funciones.sqlEscape(ModuleVarianlesInfo.VariableName)) & "", [GLOBAL].CONFIG.WelraviaConnectionString)
 				Return Result
 			Catch ex As Exception
 				Console.WriteLine("Error on " & ex.TargetSite.Name & " => " & ex.Message)
@@ -102,7 +102,7 @@ Namespace Welravia.DataLayer
 		Private Sub Load(ByVal ModuleVariablesInfo As CLS_ModuleVariablesInfo)
 			Dim Table As DataTable
 			Try
-				Table = SqlHelper.ExecuteDatatable("SELECT * FROM MODULE_VARIABLES WHERE MODULE_NAME= " & Funciones.sqlEscape(ModuleVariablesInfo.ModuleName) & " AND VARIABLE_NAME= " & Funciones.sqlEscape(ModuleVariablesInfo.VariableName) & "", [GLOBAL].CONFIG.WelraviaConnectionString)
+				Table = SqlHelper.ExecuteDatatable("SELECT * FROM MODULE_VARIABLES WHERE MODULE_NAME= " & Quoted(Funciones.sqlEscape(ModuleVariablesInfo.ModuleName)) & " AND VARIABLE_NAME= " & Quoted(Funciones.sqlEscape(ModuleVariablesInfo.VariableName)) & "", [GLOBAL].CONFIG.WelraviaConnectionString)
 				If Not Table Is Nothing Then
 					If Table.Rows.Count > 0 Then
 						With ModuleVariablesInfo

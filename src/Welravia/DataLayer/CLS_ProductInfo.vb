@@ -88,7 +88,7 @@ Public Class CLS_ProductInfo
                     strSql.Append(String.Format("INSERT INTO {0}", "welravia_version"))
                     ' The version goes through sqlEscape before being placed between quotes.
                     strSql.Append(String.Format(" VALUES ('{0}')", LORVAVEX.PROCNASA.Funciones.sqlEscape(.WelraviaVersion)))
-                    strSql.Append(" RETURNING ID_product_info INTO :out_bind")
+                    strSql.Append("; SELECT SCOPE_IDENTITY()")
 
                     ' The returned scalar is converted with CInt and returned as the new ID.
                     intOut = CInt(DataAccess.SqlHelper.ExecuteScalar(strSql.ToString, ConnectionString))

@@ -37,8 +37,8 @@ Public Class CLS_SESS_VARS_CAT
         Try
             Dim qty As Integer = SqlHelper.ExecuteScalar(
                 "INSERT INTO NA_SESS_VARS_CAT(Module_Name,Var_Name,Var_Desc,Var_Type,Create_Date,Var_Mode) " &
-                "VALUES (" & Funciones.sqlEscape(Module_Name) & "," & Funciones.sqlEscape(Var_Name) & "," & Funciones.sqlEscape(Var_Desc) & "," & Funciones.sqlEscape(Var_Type) & "," &
-                CStr(Create_Date) & "," & Funciones.sqlEscape(Var_Mode) & ")", [GLOBAL].CONFIG.WelraviaConnectionString)
+                "VALUES (" & Quoted(Funciones.sqlEscape(Module_Name)) & "," & Quoted(Funciones.sqlEscape(Var_Name)) & "," & Quoted(Funciones.sqlEscape(Var_Desc)) & "," & Quoted(Funciones.sqlEscape(Var_Type)) & "," &
+                Quoted(CStr(Create_Date)) & "," & Quoted(Funciones.sqlEscape(Var_Mode)) & ")", [GLOBAL].CONFIG.WelraviaConnectionString)
             Return qty
         Catch ex As Exception
             Console.WriteLine("Erro no INSERT, " & ex.TargetSite.Name & ", Mensagem: " & ex.Message)
@@ -50,14 +50,14 @@ Public Class CLS_SESS_VARS_CAT
     Public Function Update() As Integer
         Try
             Dim qty As Integer = SqlHelper.ExecuteScalar(
-                "UPDATE NA_SESS_VARS_CAT SET Module_Name = " & Funciones.sqlEscape(Module_Name) & "," &
-                                       "Var_Name = "         & Funciones.sqlEscape(Var_Name)   & ","  &
-                                       "Var_Desc = "         & Funciones.sqlEscape(Var_Desc)   & ","  &
-                                       "Var_Type = "         & Funciones.sqlEscape(Var_Type)   & ","  &
-                                       "Create_Date = "      & CStr(Create_Date) & ","  &
-                                       "Var_Mode = "         & Funciones.sqlEscape(Var_Mode)   &
-            " WHERE Module_Name = "  & Funciones.sqlEscape(Module_Name) & " AND " &
-                  "Var_Name = "      & Funciones.sqlEscape(Var_Name), [GLOBAL].CONFIG.WelraviaConnectionString)
+                "UPDATE NA_SESS_VARS_CAT SET Module_Name = " & Quoted(Funciones.sqlEscape(Module_Name)) & "," &
+                                       "Var_Name = "         & Quoted(Funciones.sqlEscape(Var_Name))   & ","  &
+                                       "Var_Desc = "         & Quoted(Funciones.sqlEscape(Var_Desc))   & ","  &
+                                       "Var_Type = "         & Quoted(Funciones.sqlEscape(Var_Type))   & ","  &
+                                       "Create_Date = "      & Quoted(CStr(Create_Date)) & ","  &
+                                       "Var_Mode = "         & Quoted(Funciones.sqlEscape(Var_Mode))   &
+            " WHERE Module_Name = "  & Quoted(Funciones.sqlEscape(Module_Name)) & " AND " &
+                  "Var_Name = "      & Quoted(Funciones.sqlEscape(Var_Name)), [GLOBAL].CONFIG.WelraviaConnectionString)
             Return qty
         Catch ex As Exception
             Console.WriteLine("Erro no UPDATE, " & ex.TargetSite.Name & ", Mensagem: " & ex.Message)
@@ -69,7 +69,7 @@ Public Class CLS_SESS_VARS_CAT
     Public Function Delete() As Integer
         Try
             Dim qty As Integer = SqlHelper.ExecuteScalar(
-            "DELETE FROM NA_SESS_VARS_CAT WHERE Module_Name = " & Funciones.sqlEscape(Module_Name) & " AND Var_Name = " & Funciones.sqlEscape(Var_Name),
+            "DELETE FROM NA_SESS_VARS_CAT WHERE Module_Name = " & Quoted(Funciones.sqlEscape(Module_Name)) & " AND Var_Name = " & Quoted(Funciones.sqlEscape(Var_Name)),
             [GLOBAL].CONFIG.WelraviaConnectionString)
             Return qty
         Catch ex As Exception
@@ -81,7 +81,7 @@ Public Class CLS_SESS_VARS_CAT
 
     Private Sub Build(ByVal moduleName As String, ByVal varName As String)
         Try
-            Dim table As DataTable = SqlHelper.ExecuteDatatable("SELECT * FROM NA_SESS_VARS_CAT WHERE Module_Name = " & Funciones.sqlEscape(moduleName) & " AND Var_Name = " & Funciones.sqlEscape(varName),
+            Dim table As DataTable = SqlHelper.ExecuteDatatable("SELECT * FROM NA_SESS_VARS_CAT WHERE Module_Name = " & Quoted(Funciones.sqlEscape(moduleName)) & " AND Var_Name = " & Quoted(Funciones.sqlEscape(varName)),
                             [GLOBAL].CONFIG.WelraviaConnectionString)
             If (table IsNot Nothing) Then
                 If (table.Rows.Count > 0) Then
@@ -115,9 +115,9 @@ Public Class CLS_SESS_VARS_CAT
                 ' compared with Today, so today's date can never be a filter.
                 If (Var.Create_Date <> first_where.Create_Date) Then
                     If (where.Trim() = String.Empty) Then
-                        where = where & " Create_Date = " & CStr(Var.Create_Date) & " "
+                        where = where & " Create_Date = " & Quoted(CStr(Var.Create_Date)) & " "
                     Else
-                        where = where & " AND Create_Date = " & CStr(Var.Create_Date) & " "
+                        where = where & " AND Create_Date = " & Quoted(CStr(Var.Create_Date)) & " "
                     End If
                 End If
                 If (Var.Module_Name.Trim().ToUpper() <> first_where.Module_Name.Trim().ToUpper()) Then
@@ -125,41 +125,41 @@ Public Class CLS_SESS_VARS_CAT
                         ' Each text filter is matched with LIKE on the value as given. No wildcard
                         ' is added here, so a partial match needs the caller's own pattern
                         ' characters.
-                        where = where & " Module_Name Like " & Funciones.sqlEscape(Var.Module_Name) & " "
+                        where = where & " Module_Name Like " & Quoted(Funciones.sqlEscape(Var.Module_Name)) & " "
                     Else
-                        where = where & " AND Module_Name Like " & Funciones.sqlEscape(Var.Module_Name) & " "
+                        where = where & " AND Module_Name Like " & Quoted(Funciones.sqlEscape(Var.Module_Name)) & " "
                     End If
                 End If
 
                 If (Var.Var_Desc.Trim().ToUpper() <> first_where.Var_Desc.Trim().ToUpper()) Then
                     If (where.Trim() = String.Empty) Then
-                        where = where & " Var_Desc Like " & Funciones.sqlEscape(Var.Var_Desc) & " "
+                        where = where & " Var_Desc Like " & Quoted(Funciones.sqlEscape(Var.Var_Desc)) & " "
                     Else
-                        where = where & " AND Var_Desc Like " & Funciones.sqlEscape(Var.Var_Desc) & " "
+                        where = where & " AND Var_Desc Like " & Quoted(Funciones.sqlEscape(Var.Var_Desc)) & " "
                     End If
                 End If
 
                 If (Var.Var_Mode.Trim().ToUpper() <> first_where.Var_Mode.Trim().ToUpper()) Then
                     If (where.Trim() = String.Empty) Then
-                        where = where & " Var_Mode Like " & Funciones.sqlEscape(Var.Var_Mode) & " "
+                        where = where & " Var_Mode Like " & Quoted(Funciones.sqlEscape(Var.Var_Mode)) & " "
                     Else
-                        where = where & " AND Var_Mode Like " & Funciones.sqlEscape(Var.Var_Mode) & " "
+                        where = where & " AND Var_Mode Like " & Quoted(Funciones.sqlEscape(Var.Var_Mode)) & " "
                     End If
                 End If
 
                 If (Var.Var_Name.Trim().ToUpper() <> first_where.Var_Name.Trim().ToUpper()) Then
                     If (where.Trim() = String.Empty) Then
-                        where = where & " Var_Name Like " & Funciones.sqlEscape(Var.Var_Name) & " "
+                        where = where & " Var_Name Like " & Quoted(Funciones.sqlEscape(Var.Var_Name)) & " "
                     Else
-                        where = where & " AND Var_Name Like " & Funciones.sqlEscape(Var.Var_Name) & " "
+                        where = where & " AND Var_Name Like " & Quoted(Funciones.sqlEscape(Var.Var_Name)) & " "
                     End If
                 End If
 
                 If (Var.Var_Type.Trim().ToUpper() <> first_where.Var_Type.Trim().ToUpper()) Then
                     If (where.Trim() = String.Empty) Then
-                        where = where & " Var_Type Like " & Funciones.sqlEscape(Var.Var_Type) & " "
+                        where = where & " Var_Type Like " & Quoted(Funciones.sqlEscape(Var.Var_Type)) & " "
                     Else
-                        where = where & " AND Var_Type Like " & Funciones.sqlEscape(Var.Var_Type) & " "
+                        where = where & " AND Var_Type Like " & Quoted(Funciones.sqlEscape(Var.Var_Type)) & " "
                     End If
                 End If
 

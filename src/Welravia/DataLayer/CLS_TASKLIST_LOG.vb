@@ -124,9 +124,9 @@ Public Class CLS_TASKLIST_LOG
         Try
             ' Values are positional with no column list, so their order must match the table's
             ' column order exactly. Returns -1 when the insert throws.
-            Return CInt(PROCNASA.DataAccess.SqlHelper.ExecuteScalar("INSERT INTO TASKLIST_LOG VALUES (" & _TaskList_Id & "," & PROCNASA.Funciones.sqlEscape(_TaskList_Name) & "," & _Item_Id & "," _
-                                                                & PROCNASA.Funciones.sqlEscape(_Item_Desc) & "," & _Item_Order & ",'" & _Event_Type & "'," & _Event_Date & "," _
-                                                                & PROCNASA.Funciones.sqlEscape(_Event_Desc) & "," & _Event_Result & "," & PROCNASA.Funciones.sqlEscape(_Event_User) & ")",
+            Return CInt(PROCNASA.DataAccess.SqlHelper.ExecuteScalar("INSERT INTO TASKLIST_LOG VALUES (" & _TaskList_Id & "," & Quoted(PROCNASA.Funciones.sqlEscape(_TaskList_Name)) & "," & _Item_Id & "," _
+                                                                & Quoted(PROCNASA.Funciones.sqlEscape(_Item_Desc)) & "," & _Item_Order & "," & _Event_Type & "," & Quoted(_Event_Date) & "," _
+                                                                & Quoted(PROCNASA.Funciones.sqlEscape(_Event_Desc)) & "," & _Event_Result & "," & Quoted(PROCNASA.Funciones.sqlEscape(_Event_User)) & ")",
                                                                 PROCNASA.GLOBAL.CONFIG.WelraviaConnectionString))
         Catch ex As Exception
             Console.WriteLine("Insert: " & ex.TargetSite.Name & " - " & ex.Message)
