@@ -114,6 +114,7 @@ Public Class WelraviaConfigTests
         config.SmtpSSL = False
         Assert.Equal(1, cfg.Update(config))
         Assert.Equal(0, cfg.Update(New CLS_WelraviaConfigurationInfo With {.Id = config.Id + 100}))
+        Assert.Equal(config.Id, cfg.GetConfig("NADIE").Id)
         Dim updated = cfg.GetConfig("ADM")
         Assert.Equal("Av. Central 1", updated.ClientAddress)
         Assert.False(updated.SmtpSSL)
@@ -179,7 +180,10 @@ Public Class WelraviaConfigTests
         Dim byName = hdr.FindBy(New CLS_TaskListInfo With {.Name = "Cierre diario"}).Single()
         Assert.Equal("Cierre del dia's", byName.Description)
         Assert.Equal(2, byName.CurrentStep)
-        Assert.True(hdr.FindBy(New CLS_TaskListInfo With {.Code = "TL9B"}).Single().IsSilenceMode)
+        Assert.True(hdr.FindBy(New CLS_TaskListInfo With {.CreationUser = "ADM", .Code = "TL9B", .Id = backup}).Single().IsSilenceMode)
+        Assert.Equal(closing, hdr.SimpleHelp_FindBy(New CLS_TaskListInfo With {.Name = "Cierre diario", .CurrentStep = 2}).Single().Id)
+        Assert.Equal({"TaskList_id", "TaskList_Code", "TaskList_Name", "TaskList_Description"},
+                     hdr.GetSimpleHelpTable().Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName).ToArray())
 
         Assert.Equal("Respaldo", hdr.GetTaskListName(backup))
         Assert.Equal(backup, hdr.GetTaskListId("Respaldo"))
