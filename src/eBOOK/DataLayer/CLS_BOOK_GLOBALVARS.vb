@@ -37,10 +37,10 @@ Public Class CLS_BOOK_GLOBALVARS
     ''' </summary>
     <System.ComponentModel.CategoryAttribute("Datos"), _
      System.ComponentModel.DescriptionAttribute("Indicates the Id of the variable."), _
-      ComponentModel.Browsable(False), _
-      ComponentModel.Bindable(False), _
-      ComponentModel.DesignOnly(False), _
-      ComponentModel.ReadOnly(True)> _
+      System.ComponentModel.Browsable(False), _
+      System.ComponentModel.Bindable(False), _
+      System.ComponentModel.DesignOnly(False), _
+      System.ComponentModel.ReadOnly(True)> _
    Public Property Id() As Integer
         Get
             Return _id
@@ -54,10 +54,10 @@ Public Class CLS_BOOK_GLOBALVARS
 #Region "Properties"
     <System.ComponentModel.CategoryAttribute("Datos"), _
      System.ComponentModel.DescriptionAttribute("Indicates the book where the variable is located."), _
-       ComponentModel.Browsable(False), _
-       ComponentModel.Bindable(False), _
-       ComponentModel.DesignOnly(False), _
-       ComponentModel.ReadOnly(True)> _
+       System.ComponentModel.Browsable(False), _
+       System.ComponentModel.Bindable(False), _
+       System.ComponentModel.DesignOnly(False), _
+       System.ComponentModel.ReadOnly(True)> _
     Public Property BOOK_Id() As Integer
         Get
             Return (_idbook)
@@ -71,10 +71,10 @@ Public Class CLS_BOOK_GLOBALVARS
 #Region "Properties"
     <System.ComponentModel.CategoryAttribute("Datos"), _
     System.ComponentModel.DescriptionAttribute("Indicates the name of the variable."), _
-      ComponentModel.Browsable(False), _
-      ComponentModel.Bindable(False), _
-      ComponentModel.DesignOnly(False), _
-      ComponentModel.ReadOnly(True)> _
+      System.ComponentModel.Browsable(False), _
+      System.ComponentModel.Bindable(False), _
+      System.ComponentModel.DesignOnly(False), _
+      System.ComponentModel.ReadOnly(True)> _
     Public Property Book_Field() As String
         Get
             Return (_namefield)
