@@ -114,3 +114,99 @@ GO
 IF OBJECT_ID('iSpecialEvent_Sist_Det') IS NULL
 CREATE TABLE iSpecialEvent_Sist_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
 GO
+-- issue 13: attachments, session variables, subsets and the document book
+-- Files attached to a record of a program section (eBOOK.DataLayer.CLS_FileAttach).
+IF OBJECT_ID('FileAttach') IS NULL
+CREATE TABLE FileAttach (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    FileName NVARCHAR(255) NULL,
+    FileSize REAL NULL,
+    FileData VARBINARY(MAX) NULL,
+    ContentType NVARCHAR(100) NULL,
+    ProgramSec NVARCHAR(50) NULL,
+    IdSec INT NULL,
+    AttachDate DATETIME NULL DEFAULT (getdate())
+)
+GO
+-- Generated report files (CLS_FileAttach.UpdatedbEf_TempCrystal).
+IF OBJECT_ID('bd_ef_TempCrystal') IS NULL
+CREATE TABLE bd_ef_TempCrystal (
+    Id INT NOT NULL PRIMARY KEY,
+    FilePDF VARBINARY(MAX) NULL
+)
+GO
+-- A file attached to one field of one row of a book (CLS_FileFieldAttachmentDAO).
+IF OBJECT_ID('FNFIELD_ATTACH') IS NULL
+CREATE TABLE FNFIELD_ATTACH (
+    FFIE_INDEX_ID INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    FFIE_FILE_NAME NVARCHAR(255) NULL,
+    FFIE_FILE_SIZE REAL NULL,
+    FFIE_FILE_DATA VARBINARY(MAX) NULL,
+    FFIE_CONTENT_TYPE NVARCHAR(100) NULL,
+    FFIE_BOOK INT NOT NULL,
+    FFIE_SRCTYP CHAR(1) NOT NULL,
+    FFIE_ROW_ID INT NOT NULL,
+    FFIE_FIELD_NAME NVARCHAR(128) NOT NULL,
+    MODIFYING_USER NVARCHAR(6) NULL
+)
+GO
+-- Saved work sessions and their variables (Pok_SessVars: CLS_SESSVARS_HDR, CLS_SESSVARS_DET).
+IF SCHEMA_ID('bdg') IS NULL
+EXEC ('CREATE SCHEMA bdg')
+GO
+IF OBJECT_ID('bdg.dg_session') IS NULL
+CREATE TABLE bdg.dg_session (
+    session_id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    create_date DATETIME NULL DEFAULT (getdate()),
+    session_status SMALLINT NULL,
+    create_user NVARCHAR(50) NULL
+)
+GO
+IF OBJECT_ID('bdg.dg_session_variables') IS NULL
+CREATE TABLE bdg.dg_session_variables (
+    session_id INT NOT NULL,
+    var_name NVARCHAR(100) NOT NULL,
+    var_value NVARCHAR(MAX) NULL,
+    PRIMARY KEY (session_id, var_name)
+)
+GO
+-- Internal book SubSet_Sist (CLS_Subset): a subset is a document (Id is its NUM_DOC), its
+-- processes are the document's detail rows (ID is their document's NUM_DOC).
+IF NOT EXISTS (SELECT 1 FROM CONF_BLOQ WHERE Name = 'SubSet_Sist')
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('SubSet_Sist', 'Configuracion de los subsets', 'ENABLED', 'False', 0, 0, 1, 0, 0, 'SubSet_Sist_Enc', 'SubSet_Sist_Det', GETDATE(), GETDATE())
+GO
+IF NOT EXISTS (SELECT 1 FROM p_Bloques WHERE Nombre_bloq = 'SubSet_Sist')
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'SubSet_Sist'
+GO
+IF OBJECT_ID('SubSet_Sist_Enc') IS NULL
+CREATE TABLE SubSet_Sist_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL,
+    Id AS (NUM_DOC), Clave nvarchar(50) NULL, Titulo nvarchar(255) NULL, Origen_Tipo int NULL, Origen_Id int NULL, Filtro_Id int NULL, Permitir_Altas int NULL, Permitir_Edicion int NULL, BotonExcel int NULL, MultiSelect int NULL,
+    Plantilla_Correo_Id int NULL, BotonCorreo int NULL, BotonPreview int NULL, Solo_Lectura int NULL, Permitir_Borrado int NULL, Permitir_Edicion_En_Pantalla int NULL, Id_Ciclo_de_Firmas int NULL, Permiso_ABC int NULL,
+    GenerarArchivo int NULL, Origen_Tipo_detalle int NULL, Origen_Id_detalle int NULL, Origen_detalle int NULL, Campo_relacion_detalle nvarchar(128) NULL, Campo_relacion_Encabezado nvarchar(128) NULL)
+GO
+IF OBJECT_ID('SubSet_Sist_Det') IS NULL
+CREATE TABLE SubSet_Sist_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL,
+    ID AS (NUM_DOC), Proceso nvarchar(255) NULL, Ruta_Proceso nvarchar(500) NULL, Parametros nvarchar(MAX) NULL, Ejecutar_Autimaticamente int NULL, Visible int NULL)
+GO
+-- Book Documentos: its header is edited through Datasets/CLS_BookDataset (ID receives the new
+-- CVE_ENC, FHA_ALTA/USUARIO and FHA_CAMBIO/ULTIMOUSR are the audit columns it writes), its detail
+-- rows through CLS_Book_Document (ir_doc_num_Doc is the document, CODIGO_LORVAVEX receives the new
+-- idDet).
+IF NOT EXISTS (SELECT 1 FROM CONF_BLOQ WHERE Name = 'Documentos')
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('Documentos', 'Documentos', 'ENABLED', 'False', 0, 0, 0, 0, 0, 'Documentos_Enc', 'Documentos_Det', GETDATE(), GETDATE())
+GO
+IF NOT EXISTS (SELECT 1 FROM p_Bloques WHERE Nombre_bloq = 'Documentos')
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'Documentos'
+GO
+IF OBJECT_ID('Documentos_Enc') IS NULL
+CREATE TABLE Documentos_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL,
+    ID bigint NULL, ID_BIBLIOTECA int NULL, ID_FUNCIONARIO int NULL, ID_REVISOR int NULL, ACTIVO int NULL, FECHA_CANCELACION datetime NULL, ID_GUID uniqueidentifier NULL, DESCRIPCION nvarchar(255) NULL)
+GO
+IF OBJECT_ID('Documentos_Det') IS NULL
+CREATE TABLE Documentos_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL,
+    ir_doc_num_Doc int NULL, CODIGO_LORVAVEX int NULL, ID_GUID uniqueidentifier NULL, DESCRIPCION nvarchar(255) NULL)
+GO

@@ -132,7 +132,7 @@ Public Class CLS_Book_Document
                 If strParameter_Identificcador.Trim() <> String.Empty AndAlso strParameter_Value_Identificcador.Trim() <> String.Empty Then
 
                     sCommand = sqlfunctions.DataAdapter.InsertCommand
-                    Dim CommandText As String = "(" & strParameter_Identificcador & "," & strParameter_Value_Identificcador & ")" & sqlfunctions.DataAdapter.InsertCommand.CommandText & " SET " & strParameter_Value_Identificcador & " = SCOPE_IDENTITY();"
+                    Dim CommandText As String = "--(" & strParameter_Identificcador & "," & strParameter_Value_Identificcador & ")" & vbCrLf & sqlfunctions.DataAdapter.InsertCommand.CommandText & " SET " & strParameter_Value_Identificcador & " = SCOPE_IDENTITY();"
 
                     Dim sCommand_a As New SqlClient.SqlCommand()
                     sCommand_a.CommandText = CommandText
@@ -141,7 +141,7 @@ Public Class CLS_Book_Document
                     sCommand_a.Connection = sCommand.Connection
                     If sCommand.Parameters.Count > 0 Then
                         For Each spr In sCommand.Parameters
-                            If spr.SourceColumn.Trim.ToUpper().Equals("IR_DOC_NUM_DOC") Then
+                            If spr.SourceColumn.Trim.ToUpper().Equals("CODIGO_LORVAVEX") Then
                                 sCommand_a.Parameters.Add(New SqlClient.SqlParameter(spr.ParameterName, spr.SqlDbType, spr.Size, spr.SourceColumn))
                                 sCommand_a.Parameters(sCommand_a.Parameters.Count - 1).Direction = ParameterDirection.InputOutput
                             Else

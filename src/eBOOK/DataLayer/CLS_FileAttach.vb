@@ -65,7 +65,7 @@ Public Class CLS_FileAttach
                 .CommandType = CommandType.Text
                 ' The Id is written into the statement as an integer, while all other values go
                 ' through parameters. As in Insert, FileSize is taken from FileData.Length.
-                .CommandText = String.Format("UPDATE [FileAttach] SET [FileName] = @FileName,[FileSize] = @FileSize,[FileData] = @FileData,[ContentType] = @ContentType,[ProgramSec] = @ProgramSec,[IdSec] = @IdSec WHERE [Id] ={0} SELECT SCOPE_IDENTITY()", FileAttachInfo.Id)
+                .CommandText = String.Format("UPDATE [FileAttach] SET [FileName] = @FileName,[FileSize] = @FileSize,[FileData] = @FileData,[ContentType] = @ContentType,[ProgramSec] = @ProgramSec,[IdSec] = @IdSec WHERE [Id] ={0} SELECT @@ROWCOUNT", FileAttachInfo.Id)
                 With .Parameters
                     .Add(New SqlParameter("@FileName", SqlDbType.NVarChar, 255, "FileName"))
                     .Add(New SqlParameter("@FileSize", SqlDbType.Real, 4, "FileSize"))

@@ -45,7 +45,7 @@ Namespace eBook.DataLayer
           dataDao.Command.CommandText = "INSERT INTO FNFIELD_ATTACH (FFIE_FILE_NAME, FFIE_FILE_SIZE, FFIE_FILE_DATA, " +
                         "FFIE_CONTENT_TYPE, FFIE_BOOK, FFIE_SRCTYP, FFIE_ROW_ID, FFIE_FIELD_NAME, MODIFYING_USER) " +
                         "VALUES (@FFIE_FILE_NAME, @FFIE_FILE_SIZE, @FFIE_FILE_DATA, " +
-                        "@FFIE_CONTENT_TYPE, @FFIE_BOOK, @FFIE_SRCTYP, @FFIE_ROW_ID, @FFIE_FIELD_NAME, @MODIFYING_USER)"
+                        "@FFIE_CONTENT_TYPE, @FFIE_BOOK, @FFIE_SRCTYP, @FFIE_ROW_ID, @FFIE_FIELD_NAME, @MODIFYING_USER) SELECT SCOPE_IDENTITY()"
 
           ' The fourth argument is a source column, which only a DataAdapter reads. Here the
           ' values are assigned directly below.
@@ -114,7 +114,7 @@ Namespace eBook.DataLayer
                         "FFIE_SRCTYP = @FFIE_SRCTYP, FFIE_ROW_ID = @FFIE_ROW_ID, " +
                         "FFIE_FIELD_NAME = @FFIE_FIELD_NAME, MODIFYING_USER = @MODIFYING_USER " +
                         "WHERE FFIE_BOOK = @FFIE_BOOK AND FFIE_SRCTYP = @FFIE_SRCTYP AND FFIE_ROW_ID = @FFIE_ROW_ID " +
-                        "AND FFIE_FIELD_NAME = @FFIE_FIELD_NAME"
+                        "AND FFIE_FIELD_NAME = @FFIE_FIELD_NAME SELECT @@ROWCOUNT"
 
           dataDao.Command.Parameters.Add(New SqlClient.SqlParameter("@FFIE_FILE_NAME", SqlDbType.NVarChar, 255, "FFIE_FILE_NAME"))
           dataDao.Command.Parameters.Add(New SqlClient.SqlParameter("@FFIE_FILE_SIZE", SqlDbType.Real, 4, "FFIE_FILE_SIZE"))
@@ -157,7 +157,7 @@ Namespace eBook.DataLayer
       Try
 
         ' Id is an Integer, so the formatted text contains only digits and an optional minus sign.
-        Dim i As Integer = CInt(SqlHelper.ExecuteScalar(String.Format("DELETE FROM FNFIELD_ATTACH WHERE FFIE_INDEX_ID = {0}", Id),
+        Dim i As Integer = CInt(SqlHelper.ExecuteScalar(String.Format("DELETE FROM FNFIELD_ATTACH WHERE FFIE_INDEX_ID = {0} SELECT @@ROWCOUNT", Id),
                                       ConnectionString))
         Return i
 
@@ -174,7 +174,7 @@ Namespace eBook.DataLayer
 
         ' Doubling single quotes keeps SectionType and FieldName inside their SQL string literals.
         ' The integer arguments can only format as digits and a sign.
-        Dim i As Integer = CInt(SqlHelper.ExecuteScalar(String.Format("DELETE FROM FNFIELD_ATTACH WHERE FFIE_BOOK = {0} AND FFIE_SRCTYP = '{1}' AND FFIE_ROW_ID = {2} AND FFIE_FIELD_NAME = '{3}'",
+        Dim i As Integer = CInt(SqlHelper.ExecuteScalar(String.Format("DELETE FROM FNFIELD_ATTACH WHERE FFIE_BOOK = {0} AND FFIE_SRCTYP = '{1}' AND FFIE_ROW_ID = {2} AND FFIE_FIELD_NAME = '{3}' SELECT @@ROWCOUNT",
                                                                               BookId, Replace(SectionType, "'", "''"), RowId, Replace(FieldName, "'", "''")),
                                       ConnectionString))
         Return i

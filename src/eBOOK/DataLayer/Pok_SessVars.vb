@@ -40,7 +40,7 @@ Namespace eBOOK.DataLayer
                                                 "session_status,create_user)" &
                                             " values(" &
                                                 Session_Status & ", " &
-                                                sqlEscape(Create_User) &
+                                                SqlQuote(Create_User) &
                                             ")", CONFIG.SystemConnectionString)
             Catch ex As Exception
                 Console.WriteLine("Error: " & ex.TargetSite.Name & " Message :" & ex.Message)
@@ -51,10 +51,10 @@ Namespace eBOOK.DataLayer
         Public Function Update() As Integer
             Try
                 Return SqlHelper.ExecuteScalar("update bdg.dg_session set " &
-                                                "create_date = " & Create_Date & ", " &
+                                                "create_date = '" & Create_Date & "', " &
                                                 "session_status = " & Session_Status & ", " &
-                                                "create_user = " & sqlEscape(Create_User) & " " &
-                                               "where SESSION_ID=" & Session_Id & "", CONFIG.SystemConnectionString)
+                                                "create_user = " & SqlQuote(Create_User) & " " &
+                                               "where SESSION_ID=" & Session_Id & " SELECT @@ROWCOUNT", CONFIG.SystemConnectionString)
             Catch ex As Exception
                 Console.WriteLine("Error: " & ex.TargetSite.Name & " Message :" & ex.Message)
                 Return -1
@@ -66,7 +66,7 @@ Namespace eBOOK.DataLayer
         ''' </summary>
         Public Function Delete() As Integer
             Try
-                Return SqlHelper.ExecuteScalar("delete from bdg.dg_session where session_id = " & Session_Id & "", CONFIG.SystemConnectionString)
+                Return SqlHelper.ExecuteScalar("delete from bdg.dg_session where session_id = " & Session_Id & " SELECT @@ROWCOUNT", CONFIG.SystemConnectionString)
             Catch ex As Exception
                 Console.WriteLine("Error: " & ex.TargetSite.Name & " Message :" & ex.Message)
                 Return -1
@@ -130,9 +130,9 @@ Namespace eBOOK.DataLayer
                     ' the default for user "ABC".
                     If Session.Create_User.Trim.ToUpper <> defaultCLS.Create_User.Trim.ToUpper Then
                         If _qwhere.Trim = String.Empty Then
-                            _qwhere &= " create_user = " & sqlEscape(Session.Create_User)
+                            _qwhere &= " create_user = " & SqlQuote(Session.Create_User)
                         Else
-                            _qwhere &= " and create_user like " & sqlEscape(Session.Create_User)
+                            _qwhere &= " and create_user like " & SqlQuote(Session.Create_User)
                         End If
 
                     End If
@@ -206,8 +206,8 @@ Namespace eBOOK.DataLayer
                                                 "session_id, var_name, var_value)" &
                                             " values(" &
                                                 Session_Id & ", " &
-                                                sqlEscape(Var_Name) & ", " &
-                                                sqlEscape(Var_Value) &
+                                                SqlQuote(Var_Name) & ", " &
+                                                SqlQuote(Var_Value) &
                                             ")", CONFIG.SystemConnectionString)
             Catch ex As Exception
                 Console.WriteLine("Error: " & ex.TargetSite.Name & " Message :" & ex.Message)
@@ -220,8 +220,8 @@ Namespace eBOOK.DataLayer
         Public Function Update() As Integer
             Try
                 Return SqlHelper.ExecuteScalar("update bdg.dg_session_variables set " &
-                                                "var_value = " & sqlEscape(Var_Value) & " " &
-                                               "where SESSION_ID=" & Session_Id & " AND var_name = " & sqlEscape(Var_Name), CONFIG.SystemConnectionString)
+                                                "var_value = " & SqlQuote(Var_Value) & " " &
+                                               "where SESSION_ID=" & Session_Id & " AND var_name = " & SqlQuote(Var_Name), CONFIG.SystemConnectionString)
             Catch ex As Exception
                 Console.WriteLine("Error: " & ex.TargetSite.Name & " Message :" & ex.Message)
                 Return -1
@@ -229,7 +229,7 @@ Namespace eBOOK.DataLayer
         End Function
         Public Function Delete() As Integer
             Try
-                Return SqlHelper.ExecuteScalar("delete from bdg.dg_session_variables where session_id = " & Session_Id & " AND var_name = " & sqlEscape(Var_Name), CONFIG.SystemConnectionString)
+                Return SqlHelper.ExecuteScalar("delete from bdg.dg_session_variables where session_id = " & Session_Id & " AND var_name = " & SqlQuote(Var_Name), CONFIG.SystemConnectionString)
             Catch ex As Exception
                 Console.WriteLine("Error: " & ex.TargetSite.Name & " Message :" & ex.Message)
                 Return -1
@@ -238,7 +238,7 @@ Namespace eBOOK.DataLayer
         Private Sub CargarDatos(Session_Id As Integer, Var_Name As String)
             Try
                 Dim datosDT As DataTable = SqlHelper.ExecuteDatatable("Select * from bdg.dg_session_variables " &
-                                                                      "where session_id = " & Session_Id & " AND var_name = " & sqlEscape(Var_Name), CONFIG.SystemConnectionString)
+                                                                      "where session_id = " & Session_Id & " AND var_name = " & SqlQuote(Var_Name), CONFIG.SystemConnectionString)
                 If Not datosDT Is Nothing Then
                     If datosDT.Rows.Count > 0 Then
 
@@ -281,16 +281,16 @@ Namespace eBOOK.DataLayer
                     ' compared exactly, so a value of only spaces still filters.
                     If Variable.Var_Name.Trim.ToUpper <> defaultCLS.Var_Name.Trim.ToUpper Then
                         If _qwhere.Trim = String.Empty Then
-                            _qwhere &= " var_name = " & sqlEscape(Variable.Var_Name)
+                            _qwhere &= " var_name = " & SqlQuote(Variable.Var_Name)
                         Else
-                            _qwhere &= " AND var_name = " & sqlEscape(Variable.Var_Name)
+                            _qwhere &= " AND var_name = " & SqlQuote(Variable.Var_Name)
                         End If
                     End If
                     If Variable.Var_Value <> defaultCLS.Var_Value Then
                         If _qwhere.Trim = String.Empty Then
-                            _qwhere &= " var_value = " & sqlEscape(Variable.Var_Value)
+                            _qwhere &= " var_value = " & SqlQuote(Variable.Var_Value)
                         Else
-                            _qwhere &= " and var_value = " & sqlEscape(Variable.Var_Value)
+                            _qwhere &= " and var_value = " & SqlQuote(Variable.Var_Value)
                         End If
 
                     End If
@@ -326,7 +326,7 @@ Namespace eBOOK.DataLayer
         ''' </summary>
         Public Shared Function ClearVariables(SessionId As Integer) As Integer
             Try
-                Return SqlHelper.ExecuteScalar("delete from bdg.dg_session_variables where session_id = " & SessionId & "", CONFIG.SystemConnectionString)
+                Return SqlHelper.ExecuteScalar("delete from bdg.dg_session_variables where session_id = " & SessionId & " SELECT @@ROWCOUNT", CONFIG.SystemConnectionString)
             Catch ex As Exception
                 Console.WriteLine("Error: " & ex.TargetSite.Name & " Message :" & ex.Message)
                 Return -1

@@ -111,6 +111,7 @@ Public Class CLS_BookDataAdapter
                     .CommandType = BaseInsertCommand.CommandType
                     ' A Nothing transaction wrapper fails here inside the Try and surfaces as the
                     ' wrapped exception.
+                    .Connection = Transaction.Connection
                     .Transaction = Transaction.Transaction
 
                     .UpdatedRowSource = Data.UpdateRowSource.Both
@@ -189,6 +190,7 @@ Public Class CLS_BookDataAdapter
         Try
             Dim tmp As New SqlCommand
             tmp.CommandText = String.Format("delete from {0} where id =@Original_Id", TableName)
+            tmp.Connection = Transaction.Connection
             tmp.Transaction = Transaction.Transaction
             tmp.Parameters.Add(New SqlClient.SqlParameter("@Original_Id", Data.SqlDbType.BigInt, 0, "id"))
 
@@ -234,8 +236,9 @@ Public Class CLS_BookDataAdapter
         Try
             Dim tmp As New SqlCommand
             tmp = BaseUpdateCommand.Clone
-            ' Any transaction the clone took over from the base command is replaced by the
-            ' supplied one.
+            ' Any connection and transaction the clone took over from the base command are
+            ' replaced by the supplied ones.
+            tmp.Connection = Transaction.Connection
             tmp.Transaction = Transaction.Transaction
             Return tmp
         Catch ex As Exception

@@ -164,13 +164,13 @@ Public Class CLS_BookDataset
     Public Sub FillTable(ByVal predefinedFilter As String)
         Try
             If Not String.IsNullOrEmpty(Me.TableName) AndAlso Me.HeaderTable IsNot Nothing Then
-                Me.bt.SelectCommand.CommandText = String.Format("", Me.TableName, IIf(predefinedFilter.Trim() <> String.Empty, "" & predefinedFilter, String.Empty))
+                Me.bt.SelectCommand.CommandText = String.Format("SELECT * FROM {0} WHERE 1=1 {1} AND FECHA_CANCELACION IS NULL", Me.TableName, IIf(predefinedFilter.Trim() <> String.Empty, " AND " & predefinedFilter, String.Empty))
                 Me.HeaderTable.Clear()
                 Me.bt.Fill(Me.HeaderTable)
                 Me.HeaderTable.AcceptChanges()
             End If
         Catch ex As Exception
-            Dim sMsgUsr As String = String.Format("", ex.Message)
+            Dim sMsgUsr As String = String.Format("Error al llenar la tabla del libro-Tabla:[{0}].:::.[{1}]", Me.TableName, ex.Message)
             Console.WriteLine(sMsgUsr)
             Throw New Exception(sMsgUsr)
         End Try
@@ -182,13 +182,13 @@ Public Class CLS_BookDataset
         Dim ErrorMessage As String = String.Empty
         Try
             If gUsuario Is Nothing Then
-                Throw New Exception("")
+                Throw New Exception("No hay un usuario firmado para guardar los cambios del libro.")
             End If
             Dim Rows As DataRow() = Me.HeaderTable.Select(String.Empty, String.Empty, DataViewRowState.Added)
             If Rows.Length > 0 Then
                 For Each Row As DataRow In Rows
-                    Row("") = Now
-                    Row("") = gUsuario.Login
+                    Row("FHA_ALTA") = Now
+                    Row("USUARIO") = gUsuario.Login
                     If Me.HeaderTable.Columns.Contains(ID_GUID) Then
                         Row(ID_GUID) = System.Guid.NewGuid
                     End If
@@ -197,8 +197,8 @@ Public Class CLS_BookDataset
             Rows = Me.HeaderTable.Select(String.Empty, String.Empty, DataViewRowState.ModifiedCurrent)
             If Rows.Length > 0 Then
                 For Each Row As DataRow In Rows
-                    Row("") = Now
-                    Row("") = gUsuario.Login
+                    Row("FHA_CAMBIO") = Now
+                    Row("ULTIMOUSR") = gUsuario.Login
                 Next
             End If
             If String.IsNullOrEmpty(Me.ConnectionString) AndAlso CONFIG IsNot Nothing AndAlso Not String.IsNullOrEmpty(CONFIG.SystemConnectionString) Then
@@ -237,7 +237,7 @@ Public Class CLS_BookDataset
                 Throw New Exception(ErrorMessage)
             End If
         Catch ex As Exception
-            Dim sMsgUsr As String = String.Format("", ex.Message)
+            Dim sMsgUsr As String = String.Format("Error al guardar los cambios del libro-Tabla:[{0}].:::.[{1}]", Me.TableName, ex.Message)
             Console.WriteLine(sMsgUsr)
             Throw New Exception(sMsgUsr)
         End Try
@@ -249,8 +249,8 @@ Public Class CLS_BookDataset
             Dim Rows As DataRow() = Me.HeaderTable.Select(String.Empty, String.Empty, DataViewRowState.Added)
             If Rows.Length > 0 Then
                 For Each Row As DataRow In Rows
-                    Row("") = Now
-                    Row("") = gUsuario.Login
+                    Row("FHA_ALTA") = Now
+                    Row("USUARIO") = gUsuario.Login
                     If Me.HeaderTable.Columns.Contains(ID_GUID) Then
                         Row(ID_GUID) = System.Guid.NewGuid
                     End If
@@ -259,8 +259,8 @@ Public Class CLS_BookDataset
             Rows = Me.HeaderTable.Select(String.Empty, String.Empty, DataViewRowState.ModifiedCurrent)
             If Rows.Length > 0 Then
                 For Each Row As DataRow In Rows
-                    Row("") = Now
-                    Row("") = gUsuario.Login
+                    Row("FHA_CAMBIO") = Now
+                    Row("ULTIMOUSR") = gUsuario.Login
                 Next
             End If
             If String.IsNullOrEmpty(Me.ConnectionString) AndAlso CONFIG IsNot Nothing AndAlso Not String.IsNullOrEmpty(CONFIG.SystemConnectionString) Then
@@ -277,7 +277,7 @@ Public Class CLS_BookDataset
                 Throw New Exception(ErrorMessage)
             End If
         Catch ex As Exception
-            Dim sMsgUsr As String = String.Format("", ex.Message)
+            Dim sMsgUsr As String = String.Format("Error al guardar los cambios del libro-Tabla:[{0}].:::.[{1}]", Me.TableName, ex.Message)
             Console.WriteLine(sMsgUsr)
             Throw New Exception(sMsgUsr)
         End Try
