@@ -156,8 +156,8 @@ Namespace SqlServerStandIn
             Dim nul = Function() a.Any(Function(x) NullOrDb(x))
             Select Case name
                 Case "tsql_add" : Return Add(a(0), a(1))
-                Case "tsql_getdate" : Return Canon(DateTime.Now)
-                Case "tsql_getutcdate" : Return Canon(DateTime.UtcNow)
+                Case "tsql_getdate" : Return Canon(AsDatetime(DateTime.Now))
+                Case "tsql_getutcdate" : Return Canon(AsDatetime(DateTime.UtcNow))
                 Case "tsql_newid" : Return Guid.NewGuid().ToString().ToUpperInvariant()
                 Case "tsql_convert"
                     Dim t = TypeSpec.Parse(s(0))

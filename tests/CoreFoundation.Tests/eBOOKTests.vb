@@ -192,3 +192,267 @@ Public Class eBOOKTests
     End Sub
 
 End Class
+
+' issue 13
+''' <summary>
+''' eBOOK/DataLayer: a book's rows edited directly (Datasets/CLS_BookDataset and CLS_BookDataAdapter,
+''' CLS_Book_Document), attachments, session variables, subsets and the book helpers.
+''' </summary>
+<Collection("StandIn")>
+Public Class BookDataTests
+
+    ''' <summary>First value of the SQL run on the System database (Nothing for none or NULL).</summary>
+    Private Shared Function Exec(ByVal sql As String) As Object
+        Return DataAccess.SqlHelper.ExecuteScalar(sql, [GLOBAL].CONFIG.SystemConnectionString)
+    End Function
+
+    ''' <summary>Runs the work with user (or no user) signed in, then restores the previous one.</summary>
+    Private Sub SignedIn(ByVal user As Classes.CLS_USUARIO, ByVal work As Action)
+        Dim previous As Classes.CLS_USUARIO = [GLOBAL].gUsuario
+        [GLOBAL].gUsuario = user
+        Try
+            work()
+        Finally
+            [GLOBAL].gUsuario = previous
+        End Try
+    End Sub
+
+    Private Shared Function AddRow(ByVal table As DataTable, ByVal description As String) As DataRow
+        Dim row As DataRow = table.NewRow()
+        row("DESCRIPCION") = description
+        table.Rows.Add(row)
+        Return row
+    End Function
+
+    ' J151
+    <Fact>
+    Public Sub BookDataset_AddsAndChangesRowsAsTheSignedInUser_AndFillsByFilter()
+        SignedIn(New Classes.CLS_USUARIO With {.Login = "editor"},
+            Sub()
+                Dim bookId As Integer = New CLS_Conf_Bloq().GetBookId("Documentos")
+                Dim byName As New Datasets.CLS_BookDataset("Documentos")
+                Dim first As DataRow = AddRow(byName.HeaderTable, "ds-uno")
+                AddRow(byName.HeaderTable, "ds-dos")
+                byName.Update()
+
+                Assert.Equal(CLng(Exec("SELECT CVE_ENC FROM Documentos_Enc WHERE DESCRIPCION = 'ds-uno'")), CLng(first("ID")))
+                Assert.Equal(2, CInt(Exec("SELECT COUNT(*) FROM Documentos_Enc WHERE DESCRIPCION LIKE 'ds-%' AND USUARIO = 'editor' AND FHA_ALTA IS NOT NULL AND ACTIVO = 1 AND ID_GUID IS NOT NULL AND ID_BIBLIOTECA = " & bookId)))
+
+                Dim byId As New Datasets.CLS_BookDataset(bookId, "DESCRIPCION = 'ds-dos'")
+                Assert.Single(byId.HeaderTable.Rows)("DESCRIPCION") = "ds-dos cambiado"
+                byId.Update()
+                Assert.Equal("editor", Exec("SELECT ULTIMOUSR FROM Documentos_Enc WHERE DESCRIPCION = 'ds-dos cambiado' AND FHA_CAMBIO IS NOT NULL"))
+
+                byId.FillTable("DESCRIPCION LIKE 'ds-uno%'")
+                Assert.Equal("ds-uno", Assert.Single(byId.HeaderTable.Rows)("DESCRIPCION"))
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub BookDataset_Update_RefusesWithoutASignedInUser()
+        SignedIn(Nothing,
+            Sub()
+                Dim dataset As New Datasets.CLS_BookDataset("Documentos")
+                AddRow(dataset.HeaderTable, "ds-sin usuario")
+                Dim refused As Exception = Assert.Throws(Of Exception)(Sub() dataset.Update())
+                Assert.Contains("usuario", refused.Message)
+                Assert.Equal(0, CInt(Exec("SELECT COUNT(*) FROM Documentos_Enc WHERE DESCRIPCION = 'ds-sin usuario'")))
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub BookDataset_UpdateInsideATransaction_IsUndoneByItsRollback()
+        SignedIn(New Classes.CLS_USUARIO With {.Login = "editor"},
+            Sub()
+                Dim transaction As New DataAccess.CLS_SqlCommandWithTransaction([GLOBAL].CONFIG.SystemConnectionString)
+                Dim dataset As New Datasets.CLS_BookDataset("Documentos", "DESCRIPCION LIKE 'ds-tx%'", transaction)
+                AddRow(dataset.HeaderTable, "ds-tx")
+                dataset.Update(transaction)
+                Assert.Equal(1, CInt(transaction.ExecuteScalar("SELECT COUNT(*) FROM Documentos_Enc WHERE DESCRIPCION = 'ds-tx' AND USUARIO = 'editor'")))
+                transaction.RollBackTransaction()
+                Assert.Equal(0, CInt(Exec("SELECT COUNT(*) FROM Documentos_Enc WHERE DESCRIPCION = 'ds-tx'")))
+            End Sub)
+    End Sub
+
+    ' J150
+    <Fact>
+    Public Sub BookDataAdapter_TransactionCommands_InsertReturnsTheNewId_UpdateAndDeleteByTheRowsId()
+        Exec("INSERT INTO Documentos_Enc (ID, DESCRIPCION) VALUES (150001, 'ad-borrar')")
+        Exec("INSERT INTO Documentos_Enc (ID, DESCRIPCION) VALUES (150002, 'ad-cambiar')")
+        Dim transaction As New DataAccess.CLS_SqlCommandWithTransaction([GLOBAL].CONFIG.SystemConnectionString)
+        Dim added As DataRow
+        Try
+        Dim adapter As New SqlDataAdapter(New SqlCommand("SELECT * FROM Documentos_Enc WHERE DESCRIPCION LIKE 'ad-%'", transaction.Connection, transaction.Transaction))
+        Using builder As New SqlCommandBuilder(adapter)
+            adapter.InsertCommand = Datasets.CLS_BookDataAdapter.GetBookInsertCommand(builder.GetInsertCommand(True), transaction)
+            adapter.UpdateCommand = Datasets.CLS_BookDataAdapter.GetBookUpdateCommand(builder.GetUpdateCommand(True), transaction)
+            adapter.DeleteCommand = Datasets.CLS_BookDataAdapter.GetBookDeleteCommand("Documentos_Enc", builder.GetDeleteCommand(True), transaction)
+        End Using
+        Dim table As New DataTable()
+        adapter.Fill(table)
+        table.Select("ID = 150001")(0).Delete()
+        table.Select("ID = 150002")(0)("DESCRIPCION") = "ad-cambiado"
+        added = AddRow(table, "ad-nuevo")
+        adapter.Update(table)
+        transaction.Transaction.Commit()
+        Finally
+            transaction.RollBackTransaction()
+        End Try
+
+        Assert.Equal(CLng(Exec("SELECT CVE_ENC FROM Documentos_Enc WHERE DESCRIPCION = 'ad-nuevo'")), CLng(added("ID")))
+        Assert.Equal(0, CInt(Exec("SELECT COUNT(*) FROM Documentos_Enc WHERE ID = 150001")))
+        Assert.Equal("ad-cambiado", Exec("SELECT DESCRIPCION FROM Documentos_Enc WHERE ID = 150002"))
+    End Sub
+
+    <Fact>
+    Public Sub BookDataset_DeletesARowByItsId()
+        Exec("INSERT INTO Documentos_Enc (ID, DESCRIPCION) VALUES (150003, 'ds-borrar')")
+        SignedIn(New Classes.CLS_USUARIO With {.Login = "editor"},
+            Sub()
+                Dim dataset As New Datasets.CLS_BookDataset("Documentos", "DESCRIPCION = 'ds-borrar'")
+                Assert.Single(dataset.HeaderTable.Rows).Delete()
+                dataset.Update()
+            End Sub)
+        Assert.Equal(0, CInt(Exec("SELECT COUNT(*) FROM Documentos_Enc WHERE ID = 150003")))
+    End Sub
+
+    ' J55
+    <Fact>
+    Public Sub BookDocument_LoadsADocumentsRows_AndUpdateReturnsTheNewRowsIdIntoIt()
+        [GLOBAL].CONFIG.ID_DATABASEOBJECT = "ID_GUID"
+        Exec("INSERT INTO Documentos_Det (ir_doc_num_Doc, DESCRIPCION) VALUES (5501, 'doc-a')")
+        Exec("INSERT INTO Documentos_Det (ir_doc_num_Doc, DESCRIPCION) VALUES (5501, 'doc-b')")
+        Exec("INSERT INTO Documentos_Det (ir_doc_num_Doc, DESCRIPCION) VALUES (5502, 'doc-c')")
+        Dim document As New CLS_Book_Document("Documentos_Det")
+        document.Num_Doc = 5501
+        Assert.Equal({"doc-a", "doc-b"}, document.dtDocument.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("DESCRIPCION"))).OrderBy(Function(d) d).ToArray())
+
+        Dim row As DataRow = document.dtDocument.NewRow()
+        row("ir_doc_num_Doc") = 5501
+        row("DESCRIPCION") = "doc-nuevo"
+        document.dtDocument.Rows.Add(row)
+        document.Update(True)
+
+        Assert.Equal(CInt(Exec("SELECT idDet FROM Documentos_Det WHERE DESCRIPCION = 'doc-nuevo' AND ir_doc_num_Doc = 5501 AND ID_GUID IS NOT NULL")), CInt(row("CODIGO_LORVAVEX")))
+        Assert.Throws(Of Exception)(Function() New CLS_Book_Document("Documentos_NoExiste"))
+    End Sub
+
+    ' J69
+    <Fact>
+    Public Sub FileAttach_AttachesReadsUpdatesFindsAndDeletesFilesOfARecord()
+        Dim files As New CLS_FileAttach()
+        Dim first As Integer = files.Insert(New CLS_FileAttachInfo With {.FileName = "uno.pdf", .ContentType = "application/pdf", .ProgramSec = "FA69", .IdSec = 1, .FileData = {1, 2, 3}})
+        Dim second As Integer = files.Insert(New CLS_FileAttachInfo With {.FileName = "d'os.txt", .ContentType = "text/plain", .ProgramSec = "FA69", .IdSec = 1, .FileData = {4, 5}})
+
+        Assert.Equal(New Byte() {1, 2, 3}, files.GetFileData(first))
+        Dim read As CLS_FileAttachInfo = files.GetFileAttach(second, True)
+        Assert.Equal("d'os.txt", read.FileName)
+        Assert.Equal(2, read.FileSize)
+        Assert.Equal(New Byte() {4, 5}, read.FileData)
+
+        read.FileData = {9, 9, 9, 9}
+        Assert.Equal(1, files.Update(read))
+        Assert.Equal(4, files.GetFileAttach(second, False).FileSize)
+        Assert.Equal(second, Assert.Single(files.FindBy(New CLS_FileAttachInfo With {.ProgramSec = "FA69", .ContentType = "text"}, False)).Id)
+
+        files.Delete(first)
+        Assert.Null(files.GetFileAttach(first, True))
+        Assert.Equal(New Byte() {9, 9, 9, 9}, files.GetFileData("FA69", 1))
+        Assert.Throws(Of Exception)(Function() files.FindBy(Nothing, False))
+    End Sub
+
+    ' J70
+    <Fact>
+    Public Sub FileFieldAttachment_AttachesAFileToAFieldOfARow_ReadsUpdatesAndDeletesIt()
+        Dim dao As New CLS_FileFieldAttachmentDAO()
+        Dim photo As New CLS_FileFieldAttachInfo With {.FileName = "foto.png", .FileSize = 3, .FileData = {7, 8, 9}, .ContentType = "image/png", .BookId = 70, .SectionType = "E", .RowId = 1, .FieldName = "FOTO", .UserInitials = "ABC"}
+        Dim first As Integer = dao.Insert(photo)
+        Dim second As Integer = dao.Insert(New CLS_FileFieldAttachInfo With {.FileName = "firma.png", .FileSize = 1, .FileData = {1}, .BookId = 70, .SectionType = "E", .RowId = 2, .FieldName = "FOTO"})
+        Assert.Equal(first + 1, second)
+
+        Assert.Equal("foto.png", dao.GetFileName(70, "E", 1, "FOTO"))
+        Assert.Equal(New Byte() {7, 8, 9}, dao.GetFileData(70, "E", 1, "FOTO"))
+        photo.FileName = "foto2.png"
+        photo.FileData = {6}
+        Assert.Equal(1, dao.Update(photo))
+        Assert.Equal("foto2.png", dao.GetFileName(70, "E", 1, "FOTO"))
+
+        Assert.Equal(1, dao.Delete(70, "E", 1, "FOTO"))
+        Assert.Equal(String.Empty, dao.GetFileName(70, "E", 1, "FOTO"))
+        Assert.Equal(1, dao.Delete(second))
+        Assert.Null(dao.GetFileData(70, "E", 2, "FOTO"))
+        Assert.Contains("not valid", Assert.Throws(Of Exception)(Function() dao.Insert(Nothing)).Message)
+    End Sub
+
+    ' J86
+    <Fact>
+    Public Sub SessionVariables_SavedReadUpdatedAndCleared()
+        SignedIn(New Classes.CLS_USUARIO With {.Login = "sesion", .Iniciales = "SV"},
+            Sub()
+                Call New CLS_SESSVARS_HDR With {.Session_Status = 86}.Insert()
+                Dim session As CLS_SESSVARS_HDR = Assert.Single(CLS_SESSVARS_HDR.findBy(New CLS_SESSVARS_HDR With {.Session_Status = 86}))
+                Assert.Equal("SV", session.Create_User)
+                For Each name As String In {"A", "B", "C"}
+                    Call New CLS_SESSVARS_DET With {.Session_Id = session.Session_Id, .Var_Name = name, .Var_Value = "v'" & name}.Insert()
+                Next
+
+                Dim b As New CLS_SESSVARS_DET(session.Session_Id, "B")
+                Assert.Equal("v'B", b.Var_Value)
+                b.Var_Value = "nuevo"
+                b.Update()
+                Assert.Equal("nuevo", New CLS_SESSVARS_DET(session.Session_Id, "B").Var_Value)
+                Assert.Equal(3, CLS_SESSVARS_DET.findBy(New CLS_SESSVARS_DET With {.Session_Id = session.Session_Id}).Length)
+
+                session.Session_Status = 2
+                Assert.Equal(1, session.Update())
+                Assert.Equal(2, New CLS_SESSVARS_HDR(session.Session_Id).Session_Status)
+                Assert.Equal(3, CLS_SESSVARS_DET.ClearVariables(session.Session_Id))
+                Assert.Null(CLS_SESSVARS_DET.findBy(New CLS_SESSVARS_DET With {.Session_Id = session.Session_Id}))
+                Assert.Equal(1, session.Delete())
+                Assert.Null(CLS_SESSVARS_HDR.findBy(Nothing))
+            End Sub)
+    End Sub
+
+    ' J80
+    <Fact>
+    Public Sub Subset_WithTwoProcesses_InsertedReadUpdated_AndItsProcessesDeleted()
+        Dim subsets As New CLS_Subset()
+        Dim info As New InternalBooks.CLS_SubsetInfo With {.Code = "SS80", .Title = "Subset O'80", .SourceType = InternalBooks.CLS_SubsetInfo.eSubSetSourceType.View, .SourceId = 4, .AllowNew = True, .RelationShipFieldDet = "NUM_DOC"}
+        info.Processes.Add(New InternalBooks.CLS_SubsetProcessInfo With {.ProcessName = "Uno", .FullPath = "c:\p\uno.exe", .Parameters = "a=1", .Visible = True})
+        info.Processes.Add(New InternalBooks.CLS_SubsetProcessInfo With {.ProcessName = "Dos", .UpdateAfterExecution = True})
+        Dim id As Integer = subsets.Insert(info)
+
+        Dim read As InternalBooks.CLS_SubsetInfo = subsets.GetSubSetConfiguration("SS80")
+        Assert.Equal(id, read.Id)
+        Assert.Equal("Subset O'80", read.Title)
+        Assert.Equal(InternalBooks.CLS_SubsetInfo.eSubSetSourceType.View, read.SourceType)
+        Assert.True(read.AllowNew)
+        Assert.False(read.AllowEdit)
+        Assert.Equal({"Dos", "Uno"}, read.Processes.Select(Function(p) p.ProcessName).OrderBy(Function(n) n).ToArray())
+        Dim uno As InternalBooks.CLS_SubsetProcessInfo = read.Processes.Single(Function(p) p.ProcessName = "Uno")
+        Assert.Equal("A=1", uno.Parameters)
+        Assert.True(uno.Visible)
+        Assert.False(uno.UpdateAfterExecution)
+
+        read.Title = "Cambiado"
+        read.Processes.Remove(uno)
+        Assert.Equal(1, subsets.Update(read))
+        Dim updated As InternalBooks.CLS_SubsetInfo = subsets.GetSubSetConfiguration(id)
+        Assert.Equal("Cambiado", updated.Title)
+        Assert.True(Assert.Single(updated.Processes).UpdateAfterExecution)
+        Assert.Equal(id, Assert.Single(subsets.FindBy(New InternalBooks.CLS_SubsetInfo With {.Code = "SS80"})).Id)
+
+        subsets.DeleteProcess(id)
+        Assert.Empty(subsets.GetSubsetProcessList(id))
+        Assert.Throws(Of Exception)(Function() subsets.Insert(Nothing))
+    End Sub
+
+    ' J52
+    <Fact>
+    Public Sub Book_isReservedName_MatchesTheFixedFieldsOfABooksTables()
+        Assert.True(CLS_Book.isReservedName(" num_doc "))
+        Assert.True(CLS_Book.isReservedName("Concatenado"))
+        Assert.False(CLS_Book.isReservedName("DESCRIPCION"))
+    End Sub
+
+End Class
