@@ -149,7 +149,7 @@ Namespace SqlServerStandIn
             If p.Count >= 2 AndAlso p(0).Equals("dbo", StringComparison.OrdinalIgnoreCase) Then p.RemoveAt(0)
             Dim isSchema = Function(x As String) x = "" OrElse x.Equals("dbo", StringComparison.OrdinalIgnoreCase)
             Dim isCat = Function(x As String) x.Equals("sys", StringComparison.OrdinalIgnoreCase) OrElse x.Equals("INFORMATION_SCHEMA", StringComparison.OrdinalIgnoreCase)
-            If p.Count = 2 AndAlso Not isCat(p(0)) AndAlso Not S.TableExists("main", p(0)) AndAlso S.TableExists("main", p(1)) Then p.RemoveAt(0) ' a table of another schema (bdg.dg_session)
+            If p.Count = 2 AndAlso Not isCat(p(0)) AndAlso Columns(Nothing, p(1)) IsNot Nothing AndAlso Columns(Nothing, p(0)) Is Nothing Then p.RemoveAt(0) ' a table of another schema (bdg.dg_session)
             If p.Count = 3 AndAlso isCat(p(1)) Then Return CatalogTok(p(0), p(1) & "." & p(2))
             If p.Count = 3 AndAlso isSchema(p(1)) Then
                 Dim obj = p(2)
