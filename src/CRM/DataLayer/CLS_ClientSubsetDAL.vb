@@ -287,12 +287,12 @@ Namespace CRM.DataLayer
                 If Not String.IsNullOrEmpty(TableName) AndAlso Not String.IsNullOrEmpty(TableName2) AndAlso Not String.IsNullOrEmpty(TableName3) Then
 
                     Dim MyQuery As New StringBuilder
-                    MyQuery.AppendFormat("SELECT {0} {1} {2},", "Id", "as", "BUS")
-                    MyQuery.AppendFormat("{0}.{1} as {2} ", "iADM_Client", "Campo6", "Cliente")
+                    MyQuery.AppendFormat("SELECT {0} {1} {2},", TableName2 & ".Id", "as", "BUS")
+                    MyQuery.AppendFormat("{0}.{1} as {2} ", TableName3, "Campo6", "Cliente")
                     MyQuery.AppendFormat("FROM {0} ", TableName)
                     MyQuery.AppendFormat("INNER JOIN {0} ON {0}.Id = {1} ", TableName2, "idClientType")
                     MyQuery.AppendFormat("INNER JOIN {0} ON {0}.RNC_REC = {1} ", TableName3, "RncPAT")
-                    MyQuery.AppendFormat("ORDER BY {0}.{1} ", "eGRD_BUS", "Id")
+                    MyQuery.AppendFormat("ORDER BY {0}.{1} ", TableName2, "Id")
 
                     Sql = MyQuery.ToString()
                 End If

@@ -174,17 +174,17 @@ Public Class CLS_CustomerAdditionalDAL
                         ' sqlEscape.
                         If .PageDescription.Trim.ToUpper <> aux.PageDescription.Trim.ToUpper Then
                             If Not String.IsNullOrEmpty(SearchString.ToString.Trim) Then SearchString.Append(" and ")
-                            SearchString.Append(String.Format("PageDescription like {0}", PROCNASA.Funciones.sqlEscape(.PageDescription)))
+                            SearchString.Append(String.Format("PageDescription like '{0}'", PROCNASA.Funciones.sqlEscape(.PageDescription)))
                         End If
 
                         If .PageName.Trim.ToUpper <> aux.PageName.Trim.ToUpper Then
                             If Not String.IsNullOrEmpty(SearchString.ToString.Trim) Then SearchString.Append(" and ")
-                            SearchString.Append(String.Format("PageName like {0}", PROCNASA.Funciones.sqlEscape(.PageName)))
+                            SearchString.Append(String.Format("PageName like '{0}'", PROCNASA.Funciones.sqlEscape(.PageName)))
                         End If
 
                         If .RelationFieldName.Trim.ToUpper <> aux.RelationFieldName.Trim.ToUpper Then
                             If Not String.IsNullOrEmpty(SearchString.ToString.Trim) Then SearchString.Append(" and ")
-                            SearchString.Append(String.Format("RelationFieldName like {0}", PROCNASA.Funciones.sqlEscape(.RelationFieldName)))
+                            SearchString.Append(String.Format("RelationFieldName like '{0}'", PROCNASA.Funciones.sqlEscape(.RelationFieldName)))
                         End If
 
                         ' ViewId is never used as a filter, even when it is set.

@@ -23,7 +23,7 @@ Namespace CRM.DataLayer
                         SQLCmd.Append(String.Format("SELECT Emp.{0} AS {1}, {2}", "icEstablecimiento", "IdEmpresa", "Emp.Nombre"))
                         SQLCmd.Append(String.Format(", {0}.{1} AS {2}", "Emp", "Clave", "ClaveEmpresa"))
                         SQLCmd.Append(String.Format(", {0}.{1} AS {2}", "R", "ClaveHotel", "ClaveHotel"))
-                        SQLCmd.Append(String.Format(", {0}, {1}, {2}", "R.IdHotel", "R.Item_Local", "Emp.Item_Local"))
+                        SQLCmd.Append(String.Format(", {0}, {1}, {2}", "R.IdHotel", "R.Item_Local", "Emp.Item_Local AS Item_LocalEmpresa"))
                         SQLCmd.Append(String.Format(" FROM {0} R", RelEstComBook))
                         SQLCmd.Append(String.Format(" INNER JOIN {0} Emp On R.{1} = Emp.{2}", EstBook, "IdEmpresa", "icEstablecimiento"))
                         SQLCmd.Append(String.Format(" WHERE (R.{1} = {0})", HotelId, "IdHotel"))

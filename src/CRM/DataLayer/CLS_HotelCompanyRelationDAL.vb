@@ -117,10 +117,10 @@ Namespace CRM.DataLayer
                         End If
                         If p.Id <> .Id Then
                             If Not String.IsNullOrEmpty(sqlFilter.ToString.Trim) Then sqlFilter.Append(" OR ")
-                            sqlFilter.Append(String.Format("HotelId like {0}", .HotelId))
+                            sqlFilter.Append(String.Format("icCliente = {0}", .Id))
                         End If
                     End With 'Relation
-                    If Not String.IsNullOrEmpty(sqlFilter.ToString) Then sqlFilter.Append(" OR ")
+                    If String.IsNullOrEmpty(sqlFilter.ToString) Then sqlFilter.Append("1=1")
                     sqlFilter.Append(" ORDER BY Created")
                     Dim DT As DataTable = SQL.SQLDisconectedSchema.ExecuteDatatable(String.Format("SELECT * FROM {0} WHERE {1}", eBOOK.DataLayer.Functions.GetHeaderTableName("CRM_RelHotel"), sqlFilter.ToString), EVRERA.GLOBAL.CONFIG.SystemConnectionString)
                     If DT IsNot Nothing AndAlso DT.Rows.Count > 0 Then

@@ -213,6 +213,7 @@ Namespace eBOOK.DataLayer
                         New CLS_FieldValues("CVE_BLOQ", BookIdOf(Book, connection, transaction), ModEnums.FieldType.Numero),
                         New CLS_FieldValues(PrimaryKey, numDoc, ModEnums.FieldType.Numero)}
                     InsertRow(Book.Header, keys, Header, connection, transaction)
+                    SetDocumentId(Book.Header, numDoc, connection, transaction)
                     WriteDetails(Book, numDoc, Details, connection, transaction)
                     Return numDoc
                 End Function)
