@@ -5,15 +5,14 @@ Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer
 
 Namespace CRM.DataLayer
 ''' <summary>
-''' Shared helpers that build Oracle query text for the basic reports. No instance state is kept;
+''' Shared helpers that build the query text for the basic reports. No instance state is kept;
 ''' table names are resolved again on each call.
 ''' </summary>
 Public Class CLS_BasicReportsDAL
 
     ''' <summary>
     ''' Name of the view that GetCompanyContactsViewScript creates and that the company listings
-    ''' read. It stays uppercase because the USER_VIEWS lookup compares it against the stored name,
-    ''' and Oracle stores unquoted names in uppercase.
+    ''' read. The INFORMATION_SCHEMA.VIEWS lookup compares it against the stored name.
     ''' </summary>
     Private Shared TABLE_COMPANYCONTACT As String = "VIEW_COMPANYCONTACTS"
 
@@ -42,13 +41,13 @@ Public Class CLS_BasicReportsDAL
                 Throw New Exception(String.Format("No se encontró la tabla asociada al libro {0}", DefaultBooks.None.Company))
             End If
             Dim builder As New System.Text.StringBuilder
-            builder.AppendLine(String.Format("SELECT x.{0} AS NOMBRE ", DefaultBooks.Activity.NameField))
-            builder.AppendLine(String.Format(",a.{0} AS FICHA ", ACTIVITIES))
-            builder.AppendLine(String.Format(",b.{0} AS ACTIVIDAD ", STATES))
-            builder.AppendLine(String.Format(",c.{0} AS EMPRESA ,d.{1} AS STATUS ", ORGCOMPANY, "IDSTATUS"))
+            builder.AppendLine(String.Format("SELECT a.{0} AS NOMBRE ", DefaultBooks.Activity.NameField))
+            builder.AppendLine(String.Format(",a.{0} AS FICHA ", "IDACTIVITY"))
+            builder.AppendLine(String.Format(",d.{0} AS ACTIVIDAD ", DefaultBooks.State.NameField))
+            builder.AppendLine(String.Format(",c.{0} AS EMPRESA ,d.{1} AS STATUS ", "NOMBREORGCOMPANY", "IDSTATUS"))
             ' Rows are limited to IDSTATUS = 1. The completed report uses the same joins on the
             ' activity side but filters on 2.
-            builder.AppendLine("FROM CRM_ACTIVITIES a INNER JOIN MINETRA_ACTIVITIES_X_STATES b ON a.IDACTIVITY=b.IDACTIVITY INNER JOIN CRM_ORGCOMPANY c ON b.IDORGCOMPANY=c.IDORGCOMPANY INNER JOIN MINETRA_STATUS d ON b.IDSTATUS = d.IDSTATUS WHERE b.IDSTATUS = 1")
+            builder.AppendLine(String.Format("FROM {0} a INNER JOIN MINETRA_ACTIVITIES_X_STATES b ON a.IDACTIVITY=b.IDACTIVITY INNER JOIN {2} c ON b.IDORGCOMPANY=c.IDORGCOMPANY INNER JOIN {1} d ON b.IDSTATUS = d.IDSTATUS WHERE b.IDSTATUS = 1", ACTIVITIES, STATES, ORGCOMPANY))
             strScript = builder.ToString
             Return strScript
 
@@ -82,11 +81,11 @@ Public Class CLS_BasicReportsDAL
                 Throw New Exception(String.Format("No se encontró la tabla asociada al libro {0}", DefaultBooks.None.Company))
             End If
             Dim builder As New System.Text.StringBuilder
-            ' In Oracle, || treats NULL as an empty string, so missing name parts leave extra
-            ' spaces. Parts A, NULL, B, NULL give "A  B ".
-            builder.AppendLine("SELECT x.PRIMER_NOMBRE ||' '|| x.SEGUNDO_NOMBRE ||' '|| x.PRIMER_APELLIDO ||' '|| x.SEGUNDO_APELLIDO AS NOMBRE ")
-            builder.AppendLine(String.Format(",a.{0} AS FICHA ", ACTIVITIES))
-            builder.AppendLine(",a.FECHA_ACTIVIDAD_FIN FROM CRM_ACTIVITIES a INNER JOIN MINETRA_ACTIVITIES_X_STATES b ON a.IDACTIVITY=b.IDACTIVITY INNER JOIN MINETRA_STATUS d ON b.IDSTATUS = d.IDSTATUS WHERE b.IDSTATUS = 2")
+            ' CONCAT treats NULL as an empty string, so missing name parts leave extra spaces.
+            ' Parts A, NULL, B, NULL give "A  B ".
+            builder.AppendLine("SELECT CONCAT(a.PRIMER_NOMBRE, ' ', a.SEGUNDO_NOMBRE, ' ', a.PRIMER_APELLIDO, ' ', a.SEGUNDO_APELLIDO) AS NOMBRE ")
+            builder.AppendLine(String.Format(",a.{0} AS FICHA ", "IDACTIVITY"))
+            builder.AppendLine(String.Format(",a.FECHA_ACTIVIDAD_FIN FROM {0} a INNER JOIN MINETRA_ACTIVITIES_X_STATES b ON a.IDACTIVITY=b.IDACTIVITY INNER JOIN {1} d ON b.IDSTATUS = d.IDSTATUS WHERE b.IDSTATUS = 2", ACTIVITIES, STATES))
             strScript = builder.ToString
             Return strScript
         Catch ex As Exception
@@ -115,13 +114,13 @@ Public Class CLS_BasicReportsDAL
                 Throw New Exception(String.Format("No se encontró la tabla asociada al libro {0}", DefaultBooks.None.Company))
             End If
             Dim builder As New System.Text.StringBuilder
-            builder.AppendLine(String.Format("SELECT x.{0} AS NOMBRE ", DefaultBooks.Activity.NameField))
-            builder.AppendLine(String.Format(",a.{0} AS FICHA ", ACTIVITIES))
-            builder.AppendLine(String.Format(",c.{0} AS EJECUTIVO ", STATES))
-            builder.AppendLine(String.Format(",d.{0} AS EMPRESA ,b.{1} AS STATUS ", ORGCOMPANY, "IDSTATUS"))
+            builder.AppendLine(String.Format("SELECT a.{0} AS NOMBRE ", DefaultBooks.Activity.NameField))
+            builder.AppendLine(String.Format(",a.{0} AS FICHA ", "IDACTIVITY"))
+            builder.AppendLine(String.Format(",a.{0} AS EJECUTIVO ", "EJECUTIVO"))
+            builder.AppendLine(String.Format(",d.{0} AS EMPRESA ,b.{1} AS STATUS ", "NOMBREORGCOMPANY", "IDSTATUS"))
             ' With INNER JOIN, a condition in ON filters the same rows as it would in WHERE. The
             ' IDSTATUS = 1 filter therefore matches the pending report.
-            builder.AppendLine("FROM CRM_ACTIVITIES a INNER JOIN MINETRA_ACTIVITIES_X_STATES  b ON a.IDACTIVITY=b.IDACTIVITY INNER JOIN CRM_ORGCOMPANY  d ON  b.IDORGCOMPANY = d.IDORGCOMPANY AND b.IDSTATUS=1 ")
+            builder.AppendLine(String.Format("FROM {0} a INNER JOIN MINETRA_ACTIVITIES_X_STATES  b ON a.IDACTIVITY=b.IDACTIVITY INNER JOIN {1}  d ON  b.IDORGCOMPANY = d.IDORGCOMPANY AND b.IDSTATUS=1 ", ACTIVITIES, ORGCOMPANY))
             strScript = builder.ToString
             Return strScript
 
@@ -165,16 +164,14 @@ Public Class CLS_BasicReportsDAL
             End If
 
             Dim builderExists As New System.Text.StringBuilder
-            ' USER_VIEWS covers only the connected schema. Selecting from DUAL gives exactly one
-            ' row, so the scalar is always 1 or 0.
-            builderExists.AppendLine(String.Format("SELECT CASE WHEN EXISTS (SELECT 1 FROM USER_VIEWS WHERE VIEW_NAME = '{0}') ", TABLE_COMPANYCONTACT))
+            ' The scalar is always 1 or 0.
+            builderExists.AppendLine(String.Format("SELECT CASE WHEN EXISTS (SELECT 1 FROM INFORMATION_SCHEMA.VIEWS WHERE TABLE_NAME = '{0}') ", TABLE_COMPANYCONTACT))
             builderExists.AppendLine("THEN 1 ")
             builderExists.AppendLine("ELSE 0 END ")
-            builderExists.AppendLine("FROM DUAL")
             If CInt(SQLDisconectedSchema.ExecuteScalar(builderExists.ToString, PROCNASA.[GLOBAL].CONFIG.SystemConnectionString)) = 1 Then
                 ' A plain CREATE VIEW fails when the view already exists, so the existence check
                 ' picks the statement that will succeed.
-                strCreate = "CREATE OR REPLACE VIEW"
+                strCreate = "ALTER VIEW"
             Else
                 strCreate = "CREATE VIEW"
             End If

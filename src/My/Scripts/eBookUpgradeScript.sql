@@ -241,3 +241,91 @@ GO
 IF OBJECT_ID('iADM_Client_Det') IS NULL
 CREATE TABLE iADM_Client_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
 GO
+-- issue 8: default books and the activity states the CRM reports read.
+IF NOT EXISTS (SELECT 1 FROM CONF_BLOQ WHERE Name = 'eActivity')
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('eActivity', 'Actividades', 'ENABLED', 'False', 0, 0, 0, 0, 0, 'eActivity_Enc', 'eActivity_Det', GETDATE(), GETDATE())
+GO
+IF NOT EXISTS (SELECT 1 FROM p_Bloques WHERE Nombre_bloq = 'eActivity')
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'eActivity'
+GO
+IF OBJECT_ID('eActivity_Enc') IS NULL
+CREATE TABLE eActivity_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, IDACTIVITY numeric(9) NULL, Nombre nvarchar(100) NULL, PRIMER_NOMBRE nvarchar(50) NULL, SEGUNDO_NOMBRE nvarchar(50) NULL, PRIMER_APELLIDO nvarchar(50) NULL, SEGUNDO_APELLIDO nvarchar(50) NULL, EJECUTIVO nvarchar(100) NULL, FECHA_ACTIVIDAD_FIN datetime NULL)
+GO
+IF OBJECT_ID('eActivity_Det') IS NULL
+CREATE TABLE eActivity_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+IF NOT EXISTS (SELECT 1 FROM CONF_BLOQ WHERE Name = 'eStatus')
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('eStatus', 'Estatus', 'ENABLED', 'False', 0, 0, 0, 0, 0, 'eStatus_Enc', 'eStatus_Det', GETDATE(), GETDATE())
+GO
+IF NOT EXISTS (SELECT 1 FROM p_Bloques WHERE Nombre_bloq = 'eStatus')
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'eStatus'
+GO
+IF OBJECT_ID('eStatus_Enc') IS NULL
+CREATE TABLE eStatus_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, IDSTATUS numeric(9) NULL, IDESTADO numeric(9) NULL, ES_05 nvarchar(100) NULL)
+GO
+IF OBJECT_ID('eStatus_Det') IS NULL
+CREATE TABLE eStatus_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+IF NOT EXISTS (SELECT 1 FROM CONF_BLOQ WHERE Name = 'eCompany')
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('eCompany', 'Empresas', 'ENABLED', 'False', 0, 0, 0, 0, 0, 'eCompany_Enc', 'eCompany_Det', GETDATE(), GETDATE())
+GO
+IF NOT EXISTS (SELECT 1 FROM p_Bloques WHERE Nombre_bloq = 'eCompany')
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'eCompany'
+GO
+IF OBJECT_ID('eCompany_Enc') IS NULL
+CREATE TABLE eCompany_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, IDORGCOMPANY numeric(9) NULL, NOMBREORGCOMPANY nvarchar(150) NULL, IDSTATUS numeric(9) NULL)
+GO
+IF OBJECT_ID('eCompany_Det') IS NULL
+CREATE TABLE eCompany_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+IF NOT EXISTS (SELECT 1 FROM CONF_BLOQ WHERE Name = 'eCompanyContact')
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('eCompanyContact', 'Contactos de empresas', 'ENABLED', 'False', 0, 0, 0, 0, 0, 'eCompanyContact_Enc', 'eCompanyContact_Det', GETDATE(), GETDATE())
+GO
+IF NOT EXISTS (SELECT 1 FROM p_Bloques WHERE Nombre_bloq = 'eCompanyContact')
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'eCompanyContact'
+GO
+IF OBJECT_ID('eCompanyContact_Enc') IS NULL
+CREATE TABLE eCompanyContact_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, IDCOMPANYCONTACT numeric(9) NULL, IDORGCOMPANY numeric(9) NULL, IDPERSONACONTACTO numeric(9) NULL, IDCONTACT numeric(9) NULL, IDSTATUS numeric(9) NULL, NOMBRECARGO nvarchar(100) NULL)
+GO
+IF OBJECT_ID('eCompanyContact_Det') IS NULL
+CREATE TABLE eCompanyContact_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+IF NOT EXISTS (SELECT 1 FROM CONF_BLOQ WHERE Name = 'ePerson')
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('ePerson', 'Personas', 'ENABLED', 'False', 0, 0, 0, 0, 0, 'ePerson_Enc', 'ePerson_Det', GETDATE(), GETDATE())
+GO
+IF NOT EXISTS (SELECT 1 FROM p_Bloques WHERE Nombre_bloq = 'ePerson')
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'ePerson'
+GO
+IF OBJECT_ID('ePerson_Enc') IS NULL
+CREATE TABLE ePerson_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, IDPERSONA numeric(9) NULL, Nombre nvarchar(100) NULL, TELEFONOPERSONA nvarchar(50) NULL, MAILPERSONA nvarchar(150) NULL)
+GO
+IF OBJECT_ID('ePerson_Det') IS NULL
+CREATE TABLE ePerson_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+IF NOT EXISTS (SELECT 1 FROM CONF_BLOQ WHERE Name = 'eContact')
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('eContact', 'Contactos', 'ENABLED', 'False', 0, 0, 0, 0, 0, 'eContact_Enc', 'eContact_Det', GETDATE(), GETDATE())
+GO
+IF NOT EXISTS (SELECT 1 FROM p_Bloques WHERE Nombre_bloq = 'eContact')
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'eContact'
+GO
+IF OBJECT_ID('eContact_Enc') IS NULL
+CREATE TABLE eContact_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, IDCONTACT numeric(9) NULL, IDSTATUS numeric(9) NULL, CODIGOCONTACTO nvarchar(50) NULL)
+GO
+IF OBJECT_ID('eContact_Det') IS NULL
+CREATE TABLE eContact_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+IF OBJECT_ID('MINETRA_ACTIVITIES_X_STATES') IS NULL
+CREATE TABLE MINETRA_ACTIVITIES_X_STATES (IDACTIVITY numeric(9) NULL, IDORGCOMPANY numeric(9) NULL, IDSTATUS numeric(9) NULL)
+GO
