@@ -1,3 +1,4 @@
+Imports System.Data.SqlClient
 Imports LORVAVEX.MINETRA.CoreFoundation.CRM.DataLayer
 Imports LORVAVEX.MINETRA.CoreFoundation.CRM.EntityObjects
 Imports LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer
@@ -36,6 +37,11 @@ Public Class CRMTests
         Assert.Equal({"Name", "Description"}, help.Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName).ToArray())
         Assert.Equal({"Hotel Mar Azul", "Hotel Sierra"}, help.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Name"))).OrderBy(Function(n) n).ToArray())
 
+        ' A deleted hotel (DTELEMIN) is left out of the search, not of the help list.
+        SetColumn(CLS_HotelDAL.BookName, "DTELEMIN", 1, secondId)
+        Assert.Null(CLS_HotelDAL.FindBy(New CLS_HotelInfo With {.Server = "srv2"}))
+        Assert.Equal(2, CLS_HotelDAL.GetSimpleHelpTable().Rows.Count)
+
         Assert.Equal("El objeto HotelConfig es invalido", Assert.Throws(Of Exception)(Function() CLS_HotelDAL.Insert(Nothing)).Message)
         Assert.Equal("El objeto HotelConfig es invalido", Assert.Throws(Of Exception)(Function() CLS_HotelDAL.Update(New CLS_HotelInfo With {.Name = "Sin Id"})).Message)
     End Sub
@@ -55,6 +61,10 @@ Public Class CRMTests
 
         Assert.Equal(secondId, Assert.Single(CLS_ClientSubsetDAL.FindBy(New CLS_ClientSubsetInfo With {.Nombre = "O'Higgins"})).Id)
         Assert.Equal({firstId, secondId}, CLS_ClientSubsetDAL.FindBy(New CLS_ClientSubsetInfo).Select(Function(s) s.Id).ToArray())
+        Assert.Equal(2, CLS_ClientSubsetDAL.GetSimpleReport().Rows.Count)
+        ' A subset whose status is 4 or more is left out of the search, not of the report.
+        SetColumn(CLS_ClientSubsetDAL.BookName, "eBookStatus", 4, secondId)
+        Assert.Equal(firstId, Assert.Single(CLS_ClientSubsetDAL.FindBy(New CLS_ClientSubsetInfo)).Id)
         Assert.Equal(2, CLS_ClientSubsetDAL.GetSimpleReport().Rows.Count)
         Assert.Equal("DataLayer Exception: Register null", Assert.Throws(Of Exception)(Function() CLS_ClientSubsetDAL.Insert(Nothing)).Message)
 
@@ -129,6 +139,17 @@ Public Class CRMTests
     <Fact>
     Public Sub HotelCompany_RefusesAHotelIdOfZero()
         Assert.Equal("Error: Argument 'HotelId' can't be zero (0) or negative.", Assert.Throws(Of Exception)(Function() CLS_HotelCompanyDAL.GetLocalHotelCompanies(0)).Message)
+    End Sub
+
+    ''' <summary>Sets one column of a book's document, as the programs that keep the book do.</summary>
+    Private Shared Sub SetColumn(ByVal BookName As String, ByVal Column As String, ByVal Value As Integer, ByVal Id As Integer)
+        Using connection As New SqlConnection([GLOBAL].CONFIG.SystemConnectionString),
+              command As New SqlCommand(String.Format("UPDATE {0} SET {1} = @Value WHERE NUM_DOC = @Id", eBOOK.DataLayer.Functions.GetHeaderTableName(BookName), Column), connection)
+            command.Parameters.AddWithValue("@Value", Value)
+            command.Parameters.AddWithValue("@Id", Id)
+            connection.Open()
+            Assert.Equal(1, command.ExecuteNonQuery())
+        End Using
     End Sub
 
 End Class

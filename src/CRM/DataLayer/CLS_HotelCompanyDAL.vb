@@ -30,7 +30,7 @@ Namespace CRM.DataLayer
                         SQLCmd.Append(" ORDER BY Emp.Nombre")
                         Return Common.DataLayer.DataAccess.SQL.SQLDisconectedSchema.ExecuteDatatable(SQLCmd.ToString, EVRERA.GLOBAL.CONFIG.SystemConnectionString)
                     Else
-                        Throw New Exception(String.Format("No book {0} setted up to get the related Hotel-Companies", ""))
+                        Throw New Exception(String.Format("No book {0} setted up to get the related Hotel-Companies", If(String.IsNullOrEmpty(EstBook), .Tab_EstBookId, .Tabcia73BookId)))
                     End If
                 End With
             Catch ex As Exception
