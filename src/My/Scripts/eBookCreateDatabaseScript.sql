@@ -129,7 +129,7 @@ GO
 -- issue 8: CRM and Front books (CRM/DataLayer, Front/DataLayer): catalogue rows and tables, laid out as
 -- CLS_MAESTRA makes them; Id/icCliente carry the document number (eBOOK.DataLayer.Functions).
 INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
-VALUES ('CRM_Hotels', 'Hoteles (CRM)', 'ENABLED', 'False', 0, 0, 1, 0, 0, 'CRM_Hotels_Enc', 'CRM_Hotels_Det', GETDATE(), GETDATE())
+VALUES ('CRM_Hotels', 'Hoteles (CRM)', 'ENABLED', 'False', 0, 0, 0, 0, 0, 'CRM_Hotels_Enc', 'CRM_Hotels_Det', GETDATE(), GETDATE())
 GO
 INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
 SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'CRM_Hotels'
@@ -149,7 +149,7 @@ GO
 CREATE TABLE iCRM_ClientSubset_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
 GO
 INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
-VALUES ('CRM_GeneralConfig', 'Configuracion general (CRM)', 'ENABLED', 'False', 0, 0, 1, 0, 0, 'CRM_GeneralConfig_Enc', 'CRM_GeneralConfig_Det', GETDATE(), GETDATE())
+VALUES ('CRM_GeneralConfig', 'Configuracion general (CRM)', 'ENABLED', 'False', 0, 0, 0, 0, 0, 'CRM_GeneralConfig_Enc', 'CRM_GeneralConfig_Det', GETDATE(), GETDATE())
 GO
 INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
 SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'CRM_GeneralConfig'
@@ -169,7 +169,7 @@ GO
 CREATE TABLE iCRM_AdditionalInfo_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
 GO
 INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
-VALUES ('CRM_RelHotel', 'Relacion hotel-empresa (CRM)', 'ENABLED', 'False', 0, 0, 1, 0, 0, 'CRM_RelHotel_Enc', 'CRM_RelHotel_Det', GETDATE(), GETDATE())
+VALUES ('CRM_RelHotel', 'Relacion hotel-empresa (CRM)', 'ENABLED', 'False', 0, 0, 0, 0, 0, 'CRM_RelHotel_Enc', 'CRM_RelHotel_Det', GETDATE(), GETDATE())
 GO
 INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
 SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'CRM_RelHotel'
@@ -199,7 +199,7 @@ GO
 CREATE TABLE iADM_ClientType_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
 GO
 INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
-VALUES ('eGRD_BUS', 'Unidades de negocio', 'ENABLED', 'False', 0, 0, 1, 0, 0, 'eGRD_BUS_Enc', 'eGRD_BUS_Det', GETDATE(), GETDATE())
+VALUES ('eGRD_BUS', 'Unidades de negocio', 'ENABLED', 'False', 0, 0, 0, 0, 0, 'eGRD_BUS_Enc', 'eGRD_BUS_Det', GETDATE(), GETDATE())
 GO
 INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
 SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'eGRD_BUS'
