@@ -185,7 +185,7 @@ INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
 SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'SubSet_Sist'
 GO
 CREATE TABLE SubSet_Sist_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL,
-    Id AS (NUM_DOC), Clave nvarchar(50) NULL, Titulo nvarchar(255) NULL, Origen_Tipo int NULL, Origen_Id int NULL, Filtro_Id int NULL, Permitir_Altas int NULL, Permitir_Edicion int NULL, BotonExcel int NULL, MultiSelect int NULL,
+    Id int NULL, Clave nvarchar(50) NULL, Titulo nvarchar(255) NULL, Origen_Tipo int NULL, Origen_Id int NULL, Filtro_Id int NULL, Permitir_Altas int NULL, Permitir_Edicion int NULL, BotonExcel int NULL, MultiSelect int NULL,
     Plantilla_Correo_Id int NULL, BotonCorreo int NULL, BotonPreview int NULL, Solo_Lectura int NULL, Permitir_Borrado int NULL, Permitir_Edicion_En_Pantalla int NULL, Id_Ciclo_de_Firmas int NULL, Permiso_ABC int NULL,
     GenerarArchivo int NULL, Origen_Tipo_detalle int NULL, Origen_Id_detalle int NULL, Origen_detalle int NULL, Campo_relacion_detalle nvarchar(128) NULL, Campo_relacion_Encabezado nvarchar(128) NULL)
 GO
@@ -207,4 +207,158 @@ CREATE TABLE Documentos_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ n
 GO
 CREATE TABLE Documentos_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL,
     ir_doc_num_Doc int NULL, CODIGO_LORVAVEX int NULL, ID_GUID uniqueidentifier NULL, DESCRIPCION nvarchar(255) NULL)
+-- issue 8: CRM and Front books (CRM/DataLayer, Front/DataLayer): catalogue rows and tables, laid out as
+-- CLS_MAESTRA makes them; Id/icCliente carry the document number (eBOOK.DataLayer.Functions).
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('CRM_Hotels', 'Hoteles (CRM)', 'ENABLED', 'False', 0, 0, 0, 0, 0, 'CRM_Hotels_Enc', 'CRM_Hotels_Det', GETDATE(), GETDATE())
+GO
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'CRM_Hotels'
+GO
+CREATE TABLE CRM_Hotels_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, Id numeric(9) NULL, Code nvarchar(50) NULL, Name nvarchar(100) NULL, Description nvarchar(255) NULL, Server nvarchar(100) NULL, Port int NULL, TypTab nvarchar(1) NULL, EmailHotelAdmin nvarchar(255) NULL, DTELEMIN int NOT NULL DEFAULT (0))
+GO
+CREATE TABLE CRM_Hotels_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('iCRM_ClientSubset', 'Subconjuntos de clientes (CRM)', 'ENABLED', 'False', 0, 0, 1, 0, 0, 'iCRM_ClientSubset_Enc', 'iCRM_ClientSubset_Det', GETDATE(), GETDATE())
+GO
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'iCRM_ClientSubset'
+GO
+CREATE TABLE iCRM_ClientSubset_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, Id numeric(9) NULL, Campo1 nvarchar(100) NULL, Campo2 nvarchar(255) NULL, Campo3 nvarchar(MAX) NULL, eBookStatus int NOT NULL DEFAULT (0))
+GO
+CREATE TABLE iCRM_ClientSubset_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('CRM_GeneralConfig', 'Configuracion general (CRM)', 'ENABLED', 'False', 0, 0, 0, 0, 0, 'CRM_GeneralConfig_Enc', 'CRM_GeneralConfig_Det', GETDATE(), GETDATE())
+GO
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'CRM_GeneralConfig'
+GO
+CREATE TABLE CRM_GeneralConfig_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, icCliente numeric(9) NULL, CFG_sigClaveClienteXXX nvarchar(50) NULL, CFG_PermiteReplicarXXX int NULL)
+GO
+CREATE TABLE CRM_GeneralConfig_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('iCRM_AdditionalInfo', 'Paginas adicionales de clientes (CRM)', 'ENABLED', 'False', 0, 0, 1, 0, 0, 'iCRM_AdditionalInfo_Enc', 'iCRM_AdditionalInfo_Det', GETDATE(), GETDATE())
+GO
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'iCRM_AdditionalInfo'
+GO
+CREATE TABLE iCRM_AdditionalInfo_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, Id numeric(9) NULL, BookId numeric(9) NULL, PageName nvarchar(100) NULL, PageDescription nvarchar(255) NULL, RelationFieldName nvarchar(100) NULL, RelationType int NULL, ViewId numeric(9) NULL)
+GO
+CREATE TABLE iCRM_AdditionalInfo_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('CRM_RelHotel', 'Relacion hotel-empresa (CRM)', 'ENABLED', 'False', 0, 0, 0, 0, 0, 'CRM_RelHotel_Enc', 'CRM_RelHotel_Det', GETDATE(), GETDATE())
+GO
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'CRM_RelHotel'
+GO
+CREATE TABLE CRM_RelHotel_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, icCliente numeric(9) NULL, IdEmpresa numeric(9) NULL, IdHotel numeric(9) NULL, ClaveHotel nvarchar(50) NULL, Item_Local nvarchar(50) NULL, Created datetime DEFAULT (getdate()))
+GO
+CREATE TABLE CRM_RelHotel_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('iFrontGeneralConfig', 'Configuracion general (Front)', 'ENABLED', 'False', 0, 0, 1, 0, 0, 'iFrontGeneralConfig_Enc', 'iFrontGeneralConfig_Det', GETDATE(), GETDATE())
+GO
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'iFrontGeneralConfig'
+GO
+CREATE TABLE iFrontGeneralConfig_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, Id numeric(9) NULL)
+GO
+CREATE TABLE iFrontGeneralConfig_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('iADM_ClientType', 'Tipos de cliente', 'ENABLED', 'False', 0, 0, 1, 0, 0, 'iADM_ClientType_Enc', 'iADM_ClientType_Det', GETDATE(), GETDATE())
+GO
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'iADM_ClientType'
+GO
+CREATE TABLE iADM_ClientType_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, idClientType numeric(9) NULL)
+GO
+CREATE TABLE iADM_ClientType_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('eGRD_BUS', 'Unidades de negocio', 'ENABLED', 'False', 0, 0, 0, 0, 0, 'eGRD_BUS_Enc', 'eGRD_BUS_Det', GETDATE(), GETDATE())
+GO
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'eGRD_BUS'
+GO
+CREATE TABLE eGRD_BUS_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, Id numeric(9) NULL, RncPAT nvarchar(20) NULL)
+GO
+CREATE TABLE eGRD_BUS_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('iADM_Client', 'Clientes', 'ENABLED', 'False', 0, 0, 1, 0, 0, 'iADM_Client_Enc', 'iADM_Client_Det', GETDATE(), GETDATE())
+GO
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'iADM_Client'
+GO
+CREATE TABLE iADM_Client_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, RNC_REC nvarchar(20) NULL, Campo6 nvarchar(100) NULL)
+GO
+CREATE TABLE iADM_Client_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+-- issue 8: default books and the activity states the CRM reports (CLS_BasicReportsDAL) read.
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('eActivity', 'Actividades', 'ENABLED', 'False', 0, 0, 0, 0, 0, 'eActivity_Enc', 'eActivity_Det', GETDATE(), GETDATE())
+GO
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'eActivity'
+GO
+CREATE TABLE eActivity_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, IDACTIVITY numeric(9) NULL, Nombre nvarchar(100) NULL, PRIMER_NOMBRE nvarchar(50) NULL, SEGUNDO_NOMBRE nvarchar(50) NULL, PRIMER_APELLIDO nvarchar(50) NULL, SEGUNDO_APELLIDO nvarchar(50) NULL, EJECUTIVO nvarchar(100) NULL, FECHA_ACTIVIDAD_FIN datetime NULL)
+GO
+CREATE TABLE eActivity_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('eStatus', 'Estatus', 'ENABLED', 'False', 0, 0, 0, 0, 0, 'eStatus_Enc', 'eStatus_Det', GETDATE(), GETDATE())
+GO
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'eStatus'
+GO
+CREATE TABLE eStatus_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, IDSTATUS numeric(9) NULL, IDESTADO numeric(9) NULL, ES_05 nvarchar(100) NULL)
+GO
+CREATE TABLE eStatus_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('eCompany', 'Empresas', 'ENABLED', 'False', 0, 0, 0, 0, 0, 'eCompany_Enc', 'eCompany_Det', GETDATE(), GETDATE())
+GO
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'eCompany'
+GO
+CREATE TABLE eCompany_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, IDORGCOMPANY numeric(9) NULL, NOMBREORGCOMPANY nvarchar(150) NULL, IDSTATUS numeric(9) NULL)
+GO
+CREATE TABLE eCompany_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('eCompanyContact', 'Contactos de empresas', 'ENABLED', 'False', 0, 0, 0, 0, 0, 'eCompanyContact_Enc', 'eCompanyContact_Det', GETDATE(), GETDATE())
+GO
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'eCompanyContact'
+GO
+CREATE TABLE eCompanyContact_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, IDCOMPANYCONTACT numeric(9) NULL, IDORGCOMPANY numeric(9) NULL, IDPERSONACONTACTO numeric(9) NULL, IDCONTACT numeric(9) NULL, IDSTATUS numeric(9) NULL, NOMBRECARGO nvarchar(100) NULL)
+GO
+CREATE TABLE eCompanyContact_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('ePerson', 'Personas', 'ENABLED', 'False', 0, 0, 0, 0, 0, 'ePerson_Enc', 'ePerson_Det', GETDATE(), GETDATE())
+GO
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'ePerson'
+GO
+CREATE TABLE ePerson_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, IDPERSONA numeric(9) NULL, Nombre nvarchar(100) NULL, TELEFONOPERSONA nvarchar(50) NULL, MAILPERSONA nvarchar(150) NULL)
+GO
+CREATE TABLE ePerson_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('eContact', 'Contactos', 'ENABLED', 'False', 0, 0, 0, 0, 0, 'eContact_Enc', 'eContact_Det', GETDATE(), GETDATE())
+GO
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'eContact'
+GO
+CREATE TABLE eContact_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, IDCONTACT numeric(9) NULL, IDSTATUS numeric(9) NULL, CODIGOCONTACTO nvarchar(50) NULL)
+GO
+CREATE TABLE eContact_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+CREATE TABLE MINETRA_ACTIVITIES_X_STATES (IDACTIVITY numeric(9) NULL, IDORGCOMPANY numeric(9) NULL, IDSTATUS numeric(9) NULL)
 GO
