@@ -845,6 +845,7 @@ Namespace SqlServerStandIn
                 Atomic(Function()
                            Exec("DROP VIEW IF EXISTS " & Q(name))
                            Exec("CREATE VIEW " & Q(name) & " AS " & sql)
+                           CreateUpdatableViewTriggers(name, vq)
                            Return 0
                        End Function)
             End If

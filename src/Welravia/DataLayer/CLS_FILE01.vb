@@ -21,7 +21,7 @@ Public Class CLS_FILE01
         If MenuOption Is Nothing Then Throw New Exception("No se puede acceder a un objeto nulo.")
 
         With MenuOption
-            Return CStr("BEGIN" & ControlChars.Lf & IIf(.Icon IsNot Nothing, "DECLARE @Icon VARBINARY(MAX)" & ControlChars.Lf, String.Empty) & String.Empty & IIf(.FileData IsNot Nothing, "DECLARE @FileData VARBINARY(MAX)" & ControlChars.Lf, String.Empty) & "DECLARE @Inserted TABLE (Id INT)" & ControlChars.Lf & "INSERT INTO ENF_MENUS_OPCIONES (Menu_ID, Item_Type, File_Full_Path, Short_Descrip, Long_Descrip, Parameters, Creation_Date, Modification_Date, Creation_User, Modification_User, File_Date, File_Size, Url_Documentation, Program_Code, Icon, Record_File" & ControlChars.Lf & ") OUTPUT INSERTED.ID_Option INTO @Inserted" & ControlChars.Lf & "VALUES (" & .MenuId & ", " & .ItemType & ", " & PROCNASA.Funciones.sqlEscape(.FileFullPath) & ", " & PROCNASA.Funciones.sqlEscape(.ShortDescription) & ", " & PROCNASA.Funciones.sqlEscape(.LongDescription) & ", " & PROCNASA.Funciones.sqlEscape(.Parameters) & ", " & Format(.CreationDate, "dd/MM/yyyy HH:mm:ss") & ", " & Format(.ModificationDate, "dd/MM/yyyy HH:mm:ss") & ", " & PROCNASA.Funciones.sqlEscape(.CreationUser) & ", " & PROCNASA.Funciones.sqlEscape(.ModificationUser) & ", " & Format(.FileDate, "dd/MM/yyyy HH:mm:ss") & ", " & .FileSize & ", " & PROCNASA.Funciones.sqlEscape(.UrlDocumentation) & ", " & PROCNASA.Funciones.sqlEscape(.ProgramCode) & ") " & ControlChars.Lf & "SELECT ID_Option FROM @Inserted" & ControlChars.Lf & IIf(.Icon IsNot Nothing, "OUTPUT @Icon, @FileData INTO @Inserted" & ControlChars.Lf, String.Empty) & String.Empty & IIf(.FileData IsNot Nothing, "OUTPUT @Icon, @FileData INTO @Inserted" & ControlChars.Lf, String.Empty) & "END")
+            Return CStr("BEGIN" & ControlChars.Lf & "DECLARE @Inserted TABLE (Id INT)" & ControlChars.Lf & "INSERT INTO ENF_MENUS_OPCIONES (Menu_ID, Item_Type, File_Full_Path, Short_Descrip, Long_Descrip, Parameters, Creation_Date, Modification_Date, Creation_User, Modification_User, File_Date, File_Size, Url_Documentation, Program_Code, Icon, Record_File" & ControlChars.Lf & ") OUTPUT INSERTED.ID_Option INTO @Inserted" & ControlChars.Lf & "VALUES (" & .MenuId & ", " & .ItemType & ", '" & PROCNASA.Funciones.sqlEscape(.FileFullPath) & "', '" & PROCNASA.Funciones.sqlEscape(.ShortDescription) & "', '" & PROCNASA.Funciones.sqlEscape(.LongDescription) & "', '" & PROCNASA.Funciones.sqlEscape(.Parameters) & "', '" & Format(.CreationDate, "yyyyMMdd HH:mm:ss") & "', '" & Format(.ModificationDate, "yyyyMMdd HH:mm:ss") & "', '" & PROCNASA.Funciones.sqlEscape(.CreationUser) & "', '" & PROCNASA.Funciones.sqlEscape(.ModificationUser) & "', '" & Format(.FileDate, "yyyyMMdd HH:mm:ss") & "', " & .FileSize & ", '" & PROCNASA.Funciones.sqlEscape(.UrlDocumentation) & "', '" & PROCNASA.Funciones.sqlEscape(.ProgramCode) & "', " & IIf(.Icon IsNot Nothing, "@Icon", "NULL") & ", " & IIf(.FileData IsNot Nothing, "@FileData", "NULL") & ") " & ControlChars.Lf & "SELECT Id FROM @Inserted" & ControlChars.Lf & "END")
         End With
     End Function
 
@@ -42,7 +42,7 @@ Public Class CLS_FILE01
         If OptionId <= 0 Then Return result
         If Not ((Icon IsNot Nothing AndAlso Icon.Length > 0) OrElse (FileData IsNot Nothing AndAlso FileData.Length > 0)) Then Return result
         Dim dataClass As New PROCNASA.DataAccess.CLS_DATA(_ConnectionString)
-        dataClass.SetDataAdapter_("SELECT Icon, Record_File FROM ENF_MENUS_OPCIONES WHERE ID_Option = " & OptionId)
+        dataClass.SetDataAdapter_("SELECT ID_Option, Icon, Record_File FROM ENF_MENUS_OPCIONES WHERE ID_Option = " & OptionId)
         Dim table As New DataTable
         dataClass.DataAdapter.Fill(table)
 
@@ -65,11 +65,11 @@ Public Class CLS_FILE01
 
             Dim num2 As Integer
             With MenuOption
-                num2 = CInt(PROCNASA.DataAccess.SqlHelper.ExecuteScalar(String.Format("DECLARE @Updated TABLE (ID INT)" & vbLf & "DECLARE @Icon VARBINARY(MAX)" & vbLf & "DECLARE @RecordFile VARBINARY(MAX)" & vbLf & "UPDATE ENF_MENUS_OPCIONES SET Menu_ID = {0} " & vbLf & ", Item_Type = {1}" & vbLf & ", File_Full_Path = {2}" & vbLf & ", Short_Descrip = {3}" & vbLf & ", Long_Descrip = {4}" & vbLf & ", Parameters = {5}" & vbLf & ", Creation_Date = {6}" & vbLf & ", Modification_Date = {7}" & vbLf & ", Creation_User = {8}" & vbLf & ", Modification_User = {9}" & vbLf & ", File_Date = {10}" & vbLf & ", File_Size = {11}" & vbLf & ", Url_Documentation = {12}" & vbLf & ", Program_Code = {13}" & vbLf & "OUTPUT INSERTED.ID_Option INTO @Updated" & vbLf & "WHERE ID_Option = {14}" & vbLf & "SELECT ID FROM @Updated" & vbLf & "OUTPUT INSERTED.Icon, INSERTED.Record_File INTO @Icon, @RecordFile" & vbLf, New Object(14) {.MenuId, .ItemType, PROCNASA.Funciones.sqlEscape(.FileFullPath), PROCNASA.Funciones.sqlEscape(.ShortDescription), PROCNASA.Funciones.sqlEscape(.LongDescription), PROCNASA.Funciones.sqlEscape(.Parameters), Format(.CreationDate, "dd/MM/yyyy HH:mm:ss"), Format(.ModificationDate, "dd/MM/yyyy HH:mm:ss"), PROCNASA.Funciones.sqlEscape(.CreationUser), PROCNASA.Funciones.sqlEscape(.ModificationUser), Format(.FileDate, "dd/MM/yyyy HH:mm:ss"), .FileSize, PROCNASA.Funciones.sqlEscape(.UrlDocumentation), PROCNASA.Funciones.sqlEscape(.ProgramCode), .Id}), _ConnectionString))
+                num2 = CInt(PROCNASA.DataAccess.SqlHelper.ExecuteScalar(String.Format("DECLARE @Updated TABLE (ID INT)" & vbLf & "DECLARE @Icon VARBINARY(MAX)" & vbLf & "DECLARE @RecordFile VARBINARY(MAX)" & vbLf & "UPDATE ENF_MENUS_OPCIONES SET Menu_ID = {0} " & vbLf & ", Item_Type = {1}" & vbLf & ", File_Full_Path = '{2}'" & vbLf & ", Short_Descrip = '{3}'" & vbLf & ", Long_Descrip = '{4}'" & vbLf & ", Parameters = '{5}'" & vbLf & ", Creation_Date = '{6}'" & vbLf & ", Modification_Date = '{7}'" & vbLf & ", Creation_User = '{8}'" & vbLf & ", Modification_User = '{9}'" & vbLf & ", File_Date = '{10}'" & vbLf & ", File_Size = {11}" & vbLf & ", Url_Documentation = '{12}'" & vbLf & ", Program_Code = '{13}'" & vbLf & "OUTPUT INSERTED.ID_Option INTO @Updated" & vbLf & "WHERE ID_Option = {14}" & vbLf & "SELECT ID FROM @Updated" & vbLf, New Object(14) {.MenuId, .ItemType, PROCNASA.Funciones.sqlEscape(.FileFullPath), PROCNASA.Funciones.sqlEscape(.ShortDescription), PROCNASA.Funciones.sqlEscape(.LongDescription), PROCNASA.Funciones.sqlEscape(.Parameters), Format(.CreationDate, "yyyyMMdd HH:mm:ss"), Format(.ModificationDate, "yyyyMMdd HH:mm:ss"), PROCNASA.Funciones.sqlEscape(.CreationUser), PROCNASA.Funciones.sqlEscape(.ModificationUser), Format(.FileDate, "yyyyMMdd HH:mm:ss"), .FileSize, PROCNASA.Funciones.sqlEscape(.UrlDocumentation), PROCNASA.Funciones.sqlEscape(.ProgramCode), .Id}), _ConnectionString))
                 Dim flag = num2 > 0
                 If flag AndAlso ((.Icon IsNot Nothing AndAlso .Icon.Length > 0) OrElse (.FileData IsNot Nothing AndAlso .FileData.Length > 0)) Then
-                    Dim dataClass As New PROCNASA.DataAccess.CLS_DATA(PROCNASA.[GLOBAL].CONFIG.WelraviaConnectionString)
-                    dataClass.SetDataAdapter_("SELECT Icon, Record_File FROM ENF_MENUS_OPCIONES WHERE ID_Option = " & CStr(.Id))
+                    Dim dataClass As New PROCNASA.DataAccess.CLS_DATA(_ConnectionString)
+                    dataClass.SetDataAdapter_("SELECT ID_Option, Icon, Record_File FROM ENF_MENUS_OPCIONES WHERE ID_Option = " & CStr(.Id))
                     Dim table As New DataTable
                     dataClass.DataAdapter.Fill(table)
 
@@ -110,8 +110,8 @@ Public Class CLS_FILE01
 
         Dim num = CInt(DaData.SQL.SQLDisconectedSchema.ExecuteScalar(GetInsertString(MenuOption), _ConnectionString))
         If num > 0 AndAlso ((savedIcon IsNot Nothing AndAlso savedIcon.Length > 0) OrElse (savedFileData IsNot Nothing AndAlso savedFileData.Length > 0)) Then
-            Dim dataClass As New PROCNASA.DataAccess.CLS_DATA(PROCNASA.[GLOBAL].CONFIG.WelraviaConnectionString)
-            dataClass.SetDataAdapter_("SELECT Icon, Record_File FROM ENF_MENUS_OPCIONES WHERE ID_Option = " & CStr(num))
+            Dim dataClass As New PROCNASA.DataAccess.CLS_DATA(_ConnectionString)
+            dataClass.SetDataAdapter_("SELECT ID_Option, Icon, Record_File FROM ENF_MENUS_OPCIONES WHERE ID_Option = " & CStr(num))
             Dim table As New DataTable
             dataClass.DataAdapter.Fill(table)
 
@@ -234,7 +234,7 @@ Public Class CLS_FILE01
     Private Function ConcatFilter(ByVal currentFilter As String, ByVal fieldName As String, ByVal value As String) As String
         Dim builder As New StringBuilder
         If Not String.IsNullOrEmpty(currentFilter) Then builder.Append($"AND ")
-        builder.Append($"{fieldName} = {value}" & vbLf)
+        builder.Append($"{fieldName} = '{value}'" & vbLf)
         Return builder.ToString()
     End Function
 
@@ -250,7 +250,7 @@ Public Class CLS_FILE01
 
     Public Function GetOptionTable(IncludeFileData As Boolean) As DataTable
         Try
-            Return DaData.SQL.SQLDisconectedSchema.ExecuteDatatable(CStr("SELECT O.ID_Option, O.Menu_ID, O.Item_Type, O.File_Full_Path " & vbLf & "       , .Short_Descrip, O.Long_Descrip, O.Parameters" & vbLf & "       , O.Creation_Date, O.Modification_Date, O.Creation_User, O.Modification_User" & vbLf & "       , O.File_Date, O.File_Size, O.Url_Documentation, O.Program_Code, O.ICON" & vbLf & IIf(IncludeFileData, ", O.Record_File", String.Empty) & "  FROM ENF_MENUS_OPCIONES" & vbLf & "ORDER BY Item_Type, File_Full_Path" & vbLf), _ConnectionString)
+            Return DaData.SQL.SQLDisconectedSchema.ExecuteDatatable(CStr("SELECT O.ID_Option, O.Menu_ID, O.Item_Type, O.File_Full_Path " & vbLf & "       , O.Short_Descrip, O.Long_Descrip, O.Parameters" & vbLf & "       , O.Creation_Date, O.Modification_Date, O.Creation_User, O.Modification_User" & vbLf & "       , O.File_Date, O.File_Size, O.Url_Documentation, O.Program_Code, O.ICON" & vbLf & IIf(IncludeFileData, ", O.Record_File", String.Empty) & "  FROM ENF_MENUS_OPCIONES O" & vbLf & "ORDER BY Item_Type, File_Full_Path" & vbLf), _ConnectionString)
         Catch ex As Exception
             Dim message = $"No fue posible optener el elemento de meú, error: {ex.Message}"
             Console.WriteLine(message)

@@ -36,7 +36,7 @@ Namespace Welravia.DataLayer
         End Function
 
         ''' <summary>
-        ''' Sends one batch holding an INSERT for every menu row, using its NIVEL as the menu item
+        ''' Sends one batch holding an INSERT for every menu row, using its EstadoId as the menu item
         ''' id and permission 1. Returns False only when the menu table is null or empty.
         ''' </summary>
         Public Function ActivateMenuForUser(Initials As String) As Boolean
@@ -45,7 +45,7 @@ Namespace Welravia.DataLayer
             If MenuTable IsNot Nothing AndAlso MenuTable.Rows.Count > 0 Then
                 Dim SQL As New StringBuilder
                 For Each MenuRow As DataRow In MenuTable.Rows
-                    SQL.AppendLine(String.Format("Insert into MENU_ACCESS(INICIALES,MENU_LOAD_ID,PERMISION) values ('{0}',{1},{2})", Replace(Initials, "'", "''"), MenuRow("NIVEL"), 1))
+                    SQL.AppendLine(String.Format("Insert into MENU_ACCESS(INICIALES,MENU_LOAD_ID,PERMISION) values ('{0}',{1},{2})", Replace(Initials, "'", "''"), MenuRow("EstadoId"), 1))
                 Next
                 SqlHelper.ExecuteNonQuery(SQL.ToString(), ConnectionString)
                 Return True

@@ -134,7 +134,7 @@ Public Class CLS_NIVMEN00
                     SqlHelper.ExecuteNonQuery(String.Format("Delete From nivmen00 Where ValorAsociadoId = {0}", MenuId.ToString), ConnectionString)
                     SqlHelper.ExecuteNonQuery(String.Format("Delete From nivacc00 Where almacc = {0}", MenuId.ToString), ConnectionString)
                 End If
-                SqlHelper.ExecuteNonQuery(String.Format("Delete From NIVMEN00 Where estadoId = {0}", MenuId), ConnectionString)
+                Delete = SqlHelper.ExecuteNonQuery(String.Format("Delete From NIVMEN00 Where estadoId = {0}", MenuId), ConnectionString)
             End If
 
         Catch ex As Exception
@@ -300,6 +300,8 @@ Public Class CLS_NIVMEN00
 
                 If query.ToString.Trim <> String.Empty Then
                     query = New StringBuilder(String.Format("Select * FROM NIVMEN00 Where {0}", query.ToString))
+                Else
+                    query = New StringBuilder("Select * FROM NIVMEN00")
                 End If
 
                 Dim table As DataTable = SqlHelper.ExecuteDatatable(String.Format("{0} Order by ValorAsociadoId", query.ToString), ConnectionString)
@@ -355,7 +357,7 @@ Public Class CLS_NIVMEN00
                 End If
                 Dim AlertError As Boolean
                 Try
-                    Dim paths = SqlHelper.ExecuteScalar(String.Format("SELECT PrgMen From NIVMEN00 WHERE ValorAsociadoId = {0} ORDER BY ValorAsociadoId DESC", MenuConfig.ParentId), Connection, Transaction)
+                    Dim paths = SqlHelper.ExecuteScalar(String.Format("SELECT PrgMen From NIVMEN00 WHERE ValorAsociadoId = {0} ORDER BY PrgMen DESC", MenuConfig.ParentId), Connection, Transaction)
 
                     If paths IsNot Nothing AndAlso Not IsDBNull(paths) AndAlso CStr(paths).Length > 0 Then
                         Dim Carray As Char() = CStr(paths).ToCharArray()
@@ -436,12 +438,12 @@ Public Class CLS_NIVMEN00
 
                             Dim command As New SqlCommand(sb.ToString, Connection, Transaction)
                             Try
-                                ' @IMAGEN and @ID are added only when the matching value is set.
+                                ' @Icon and @FileData are added only when the matching value is set.
                                 If OptionConfig.Icon IsNot Nothing Then
-                                    command.Parameters.AddWithValue("@IMAGEN", OptionConfig.Icon)
+                                    command.Parameters.AddWithValue("@Icon", OptionConfig.Icon)
                                 End If
                                 If OptionConfig.FileData IsNot Nothing Then
-                                    command.Parameters.AddWithValue("@ID", OptionConfig.FileData)
+                                    command.Parameters.AddWithValue("@FileData", OptionConfig.FileData)
                                 End If
                                 Dim Id As Object = command.ExecuteScalar
                             Finally
@@ -452,9 +454,10 @@ Public Class CLS_NIVMEN00
                     End If
 
                 Catch ex As Exception
-                    ' Failures here are logged to the event log and not rethrown. If no id was
-                    ' read, CInt(Nothing) makes the method return 0.
+                    ' Failures here are logged to the event log and not rethrown; the work is
+                    ' rolled back and CInt(Nothing) makes the method return 0.
                     AlertError = True
+                    Result = Nothing
                     CLS_EventLog.WriteToEventLog(ex.Message, "Crear elemento de menu", EventLogEntryType.[Error], "Welravia")
                 Finally
                     If SqlHelper.CHKConnections Is Nothing Then
@@ -534,7 +537,7 @@ Public Class CLS_NIVMEN00
         ' Children of matching items are moved under parent 1 before the deletes, so they are not
         ' deleted with them.
         sb.AppendLine(String.Format("Update nivmen00 Set valorAsociadoId = 1 Where valorAsociadoId IN (Select EstadoId from nivmen00 where prgmen Like '{0}')", sqlEscape(ProgramCode)))
-        sb.AppendLine(String.Format("Update Nivmen00 Set NrdMen = -1 Where prgmen Like '{0}'", "V499", ProgramCode))
+        sb.AppendLine(String.Format("Update Nivmen00 Set NrdMen = -1 Where prgmen Like '{1}'", "V499", sqlEscape(ProgramCode)))
 
 
         ' The exact match and the LIKE match both run, so ProgramCode may carry wildcards.
@@ -562,7 +565,7 @@ Public Class CLS_NIVMEN00
         Try
             Using Data As SqlConnection = New SqlConnection(ConnectionString)
                 Data.Open()
-                Dim sqlInsert As String = String.Format("SELECT PrgMen From NIVMEN00 WHERE ValorAsociadoId = {0} ORDER BY ValorAsociadoId DESC", ParentId)
+                Dim sqlInsert As String = String.Format("SELECT PrgMen From NIVMEN00 WHERE ValorAsociadoId = {0} ORDER BY PrgMen DESC", ParentId)
                 Dim paths As Object
                 Using comando As New SqlCommand(sqlInsert, Data)
                     paths = comando.ExecuteScalar
@@ -615,7 +618,7 @@ Public Class CLS_NIVMEN00
                 Dim path As String = SqlHelper.ExecuteScalar(String.Format("Select PrgMen From NIVMEN00 Where EstadoId = {0}", ItemId), ConnectionString)
                 Return path
             End If
-            Return False
+            Return Nothing
         Catch ex As Exception
             Throw New Exception(String.Format("Ha ocurrido un error al obtener el codigo de programa: {0}", ex.Message))
         End Try

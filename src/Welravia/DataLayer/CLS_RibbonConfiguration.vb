@@ -173,7 +173,7 @@ Public Class CLS_RibbonConfiguration
             With RibbonConfigurationInfo
                 Dim Query As String = "INSERT INTO [dbo].[DataRibbonItem] " +
                                     String.Format("([ParentId],[Descripcion],MenuOptionId,[Order],ItemType,[ProgramCode]) " +
-                                                  "VALUES ({0}, '{1}', {2},{3},{4},'{5}')", .ParentId, SqlText(.Descripcion), .MenuOptionId, .Order, .ItemType, SqlText(.ProgramCode))
+                                                  "VALUES ({0}, '{1}', {2},{3},{4},'{5}') SELECT SCOPE_IDENTITY()", .ParentId, SqlText(.Descripcion), .MenuOptionId, .Order, .ItemType, SqlText(.ProgramCode))
 
                 Result = SqlHelper.ExecuteScalar(Query, ConnectionString)
             End With
@@ -218,7 +218,7 @@ Public Class CLS_RibbonConfiguration
                 ' Unlike InsertChild, no MenuOptionId is written, so the column takes its database
                 ' default.
                 Dim Query As String = "INSERT INTO [dbo].[DataRibbonItem] " +
-                                        String.Format("([ParentId],[Descripcion],[Order],ItemType,[ProgramCode]) VALUES({0}, '{1}', {2},{3},'{4}')",
+                                        String.Format("([ParentId],[Descripcion],[Order],ItemType,[ProgramCode]) VALUES({0}, '{1}', {2},{3},'{4}') SELECT SCOPE_IDENTITY()",
                                                     .ParentId, SqlText(.Descripcion), .Order, .ItemType, SqlText(.ProgramCode))
 
                 Result = SqlHelper.ExecuteScalar(Query, ConnectionString)
@@ -377,7 +377,7 @@ WHERE Id = {1}]]>.Value
 
         Dim Result As Integer
 
-        Result = SqlHelper.ExecuteNonQuery(Query, CONFIG.WelraviaConnectionString)
+        Result = SqlHelper.ExecuteNonQuery(Query, ConnectionString)
 
     End Sub
 
@@ -438,7 +438,7 @@ WHERE Id = {1}]]>.Value
                 FindProgramCodeItem = SqlHelper.ExecuteScalar(String.Format(<![CDATA[SELECT ProgramCode FROM dbo.[DataRibbonPage] WHERE id IN (SELECT pageid FROM dbo.[DataRibbonGroup] WHERE id IN (SELECT parentId FROM dbo.[DataRibbonItem] WHERE ID = {0}))]]>.Value, ItemId), ConnectionString)
                 Exit Function
             Else
-                Return False
+                Return Nothing
             End If
 
         Catch ex As Exception
@@ -481,7 +481,7 @@ WHERE Id = {1}]]>.Value
                 ' An id from the list is deleted only if its MenuOption also appears among the
                 ' options vi_ribbon lists for the ProgramCode in Parent.
                 Query = String.Format(<![CDATA[DELETE FROM [dbo].[DataRibbonItem] WHERE ID 
-IN (SELECT Id FROM dbo.DataRibbonItem WHERE MenuOption IN (SELECT opt FROM (SELECT MenuOption as opt,  Descripcion FROM vi_ribbon WHERE ProgramCode = '{0}') t ) AND Id IN ({1}))]]>.Value, SqlText(Parent), opciones)
+IN (SELECT Id FROM dbo.DataRibbonItem WHERE MenuOptionId IN (SELECT opt FROM (SELECT MenuOption as opt,  Descripcion FROM vi_ribbon WHERE ProgramCode = '{0}') t ) AND Id IN ({1}))]]>.Value, SqlText(Parent), opciones)
 
                 CLS_FileAccess.WriteTextFile("C:\Temp\estudio.txt", Query)
 
