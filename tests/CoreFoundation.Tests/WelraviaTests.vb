@@ -196,6 +196,10 @@ Public Class WelraviaMenuTests
         Assert.Equal(Bytes(64, 4), saved.Icon)
         Assert.Equal(Bytes(3000, 5), saved.FileData)
         Assert.Equal(0, dal.CreateMenuItem(Nothing, Nothing))
+        ' A screen with no dates can't be written (year 1 is out of datetime's range): nothing of the item stays.
+        Assert.Equal(0, dal.CreateMenuItem(NewMenu(rootId, "Roto", "V90009"), New CLS_MenuOptionInfo))
+        Assert.Equal(0, dal.ExistProgramCode("V90009"))
+        Assert.Equal(4, CInt(Scalar("SELECT COUNT(*) FROM nivper00 WHERE Coduse = N'A" & tag & "'", cs)))
 
         Dim tree = dal.GetTreeMenuTable()
         Assert.Equal({rootId, invoicesId, notesId, creditsId}, Ids(tree, "EstadoId"))
