@@ -54,11 +54,13 @@ Public Class WelraviaMenuTests
     ' J38
     <Fact>
     Public Sub J38_Ribbon_PageGroupItemsUpdateReadAndRemove()
-        Dim dal As New CLS_RibbonConfiguration() With {.ConnectionString = FreshWelravia()}
+        Dim cs = FreshWelravia()
+        Dim dal As New CLS_RibbonConfiguration() With {.ConnectionString = cs}
         Dim code = Unique("P")
+        Dim optionId = New CLS_FILE01(cs).Insert(NewOption(code, "Abrir"))
         Dim pageId = dal.InsertParent(New CLS_RibbonConfigurationInfo With {.ParentId = 0, .Descripcion = "Inicio", .Order = 1, .ItemType = 0, .ProgramCode = code})
         Dim groupId = dal.InsertParent(New CLS_RibbonConfigurationInfo With {.ParentId = pageId, .Descripcion = "Archivo", .Order = 1, .ItemType = 1, .ProgramCode = code})
-        Dim openId = dal.InsertChild(New CLS_RibbonConfigurationInfo With {.ParentId = groupId, .Descripcion = "Abrir", .MenuOptionId = 11, .Order = 2, .ItemType = 2, .ProgramCode = code})
+        Dim openId = dal.InsertChild(New CLS_RibbonConfigurationInfo With {.ParentId = groupId, .Descripcion = "Abrir", .MenuOptionId = optionId, .Order = 2, .ItemType = 2, .ProgramCode = code})
         Dim saveId = dal.InsertChild(New CLS_RibbonConfigurationInfo With {.ParentId = groupId, .Descripcion = "Guardar d'Or", .MenuOptionId = 12, .Order = 3, .ItemType = 2, .ProgramCode = code})
         Assert.True(pageId > 0 AndAlso groupId > pageId AndAlso saveId > openId AndAlso openId > groupId)
         Assert.True(dal.PageAlreadyExists("Inicio"))
@@ -75,15 +77,16 @@ Public Class WelraviaMenuTests
         Assert.Equal("Guardar d'Or", page.Rows(1)("Descripcion"))
         Assert.Empty(Ids(dal.GetPageConfiguration("Inicio", "otro"), "ID"))
         Assert.Equal(saveId, dal.GetOptionMenu(12, code))
+        Assert.Equal(openId, dal.GetOptionMenu(optionId, code))
         Assert.Equal(code, dal.FindProgramCodeItem(saveId))
         Assert.Null(dal.FindProgramCodeItem(0))
 
-        Dim logFile = Path.Combine(Path.GetTempPath(), "C", "Temp", "estudio.txt")
-        dal.RibbonRemoveItems(New List(Of Integer) From {openId})
-        Assert.Contains("IN (" & openId & ")", File.ReadAllText(logFile))
+        dal.RibbonRemoveItems(code, New List(Of Integer) From {openId, saveId})
         dal.RibbonRemoveEmptyGroups(pageId)
         Assert.Equal({groupId, saveId}, Ids(dal.GetPageConfiguration("Inicio", code), "ID"))
+        Dim logFile = Path.Combine(Path.GetTempPath(), "C", "Temp", "estudio.txt")
         dal.RibbonRemoveItems(New List(Of Integer) From {saveId})
+        Assert.Contains("IN (" & saveId & ")", File.ReadAllText(logFile))
         dal.RibbonRemoveEmptyGroups(pageId)
         Assert.Empty(Ids(dal.GetPageConfiguration("Inicio", code), "ID"))
         Assert.Equal(pageId, dal.RibbonGetElementById(pageId).Id)
