@@ -103,7 +103,9 @@ Public Class WelraviaMenuTests
         first.Icon = icon
         first.FileData = fileData
         Dim id = dal.CreateMenuOption(first)
-        Dim secondId = dal.Insert(NewOption(code, "Notas"))
+        Dim second = NewOption(code, "Notas")
+        second.Icon = Bytes(20, 6)
+        Dim secondId = dal.Insert(second)
         Assert.True(id > 0 AndAlso secondId > id)
 
         Dim back = dal.GetEntityObject(id, True)
@@ -112,7 +114,8 @@ Public Class WelraviaMenuTests
         Assert.Equal("Facturas d'Or", back.ShortDescription)
         Assert.Equal(New Date(2024, 3, 15, 9, 30, 5), back.CreationDate)
         Assert.Equal(New Date(2024, 2, 28, 23, 59, 59), back.FileDate)
-        Assert.Null(dal.GetEntityObject(secondId, True).Icon)
+        Assert.Equal(Bytes(20, 6), dal.GetEntityObject(secondId, True).Icon)
+        Assert.Null(dal.GetEntityObject(secondId, True).FileData)
 
         back.LongDescription = "Pantalla de facturas"
         back.ModificationDate = New Date(2024, 12, 31, 18, 0, 0)

@@ -30,7 +30,11 @@ Public Class CLS_FILE01
             Throw New Exception("No se puede acceder a un objeto nulo.")
         Else
             With MenuOption
+                ' The row goes in without its files (this insert passes no parameters); SaveFileAndIconData writes them.
+                Dim icon As Byte() = .Icon, fileData As Byte() = .FileData
+                .Icon = Nothing : .FileData = Nothing
                 Dim num As Integer = CInt(DaData.SQL.SQLDisconectedSchema.ExecuteScalar(GetInsertString(MenuOption), _ConnectionString))
+                .Icon = icon : .FileData = fileData
                 SaveFileAndIconData(num, .Icon, .FileData)
                 Return num
             End With
