@@ -194,6 +194,7 @@ Public Class WelraviaMenuTests
         Assert.Equal("01", dal.GetEntityObject(rootId).Code)
         Assert.Equal("V90001", dal.GetEntityObject(invoicesId).Code)
         Assert.Equal("V90003", third.Code)
+        Assert.Equal("V90004", dal.GetOrderMenu(rootId))
 
         Assert.Equal(4, CInt(Scalar("SELECT COUNT(*) FROM nivper00 WHERE Coduse = N'A" & tag & "' AND Pwdper IS NOT NULL AND pwper2 IS NOT NULL", cs)))
         Assert.Equal(4, CInt(Scalar("SELECT COUNT(*) FROM nivper00 WHERE Coduse = N'B" & tag & "'", cs)))
