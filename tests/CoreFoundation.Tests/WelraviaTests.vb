@@ -208,6 +208,18 @@ Public Class WelraviaMenuTests
         Assert.Equal(0, dal.ExistProgramCode("V90009"))
         Assert.Equal(4, CInt(Scalar("SELECT COUNT(*) FROM nivper00 WHERE Coduse = N'A" & tag & "'", cs)))
 
+        ' Inside the caller's shared transaction the item is the caller's to keep or roll back.
+        Dim ambient = DataAccess.SqlHelper.GetCHKConnections(cs)
+        Try
+            Assert.True(dal.CreateMenuItem(NewMenu(rootId, "Caja", "V90005"), Nothing) > creditsId)
+            Assert.Equal(1, CInt(DataAccess.SqlHelper.ExecuteScalar("SELECT COUNT(*) FROM NIVMEN00 WHERE PrgMen = 'V90005'", ambient.Item1, ambient.Item2)))
+            ambient.Item2.Rollback()
+        Finally
+            ambient.Item1.Close()
+            DataAccess.SqlHelper.CHKConnections = Nothing
+        End Try
+        Assert.Equal(0, dal.ExistProgramCode("V90005"))
+
         Dim tree = dal.GetTreeMenuTable()
         Assert.Equal({rootId, invoicesId, notesId, creditsId}, Ids(tree, "EstadoId"))
 
