@@ -342,6 +342,8 @@ Namespace SqlServerStandIn
                 If t.IsOp("(") Then
                     Dim j = Match(toks, i)
                     Dim inner = toks.GetRange(i + 1, j - i - 1)
+                    ' issue 10: IN () is a syntax error on SQL Server (SQLite takes it as an empty list).
+                    If inner.Count = 0 AndAlso L.Count > 0 AndAlso L.Last().IsWord("IN") Then Throw New TsqlError(102, "Incorrect syntax near ')'.", 15)
                     L.Add(New Token(TK.Raw, Nothing) With {.Sql = "(" & Seq(inner) & ")", .Inner = inner})
                     i = j + 1 : Continue While
                 End If

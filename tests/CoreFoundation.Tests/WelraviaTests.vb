@@ -257,6 +257,8 @@ Public Class WelraviaMenuTests
         Assert.False(CBool(all.Rows(1)("PERMISION")))
         Assert.Equal({12, 14}, Ids(dal.GetAllUserPermitions("", "POS" & tag, "OTRO" & tag), "MENU_LOAD_ID"))
         Assert.Equal({10, 11}, Ids(dal.GetMenuPermitionsByUser(" " & initials & " "), "MENU_LOAD_ID"))
+        DataAccess.SqlHelper.ExecuteNonQuery(String.Format("INSERT INTO tbl_USUARIO (LOGIN, INICIALES) VALUES ('x{0}', 'X{0}')", tag), minetra)
+        Assert.Equal({15, 12}, Ids(dal.GetAllUserPermitions("X" & tag, "POS" & tag, group), "MENU_LOAD_ID"))
 
         Assert.False(dal.ActivateMenuForUser("Z" & tag))
         Dim menus As New CLS_NIVMEN00(cs)

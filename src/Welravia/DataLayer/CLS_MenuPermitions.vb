@@ -91,11 +91,11 @@ Namespace Welravia.DataLayer
             Else
                 Dim User As CLS_USUARIO = CLS_USUARIO.GetUsuaurioByIniciales_(Initials)
                 Dim GroupCondition As String
-                GroupCondition = "("
+                GroupCondition = "(NULL,"
                 For Each Group As CLS_GROUP In User.GroupsInfo
                     GroupCondition &= String.Format("'{0}',", Replace(Group.Clave, "'", "''"))
                 Next
-                ' Drops the trailing comma, so groups A and B give "('A','B')".
+                ' Drops the trailing comma, so groups A and B give "(NULL,'A','B')" and no group "(NULL)".
                 GroupCondition = GroupCondition.TrimEnd(",")
                 GroupCondition &= ")"
                 SQL = String.Format("select * from MENU_ACCESS where CODE_GROUP in {0}", GroupCondition)
