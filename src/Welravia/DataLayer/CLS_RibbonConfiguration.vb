@@ -478,7 +478,7 @@ WHERE Id = {1}]]>.Value
                 opciones = String.Join(",", CurrentOptionsList.ToArray)
 
                 Dim Query As String = String.Empty
-                ' An id from the list is deleted only if its MenuOption also appears among the
+                ' An id from the list is deleted only if its MenuOptionId also appears among the
                 ' options vi_ribbon lists for the ProgramCode in Parent.
                 Query = String.Format(<![CDATA[DELETE FROM [dbo].[DataRibbonItem] WHERE ID 
 IN (SELECT Id FROM dbo.DataRibbonItem WHERE MenuOptionId IN (SELECT opt FROM (SELECT MenuOption as opt,  Descripcion FROM vi_ribbon WHERE ProgramCode = '{0}') t ) AND Id IN ({1}))]]>.Value, SqlText(Parent), opciones)
