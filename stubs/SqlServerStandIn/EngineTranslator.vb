@@ -318,7 +318,7 @@ Namespace SqlServerStandIn
             "LEN", "DATALENGTH", "LEFT", "RIGHT", "CHARINDEX", "CONCAT", "ISDATE", "ISNUMERIC", "REPLICATE", "SPACE", "STR",
             "STUFF", "REVERSE", "PATINDEX", "FORMAT", "QUOTENAME", "FLOOR", "CEILING", "POWER", "SQRT", "SIGN", "SQUARE",
             "LOG", "LOG10", "EXP", "PI", "RAND", "DATEFROMPARTS", "EOMONTH", "ROUND", "NEWID", "GETDATE", "GETUTCDATE",
-            "DATEADD", "DATEDIFF", "DATEPART", "DATENAME", "CONCAT_WS"}
+            "DATEADD", "DATEDIFF", "DATEPART", "DATENAME", "CONCAT_WS", "ENCRYPTBYPASSPHRASE"}
         Private Shared ReadOnly SessionFuncs As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {
             "OBJECT_ID", "OBJECT_NAME", "DB_ID", "DB_NAME", "COL_LENGTH", "IDENT_CURRENT", "SCOPE_IDENTITY", "OBJECTPROPERTY",
             "OBJECT_DEFINITION", "SUSER_SNAME", "SUSER_NAME", "USER_NAME", "HOST_NAME", "APP_NAME", "SERVERPROPERTY",
@@ -343,6 +343,8 @@ Namespace SqlServerStandIn
                 If t.IsOp("(") Then
                     Dim j = Match(toks, i)
                     Dim inner = toks.GetRange(i + 1, j - i - 1)
+                    ' IN () is a syntax error on SQL Server (SQLite takes it as an empty list).
+                    If inner.Count = 0 AndAlso L.Count > 0 AndAlso L.Last().IsWord("IN") Then Throw New TsqlError(102, "Incorrect syntax near ')'.", 15)
                     Dim sql = Seq(inner)
                     If ScalarSubquery(L, inner) Then sql = "CASE WHEN (SELECT COUNT(*) FROM (" & sql & ")) > 1 THEN tsql_many_rows() ELSE (" & sql & ") END"
                     L.Add(New Token(TK.Raw, Nothing) With {.Sql = "(" & sql & ")", .Inner = inner})
