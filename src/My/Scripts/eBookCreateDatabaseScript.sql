@@ -126,3 +126,218 @@ CREATE TABLE iSpecialEvent_Sist_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_
 GO
 ALTER TABLE iSpecialEvent_Sist_Det ADD Concatenado varchar(1000) NULL
 GO
+-- issue 16: InternalBooks I. Internal books registered in the catalogue with CLS_MAESTRA's layout; Id (the
+-- name the classes read) is computed from NUM_DOC, the document number the book engine writes.
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('eAccountingSystem', 'Sistemas contables', 'ENABLED', 'False', 0, 0, 1, 0, 0, 'eAccountingSystem_Enc', 'eAccountingSystem_Det', GETDATE(), GETDATE())
+GO
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'eAccountingSystem'
+GO
+CREATE TABLE eAccountingSystem_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, Id AS (NUM_DOC), Clave nvarchar(50) NULL, NombreEnSistema nvarchar(200) NULL, Descripcion nvarchar(500) NULL, IdBookPolizas numeric(9) NULL, IdBookSaldos numeric(9) NULL, IdBookPresupuestos numeric(9) NULL, IdCapturaContable numeric(9) NULL, IdCatalogoCuentas numeric(9) NULL, IdCatalogoDeptos numeric(9) NULL, IdBalanzaComprobacion numeric(9) NULL, IdPolizasPorFecha numeric(9) NULL, IdPolizasXFechaResumen numeric(9) NULL, IdAuxiliarMensual numeric(9) NULL, IdAuxiliarAnual numeric(9) NULL, IdRelacionCtaDepto numeric(9) NULL, IdBalanzaComprobacionAnual numeric(9) NULL, IdAuxiliarMensualDepto numeric(9) NULL, IdNivelAuxiliarMensualDeptoContable numeric(9) NULL, IdAuxiliarAnualDepto numeric(9) NULL, IdNivelAuxiliarAnualDeptoContable numeric(9) NULL, IdPolizasXFechaResumenDepto numeric(9) NULL, IdEstadoResultados numeric(9) NULL, IdEstadoResultadosxDepto numeric(9) NULL, IdBalanceGeneral numeric(9) NULL, EsEmpresaConsolidadora nvarchar(10) NULL, lBloquearEditarPolizas nvarchar(10) NULL)
+GO
+CREATE TABLE eAccountingSystem_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('ActiveUsers', 'Usuarios activos', 'ENABLED', 'False', 0, 0, 1, 0, 0, 'ActiveUsers_Enc', 'ActiveUsers_Det', GETDATE(), GETDATE())
+GO
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'ActiveUsers'
+GO
+CREATE TABLE ActiveUsers_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, ID AS (NUM_DOC), NOMBRE_USUARIO nvarchar(100) NULL, FECHA_INICIO datetime NULL, SECCION nvarchar(100) NULL, ID_CAPTURA float NULL)
+GO
+CREATE TABLE ActiveUsers_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('eAviso', 'Avisos', 'ENABLED', 'False', 0, 0, 1, 0, 0, 'eAviso_Enc', 'eAviso_Det', GETDATE(), GETDATE())
+GO
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'eAviso'
+GO
+CREATE TABLE eAviso_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, Id AS (NUM_DOC), Activo bit NULL, IdProceso numeric(9) NULL, Instrucciones nvarchar(MAX) NULL, Titulo nvarchar(200) NULL, Valor nvarchar(MAX) NULL)
+GO
+CREATE TABLE eAviso_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('f_inf_label_list', 'Años', 'ENABLED', 'False', 0, 0, 1, 0, 0, 'f_inf_label_list_Enc', 'f_inf_label_list_Det', GETDATE(), GETDATE())
+GO
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'f_inf_label_list'
+GO
+CREATE TABLE f_inf_label_list_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, anio int NULL)
+GO
+CREATE TABLE f_inf_label_list_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('INF_AyudasTablerosCrystal', 'Ayudas de los tableros', 'ENABLED', 'False', 0, 0, 1, 0, 0, 'INF_AyudasTablerosCrystal_Enc', 'INF_AyudasTablerosCrystal_Det', GETDATE(), GETDATE())
+GO
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'INF_AyudasTablerosCrystal'
+GO
+CREATE TABLE INF_AyudasTablerosCrystal_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, Id AS (NUM_DOC), consulta nvarchar(MAX) NULL, title nvarchar(200) NULL, tamanhox int NULL, tamanhoy int NULL, idfiltro int NULL)
+GO
+CREATE TABLE INF_AyudasTablerosCrystal_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('TreeStructCfg_Sist', 'Configuraciones de vista de arbol', 'ENABLED', 'False', 0, 0, 1, 0, 0, 'TreeStructCfg_Sist_Enc', 'TreeStructCfg_Sist_Det', GETDATE(), GETDATE())
+GO
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'TreeStructCfg_Sist'
+GO
+CREATE TABLE TreeStructCfg_Sist_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, id AS (NUM_DOC), bookid numeric(9) NULL, codigo nvarchar(50) NULL, Titulo nvarchar(200) NULL, Activo int NULL, AllowEdit int NULL, AllowExportExcel int NULL, AllowMoveTree int NULL, AllowPrintPreview int NULL, AllowDelete int NULL, FieldParentName nvarchar(128) NULL, BookCategoryId numeric(9) NULL, IsAccountingCatalog int NULL, AccountCaracterNumber int NULL)
+GO
+CREATE TABLE TreeStructCfg_Sist_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('TreeStructFields_Sist', 'Campos de las vistas de arbol', 'ENABLED', 'False', 0, 0, 1, 0, 0, 'TreeStructFields_Sist_Enc', 'TreeStructFields_Sist_Det', GETDATE(), GETDATE())
+GO
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'TreeStructFields_Sist'
+GO
+CREATE TABLE TreeStructFields_Sist_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, Id AS (NUM_DOC), TreeCfgId numeric(9) NULL, FieldName nvarchar(128) NULL, FieldDescription nvarchar(200) NULL, [Order] int NULL)
+GO
+CREATE TABLE TreeStructFields_Sist_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('iCatalogoConfig', 'Configuraciones de catalogos', 'ENABLED', 'False', 0, 0, 1, 0, 0, 'iCatalogoConfig_Enc', 'iCatalogoConfig_Det', GETDATE(), GETDATE())
+GO
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'iCatalogoConfig'
+GO
+CREATE TABLE iCatalogoConfig_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, Id AS (NUM_DOC), Code nvarchar(50) NULL, Name nvarchar(200) NULL, Description nvarchar(500) NULL, IdCatalog numeric(9) NULL, IdTreeConfig numeric(9) NULL)
+GO
+CREATE TABLE iCatalogoConfig_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('iCicloDeFirmas', 'Ciclos de firmas', 'ENABLED', 'False', 0, 0, 1, 0, 0, 'iCicloDeFirmas_Enc', 'iCicloDeFirmas_Det', GETDATE(), GETDATE())
+GO
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'iCicloDeFirmas'
+GO
+CREATE TABLE iCicloDeFirmas_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, Id AS (NUM_DOC), Clave nvarchar(50) NULL, BookId numeric(9) NULL, [Descripción] nvarchar(500) NULL, Nombre nvarchar(200) NULL, TipodeCiclo int NULL, PermitirCancelar bit NULL, PermitirDescartar bit NULL, ProcesoTerminalCiclo numeric(9) NULL, UseSchedule bit NULL, ScheduleId numeric(9) NULL, Activarfirmalote bit NULL, Autofinalizaproceso bit NULL, Reportelotes numeric(9) NULL, activadevolucion bit NULL, ReporteDevolucion numeric(9) NULL, Camposvalidacionsustitucion nvarchar(MAX) NULL)
+GO
+CREATE TABLE iCicloDeFirmas_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('iProceso', 'Procesos', 'ENABLED', 'False', 0, 0, 1, 0, 0, 'iProceso_Enc', 'iProceso_Det', GETDATE(), GETDATE())
+GO
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'iProceso'
+GO
+CREATE TABLE iProceso_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, Id AS (NUM_DOC), Clave nvarchar(50) NULL, [Descripción] nvarchar(500) NULL)
+GO
+CREATE TABLE iProceso_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('iDirectoryConfig', 'Configuraciones de directorios de contactos', 'ENABLED', 'False', 0, 0, 1, 0, 0, 'iDirectoryConfig_Enc', 'iDirectoryConfig_Det', GETDATE(), GETDATE())
+GO
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'iDirectoryConfig'
+GO
+CREATE TABLE iDirectoryConfig_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, Id AS (NUM_DOC), BookId numeric(9) NULL, Code nvarchar(50) NULL, Name nvarchar(200) NULL, Description nvarchar(500) NULL, IsPublic bit NULL)
+GO
+CREATE TABLE iDirectoryConfig_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('iDBConnection', 'Conexiones a bases de datos', 'ENABLED', 'False', 0, 0, 1, 0, 0, 'iDBConnection_Enc', 'iDBConnection_Det', GETDATE(), GETDATE())
+GO
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'iDBConnection'
+GO
+CREATE TABLE iDBConnection_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, Id AS (NUM_DOC), DatabaseType int NULL, Server nvarchar(128) NULL, [Database] nvarchar(128) NULL, UserName nvarchar(128) NULL, Password nvarchar(128) NULL, ProgramName nvarchar(128) NULL, ProgramSectionName nvarchar(128) NULL)
+GO
+CREATE TABLE iDBConnection_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('iFirmaDelDocumento', 'Firmas de los documentos', 'ENABLED', 'False', 0, 0, 1, 0, 0, 'iFirmaDelDocumento_Enc', 'iFirmaDelDocumento_Det', GETDATE(), GETDATE())
+GO
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'iFirmaDelDocumento'
+GO
+CREATE TABLE iFirmaDelDocumento_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, Id AS (NUM_DOC), FechaFirmado datetime NULL, GrupoFirmante numeric(9) NULL, Iniciales nvarchar(20) NULL, DocId numeric(9) NULL, Ciclo numeric(9) NULL, FirmaEncriptada nvarchar(MAX) NULL, Cancelada bit NULL, FechaCancelacion datetime NULL, GrupoOrden numeric(9) NULL, DocumentoBookId numeric(9) NULL, Devuelto bit NULL, FechaDevolucion datetime NULL)
+GO
+CREATE TABLE iFirmaDelDocumento_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('iFirmasPorLote', 'Firmas por lote', 'ENABLED', 'False', 0, 0, 1, 0, 0, 'iFirmasPorLote_Enc', 'iFirmasPorLote_Det', GETDATE(), GETDATE())
+GO
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'iFirmasPorLote'
+GO
+CREATE TABLE iFirmasPorLote_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, Id AS (NUM_DOC), ClaveLote nvarchar(50) NULL, DescripcionLote nvarchar(500) NULL, FechaFirmado datetime NULL, Folio numeric(9) NULL, CicloFirmaId numeric(9) NULL, Paso numeric(9) NULL, Estado int NULL DEFAULT (1))
+GO
+CREATE TABLE iFirmasPorLote_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL, Id AS (NUM_DOC), IdLote numeric(9) NULL, IdDocumento numeric(9) NULL, Devuelto bit NULL, CicloId numeric(9) NULL, Paso numeric(9) NULL, Folio numeric(9) NULL, Estado int NULL DEFAULT (1), FechaDevuelto datetime NULL)
+GO
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('iQuestions', 'Preguntas del foro', 'ENABLED', 'False', 0, 0, 1, 0, 0, 'iQuestions_Enc', 'iQuestions_Det', GETDATE(), GETDATE())
+GO
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'iQuestions'
+GO
+CREATE TABLE iQuestions_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, Grupo nvarchar(100) NULL)
+GO
+CREATE TABLE iQuestions_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('iForumTopic', 'Temas del foro', 'ENABLED', 'False', 0, 0, 1, 0, 0, 'iForumTopic_Enc', 'iForumTopic_Det', GETDATE(), GETDATE())
+GO
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'iForumTopic'
+GO
+CREATE TABLE iForumTopic_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, status int NULL, [group] nvarchar(100) NULL)
+GO
+CREATE TABLE iForumTopic_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('iIntegradorConfig', 'Configuraciones de integradores', 'ENABLED', 'False', 0, 0, 1, 0, 0, 'iIntegradorConfig_Enc', 'iIntegradorConfig_Det', GETDATE(), GETDATE())
+GO
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'iIntegradorConfig'
+GO
+CREATE TABLE iIntegradorConfig_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, id AS (NUM_DOC), clave nvarchar(50) NULL, nombre nvarchar(200) NULL, descripcion nvarchar(500) NULL, Usaragenda int NULL, BookId numeric(9) NULL, ViewId numeric(9) NULL, ScheduleId numeric(9) NULL, ShowEmailButton bit NULL, SysAdd bit NULL, NoAdd bit NULL, SysEdit bit NULL, NoEdit bit NULL, SysDelete bit NULL, NoDelete bit NULL, SysTracing bit NULL, NoTracing bit NULL, SysTools bit NULL, NoTools bit NULL, AutoSummaryTypeNum bit NULL)
+GO
+CREATE TABLE iIntegradorConfig_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('iIntegradorPestanas', 'Pestañas de los integradores', 'ENABLED', 'False', 0, 0, 1, 0, 0, 'iIntegradorPestanas_Enc', 'iIntegradorPestanas_Det', GETDATE(), GETDATE())
+GO
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'iIntegradorPestanas'
+GO
+CREATE TABLE iIntegradorPestanas_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, IDINTEGRADORCAMPOS AS (NUM_DOC), IDLIBRO numeric(9) NULL, NOMBREPAGINA nvarchar(200) NULL, DESCRIPCIONPAGINA nvarchar(500) NULL, CAMPORELACIONADO nvarchar(128) NULL, TIPORELACION int NULL, IDCONFIGURACION numeric(9) NULL, IDTABLAVISTA numeric(9) NULL, ORDEN int NULL, CAMPOPADRERELACIONAL nvarchar(128) NULL)
+GO
+CREATE TABLE iIntegradorPestanas_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('iMatriculaConfig', 'Series de folios', 'ENABLED', 'False', 0, 0, 1, 0, 0, 'iMatriculaConfig', 'iMatriculaConfig_Det', GETDATE(), GETDATE())
+GO
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'iMatriculaConfig'
+GO
+CREATE TABLE iMatriculaConfig (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, id AS (NUM_DOC), serie nvarchar(400) NULL, descripcion nvarchar(500) NULL, nextfol int NULL)
+GO
+CREATE TABLE iMatriculaConfig_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+-- Template controls (CLS_ComplementaryTemplateControls) write their own rows; MAESTRA names their tables:
+-- LoggedOn the controls, Creator their relations (the book's detail table).
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('CompControls_Sist', 'Controles complementarios de las plantillas', 'ENABLED', 'False', 0, 0, 1, 0, 0, 'CompControls_Sist_Enc', 'CompControls_Sist_Det', GETDATE(), GETDATE())
+GO
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'CompControls_Sist'
+GO
+CREATE TABLE CompControls_Sist_Enc (Id int IDENTITY(1,1) NOT NULL PRIMARY KEY, CreatedOn datetime NULL, LoggedOn nvarchar(50) NULL, Nombre nvarchar(128) NULL, Titulo nvarchar(200) NULL, TipoControl int NULL, CoordX int NULL, CoordY int NULL, InternalBookId int NULL, PageIndex int NULL, Altura int NULL, Ancho int NULL, SourceType int NULL, SourceId int NULL, TabIndex int NULL, ShortOutputText nvarchar(200) NULL, SecondaryShortOutputText nvarchar(200) NULL, ThirdShortOutputText nvarchar(200) NULL)
+GO
+CREATE TABLE CompControls_Sist_Det (Id int IDENTITY(1,1) NOT NULL PRIMARY KEY, CompControlId int NULL, CreatedOn datetime NULL, LoggedOn nvarchar(50) NULL, BookSourceField nvarchar(128) NULL, TargetPrompt nvarchar(200) NULL)
+GO
+CREATE TABLE MAESTRA (Nombre nvarchar(100) NOT NULL, LoggedOn nvarchar(128) NULL, Creator nvarchar(128) NULL)
+GO
+INSERT INTO MAESTRA (Nombre, LoggedOn, Creator) VALUES ('CompControls_Sist', 'CompControls_Sist_Enc', 'CompControls_Sist_Det')
+GO
+-- Trigger scripts kept as rows (CLS_FirmaDelDocumentoDAL) and the folio trace (CLS_MatriculaDal.GetOrCreateFolioScript).
+CREATE TABLE iTriggers_Config (TriggerTable nvarchar(128) NULL)
+GO
+CREATE TABLE iTriggers (autoid int IDENTITY(1,1) NOT NULL PRIMARY KEY, ObjectTable nvarchar(128) NULL, TriggerName nvarchar(128) NULL, Settings nvarchar(MAX) NULL)
+GO
+CREATE TABLE trazabilidad (maestra nvarchar(100) NULL, Reg int NULL, Usua nvarchar(50) NULL, Fecha datetime NULL, Hora nvarchar(20) NULL, Accion nvarchar(50) NULL, Serie nvarchar(400) NULL, Anexo1 int NULL)
+GO

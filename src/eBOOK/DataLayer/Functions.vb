@@ -225,7 +225,7 @@ Namespace eBOOK.DataLayer
                     If Header IsNot Nothing AndAlso Header.Count > 0 Then
                         Using command As New SqlCommand() With {.Connection = connection, .Transaction = transaction}
                             Dim assignments As New List(Of String)
-                            For Each field As CLS_FieldValues In Header
+                            For Each field As CLS_FieldValues In WritableFields(Book.Header, Header, connection, transaction)
                                 assignments.Add(String.Format("{0} = {1}", QuoteName(field.FieldName), AddParameter(command, field)))
                             Next
                             command.CommandText = String.Format("UPDATE {0} SET {1} WHERE {2} = @Id", Book.Header, String.Join(", ", assignments), PrimaryKey)

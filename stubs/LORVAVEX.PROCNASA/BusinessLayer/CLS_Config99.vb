@@ -51,7 +51,7 @@ Namespace BusinessLayer
         Public Property ProjectCode As String = String.Empty
 
         ''' <summary>Book that holds the active users.</summary>
-        Public Property ActiveUsersBook As String = String.Empty
+        Public Property ActiveUsersBook As String = "ActiveUsers"
 
         ''' <summary>Column names of the active-users book.</summary>
         Public Property ActiveUsersFields As New CLS_ActiveUsersFields
@@ -60,10 +60,10 @@ Namespace BusinessLayer
 
     ''' <summary>Column names of the active-users book (CLS_Config99.ActiveUsersFields).</summary>
     Public Class CLS_ActiveUsersFields
-        Public Property UserName As String = String.Empty
-        Public Property StartDate As String = String.Empty
-        Public Property Division As String = String.Empty
-        Public Property ID_CAPTURA As String = String.Empty
+        Public Property UserName As String = "NOMBRE_USUARIO"
+        Public Property StartDate As String = "FECHA_INICIO"
+        Public Property Division As String = "SECCION"
+        Public Property ID_CAPTURA As String = "ID_CAPTURA"
     End Class
 
 End Namespace

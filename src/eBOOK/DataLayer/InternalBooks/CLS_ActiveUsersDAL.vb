@@ -1,3 +1,4 @@
+Imports LORVAVEX.PROCNASA.[GLOBAL]
 Imports LORVAVEX.PROCNASA.DataAccess
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.InternalBooks
 Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer

@@ -31,7 +31,7 @@ Namespace eBOOK.DataLayer.InternalBooks
 
         Else
 
-          Throw New Exception("No se encontro la tabla asociada a Libro:{0}")
+          Throw New Exception(String.Format("No se encontro la tabla asociada a Libro:{0}", "INF_AyudasTablerosCrystal"))
 
         End If
 

@@ -301,7 +301,7 @@ Public Class CLS_BookTreeStructCfg
                     With FldCfgInfo
                         ' The field name and its display description both go through QuoteName, so
                         ' each description becomes the column header in the result.
-                        strFields.Append(String.Format("{0} AS {1},", QuoteName(.FieldName), QuoteName(.FieldDescription)))
+                        strFields.Append(String.Format(",{0} AS {1}", QuoteName(.FieldName), QuoteName(.FieldDescription)))
                     End With
                 Next
                 ' The table is resolved from the book id passed in, not from BookName, so this

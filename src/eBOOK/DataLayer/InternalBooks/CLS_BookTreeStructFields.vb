@@ -202,7 +202,7 @@ Public Class CLS_BookTreeStructFields
 
                     ' Results are ordered by the Order column.
                     dTabla = LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteDatatable(
-                   String.Format("SELECT * FROM {0} {1} ORDER BY {2}", table_name, sSelectWhereStatement.ToString, "Order"),
+                   String.Format("SELECT * FROM {0} WHERE {1} ORDER BY [{2}]", table_name, sSelectWhereStatement.ToString, "Order"),
                    LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
 
                     If dTabla IsNot Nothing Then

@@ -264,7 +264,7 @@ Namespace eBook.DataLayer.InternalBooks
             m.ConnectionString = ConnectionString
 
             Dim HeaderTableName As String = Functions.GetHeaderTableName("iProceso")
-            If Not String.IsNullOrEmpty(Me._HeaderTableName) Then
+            If Not String.IsNullOrEmpty(HeaderTableName) Then
                 Result = SqlHelper.ExecuteDatatable(
                     String.Format("Select Id,Clave,Descripción From [{3}]",
                     "Id", "Clave", "Descripción", HeaderTableName), ConnectionString)
@@ -284,9 +284,9 @@ Namespace eBook.DataLayer.InternalBooks
 
                 Result = SqlHelper.ExecuteDatatable(
                     String.Format(
-                    "Select Id,Clave,Descripción From [{3}] " +
-                    "Where [{4}] = '{5}' " +
-                    "and [{6}]={7}",
+                    "Select Id,Clave,Descripción From [{5}] " +
+                    "Where [{0}] = (Select [{3}] From [{4}] " +
+                    "Where [{0}]={6})",
                     "Id", "Clave", "Descripción", "ProcesoTerminalCiclo", Me._HeaderTableName, HeaderTableName,
                     CicloId), Me.ConnectionString)
 

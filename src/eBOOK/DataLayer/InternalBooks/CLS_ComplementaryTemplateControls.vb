@@ -91,7 +91,7 @@ Public Class CLS_ComplementaryTemplateControls
         ' is skipped the same way as an empty name.
         Select Case TableName
             Case Is <> String.Empty
-                Dim dt As DataTable = DataAccess.SqlHelper.ExecuteDatatable("Select * From " & TableName & " Where Id = " & Id, Me.ConnectionString)
+                Dim dt As DataTable = DataAccess.SqlHelper.ExecuteDatatable("Select * From " & TableName & " Where CompControlId = " & Id, Me.ConnectionString)
                 If Not dt Is Nothing Then
                     If dt.Rows.Count > 0 Then
                         ControlRelations = New List(Of EntityObjects.InternalBooks.CLS_ComplementaryTemplateControlRelationInfo)
@@ -145,7 +145,7 @@ Public Class CLS_ComplementaryTemplateControls
                                 ' insert, so every relation insert below links to the new header
                                 ' row. Keep it ahead of the relation inserts, because later
                                 ' inserts in the same batch can change @@IDENTITY.
-                                Querystring = Querystring & " Insert INTO " & LoggedOn & " (CreatedOn,LoggedOn,Nombre,Titulo,TipoControl,CoordX,CoordY,InternalBookId,PageIndex,Altura,Ancho,SourceType,SourceId,TabIndex)  Values (SYSDATE,'" _
+                                Querystring = Querystring & " Insert INTO " & LoggedOn & " (CreatedOn,LoggedOn,Nombre,Titulo,TipoControl,CoordX,CoordY,InternalBookId,PageIndex,Altura,Ancho,SourceType,SourceId,TabIndex)  Values (GETDATE(),'" _
                              & Initials & "','" & LORVAVEX.PROCNASA.Funciones.sqlEscape(.Name) & "','" & LORVAVEX.PROCNASA.Funciones.sqlEscape(.Caption) & "'," & CInt(.ControlType) & "," & CInt( _
                              .CoordX).ToString() & "," & CInt(.CoordY).ToString() & "," & .TemplateId & "," & CInt(.PageIndex).ToString() & "," _
                               & CInt(.Height).ToString() & "," & CInt(.Width).ToString() & "," & CInt(.SourceType).ToString() & "," & .SourceId & "," & .TabIndex & "); SET @LastInsertedId = @@IDENTITY; "
@@ -154,7 +154,7 @@ Public Class CLS_ComplementaryTemplateControls
                                         For Each Relation As EntityObjects.InternalBooks.CLS_ComplementaryTemplateControlRelationInfo In .Relations
                                             If Not Relation Is Nothing Then
                                                 With Relation
-                                                    Querystring = Querystring & " Insert INTO " & Creator & " (CompControlId,CreatedOn,LoggedOn,BookSourceField,TargetPrompt)  Values (@LastInsertedId,SYSDATE,'" _
+                                                    Querystring = Querystring & " Insert INTO " & Creator & " (CompControlId,CreatedOn,LoggedOn,BookSourceField,TargetPrompt)  Values (@LastInsertedId,GETDATE(),'" _
                                                     & Initials & "','" & LORVAVEX.PROCNASA.Funciones.sqlEscape(.BookSourceField) _
                                                     & "','" & LORVAVEX.PROCNASA.Funciones.sqlEscape(.TargetPrompt) & "'); "
                                                 End With
@@ -217,16 +217,15 @@ Public Class CLS_ComplementaryTemplateControls
                         ' and Initials are empty without a logged-in user.
                         If LoggedOn.Trim <> String.Empty AndAlso Creator.Trim <> String.Empty Then
                             With ComplementaryControlInfo
-                                ' A negative Id is matched by its absolute value but written back
-                                ' as given. For example, Id = -7 updates row 7 and sets its Id to
-                                ' -7. Math.Abs throws OverflowException for Integer.MinValue.
+                                ' A negative Id is matched by its absolute value. Math.Abs throws
+                                ' OverflowException for Integer.MinValue.
                                 Querystring = "Select Id From " & LoggedOn & " Where Id = " & Math.Abs(.Id) & "; "
-                                Querystring = Querystring & " Update " & LoggedOn & " Set LoggedOn='" & Initials & "',Id=" & .Id & ",Nombre= '" & LORVAVEX.PROCNASA.Funciones.sqlEscape(.Name) _
+                                Querystring = Querystring & " Update " & LoggedOn & " Set LoggedOn='" & Initials & "',Nombre= '" & LORVAVEX.PROCNASA.Funciones.sqlEscape(.Name) _
                                 & "',Titulo='" & LORVAVEX.PROCNASA.Funciones.sqlEscape(.Caption) & "',TipoControl=" & CInt(.ControlType).ToString & ",CoordX=" & CInt(.CoordX).ToString() _
                                 & ",CoordY=" & CInt(.CoordY).ToString() & ", InternalBookId=" & .TemplateId & ",PageIndex=" & CInt(.PageIndex).ToString() &
                                 ",Altura=" & CInt(.Height).ToString() & ",Ancho=" & CInt(.Width).ToString() & ",SourceType=" & CInt(.SourceType).ToString() & ",TabIndex=" & .TabIndex & ",SourceId = " & .SourceId & " Where Id = " & CInt(Math.Abs(.Id)).ToString() & ";"
                                 ' Delete the old relations
-                                Querystring = Querystring & " Delete From " & Creator & " Where Id = " & Math.Abs(.Id) & "; "
+                                Querystring = Querystring & " Delete From " & Creator & " Where CompControlId = " & Math.Abs(.Id) & "; "
                                 If Not .Relations Is Nothing Then
                                     If .Relations.Count > 0 Then
                                         For Each Relation As EntityObjects.InternalBooks.CLS_ComplementaryTemplateControlRelationInfo In .Relations
@@ -234,10 +233,8 @@ Public Class CLS_ComplementaryTemplateControls
                                                 With Relation
                                                     ' Relation rows are written with the signed Id,
                                                     ' while the delete above uses the absolute value.
-                                                    ' For a negative Id they follow the Id just stored
-                                                    ' in the header row.
                                                     Querystring = Querystring & " Insert INTO " & Creator & " (CompControlId,CreatedOn,LoggedOn,BookSourceField,TargetPrompt)  Values (" _
-                                                                 & ComplementaryControlInfo.Id & ",SYSDATE,'" & Initials & "','" & LORVAVEX.PROCNASA.Funciones.sqlEscape(.BookSourceField) _
+                                                                 & ComplementaryControlInfo.Id & ",GETDATE(),'" & Initials & "','" & LORVAVEX.PROCNASA.Funciones.sqlEscape(.BookSourceField) _
                                                                  & "','" & LORVAVEX.PROCNASA.Funciones.sqlEscape(.TargetPrompt) & "'); "
                                                 End With
                                             End If
@@ -292,9 +289,9 @@ Public Class CLS_ComplementaryTemplateControls
                             ' InternalBookId = 5 Order By ...".
                             If .ControlType <> Target.ControlType Then
                                 If PredicateTextString.Trim = String.Empty Then
-                                    PredicateTextString = PredicateTextString & " ControlType = " & CInt(.ControlType)
+                                    PredicateTextString = PredicateTextString & " TipoControl = " & CInt(.ControlType)
                                 Else
-                                    PredicateTextString = PredicateTextString & " AND ControlType = " & CInt(.ControlType)
+                                    PredicateTextString = PredicateTextString & " AND TipoControl = " & CInt(.ControlType)
                                 End If
                             End If
                             If .CoordX <> Target.CoordX Then

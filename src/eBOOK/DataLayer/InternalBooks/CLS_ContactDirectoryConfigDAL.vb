@@ -90,9 +90,9 @@ Public Class CLS_ContactDirectoryConfigDAL
             ' so only the first missing field is reported, wrapped with the method name.
             If ConfigurationInfo Is Nothing Then Throw New Exception("Debe instanciar el objeto de configuración")
 
-            If String.IsNullOrEmpty(ConfigurationInfo.BookId) Then Throw New Exception("Debe instanciar Book Id")
+            If ConfigurationInfo.BookId = 0 Then Throw New Exception("Debe instanciar Book Id")
             If String.IsNullOrEmpty(ConfigurationInfo.Code) Then Throw New Exception("Debe instanciar Code ")
-            If String.IsNullOrEmpty(ConfigurationInfo.Id) Then Throw New Exception("Debe instanciar Id ")
+            If ConfigurationInfo.Id = 0 Then Throw New Exception("Debe instanciar Id ")
             If String.IsNullOrEmpty(ConfigurationInfo.Name) Then Throw New Exception("Debe instanciar Name ")
             Return True
         Catch ex As Exception

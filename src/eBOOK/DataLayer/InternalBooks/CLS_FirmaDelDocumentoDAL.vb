@@ -222,7 +222,7 @@ Public Class CLS_FirmaDelDocumentoDAL
 
         ' Cancelado = 1 adds a filter that drops rows with Cancelada = 1. Any other value keeps
         ' cancelled rows.
-        Dim Result As DataTable = SqlHelper.ExecuteDatatable(String.Format(sql, Me.tableName, DocumentoBookName, IdCiclo, IdDoc, If(Cancelado = 1, "AND (Cancelada<>1)", String.Empty)), ConnectionString)
+        Dim Result As DataTable = SqlHelper.ExecuteDatatable(String.Format(sql, Me.tableName, "Ciclo", IdCiclo, "DocId", IdDoc, If(Cancelado = 1, "AND (Cancelada<>1)", String.Empty)), ConnectionString)
         Return Result
     End Function
 

@@ -27,8 +27,8 @@ Public Class CLS_FirmasPorLoteDAL
             If Not String.IsNullOrEmpty([GLOBAL].CONFIG.SystemConnectionString) Then
                 ConnectionString = [GLOBAL].CONFIG.SystemConnectionString
                 Dim system_eBook As New CLS_MAESTRA
-                strHeaderTableName = system_eBook.GetHeaderTableName(MINETRA.CoreFoundation.eBook.Common.eBookProperties9001.iFirmasPorLote)
-                strDetailTableName = system_eBook.GetDetailTableName(MINETRA.CoreFoundation.eBook.Common.eBookProperties9001.iFirmasPorLote)
+                strHeaderTableName = system_eBook.GetHeaderTableName(BookName)
+                strDetailTableName = system_eBook.GetDetailTableName(BookName)
             End If
         End If
 
@@ -188,7 +188,7 @@ Public Class CLS_FirmasPorLoteDAL
             ListOfDetailParameters.Add(workingDetailList)
         Next
 
-        Return Functions.InsertinBook(MINETRA.CoreFoundation.eBook.Common.eBookProperties9001.iFirmasPorLote, ListOfParameters, ListOfDetailParameters, ConnectionString)
+        Return Functions.InsertinBook(BookName, ListOfParameters, ListOfDetailParameters, ConnectionString)
 
     End Function
 
@@ -218,7 +218,7 @@ Public Class CLS_FirmasPorLoteDAL
 
         ' The header row to change is picked by the batch Id. The detail lists go in the same
         ' shape as in Insert.
-        Return Functions.UpdateinBook(MINETRA.CoreFoundation.eBook.Common.eBookProperties9001.iFirmasPorLote, ListOfParameters, ListOfDetailParameters, FirmasPorLote.Id)
+        Return Functions.UpdateinBook(BookName, ListOfParameters, ListOfDetailParameters, FirmasPorLote.Id)
 
     End Function
 

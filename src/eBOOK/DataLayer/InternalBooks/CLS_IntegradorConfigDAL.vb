@@ -279,7 +279,7 @@ Public Class CLS_IntegradorConfigDAL
                     Fields.Add(New CLS_FieldValues("id", .Id, FieldType.Numero))
                     ' The id is sent both as a field and as the key argument of UpdateinBook, so
                     ' Additional.Id must hold the id of an existing row.
-                    Fields.Add(New CLS_FieldValues("clave", .Clave, FieldType.Numero))
+                    Fields.Add(New CLS_FieldValues("clave", .Clave, FieldType.Texto))
                     Fields.Add(New CLS_FieldValues("nombre", .Nombre, FieldType.Texto))
                     Fields.Add(New CLS_FieldValues("descripcion", .Descripcion, FieldType.Texto))
                     Fields.Add(New CLS_FieldValues("BookId", .BookId, FieldType.Numero))
@@ -384,7 +384,7 @@ Public Class CLS_IntegradorConfigDAL
 
             If Not String.IsNullOrEmpty(HeaderTableName) Then
                 ' The query returns at most one row of that book's table.
-                Table = ExecuteDatatable(String.Format("SELECT * FROM {0} limit 1", HeaderTableName), ConnectionString)
+                Table = ExecuteDatatable(String.Format("SELECT TOP 1 * FROM {0}", HeaderTableName), ConnectionString)
             Else
                 Throw New Exception(String.Format("{0}: NO EXISTE NINGÚN APUNTE BIBLIOGRÁFICO CONFIGURADO PARA ESTE TIPO DE OPERACIÓN", BookName))
             End If

@@ -257,7 +257,7 @@ Namespace eBOOK.DataLayer.InternalBooks
                                 Where.Append(" AND ")
                             End If
 
-                            Where.Append(String.Format("{0}={1}", "TIPORELACION", .RelationType))
+                            Where.Append(String.Format("{0}={1}", "TIPORELACION", CInt(.RelationType)))
                         End If
 
                         If .IdConfiguracion <> mAdditional.IdConfiguracion Then

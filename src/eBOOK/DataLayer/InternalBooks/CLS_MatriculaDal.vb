@@ -228,6 +228,8 @@ Namespace eBook.DataLayer.InternalBooks
                 Dim _Maestra As New CLS_MAESTRA With {.ConnectionString = Me.ConnectionString}
                 strTableName = _Maestra.GetHeaderTableName(BookName)
                 Dim sb As New StringBuilder
+                ' The script runs as a batch of its own and gives the folio it takes.
+                sb.AppendLine(String.Format("DECLARE @Folio INT, @Serie NVARCHAR(MAX) = '{0}'", Replace(Serie, "'", "''")))
                 sb.AppendLine(String.Format("SELECT @Folio = nextfol FROM {0} WHERE [serie] = '{1}'", strTableName, Replace(Serie, "'", "''")))
                 sb.AppendLine("IF @Folio IS NULL")
                 sb.AppendLine("BEGIN")
@@ -244,7 +246,7 @@ Namespace eBook.DataLayer.InternalBooks
                 sb.AppendLine(" ")
                 ' At most one trace row per book, folio and @Serie, so running the script again
                 ' with the same folio adds no duplicate.
-                sb.AppendLine(String.Format("IF NOT EXISTS(SELECT 1 FROM [dbo].[trazabilidad] WHERE maestra = '{0}' AND anexo1 = @Folio AND serieDoc = @Serie )", BookName))
+                sb.AppendLine(String.Format("IF NOT EXISTS(SELECT 1 FROM [dbo].[trazabilidad] WHERE maestra = '{0}' AND anexo1 = @Folio AND Serie = @Serie )", BookName))
                 sb.AppendLine(String.Format("-- {0}", strTableName))
                 ' Style 126 gives ISO 8601 text, and taking 16 characters from position 12 keeps
                 ' only the time part (hh:mi:ss.mmm). Apostrophes in the user's initials are
@@ -253,7 +255,7 @@ Namespace eBook.DataLayer.InternalBooks
                 ' Not covered by the IF NOT EXISTS above, which guards only the INSERT, so the
                 ' folio always advances. For a new series, @Folio is 2 and nextfol ends at 3.
                 sb.AppendLine(String.Format("UPDATE {0} SET nextfol += 1 WHERE [serie] = '{1}'", strTableName, Replace(Serie, "'", "''")))
-                sb.AppendLine("")
+                sb.AppendLine("SELECT @Folio")
 
                 Return sb.ToString
             Catch ex As Exception

@@ -27,7 +27,7 @@ Public Class CLS_OLAPCubeFieldCfg
             Dim strTableName As String = Functions.GetHeaderTableName(p.a(-941511597))
             Dim datTable As DataTable
 
-            If Not String.IsInterned(strTableName) Then
+            If Not String.IsNullOrEmpty(strTableName) Then
                 datTable = Common.DataLayer.DataAccess.SQL.SQLDisconectedSchema.ExecuteDatatable(String.Format(p.a(-941483517), strTableName, p.a(-941370214), Id), CONFIG.SystemConnectionString)
 
                 If Not datTable Is Nothing Then
