@@ -319,7 +319,7 @@ Namespace SqlServerStandIn
                     Next
                 Case "sys.columns", "sys.all_columns"
                     defs = "object_id int, name nvarchar(128), column_id int, system_type_id tinyint, user_type_id int, max_length smallint, precision tinyint, scale tinyint, collation_name nvarchar(128), is_nullable bit, is_identity bit, is_computed bit"
-                    forCols(Sub(o, c, i) rows.Add({o(0), c.Name, CLng(i), CLng(TypeIds(c.Type.Name)), CLng(TypeIds(c.Type.Name)), CLng(c.Type.ByteLength()), CLng(If(c.Type.IsDecimal, c.Type.Precision, If(c.Type.IsInteger, 10, 0))), CLng(c.Type.Scale), If(c.Type.IsString, "SQL_Latin1_General_CP1_CI_AS", Nothing), If(c.NotNull, 0L, 1L), If(c.IsIdentity, 1L, 0L), 0L}))
+                    forCols(Sub(o, c, i) rows.Add({o(0), c.Name, CLng(i), CLng(TypeIds(c.Type.Name)), CLng(TypeIds(c.Type.Name)), CLng(c.Type.ByteLength()), CLng(If(c.Type.IsDecimal, c.Type.Precision, If(c.Type.IsInteger, 10, 0))), CLng(c.Type.Scale), If(c.Type.IsString, "SQL_Latin1_General_CP1_CI_AS", Nothing), If(c.NotNull, 0L, 1L), If(c.IsIdentity, 1L, 0L), If(c.IsComputed, 1L, 0L)}))
                 Case "sys.types"
                     defs = "name nvarchar(128), system_type_id tinyint, user_type_id int, schema_id int, max_length smallint, precision tinyint, scale tinyint, is_nullable bit, is_user_defined bit"
                     For Each kv In TypeIds
