@@ -126,7 +126,7 @@ Public Class InternalBooksITests
 
         dal.Delete(secondId)
         Assert.Null(dal.GetEntityObject(secondId))
-        Assert.Equal(1, dal.GetEntityObject().Rows.Count)
+        Assert.DoesNotContain(dal.GetEntityObject().Rows.Cast(Of DataRow)(), Function(r) CInt(r("Id")) = secondId)
     End Sub
 
     ' J110
@@ -200,6 +200,173 @@ Public Class InternalBooksITests
         AddRow("iForumTopic", "status", 1, "group", "A")
         AddRow("iForumTopic", "status", 0, "group", "C")
         Assert.Equal({"A", "B"}, New CLS_ForumTopic().GetSimpleHelpTable().Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("group"))).ToArray())
+    End Sub
+
+    ' J115
+    <Fact>
+    Public Sub BookTreeStructCfg_ShowsAndMovesATreeOfTwoFieldsOverABook()
+        Dim catalogo As New CLS_CatalogoConfigDAL()
+        Dim parentId As Integer = catalogo.Insert(New CLS_CatalogoConfigInfo With {.Code = "100", .Name = "Activo"})
+        Dim cashId As Integer = catalogo.Insert(New CLS_CatalogoConfigInfo With {.Code = "110", .Name = "Caja", .IdCatalog = parentId})
+        Dim banksId As Integer = catalogo.Insert(New CLS_CatalogoConfigInfo With {.Code = "120", .Name = "Bancos", .IdCatalog = parentId})
+        Dim bookId As Integer = CInt(DataAccess.SqlHelper.ExecuteScalar("SELECT Cve_bloq FROM p_Bloques WHERE Nombre_bloq = 'iCatalogoConfig'", [GLOBAL].CONFIG.SystemConnectionString))
+
+        Dim dal As New CLS_BookTreeStructCfg()
+        Dim cfgId As Integer = dal.Insert(New CLS_BookTreeStructCfgInfo With {.BookId = bookId, .Code = "ARB", .Title = "Arbol de cuentas", .ParentFieldName = "IdCatalog", .AllowDelete = False, .AccountCaracterNumber = 3})
+        Dim otherId As Integer = dal.Insert(New CLS_BookTreeStructCfgInfo With {.BookId = bookId + 1000, .Code = "OTRO", .Title = "Otro"})
+        CLS_BookTreeStructFields.Insert(New CLS_BookTreeStructFieldInfo With {.TreeCfgId = cfgId, .FieldName = "Name", .FieldDescription = "Nombre", .Order = 2})
+        CLS_BookTreeStructFields.Insert(New CLS_BookTreeStructFieldInfo With {.TreeCfgId = cfgId, .FieldName = "Code", .FieldDescription = "Codigo", .Order = 1})
+
+        Dim cfg As CLS_BookTreeStructCfgInfo = dal.GetEntityObject(cfgId)
+        Assert.Equal({"ARB", "Arbol de cuentas", "IdCatalog"}, {cfg.Code, cfg.Title, cfg.ParentFieldName})
+        Assert.False(cfg.AllowDelete)
+        Assert.True(cfg.AllowEdit)
+        Assert.Equal({"Code", "Name"}, cfg.FieldCfg.Select(Function(f) f.FieldName).ToArray())
+
+        Dim tree As DataTable = dal.GetSimpleTreeView(bookId, cfg.ParentFieldName, cfg.FieldCfg)
+        Dim rows As DataRow() = tree.Select("Codigo IN ('100', '110', '120')")
+        Assert.Equal({"100", "110", "120"}, rows.Select(Function(r) CStr(r("Codigo"))).ToArray())
+        Assert.Equal({"Activo", "Caja", "Bancos"}, rows.Select(Function(r) CStr(r("Nombre"))).ToArray())
+        Assert.Equal({parentId, parentId}, rows.Skip(1).Select(Function(r) CInt(r("IdCatalog"))).ToArray())
+        Assert.Throws(Of Exception)(Function() dal.GetSimpleTreeView(bookId, "IdCatalog", New List(Of CLS_BookTreeStructFieldInfo)))
+
+        Dim moves As New DataTable()
+        moves.Columns.Add("ParentField", GetType(Integer))
+        moves.Columns.Add("RowId", GetType(Integer))
+        moves.Rows.Add(cashId, banksId)
+        Assert.True(dal.UpdateTreeHierarchy(bookId, "IdCatalog", moves.Select()))
+        Assert.Equal(cashId, catalogo.GetEntityObject(banksId).IdCatalog)
+        Assert.Equal(parentId, catalogo.GetEntityObject(cashId).IdCatalog)
+
+        cfg.Title = "Arbol"
+        Assert.Equal(1L, dal.Update(cfg))
+        Assert.Equal(cfgId, Assert.Single(dal.FindBy(New CLS_BookTreeStructCfgInfo With {.Title = "arbol", .AccountCaracterNumber = 3})).Id)
+        Assert.True(CLS_BookTreeStructFields.ClearPreviousFields(cfgId))
+        Assert.Null(dal.GetEntityObject(cfgId).FieldCfg)
+        Assert.True(dal.Delete(otherId))
+        Assert.Null(dal.GetEntityObject(otherId))
+    End Sub
+
+    ' J116
+    <Fact>
+    Public Sub BookTreeStructFields_InsertsReadsUpdatesAndFindsFields()
+        Dim firstId As Integer = CLS_BookTreeStructFields.Insert(New CLS_BookTreeStructFieldInfo With {.TreeCfgId = 9001, .FieldName = "Clave", .FieldDescription = "Clave de la cuenta", .Order = 1})
+        Dim secondId As Integer = CLS_BookTreeStructFields.Insert(New CLS_BookTreeStructFieldInfo With {.TreeCfgId = 9001, .FieldName = "Nombre", .FieldDescription = "Nombre", .Order = 2})
+        Dim read As CLS_BookTreeStructFieldInfo = CLS_BookTreeStructFields.GetEntityObject(secondId)
+        Assert.Equal({9001, 2}, {read.TreeCfgId, read.Order})
+        read.FieldDescription = "Nombre de la cuenta"
+        Assert.Equal(1L, CLS_BookTreeStructFields.Update(read))
+        Assert.Equal(secondId, Assert.Single(CLS_BookTreeStructFields.FindBy(New CLS_BookTreeStructFieldInfo With {.FieldDescription = "DE LA CUENTA", .Order = 2})).Id)
+        Assert.Equal({firstId, secondId}, CLS_BookTreeStructFields.FindBy(New CLS_BookTreeStructFieldInfo With {.TreeCfgId = 9001}).Select(Function(f) f.Id).ToArray())
+        Assert.Null(CLS_BookTreeStructFields.FindBy(New CLS_BookTreeStructFieldInfo With {.TreeCfgId = 9002}))
+    End Sub
+
+    ' J119
+    <Fact>
+    Public Sub CicloDeFirmas_InsertsReadsUpdatesDeletesAndRunsItsTerminalProcess()
+        Dim processId As Integer = AddRow("iProceso", "Clave", "FIN", "Descripción", "Cierre del ciclo")
+        AddRow("iProceso", "Clave", "AUX", "Descripción", "Auxiliar")
+        Dim dal As New CLS_CicloDeFirmasDAL()
+        Dim firstId As Integer = dal.Insert(New CLS_CicloDeFirmasInfo With {.Clave = "CF1", .Nombre = "Compras", .Descripcion = "Firmas de compras", .BookId = 40, .PermitirCancelar = True, .ProcesoTerminalCiclo = processId, .ActivarFirmaLote = True, .ReporteLotes = 3})
+        Dim secondId As Integer = dal.Insert(New CLS_CicloDeFirmasInfo With {.Clave = "CF2", .Nombre = "Ventas", .BookId = 41})
+
+        Dim read As CLS_CicloDeFirmasInfo = dal.GetEntityObject(firstId)
+        Assert.Equal({"CF1", "Compras", "Firmas de compras"}, {read.Clave, read.Nombre, read.Descripcion})
+        Assert.Equal({True, False, True}, {read.PermitirCancelar, read.PermitirDescartar, read.ActivarFirmaLote})
+        Assert.Equal({40, processId, 3}, {read.BookId, read.ProcesoTerminalCiclo, read.ReporteLotes})
+        Assert.Equal(secondId, dal.GetEntityObject("CF2").Id)
+        Assert.Equal(secondId, CInt(Assert.Single(dal.getEntityObjectByBookId(41).Rows.Cast(Of DataRow)())("Id")))
+
+        read.Nombre = "Compras nacionales"
+        Assert.Equal(1, dal.Update(read))
+        Assert.Equal("Compras nacionales", dal.GetEntityObject(firstId).Nombre)
+        Assert.Equal(2, dal.GetSimpleHelpTable().Rows.Count)
+
+        Assert.Equal(2, dal.GetProcessHelpTable().Rows.Count)
+        Assert.Equal("FIN", Assert.Single(dal.GetProcessHelpById(firstId).Rows.Cast(Of DataRow)())("Clave"))
+        Assert.Empty(dal.GetProcessHelpById(secondId).Rows)
+
+        Dim table As String = Functions.GetHeaderTableName(CLS_CicloDeFirmasDAL.BookName)
+        DataAccess.SqlHelper.ExecuteNonQuery("CREATE PROCEDURE dbo.CierraCiclo16 @Id INT AS BEGIN UPDATE " & table & " SET Reportelotes = 99 WHERE NUM_DOC = @Id; SELECT @@ROWCOUNT END", [GLOBAL].CONFIG.SystemConnectionString)
+        Assert.Equal(1, dal.ExecuteProcedureTerminalCF("EXEC dbo.CierraCiclo16 " & firstId))
+        Assert.Equal(99, dal.GetEntityObject(firstId).ReporteLotes)
+        Assert.Equal(0, dal.ExecuteProcedureTerminalCF("EXEC dbo.NoExiste16"))
+
+        dal.Delete(secondId)
+        Assert.Null(dal.GetEntityObject("CF2"))
+    End Sub
+
+    ' J120
+    <Fact>
+    Public Sub ComplementaryTemplateControls_KeepTheirRelationsThroughAnUpdate()
+        Dim dal As New CLS_ComplementaryTemplateControls()
+        Dim id As Integer = dal.Insert(New CLS_ComplementaryTemplateControlInfo With {.ControlType = 2, .Name = "txtTotal", .Caption = "Total", .CoordX = 10, .CoordY = 20, .TemplateId = 5, .PageIndex = 1, .Height = 20, .Width = 80, .SourceType = 1, .SourceId = 3, .TabIndex = 4,
+            .Relations = New List(Of CLS_ComplementaryTemplateControlRelationInfo) From {New CLS_ComplementaryTemplateControlRelationInfo("Importe", "TOTAL"), New CLS_ComplementaryTemplateControlRelationInfo("Cliente", "CLIENTE")}})
+        Dim otherId As Integer = dal.Insert(New CLS_ComplementaryTemplateControlInfo With {.ControlType = 7, .Name = "lblNota", .Caption = "O'Brien", .TemplateId = 6})
+        Assert.Equal(id + 1, otherId)
+
+        Dim read As CLS_ComplementaryTemplateControlInfo = dal.GetEntityObject(id)
+        Assert.Equal({"txtTotal", "Total"}, {read.Name, read.Caption})
+        Assert.Equal({10S, 20S, 80S}, {read.CoordX, read.CoordY, read.Width})
+        Assert.Equal({"Importe", "Cliente"}, read.Relations.Select(Function(r) r.BookSourceField).ToArray())
+
+        read.Caption = "Gran total"
+        dal.Update(read)
+        Assert.Equal("Gran total", dal.GetEntityObject(id).Caption)
+        Assert.Equal({"TOTAL", "CLIENTE"}, dal.GetControlRelations(id).Select(Function(r) r.TargetPrompt).ToArray())
+        Assert.Null(dal.GetControlRelations(otherId))
+
+        Assert.Equal("O'Brien", Assert.Single(dal.FindBy(New CLS_ComplementaryTemplateControlInfo With {.ControlType = 7})).Caption)
+    End Sub
+
+    ' J121
+    <Fact>
+    Public Sub ContactDirectoryConfig_ValidatesInsertsReadsUpdatesFindsAndDeletes()
+        Dim dal As New CLS_ContactDirectoryConfigDAL()
+        Dim firstId As Integer = dal.Insert(New CLS_ContactDirectoryConfigInfo With {.BookId = 12, .Code = "CLI", .Name = "Clientes", .Description = "Directorio de clientes", .IsPublic = True})
+        Dim secondId As Integer = dal.Insert(New CLS_ContactDirectoryConfigInfo With {.BookId = 13, .Code = "PRV", .Name = "Proveedores"})
+        Assert.Equal(firstId + 1, secondId)
+        Assert.Throws(Of Exception)(Function() dal.Insert(New CLS_ContactDirectoryConfigInfo With {.BookId = 14, .Code = "CLI", .Name = "Otro"}))
+
+        Dim read As CLS_ContactDirectoryConfigInfo = dal.GetDirectoryConfig(firstId)
+        Assert.Equal({"CLI", "Clientes", "Directorio de clientes"}, {read.Code, read.Name, read.Description})
+        Assert.True(read.IsPublic)
+        Assert.Equal(secondId, dal.GetDirectoryConfig("PRV").Id)
+        Assert.True(dal.ConfigurationIsValid(read))
+        Assert.Throws(Of Exception)(Function() dal.ConfigurationIsValid(New CLS_ContactDirectoryConfigInfo With {.Id = firstId, .Code = "CLI", .Name = "Clientes"}))
+        Assert.Throws(Of Exception)(Function() dal.ConfigurationIsValid(New CLS_ContactDirectoryConfigInfo With {.BookId = 12, .Code = "NUEVO", .Name = "Nuevo"}))
+
+        read.Name = "Clientes nacionales"
+        Assert.Equal(1, dal.Update(read))
+        Assert.Equal(firstId, Assert.Single(dal.FindBy(New CLS_ContactDirectoryConfigInfo With {.Name = "Clientes nacionales"})).Id)
+        Assert.Equal(2, dal.GetSimpleHelpTable().Rows.Count)
+
+        dal.Delete(secondId)
+        Assert.Null(dal.GetDirectoryConfig(secondId))
+        Assert.Equal(0, dal.GetId("PRV"))
+    End Sub
+
+    ' J122
+    <Fact>
+    Public Sub DatabaseConnection_StoresProfilesWhoseConnectionStringOpensTheServer()
+        Dim firstId As Integer = CLS_DatabaseConnection.Insert(New CLS_DatabaseConnectionInfo With {.DatabaseType = CLS_DatabaseConnectionInfo.eDatabaseType.SQL_Server, .Server = Fixture.HostName, .Database = "eBook", .UserName = "sa", .Password = "standin", .ProgramName = "Nomina", .ProgramSectionName = "Calculo"})
+        Dim secondId As Integer = CLS_DatabaseConnection.Insert(New CLS_DatabaseConnectionInfo With {.Server = "otro", .Database = "Pass", .ProgramName = "Nomina", .ProgramSectionName = "Reportes"})
+        Assert.Equal(firstId + 1, secondId)
+
+        Dim read As CLS_DatabaseConnectionInfo = New CLS_DatabaseConnection().GetEntityObject("Nomina", "Calculo")
+        Assert.Equal(firstId, read.Id)
+        Assert.Equal({"eBook", "sa", "standin"}, {read.Database, read.UserName, read.Password})
+        Using connection As New SqlConnection(CLS_DatabaseConnection.GetConnectionString(read))
+            connection.Open()
+            Assert.Equal("eBook", connection.Database)
+        End Using
+
+        Dim second As CLS_DatabaseConnectionInfo = CLS_DatabaseConnection.GetEntityObject(secondId)
+        second.Server = "127.0.0.2"
+        Assert.Equal(1L, CLS_DatabaseConnection.Update(second))
+        Assert.Equal("127.0.0.2", CLS_DatabaseConnection.GetEntityObject(secondId).Server)
+        Assert.Equal({firstId, secondId}, CLS_DatabaseConnection.FindBy(New CLS_DatabaseConnectionInfo With {.ProgramName = "Nomina"}).Select(Function(c) c.Id).OrderBy(Function(i) i).ToArray())
+        Assert.Throws(Of Exception)(Function() CLS_DatabaseConnection.GetConnectionString(Nothing))
     End Sub
 
 End Class

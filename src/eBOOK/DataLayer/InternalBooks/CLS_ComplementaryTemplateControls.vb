@@ -166,7 +166,7 @@ Public Class CLS_ComplementaryTemplateControls
                                 ' The batch ends with a SELECT, so ExecuteScalar returns that
                                 ' value as the new Id.
                                 Querystring = Querystring & ";"
-                                Querystring = Querystring & "SELECT @@Identity"
+                                Querystring = Querystring & "SELECT @LastInsertedId"
 
                                 ' When CHKConnections is Nothing, the whole batch is wrapped in a
                                 ' BEGIN ... END block before it runs.
