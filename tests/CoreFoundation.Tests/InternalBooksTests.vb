@@ -369,4 +369,160 @@ Public Class InternalBooksITests
         Assert.Throws(Of Exception)(Function() CLS_DatabaseConnection.GetConnectionString(Nothing))
     End Sub
 
+    ' J123
+    <Fact>
+    Public Sub FirmaDelDocumento_FindsSignaturesByCycleDocumentAndGroup_AndAssemblesTriggerText()
+        Dim dal As New CLS_FirmaDelDocumentoDAL()
+        Dim signed As New Date(2026, 5, 6, 10, 0, 0)
+        Dim firstId As Integer = dal.Insert(New CLS_FirmaDelDocumentoInfo With {.Ciclo = 7, .DocId = 70, .GrupoFirmante = 3, .GrupoOrden = 2, .Iniciales = "AN", .FechaFirmado = signed, .FirmaEncriptada = "x1", .DocumentoBookId = 12})
+        Dim secondId As Integer = dal.Insert(New CLS_FirmaDelDocumentoInfo With {.Ciclo = 7, .DocId = 70, .GrupoFirmante = 4, .GrupoOrden = 1, .Iniciales = "LU", .Cancelada = True, .FechaCancelacion = signed})
+        Dim otherId As Integer = dal.Insert(New CLS_FirmaDelDocumentoInfo With {.Ciclo = 8, .DocId = 70, .GrupoFirmante = 3, .GrupoOrden = 1})
+
+        Dim read As CLS_FirmaDelDocumentoInfo = dal.GetEntityObject(firstId)
+        Assert.Equal({"AN", "x1"}, {read.Iniciales, read.FirmaEncriptada})
+        Assert.Equal(signed, read.FechaFirmado)
+        Assert.False(read.Cancelada)
+        Assert.True(dal.GetEntityObject(secondId).Cancelada)
+
+        Dim ids = Function(t As DataTable) t.Rows.Cast(Of DataRow)().Select(Function(r) CInt(r("Id"))).ToArray()
+        Assert.Equal({secondId, firstId}, ids(dal.getEntityObjectByIdDoc(7, 70, 0)))
+        Assert.Equal({firstId}, ids(dal.getEntityObjectByIdDoc(7, 70, 1)))
+        Assert.Equal(2, dal.getEntityObjectByCicloDocumentoDataTable(7, 70).Rows.Count)
+        Assert.Equal(secondId, dal.getEntityObjectByCicloDocumentoCancelar(7, 70, 1).Id)
+        Assert.Equal({firstId}, ids(dal.getEntityObjectsbyCicloGrupo(7, 3)))
+        Assert.Equal({firstId, otherId}, ids(dal.GetEntityObjectByGrupo(3)).OrderBy(Function(i) i).ToArray())
+
+        read.Iniciales = "ANA"
+        Assert.Equal(1, dal.Update(read))
+        Assert.Equal("ANA", dal.GetEntityObject(firstId).Iniciales)
+        dal.Delete(otherId)
+        Assert.Empty(dal.GetEntityObjectByGrupo(3).Select("Id = " & otherId))
+
+        Dim cs As String = [GLOBAL].CONFIG.SystemConnectionString
+        Dim header As String = "CREATE TRIGGER [dbo].[iTrigger] ON [dbo].[iTriggers] FOR INSERT,UPDATE AS"
+        For Each line As String In {header, "DECLARE @a INT", "DECLARE @b INT", "SET @a = 1", "SET @b = 2", "UPDATE t SET c = @a ", "WHERE d = @b", "GO"}
+            DataAccess.SqlHelper.ExecuteNonQuery("INSERT INTO iTriggers (ObjectTable, TriggerName, Settings) VALUES ('trDOCUMENTO', 'trFirma', '" & line & "')", cs)
+        Next
+        DataAccess.SqlHelper.ExecuteNonQuery("INSERT INTO iTriggers_Config (TriggerTable) VALUES ('trDOCUMENTO')", cs)
+        Assert.Equal("UPDATE t SET c = @a WHERE d = @b", dal.getTriggerData("trFirma"))
+        Assert.Equal(header, dal.getTriggerData("trNoExiste"))
+        Assert.True(dal.ExistsBookTrigger(0))
+        Assert.True(dal.ExistsDefaultTrigger_Config(0))
+        Assert.False(dal.ExistsDefaultTrigger_Config(1))
+    End Sub
+
+    ' J124
+    <Fact>
+    Public Sub FirmasPorLote_GivesTheNextFolioAndMarksDocumentsOfABatch()
+        Dim dal As New CLS_FirmasPorLoteDAL()
+        Assert.Equal(0, dal.GetNextFolio())
+        Dim signed As New Date(2026, 6, 1)
+        Dim batch As New CLS_FirmaPorLoteInfo With {.ClaveLote = "L1", .DescripcionLote = "Lote uno", .FechaFirmado = signed, .FolioLote = 1, .CicloFirmaId = 7, .Paso = 2}
+        batch.Detalle.Add(New CLS_FirmasPorLoteDETInfo With {.IdDocumento = 70})
+        batch.Detalle.Add(New CLS_FirmasPorLoteDETInfo With {.IdDocumento = 71, .Devuelto = True})
+        Dim firstId As Integer = dal.Insert(batch)
+        Dim secondId As Integer = dal.Insert(New CLS_FirmaPorLoteInfo With {.ClaveLote = "L2", .FechaFirmado = signed, .FolioLote = 2, .CicloFirmaId = 7, .Paso = 2})
+        Assert.Equal(2, dal.GetNextFolio())
+
+        Dim read As CLS_FirmaPorLoteInfo = dal.GetEntityObject(firstId)
+        Assert.Equal({"L1", "Lote uno"}, {read.ClaveLote, read.DescripcionLote})
+        Assert.Equal({1, 7, 2}, {read.FolioLote, read.CicloFirmaId, read.Paso})
+        Assert.Equal({70, 71}, read.Detalle.Select(Function(d) d.IdDocumento).ToArray())
+        Assert.Equal({False, True}, read.Detalle.Select(Function(d) d.Devuelto).ToArray())
+
+        read.DescripcionLote = "Lote revisado"
+        Assert.Equal(1, dal.update(read))
+        Assert.Equal(2, dal.GetEntityObject(firstId).Detalle.Count)
+
+        Dim detail As String = New CLS_MAESTRA().GetDetailTableName(CLS_FirmasPorLoteDAL.BookName)
+        Dim cs As String = [GLOBAL].CONFIG.SystemConnectionString
+        DataAccess.SqlHelper.ExecuteNonQuery("UPDATE " & detail & " SET CicloId = 7, Paso = 2 WHERE NUM_DOC = " & firstId & " AND IdDocumento = 70", cs)
+        Assert.True(dal.DeleteDET(firstId, 7, 2))
+        Assert.False(dal.DeleteDET(firstId, 7, 3))
+        Assert.Equal(2, CInt(DataAccess.SqlHelper.ExecuteScalar("SELECT Estado FROM " & detail & " WHERE NUM_DOC = " & firstId & " AND IdDocumento = 70", cs)))
+
+        dal.Delete(secondId)
+        Assert.Equal(0, dal.GetNextFolio())
+        Assert.Equal(firstId, CInt(Assert.Single(dal.GetSimpleHelpTable().Rows.Cast(Of DataRow)())("Id")))
+    End Sub
+
+    ' J127
+    <Fact>
+    Public Sub IntegradorConfig_InsertsReadsUpdatesAndReports()
+        Dim dal As New CLS_IntegradorConfigDAL()
+        Dim firstId As Integer = dal.Insert(New CLS_IntegradorConfigInfo With {.Clave = "INT1", .Nombre = "Ventas", .Descripcion = "Integrador de ventas", .BookId = 12, .UsarAgenda = True, .ShowEmailButton = True, .SysAdd = True})
+        Dim secondId As Integer = dal.Insert(New CLS_IntegradorConfigInfo With {.Clave = "INT2", .Nombre = "Compras"})
+
+        Dim read As CLS_IntegradorConfigInfo = dal.GetEntityObject(firstId)
+        Assert.Equal({"INT1", "Ventas", "Integrador de ventas"}, {read.Clave, read.Nombre, read.Descripcion})
+        Assert.Equal({True, True, True, False}, {read.UsarAgenda, read.ShowEmailButton, read.SysAdd, read.NoAdd})
+        Assert.Equal(secondId, dal.GetEntityObject("INT2").Id)
+        Assert.Equal(secondId, dal.GetId("INT2"))
+
+        read.Clave = "VTA-1"
+        dal.Update(read)
+        Assert.Equal(firstId, dal.GetEntityObject("VTA-1").Id)
+        Assert.Null(dal.GetEntityObject("INT1"))
+
+        Dim report As DataTable = dal.GetSimpleReport()
+        Assert.Equal({"VTA-1", "INT2"}, report.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("Clave"))).ToArray())
+        Dim bookId As Integer = CInt(DataAccess.SqlHelper.ExecuteScalar("SELECT Cve_bloq FROM p_Bloques WHERE Nombre_bloq = 'iIntegradorConfig'", [GLOBAL].CONFIG.SystemConnectionString))
+        Assert.Single(dal.GetViewTableIntegradorBook(bookId).Rows)
+    End Sub
+
+    ' J128
+    <Fact>
+    Public Sub IntegradorPestanas_InsertsReadsUpdatesFindsAndReportsTabs()
+        Dim dal As New CLS_IntegradorPestanasDAL()
+        Dim firstId As Integer = dal.Insert(New CLS_IntegradorPestanasInfo With {.IdConfiguracion = 500, .BookId = 12, .PageName = "Clientes", .PageDescription = "Datos del cliente", .RelationFieldName = "IdCliente", .RelationType = CType(1, CLS_IntegradorPestanasInfo.eRelationType), .OrderIndex = 2})
+        Dim secondId As Integer = dal.Insert(New CLS_IntegradorPestanasInfo With {.IdConfiguracion = 500, .BookId = 13, .PageName = "Pedidos", .OrderIndex = 1})
+
+        Dim read As CLS_IntegradorPestanasInfo = dal.GetEntityObject(firstId)
+        Assert.Equal({"Clientes", "Datos del cliente", "IdCliente"}, {read.PageName, read.PageDescription, read.RelationFieldName})
+        Assert.Equal(1, CInt(read.RelationType))
+        Assert.Equal(secondId, dal.GetTabId_ByIntregadorIdAndTabName(500, "Pedidos"))
+        Assert.Equal(0, dal.GetTabId_ByIntregadorIdAndTabName(501, "Pedidos"))
+
+        read.PageDescription = "Cliente"
+        dal.Update(read)
+        Assert.Equal("Cliente", dal.GetEntityObject(firstId).PageDescription)
+        Assert.Equal(firstId, Assert.Single(dal.FindBy(New CLS_IntegradorPestanasInfo With {.RelationType = CType(1, CLS_IntegradorPestanasInfo.eRelationType)})).Id)
+
+        Assert.Equal({secondId, firstId}, dal.GetSimpleReport().Rows.Cast(Of DataRow)().Select(Function(r) CInt(r("IDPESTANA"))).ToArray())
+        Assert.Equal(2, dal.GetSimpleReportByIdConfig(500).Rows.Count)
+        Assert.Empty(dal.GetSimpleReportByIdConfig(501).Rows)
+    End Sub
+
+    ' J129
+    <Fact>
+    Public Sub Matricula_GivesConsecutiveFolios_AndItsScriptReturnsTheFolioAsPolizaRunsIt()
+        Dim dal As New CLS_MatriculaDal()
+        Dim firstId As Integer = dal.Insert(New CLS_MatriculaInfo With {.Serie = "A", .Descripcion = "Serie A", .NextFol = 10})
+        Dim secondId As Integer = dal.Insert(New CLS_MatriculaInfo With {.Serie = "B", .Descripcion = "Serie B", .NextFol = 1})
+        Assert.Equal("Serie A", dal.GetMatriculas(firstId).Descripcion)
+        Dim second As CLS_MatriculaInfo = dal.GetMatriculas("B")
+        Assert.Equal(secondId, second.Id)
+        second.Descripcion = "Serie de notas"
+        Assert.Equal(1, dal.Update(second))
+        Assert.Equal("Serie de notas", dal.GetMatriculas(secondId).Descripcion)
+
+        Dim cs As String = [GLOBAL].CONFIG.SystemConnectionString
+        [GLOBAL].gUsuario = New Classes.CLS_USUARIO With {.Login = "ana", .Iniciales = "AN"}
+        Try
+            Assert.Equal(10, dal.GetFolio("A"))
+            Assert.Equal(10, CInt(DataAccess.SqlHelper.ExecuteScalar(dal.GetOrCreateFolioScript("A"), cs)))
+            Assert.Equal(11, dal.GetFolio("A"))
+            Assert.Equal(11, CInt(DataAccess.SqlHelper.ExecuteScalar(dal.GetOrCreateFolioScript("A"), cs)))
+            Assert.Equal(12, dal.GetFolio("A"))
+            Assert.Equal(2, CInt(DataAccess.SqlHelper.ExecuteScalar("SELECT COUNT(*) FROM trazabilidad WHERE Serie = 'A' AND Usua = 'AN'", cs)))
+
+            Dim polizaSerie As String = "select TOP 1 [Folio] from _matriculacontable where IdCapturaContable = 3 AND AñoProceso = 26 AND MesProceso = 04 "
+            Assert.Equal(2, CInt(DataAccess.SqlHelper.ExecuteScalar(dal.GetOrCreateFolioScript(polizaSerie), cs)))
+            Assert.Equal(3, dal.GetFolio(polizaSerie))
+        Finally
+            [GLOBAL].gUsuario = Nothing
+        End Try
+        Assert.Equal(0, dal.GetFolio("Z"))
+    End Sub
+
 End Class
