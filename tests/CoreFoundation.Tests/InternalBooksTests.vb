@@ -311,7 +311,8 @@ Public Class InternalBooksITests
         Assert.Equal({"Importe", "Cliente"}, read.Relations.Select(Function(r) r.BookSourceField).ToArray())
 
         read.Caption = "Gran total"
-        dal.Update(read)
+        Assert.Equal(1, dal.Update(read))
+        Assert.Equal(0, dal.Update(New CLS_ComplementaryTemplateControlInfo With {.Id = 999999, .Name = "nada"}))
         Assert.Equal("Gran total", dal.GetEntityObject(id).Caption)
         Assert.Equal({"TOTAL", "CLIENTE"}, dal.GetControlRelations(id).Select(Function(r) r.TargetPrompt).ToArray())
         Assert.Null(dal.GetControlRelations(otherId))

@@ -219,11 +219,11 @@ Public Class CLS_ComplementaryTemplateControls
                             With ComplementaryControlInfo
                                 ' A negative Id is matched by its absolute value. Math.Abs throws
                                 ' OverflowException for Integer.MinValue.
-                                Querystring = "Select Id From " & LoggedOn & " Where Id = " & Math.Abs(.Id) & "; "
+                                Querystring = "DECLARE @Rowsaffected INT; "
                                 Querystring = Querystring & " Update " & LoggedOn & " Set LoggedOn='" & Initials & "',Nombre= '" & LORVAVEX.PROCNASA.Funciones.sqlEscape(.Name) _
                                 & "',Titulo='" & LORVAVEX.PROCNASA.Funciones.sqlEscape(.Caption) & "',TipoControl=" & CInt(.ControlType).ToString & ",CoordX=" & CInt(.CoordX).ToString() _
                                 & ",CoordY=" & CInt(.CoordY).ToString() & ", InternalBookId=" & .TemplateId & ",PageIndex=" & CInt(.PageIndex).ToString() &
-                                ",Altura=" & CInt(.Height).ToString() & ",Ancho=" & CInt(.Width).ToString() & ",SourceType=" & CInt(.SourceType).ToString() & ",TabIndex=" & .TabIndex & ",SourceId = " & .SourceId & " Where Id = " & CInt(Math.Abs(.Id)).ToString() & ";"
+                                ",Altura=" & CInt(.Height).ToString() & ",Ancho=" & CInt(.Width).ToString() & ",SourceType=" & CInt(.SourceType).ToString() & ",TabIndex=" & .TabIndex & ",SourceId = " & .SourceId & " Where Id = " & CInt(Math.Abs(.Id)).ToString() & "; SET @Rowsaffected = @@ROWCOUNT;"
                                 ' Delete the old relations
                                 Querystring = Querystring & " Delete From " & Creator & " Where CompControlId = " & Math.Abs(.Id) & "; "
                                 If Not .Relations Is Nothing Then
@@ -241,9 +241,8 @@ Public Class CLS_ComplementaryTemplateControls
                                         Next
                                     End If
                                 End If
-                                ' The scalar returned is the first column of the first row the
-                                ' batch produces.
-                                Querystring = Querystring & " SELECT @@ROWCOUNT"
+                                ' The batch ends with the number of control rows the Update changed.
+                                Querystring = Querystring & " SELECT @Rowsaffected"
                                 If DataAccess.SqlHelper.CHKConnections Is Nothing Then Querystring = "BEGIN " & Querystring & " END;"
                                 Dim Rowsaffected As Object = DataAccess.SqlHelper.ExecuteScalar(Querystring, Me.ConnectionString)
                                 Return CInt(Rowsaffected)
