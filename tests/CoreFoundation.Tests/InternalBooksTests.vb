@@ -367,6 +367,7 @@ Public Class InternalBooksITests
         Assert.Equal(1L, CLS_DatabaseConnection.Update(second))
         Assert.Equal("127.0.0.2", CLS_DatabaseConnection.GetEntityObject(secondId).Server)
         Assert.Equal({firstId, secondId}, CLS_DatabaseConnection.FindBy(New CLS_DatabaseConnectionInfo With {.ProgramName = "Nomina"}).Select(Function(c) c.Id).OrderBy(Function(i) i).ToArray())
+        Assert.Equal(secondId, Assert.Single(CLS_DatabaseConnection.FindBy(New CLS_DatabaseConnectionInfo With {.Database = "Pass"})).Id)
         Assert.Throws(Of Exception)(Function() CLS_DatabaseConnection.GetConnectionString(Nothing))
     End Sub
 

@@ -255,7 +255,7 @@ Namespace eBOOK.DataLayer.InternalBooks
                                 ' filters can be added, removed or reordered without breaking the
                                 ' clause.
                                 If (WhereQuery.ToString.Trim <> String.Empty) Then WhereQuery.Append(" AND ")
-                                WhereQuery.Append(String.Format("{0} = '{1}'", NameOf(ConnString.Database), PROCNASA.Funciones.sqlEscape(ConnEntity1.Database)))
+                                WhereQuery.Append(String.Format("[{0}] = '{1}'", NameOf(ConnString.Database), PROCNASA.Funciones.sqlEscape(ConnEntity1.Database)))
                             End If
 
                             If (ConnEntity1.DatabaseType <> ConnEntity2.DatabaseType) Then
