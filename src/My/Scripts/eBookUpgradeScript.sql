@@ -210,3 +210,71 @@ IF OBJECT_ID('Documentos_Det') IS NULL
 CREATE TABLE Documentos_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL,
     ir_doc_num_Doc int NULL, CODIGO_LORVAVEX int NULL, ID_GUID uniqueidentifier NULL, DESCRIPCION nvarchar(255) NULL)
 GO
+-- issue 18: Facturak
+-- Book eFact_GralConfig (Facturak/CLS_GeneralConfigDAL): the one row of the invoicing settings. Flags
+-- the code compares with 1 are int, those it takes as they come are bit; it also opens the book
+-- through Datasets/CLS_BookDataset, hence the ID, ID_BIBLIOTECA ... FECHA_CANCELACION columns.
+IF NOT EXISTS (SELECT 1 FROM CONF_BLOQ WHERE Name = 'eFact_GralConfig')
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, CreateDate, LastModification)
+VALUES ('eFact_GralConfig', 'Configuracion general de Facturak', 'ENABLED', 'False', 0, 0, 0, 0, 0, 'eFact_GralConfig_Enc', GETDATE(), GETDATE())
+GO
+IF NOT EXISTS (SELECT 1 FROM p_Bloques WHERE Nombre_bloq = 'eFact_GralConfig')
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT)
+SELECT ID_BLOQ, Name, HeaderTableName FROM CONF_BLOQ WHERE Name = 'eFact_GralConfig'
+GO
+IF OBJECT_ID('eFact_GralConfig_Enc') IS NULL
+CREATE TABLE eFact_GralConfig_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL,
+    ID bigint NULL, ID_BIBLIOTECA int NULL, ID_FUNCIONARIO int NULL, ID_REVISOR int NULL, ACTIVO int NULL, FECHA_CANCELACION datetime NULL,
+    CFDVersion int NULL, GenerarConFechaDeSistema int NULL, FechaContabilizacion int NULL, ModoAgenciasAuto int NULL, PSECFDI int NULL, CFDIEnProduccion int NULL,
+    UserName nvarchar(100) NULL, Password nvarchar(100) NULL, ImportedDirectory nvarchar(500) NULL, ImportInputDirectory nvarchar(500) NULL, OldDaysAllowedForImport int NULL,
+    AllowImportUnauthorized int NULL, ImportCFDIdentity int NULL, SendCFDIToMinetra int NULL, ImportProcessPrefacturas bit NULL, ValidateforWebService int NULL, NoDecimalesCFD int NULL,
+    RegimenFiscal nvarchar(100) NULL, ValidateXMLforWebService int NULL, CxCContabilizaAutomatica int NULL, HideExchangeRateXML int NULL, IdIntegrador nvarchar(100) NULL,
+    Konesh_token nvarchar(500) NULL, Konesh_cuenta nvarchar(100) NULL, Konesh_usuario nvarchar(100) NULL, Konesh_password nvarchar(100) NULL, IdVistaFacturasFijas int NULL, IdGuardataProject int NULL,
+    IsAutomaticSending2Guardata int NULL, IsDigitalizadorFacturak int NULL, IsDigitalizadorValidaNET int NULL, ImportProcessSortBy int NULL, SavePDFInDB bit NULL, FieldsOperation nvarchar(MAX) NULL,
+    IsPDFRequired int NULL, FormatOutputName nvarchar(255) NULL, IsAutoSendAcuse bit NULL, SeEnviaAlGenerar bit NULL, SeImprimeAlGenerar bit NULL, CierreDiarioActivo bit NULL, IdProjectHistorial int NULL,
+    ConservaNombreOriginal bit NULL, SeEnviaCC bit NULL, ValInterna bit NULL, ValidarSoloEnSAT bit NULL, IdSINFProject int NULL, CuentaPagoDefault nvarchar(50) NULL, ValListas bit NULL, FeedBackProcess bit NULL,
+    SerieNCAnticipo int NULL, AppendTaxAlways bit NULL, GenericPDF bit NULL, idCxCProcesoDeContabilizacion int NULL, SeriePAGDefault int NULL, TipoPagoClientes nvarchar(50) NULL, CorreosPago nvarchar(MAX) NULL,
+    PSECFDIconsultas int NULL, CuentasPropinas nvarchar(MAX) NULL)
+GO
+-- Book tbSerie (Facturak/CLS_SerieDAL): the invoice series, each in the voucher book BookId; 200-299 are
+-- the payment series.
+IF NOT EXISTS (SELECT 1 FROM CONF_BLOQ WHERE Name = 'tbSerie')
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, CreateDate, LastModification)
+VALUES ('tbSerie', 'Series de Facturak', 'ENABLED', 'False', 0, 0, 0, 0, 0, 'tbSerie_Enc', GETDATE(), GETDATE())
+GO
+IF NOT EXISTS (SELECT 1 FROM p_Bloques WHERE Nombre_bloq = 'tbSerie')
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT)
+SELECT ID_BLOQ, Name, HeaderTableName FROM CONF_BLOQ WHERE Name = 'tbSerie'
+GO
+IF OBJECT_ID('tbSerie_Enc') IS NULL
+CREATE TABLE tbSerie_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL,
+    SerieId int NULL, BookId int NULL, IsActiva bit NULL)
+GO
+-- Book tbBook (CLS_SerieDAL.GetSeriesPAG): the name of each voucher book.
+IF NOT EXISTS (SELECT 1 FROM CONF_BLOQ WHERE Name = 'tbBook')
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, CreateDate, LastModification)
+VALUES ('tbBook', 'Libros de comprobantes de Facturak', 'ENABLED', 'False', 0, 0, 0, 0, 0, 'tbBook_Enc', GETDATE(), GETDATE())
+GO
+IF NOT EXISTS (SELECT 1 FROM p_Bloques WHERE Nombre_bloq = 'tbBook')
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT)
+SELECT ID_BLOQ, Name, HeaderTableName FROM CONF_BLOQ WHERE Name = 'tbBook'
+GO
+IF OBJECT_ID('tbBook_Enc') IS NULL
+CREATE TABLE tbBook_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL,
+    BookId int NULL, BookName nvarchar(100) NULL)
+GO
+-- Book Comprobante: issued vouchers (Facturak/CLS_OperacionDAL). A voucher whose income is posted
+-- (ContabilizadoIng = 1) and whose expense is not (ContabilizadoEgr = 0) waits to be posted.
+IF NOT EXISTS (SELECT 1 FROM CONF_BLOQ WHERE Name = 'Comprobante')
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, CreateDate, LastModification)
+VALUES ('Comprobante', 'Comprobantes', 'ENABLED', 'False', 0, 0, 0, 0, 0, 'Comprobante_Enc', GETDATE(), GETDATE())
+GO
+IF NOT EXISTS (SELECT 1 FROM p_Bloques WHERE Nombre_bloq = 'Comprobante')
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT)
+SELECT ID_BLOQ, Name, HeaderTableName FROM CONF_BLOQ WHERE Name = 'Comprobante'
+GO
+IF OBJECT_ID('Comprobante_Enc') IS NULL
+CREATE TABLE Comprobante_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL,
+    ID bigint NULL, BookId int NULL, BookName nvarchar(100) NULL, Consecutivo int NULL, Serie nvarchar(25) NULL, Folio nvarchar(40) NULL, RFCEmisor nvarchar(13) NULL, RFCReceptor nvarchar(13) NULL,
+    FechaEmision datetime NULL, Total decimal(18,2) NULL, ContabilizadoIng int NULL, AnioProceso int NULL, MesProceso int NULL, ContabilizadoEgr int NULL)
+GO

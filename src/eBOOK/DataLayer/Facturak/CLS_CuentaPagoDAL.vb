@@ -89,7 +89,7 @@ Namespace eBook.DataLayer.Facturak
                 sql.AppendLine(String.Format(p.a(-941552955)))
                 Dim dtCuentaContable As DataTable = LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.DataAccess.SQL.SQLDisconectedSchema.ExecuteDatatable(sql.ToString, ConnectionString)
 
-                If dtCuentaContable IsNot Nothing And dtCuentaContable.Rows.Count > 0 Then Return dtCuentaContable.Rows(0)(p.a(-941552864))
+                If dtCuentaContable IsNot Nothing AndAlso dtCuentaContable.Rows.Count > 0 Then Return dtCuentaContable.Rows(0)(p.a(-941552864))
 
             Catch
             End Try

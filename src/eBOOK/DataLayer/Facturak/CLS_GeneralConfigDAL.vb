@@ -66,7 +66,7 @@ Namespace eBook.DataLayer.Facturak
 
                 Dim qry As String = String.Format("Select * FROM {0}", GeneralConfiguracionTableName)
                 Dim DT As DataTable = SqlHelper.ExecuteDatatable(qry, ConnectionString)
-                If DT IsNot Nothing And DT.Rows.Count > 0 Then
+                If DT IsNot Nothing AndAlso DT.Rows.Count > 0 Then
                     Dim row As DataRow = DT.Rows(0)
 
                     With GeneralConfiguracionInfo
