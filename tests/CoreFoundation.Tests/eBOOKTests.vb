@@ -456,3 +456,163 @@ Public Class BookDataTests
     End Sub
 
 End Class
+
+' issue 18
+''' <summary>eBOOK/DataLayer/Facturak: the invoicing settings, the invoice series and the vouchers waiting to be posted.</summary>
+<Collection("StandIn")>
+Public Class FacturakTests
+
+    ''' <summary>Id of a second voucher book, registered by the tests as a configured system has it.</summary>
+    Private Const PaymentBookId As Integer = 18002
+
+    Private Shared ReadOnly Property SystemDb As String
+        Get
+            Return [GLOBAL].CONFIG.SystemConnectionString
+        End Get
+    End Property
+
+    ''' <summary>Inserts one row: the values bound, in order, to the listed columns.</summary>
+    Private Shared Sub Insert(ByVal table As String, ByVal columns As String, ByVal ParamArray values() As Object)
+        Dim names As String() = columns.Split(","c).Select(Function(n) n.Trim()).ToArray()
+        Using connection As New SqlConnection(SystemDb), command As New SqlCommand(String.Format("INSERT INTO {0} ({1}) VALUES (@{2})", table, columns, String.Join(", @", names)), connection)
+            For i As Integer = 0 To values.Length - 1
+                command.Parameters.AddWithValue("@" & names(i), If(values(i), DBNull.Value))
+            Next
+            connection.Open()
+            command.ExecuteNonQuery()
+        End Using
+    End Sub
+
+    Private Shared Sub Clear(ByVal ParamArray tables() As String)
+        For Each table As String In tables
+            DataAccess.SqlHelper.ExecuteNonQuery("DELETE FROM " & table, SystemDb)
+        Next
+    End Sub
+
+    Private Const SettingsColumns As String = "ID, CFDVersion, GenerarConFechaDeSistema, FechaContabilizacion, ModoAgenciasAuto, CFDIEnProduccion, UserName, ValidateforWebService, AppendTaxAlways, GenericPDF, SeriePAGDefault, CuentaPagoDefault"
+
+    ' J106
+    <Fact>
+    Public Sub GeneralConfig_ReadsTheStoredSettingsRow_NullsAndZerosKeepWhatTheCallerHad()
+        Dim dal As New Facturak.CLS_GeneralConfigDAL()
+        Clear("eFact_GralConfig_Enc")
+        Insert("eFact_GralConfig_Enc", SettingsColumns, 1, 40, 1, 1, 0, 1, " pac01 ", 0, Nothing, True, 201, "CP-01")
+        Dim first As Facturak.CLS_GeneralConfigInfo = dal.GetGeneralConfiguracion()
+        Assert.Equal(1, first.Id)
+        Assert.Equal(Facturak.CLS_GeneralConfigInfo.eCFDVersion.CFDI40, first.CFDVersion)
+        Assert.True(first.MostrarFhaGenerarCFD)
+        Assert.True(first.FechaContabilizacion)
+        Assert.False(first.ModoAgenciasAuto)
+        Assert.True(first.CFDIEnProduccion)
+        Assert.Equal("pac01", first.UserName)
+        Assert.Equal(String.Empty, first.Password)
+        Assert.False(first.ValidateforWebService)
+        Assert.True(first.ValidateXMLforWebService)
+        Assert.True(first.AppendTaxAlways)
+        Assert.True(first.GenericPDF)
+        Assert.Equal(201, first.SeriePAGDefault)
+        Assert.Equal("CP-01", first.CuentaPagoDefault)
+
+        Clear("eFact_GralConfig_Enc")
+        Insert("eFact_GralConfig_Enc", SettingsColumns, 2, Nothing, 0, 0, 1, 0, "pac02", 1, False, Nothing, 202, Nothing)
+        Dim given As New Facturak.CLS_GeneralConfigInfo With {.CFDIEnProduccion = True, .GenericPDF = True}
+        Dim second As Facturak.CLS_GeneralConfigInfo = dal.GetGeneralConfiguracion(given)
+        Assert.Same(given, second)
+        Assert.Equal(2, second.Id)
+        Assert.False(second.MostrarFhaGenerarCFD)
+        Assert.False(second.FechaContabilizacion)
+        Assert.True(second.ModoAgenciasAuto)
+        Assert.True(second.CFDIEnProduccion)
+        Assert.Equal("pac02", second.UserName)
+        Assert.True(second.ValidateforWebService)
+        Assert.False(second.AppendTaxAlways)
+        Assert.False(second.GenericPDF)
+        Assert.Equal(202, second.SeriePAGDefault)
+        Assert.Equal(String.Empty, second.CuentaPagoDefault)
+    End Sub
+
+    <Fact>
+    Public Sub GeneralConfig_RefusesWhenItsBookIsNotRegistered()
+        DataAccess.SqlHelper.ExecuteNonQuery("UPDATE p_Bloques SET Nombre_bloq = 'eFact_GralConfig_fuera' WHERE Nombre_bloq = 'eFact_GralConfig'", SystemDb)
+        Try
+            Dim refused As Exception = Assert.Throws(Of Exception)(Function() New Facturak.CLS_GeneralConfigDAL().GetGeneralConfiguracion())
+            Assert.Contains("No se encuentra el catalogo", refused.Message)
+        Finally
+            DataAccess.SqlHelper.ExecuteNonQuery("UPDATE p_Bloques SET Nombre_bloq = 'eFact_GralConfig' WHERE Nombre_bloq = 'eFact_GralConfig_fuera'", SystemDb)
+        End Try
+    End Sub
+
+    ' J106
+    <Fact>
+    Public Sub GeneralConfig_getTransaction_SeesAndUndoesItsOwnChange()
+        Dim dal As New Facturak.CLS_GeneralConfigDAL()
+        Clear("eFact_GralConfig_Enc")
+        Insert("eFact_GralConfig_Enc", SettingsColumns, 3, 40, 0, 0, 0, 0, "antes", 1, True, False, 201, "CP-01")
+        Dim transaction As DataAccess.CLS_SqlCommandWithTransaction = dal.getTransaction()
+        DataAccess.SqlHelper.ExecuteNonQuery("UPDATE eFact_GralConfig_Enc SET UserName = 'durante'", transaction.Connection, transaction.Transaction, 0)
+        Dim inside As New Datasets.CLS_BookDataset(Facturak.CLS_GeneralConfigDAL.BookName, String.Empty, transaction)
+        Assert.Equal("durante", Assert.Single(inside.HeaderTable.Rows)("UserName"))
+        transaction.RollBackTransaction()
+        Assert.Equal("antes", dal.GetGeneralConfiguracion().UserName)
+    End Sub
+
+    ''' <summary>
+    ''' Empties the series, the voucher books' names and both voucher books (Comprobante, and a
+    ''' second one the tests register); returns the two books' ids.
+    ''' </summary>
+    Private Shared Function EmptyVoucherBooks() As Integer()
+        If DataAccess.SqlHelper.ExecuteScalar("SELECT OBJECT_ID('ComprobantePago_Enc')", SystemDb) Is Nothing Then
+            DataAccess.SqlHelper.ExecuteNonQuery("CREATE TABLE ComprobantePago_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, ID bigint NULL, BookId int NULL, BookName nvarchar(100) NULL, Consecutivo int NULL, Serie nvarchar(25) NULL, Folio nvarchar(40) NULL, RFCEmisor nvarchar(13) NULL, RFCReceptor nvarchar(13) NULL, FechaEmision datetime NULL, Total decimal(18,2) NULL, ContabilizadoIng int NULL, AnioProceso int NULL, MesProceso int NULL, ContabilizadoEgr int NULL)", SystemDb)
+            Insert("p_Bloques", "Cve_bloq, Nombre_bloq, NOMBRE_ALT", PaymentBookId, "ComprobantePago", "ComprobantePago_Enc")
+        End If
+        Clear("tbSerie_Enc", "tbBook_Enc", "Comprobante_Enc", "ComprobantePago_Enc")
+        Return {New CLS_Conf_Bloq().GetBookId("Comprobante"), PaymentBookId}
+    End Function
+
+    Private Const SeriesColumns As String = "SerieId, BookId, IsActiva"
+
+    ' J107
+    <Fact>
+    Public Sub Operacion_GetComprobantesXContabilizar_GivesTheVouchersOfTheMonthWhoseIncomeIsPostedAndExpenseNot()
+        Dim books As Integer() = EmptyVoucherBooks()
+        Insert("tbSerie_Enc", SeriesColumns, 1, books(0), True)
+        Insert("tbSerie_Enc", SeriesColumns, 201, books(1), True)
+        Const Voucher As String = "ID, BookId, BookName, Consecutivo, Serie, Folio, RFCEmisor, RFCReceptor, FechaEmision, Total, ContabilizadoIng, AnioProceso, MesProceso, ContabilizadoEgr"
+        Insert("Comprobante_Enc", Voucher, 1, books(0), "Comprobante", 1, "A", "A-1", "AAA010101AAA", "XAXX010101000", New Date(2026, 3, 2), 116.5D, 1, 2026, 3, 0)
+        Insert("Comprobante_Enc", Voucher, 2, books(0), "Comprobante", 2, "A", "A-2", "AAA010101AAA", "XAXX010101000", New Date(2026, 3, 3), 50D, 1, 2026, 3, 1)
+        Insert("Comprobante_Enc", Voucher, 3, books(0), "Comprobante", 3, "A", "A-3", "AAA010101AAA", "XAXX010101000", New Date(2026, 4, 1), 10D, 1, 2026, 4, 0)
+        Insert("ComprobantePago_Enc", Voucher, 7, books(1), "ComprobantePago", 1, "P", "P-1", "AAA010101AAA", "XEXX010101000", New Date(2026, 3, 9), 200D, 1, 2026, 3, 0)
+
+        Dim seriesBooks As ArrayList = New Facturak.CLS_SerieDAL().GetSeriesBookIds()
+        Dim pending As DataTable = New Facturak.CLS_OperacionDAL().GetComprobantesXContabilizar(seriesBooks, 2026, 3)
+
+        Assert.Equal({"A-1", "P-1"}, pending.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("Folio"))).OrderBy(Function(f) f).ToArray())
+        Dim payment As DataRow = pending.Select("Folio = 'P-1'").Single()
+        Assert.Equal(books(1), CInt(payment("BookId")))
+        Assert.Equal("XEXX010101000", payment("RFCReceptor"))
+        Assert.Equal(200D, CDec(payment("Total")))
+    End Sub
+
+    ' J108
+    <Fact>
+    Public Sub Serie_GivesEachSeriesBookOnce_AndTheActivePaymentSeriesWithTheirBooksNames()
+        Dim books As Integer() = EmptyVoucherBooks()
+        Insert("tbSerie_Enc", SeriesColumns, 1, books(0), True)
+        Insert("tbSerie_Enc", SeriesColumns, 250, books(0), True)
+        Insert("tbSerie_Enc", SeriesColumns, 201, books(1), True)
+        Insert("tbSerie_Enc", SeriesColumns, 202, books(1), False)
+        Insert("tbSerie_Enc", SeriesColumns, 300, books(1), True)
+        Insert("tbSerie_Enc", SeriesColumns, 210, Nothing, True)
+        Insert("tbBook_Enc", "BookId, BookName", books(1), "Pagos")
+        Dim series As New Facturak.CLS_SerieDAL()
+
+        Assert.Equal(books.OrderBy(Function(b) b).ToArray(), series.GetSeriesBookIds().Cast(Of Integer)().OrderBy(Function(b) b).ToArray())
+
+        Dim payment As DataRow() = series.GetSeriesPAG().Rows.Cast(Of DataRow)().ToArray()
+        Assert.Equal({201, 250, 210}, payment.Select(Function(r) CInt(r("SerieId"))).ToArray())
+        Assert.Equal("Pagos", payment(0)("BookName"))
+        Assert.True(IsDBNull(payment(1)("BookName")))
+        Assert.True(IsDBNull(payment(2)("BookId")))
+    End Sub
+
+End Class
