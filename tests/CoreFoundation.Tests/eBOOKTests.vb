@@ -489,20 +489,21 @@ Public Class FacturakTests
         Next
     End Sub
 
-    Private Const SettingsColumns As String = "ID, CFDVersion, GenerarConFechaDeSistema, FechaContabilizacion, ModoAgenciasAuto, CFDIEnProduccion, UserName, ValidateforWebService, AppendTaxAlways, GenericPDF, SeriePAGDefault, CuentaPagoDefault"
+    Private Const SettingsColumns As String = "ID, CFDVersion, GenerarConFechaDeSistema, FechaContabilizacion, ModoAgenciasAuto, PSECFDI, CFDIEnProduccion, UserName, ValidateforWebService, AppendTaxAlways, GenericPDF, SeriePAGDefault, CuentaPagoDefault"
 
     ' J106
     <Fact>
     Public Sub GeneralConfig_ReadsTheStoredSettingsRow_NullsAndZerosKeepWhatTheCallerHad()
         Dim dal As New Facturak.CLS_GeneralConfigDAL()
         Clear("eFact_GralConfig_Enc")
-        Insert("eFact_GralConfig_Enc", SettingsColumns, 1, 40, 1, 1, 0, 1, " pac01 ", 0, Nothing, True, 201, "CP-01")
+        Insert("eFact_GralConfig_Enc", SettingsColumns, 1, 40, 1, 1, 0, Nothing, 1, " pac01 ", 0, Nothing, True, 201, "CP-01")
         Dim first As Facturak.CLS_GeneralConfigInfo = dal.GetGeneralConfiguracion()
         Assert.Equal(1, first.Id)
         Assert.Equal(Facturak.CLS_GeneralConfigInfo.eCFDVersion.CFDI40, first.CFDVersion)
         Assert.True(first.MostrarFhaGenerarCFD)
         Assert.True(first.FechaContabilizacion)
         Assert.False(first.ModoAgenciasAuto)
+        Assert.Equal(Facturak.CLS_GeneralConfigInfo.ePSECFDI.UUID, first.PSECFDI)
         Assert.True(first.CFDIEnProduccion)
         Assert.Equal("pac01", first.UserName)
         Assert.Equal(String.Empty, first.Password)
@@ -514,7 +515,7 @@ Public Class FacturakTests
         Assert.Equal("CP-01", first.CuentaPagoDefault)
 
         Clear("eFact_GralConfig_Enc")
-        Insert("eFact_GralConfig_Enc", SettingsColumns, 2, Nothing, 0, 0, 1, 0, "pac02", 1, False, Nothing, 202, Nothing)
+        Insert("eFact_GralConfig_Enc", SettingsColumns, 2, Nothing, 0, 0, 1, 1, 0, "pac02", 1, False, Nothing, 202, Nothing)
         Dim given As New Facturak.CLS_GeneralConfigInfo With {.CFDIEnProduccion = True, .GenericPDF = True}
         Dim second As Facturak.CLS_GeneralConfigInfo = dal.GetGeneralConfiguracion(given)
         Assert.Same(given, second)
@@ -522,6 +523,7 @@ Public Class FacturakTests
         Assert.False(second.MostrarFhaGenerarCFD)
         Assert.False(second.FechaContabilizacion)
         Assert.True(second.ModoAgenciasAuto)
+        Assert.Equal(Facturak.CLS_GeneralConfigInfo.ePSECFDI.UUID, second.PSECFDI)
         Assert.True(second.CFDIEnProduccion)
         Assert.Equal("pac02", second.UserName)
         Assert.True(second.ValidateforWebService)
@@ -547,7 +549,7 @@ Public Class FacturakTests
     Public Sub GeneralConfig_getTransaction_SeesAndUndoesItsOwnChange()
         Dim dal As New Facturak.CLS_GeneralConfigDAL()
         Clear("eFact_GralConfig_Enc")
-        Insert("eFact_GralConfig_Enc", SettingsColumns, 3, 40, 0, 0, 0, 0, "antes", 1, True, False, 201, "CP-01")
+        Insert("eFact_GralConfig_Enc", SettingsColumns, 3, 40, 0, 0, 0, 1, 0, "antes", 1, True, False, 201, "CP-01")
         Dim transaction As DataAccess.CLS_SqlCommandWithTransaction = dal.getTransaction()
         DataAccess.SqlHelper.ExecuteNonQuery("UPDATE eFact_GralConfig_Enc SET UserName = 'durante'", transaction.Connection, transaction.Transaction, 0)
         Dim inside As New Datasets.CLS_BookDataset(Facturak.CLS_GeneralConfigDAL.BookName, String.Empty, transaction)

@@ -11,9 +11,12 @@ Namespace eBOOK.EntityObjects.Facturak
             CFDI40 = 40
         End Enum
 
-        ''' <summary>How a voucher is identified at the service provider; the stored number is the member's value.</summary>
+        ''' <summary>
+        ''' How a voucher is identified at the service provider; the stored number is the member's value.
+        ''' UUID is not the type's default, so the seed of GetGeneralConfiguracion() tells.
+        ''' </summary>
         Public Enum ePSECFDI
-            UUID = 0
+            UUID = 1
         End Enum
 
         Public Property Id As Integer
