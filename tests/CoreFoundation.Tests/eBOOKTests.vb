@@ -192,3 +192,136 @@ Public Class eBOOKTests
     End Sub
 
 End Class
+
+' issue 12
+''' <summary>eBOOK/DataLayer: reports (BW_REPORTES, CONF_REPORTES), their questions and procedures, dashboards and workspaces.</summary>
+<Collection("StandIn")>
+Public Class ReportTests
+
+    Private ReadOnly Fixture As StandInFixture
+
+    Public Sub New(ByVal Fixture As StandInFixture)
+        Me.Fixture = Fixture
+    End Sub
+
+    ''' <summary>Runs one statement on the System database with @p0, @p1... bound to the values.</summary>
+    Private Shared Function Exec(ByVal sql As String, ByVal ParamArray values() As Object) As Object
+        Using connection As New SqlConnection([GLOBAL].CONFIG.SystemConnectionString), command As New SqlCommand(sql, connection)
+            For i As Integer = 0 To values.Length - 1
+                command.Parameters.AddWithValue("@p" & i, If(values(i), DBNull.Value))
+            Next
+            connection.Open()
+            Return command.ExecuteScalar()
+        End Using
+    End Function
+
+    ' J50
+    <Fact>
+    Public Sub BaseConfReportes_InsertsReadsUpdatesSearchesAndRetiresReports()
+        Dim dal As New CLS_BaseConf_ReportesDAL With {.ConnectionString = [GLOBAL].CONFIG.SystemConnectionString}
+        dal.Insert(New CLS_ReportInfo With {.Name = "Ventas O'Neil", .Description = "Ventas del mes", .ReportType = 2, .SQLStatement = "SELECT 1", .GenerateXls = True, .BookWorkSpaceId = 4})
+        dal.Insert(New CLS_ReportInfo With {.Name = "Compras B50", .Description = "Compras", .ReportType = 3})
+
+        Dim id As Integer = dal.GetId("Ventas O'Neil")
+        Dim byId As CLS_ReportInfo = dal.GetReport(id)
+        Assert.Equal("Ventas O'Neil", byId.Name)
+        Assert.Equal(2, byId.ReportType)
+        Assert.True(byId.GenerateXls AndAlso byId.IsActive)
+        Assert.Equal(dal.GetId("Compras B50"), dal.GetReport("Compras B50").Id)
+
+        byId.Description = "Ventas de la semana"
+        dal.Update(byId)
+        Assert.Equal(id, Assert.Single(dal.FindBy(New CLS_ReportInfo With {.Description = "semana", .BookWorkSpaceId = 4})).Id)
+
+        Assert.False(dal.HasQuestion(id))
+        Exec("INSERT INTO BW_PREGUNTASCORTAS_CAT_PREGUNTA (QCC_ID, QCC_ACTIVO) VALUES (@p0, 'A')", id)
+        Assert.True(dal.HasQuestion(id))
+
+        dal.DeleteLogic(id)
+        Assert.Null(dal.GetReport(id))
+        Assert.False(dal.GetReport("Ventas O'Neil").IsActive)
+        Assert.Equal(0, CInt(dal.GetId("Ventas O'Neil")))
+        Assert.Throws(Of Exception)(Function() dal.FindBy(Nothing))
+    End Sub
+
+    ' J58
+    <Fact>
+    Public Sub ConfReportes_KeepsLongTextsWhole_AndSearchesUpdatesAndRetiresReports()
+        Dim longText As String = New String("a"c, 4000) & New String("b"c, 4000) & "fin"
+        Dim first As New CLS_CONF_REPORTES With {.Nombre = "Cartera J58", .Cadena = longText, .SentenciaSql = "SELECT 58", .Basico = True, .StoredProc = "usp_RPT_CARTERA"}
+        first.Insert()
+        Dim second As New CLS_CONF_REPORTES With {.Nombre = "Cobranza J58", .SentenciaSql = "SELECT 59"}
+        second.Insert()
+
+        Dim id As Integer = CLS_CONF_REPORTES.GetId("Cartera J58")
+        Dim byId As New CLS_CONF_REPORTES(id)
+        Assert.Equal(longText, byId.Cadena)
+        Assert.Equal("SELECT 58", byId.SentenciaSql)
+        Assert.Equal("usp_RPT_CARTERA", byId.StoredProc)
+        Assert.Equal(CLS_CONF_REPORTES.GetId("Cobranza J58"), New CLS_CONF_REPORTES("Cobranza J58").Id)
+
+        byId.Tablero = 7
+        byId.Update()
+        Assert.Equal(id, Assert.Single(CLS_CONF_REPORTES.FindBy(New CLS_CONF_REPORTES With {.Basico = True, .Tablero = 7})).Id)
+
+        Assert.False(byId.HasQuestion())
+        Exec("INSERT INTO CONF_FORMULS (ReportId, Estatus) VALUES (@p0, 1)", id)
+        Assert.True(byId.HasQuestion())
+
+        byId.DeleteLogic()
+        Assert.Null(CLS_CONF_REPORTES.FindBy(New CLS_CONF_REPORTES With {.Nombre = "Cartera J58"}))
+        Assert.Null(CLS_CONF_REPORTES.FindBy(Nothing))
+    End Sub
+
+    ' J78
+    <Fact>
+    Public Sub ReportQuestions_AddsReadsUpdatesAndDeletesTheQuestionsOfAReport()
+        Dim dal As New CLS_ReportQuestionDAL()
+        Dim ids As New List(Of Integer)
+        For Each q In {New CLS_ReportQuestionInfo With {.ReportId = 78, .FilterName = "Cliente", .FilterPrompt = "¿Cliente?", .FieldType = "TEXT", .FieldName = "Nombre", .FieldTable = "Clientes", .CompareOperator = "LIKE"},
+                       New CLS_ReportQuestionInfo With {.ReportId = 78, .FilterName = "Sucursal", .FieldType = "SELECT", .HelpId = 5, .Obligatorio = True},
+                       New CLS_ReportQuestionInfo With {.ReportId = 78, .FilterName = "Desde", .FieldType = "DATE", .DefaultValue = "O'Day"}}
+            ids.Add(dal.Insert(q))
+        Next
+        Assert.Equal(3, ids.Distinct().Count())
+        Assert.True(ids.All(Function(i) i > 0))
+
+        Dim read As CLS_ReportQuestionInfo = dal.GetVariable(ids(2))
+        Assert.Equal("Desde", read.FilterName)
+        Assert.Equal("O'Day", read.DefaultValue)
+        Assert.True(dal.GetVariable(ids(1)).Obligatorio)
+        Assert.Equal(3, dal.FindBy(New CLS_ReportQuestionInfo With {.ReportId = 78}).Count)
+        Assert.Equal(ids(1), Assert.Single(dal.FindBy(New CLS_ReportQuestionInfo With {.FieldType = "SELECT", .HelpId = 5})).Id)
+
+        read.FilterPrompt = "¿Desde cuándo?"
+        Assert.Equal(1, dal.Update(read))
+        Assert.Equal("¿Desde cuándo?", dal.GetVariable(ids(2)).FilterPrompt)
+
+        dal.Delete(ids(0))
+        Assert.Equal(2, dal.FindBy(New CLS_ReportQuestionInfo With {.ReportId = 78}).Count)
+        Assert.Throws(Of Exception)(Function() dal.GetVariable(ids(0)))
+    End Sub
+
+    ' J79
+    <Fact>
+    Public Sub SessWorkSpace_SavesReadsUpdatesAndFindsSessions()
+        Dim longChain As String = New String("c"c, 2000) & New String("d"c, 100)
+        Dim first As New CLS_SessWorkSpace With {.WsReport_Id = 79, .User_Ini = "ABC", .Chain = longChain, .SqlStatement = "SELECT 'x'", .Actual_Prompts = "p1"}
+        Dim id As Integer = first.Insert()
+        Dim second As New CLS_SessWorkSpace With {.WsReport_Id = 79, .User_Ini = "XYZ", .Filter_Selection = "f"}
+        Dim id2 As Integer = second.Insert()
+        Assert.NotEqual(id, id2)
+
+        Dim read As New CLS_SessWorkSpace(id)
+        Assert.Equal(longChain, read.Chain)
+        Assert.Equal("SELECT 'x'", read.SqlStatement)
+
+        read.Aditional_Info1 = "revisado"
+        Assert.Equal(1, read.Update())
+        Assert.Equal("revisado", New CLS_SessWorkSpace(id).Aditional_Info1)
+        Assert.Equal(2, CLS_SessWorkSpace.FindBy(New CLS_SessWorkSpace With {.WsReport_Id = 79}).Count)
+        Assert.Equal(id2, Assert.Single(CLS_SessWorkSpace.FindBy(New CLS_SessWorkSpace With {.User_Ini = "XYZ"})).Id)
+        Assert.Throws(Of Exception)(Function() New CLS_SessWorkSpace(id2 + 1000))
+    End Sub
+
+End Class

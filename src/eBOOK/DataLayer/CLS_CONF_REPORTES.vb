@@ -46,12 +46,12 @@ Namespace eBOOK.DataLayer
                 Return CInt(DataAccess.SQL.SQLDisconectedSchema.ExecuteScalar(("INSERT INTO CONF_REPORTES ( Nombre, Cadena, Cadena2, Cadena3, Basico, " + vbCrLf +
                                                                             " SentenciaSQL, SentenciaSQL2, SentenciaSQL3, ReporteX, Tablero, StoredProc, Estatus, Common_Template, GenerateXLS, GenerateXML ) VALUES (" + vbCrLf +
                                                                             "'" + SDK.Funciones.sqlEscape(Nombre) + "'," + vbCrLf +
-                                                                            "'" + SDK.Funciones.sqlEscape(Mid(Cadena, 1, 4000)) + "'," + vbCrLf + "'" + SDK.Funciones.sqlEscape(Mid(Cadena, 4001, 8000)) + "'," + vbCrLf + "'" + SDK.Funciones.sqlEscape(Mid(Cadena, 8001, 12000)) + "'," + vbCrLf +
-                                                                            "" & IIf(Basico, 1, 0) & ",'" + vbCrLf +
-                                                                            "" & SDK.Funciones.sqlEscape(Mid(SentenciaSql, 1, 4000)) & "'," + vbCrLf + "'" & SDK.Funciones.sqlEscape(Mid(SentenciaSql, 4001, 8000)) & "'," + vbCrLf + "'" & SDK.Funciones.sqlEscape(Mid(SentenciaSql, 8001, 12000)) & "'," + vbCrLf +
+                                                                            "'" + SDK.Funciones.sqlEscape(Mid(Cadena, 1, 4000)) + "'," + vbCrLf + "'" + SDK.Funciones.sqlEscape(Mid(Cadena, 4001, 4000)) + "'," + vbCrLf + "'" + SDK.Funciones.sqlEscape(Mid(Cadena, 8001, 4000)) + "'," + vbCrLf +
+                                                                            "" & IIf(Basico, 1, 0) & "," + vbCrLf +
+                                                                            "'" & SDK.Funciones.sqlEscape(Mid(SentenciaSql, 1, 4000)) & "'," + vbCrLf + "'" & SDK.Funciones.sqlEscape(Mid(SentenciaSql, 4001, 4000)) & "'," + vbCrLf + "'" & SDK.Funciones.sqlEscape(Mid(SentenciaSql, 8001, 4000)) & "'," + vbCrLf +
                                                                             "" & IIf(ReporteX <> Nothing, 1, 0) & "," + vbCrLf +
-                                                                            "" & Tablero & ",'" + vbCrLf +
-                                                                            "" & SDK.Funciones.sqlEscape(StoredProc) & "'," + vbCrLf + "'" &
+                                                                            "" & Tablero & "," + vbCrLf +
+                                                                            "'" & SDK.Funciones.sqlEscape(StoredProc) & "'," + vbCrLf + "'" &
                                                                             SDK.Funciones.sqlEscape(Estatus) & "'," + vbCrLf +
                                                                             "" & IIf(Common_Template, 1, 0) & "," + vbCrLf +
                                                                             "" & IIf(GenerateXLS, 1, 0) & "," + vbCrLf +
@@ -69,12 +69,12 @@ Namespace eBOOK.DataLayer
             Try
                 Return CInt(DataAccess.SQL.SQLDisconectedSchema.ExecuteScalar(("UPDATE CONF_REPORTES SET Nombre = '" + SDK.Funciones.sqlEscape(Nombre) + "'," + vbCrLf +
                                                                                 "Cadena='" + SDK.Funciones.sqlEscape(Mid(Cadena, 1, 4000)) + "'," + vbCrLf +
-                                                                                "Cadena2='" + SDK.Funciones.sqlEscape(Mid(Cadena, 4001, 8000)) + "'," + vbCrLf +
-                                                                                "Cadena3='" + SDK.Funciones.sqlEscape(Mid(Cadena, 8001, 12000)) + "'," + vbCrLf +
+                                                                                "Cadena2='" + SDK.Funciones.sqlEscape(Mid(Cadena, 4001, 4000)) + "'," + vbCrLf +
+                                                                                "Cadena3='" + SDK.Funciones.sqlEscape(Mid(Cadena, 8001, 4000)) + "'," + vbCrLf +
                                                                                 "Basico=" & IIf(Basico, 1, 0) & "," + vbCrLf +
                                                                                 "SentenciaSql='" & SDK.Funciones.sqlEscape(Mid(SentenciaSql, 1, 4000)) & "'," + vbCrLf +
-                                                                                "SentenciaSql2='" & SDK.Funciones.sqlEscape(Mid(SentenciaSql, 4001, 8000)) & "'," + vbCrLf +
-                                                                                "SentenciaSql3='" & SDK.Funciones.sqlEscape(Mid(SentenciaSql, 8001, 12000)) & "'," + vbCrLf +
+                                                                                "SentenciaSql2='" & SDK.Funciones.sqlEscape(Mid(SentenciaSql, 4001, 4000)) & "'," + vbCrLf +
+                                                                                "SentenciaSql3='" & SDK.Funciones.sqlEscape(Mid(SentenciaSql, 8001, 4000)) & "'," + vbCrLf +
                                                                                 "ReporteX=" & IIf(ReporteX <> Nothing, 1, 0) & "," + vbCrLf +
                                                                                 "Tablero=" & Tablero & "," + vbCrLf +
                                                                                 "StoredProc='" & SDK.Funciones.sqlEscape(StoredProc) & "'," + vbCrLf +

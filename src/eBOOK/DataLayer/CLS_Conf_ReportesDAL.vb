@@ -1,4 +1,5 @@
 Imports Oracle.ManagedDataAccess.Client
+Imports System.Windows.Forms
 Imports System.Text
 Imports LORVAVEX.PROCNASA
 Imports LORVAVEX.PROCNASA.DataAccess

@@ -95,7 +95,7 @@ Namespace eBOOK.DataLayer
         ''' Integer for the caller.
         ''' </summary>
         Public Function Insert(ByVal ReportQuestionInfo As CLS_ReportQuestionInfo) As Integer
-            Dim Id As Integer = SqlHelper.ExecuteScalar("INSERT INTO minetra_report_field " & " (FIELD_ALIAS" & "," & "FILTER_PROMPT" & "," & "FIELD_TYPE" & "," & "FIELD_TABLE" & "," & "FIELD_NAME" & "," & "COMPARE_OPERATOR" & "," & "DEFAULT_VALUE" & "," & "REPORT_ID" & "," & "HELP_ID" & "," & "EVARIABLE" & "," & "IS_REQUIRED" & "," & "READ_ONLY" & "," & "PARENT_FIELD" & "," & "M_HELP" & ") " & " VALUES (" & Funciones.sqlEscape(ReportQuestionInfo.FilterName) & "," & Funciones.sqlEscape(ReportQuestionInfo.FilterPrompt) & "," & Funciones.sqlEscape(ReportQuestionInfo.FieldType) & "," & Funciones.sqlEscape(ReportQuestionInfo.FieldTable) & "," & Funciones.sqlEscape(ReportQuestionInfo.FieldName) & "," & Funciones.sqlEscape(ReportQuestionInfo.CompareOperator) & "," & Funciones.sqlEscape(ReportQuestionInfo.DefaultValue) & "," & ReportQuestionInfo.ReportId & "," & ReportQuestionInfo.HelpId & "," & ReportQuestionInfo.EnvironmentVariable & "," & IIf(ReportQuestionInfo.Obligatorio, 1, 0) & "," & IIf(ReportQuestionInfo.SoloLectura, 1, 0) & "," & Funciones.sqlEscape(ReportQuestionInfo.FiltroPadre) & "," & IIf(ReportQuestionInfo.AyudaMultiple, 1, 0) & "," & "SEQ_minetraFields.NEXTVAL)", ConnectionString)
+            Dim Id As Integer = SqlHelper.ExecuteScalar("INSERT INTO minetra_report_field " & " (FIELD_ALIAS" & "," & "FILTER_PROMPT" & "," & "FIELD_TYPE" & "," & "FIELD_TABLE" & "," & "FIELD_NAME" & "," & "COMPARE_OPERATOR" & "," & "DEFAULT_VALUE" & "," & "REPORT_ID" & "," & "HELP_ID" & "," & "EVARIABLE" & "," & "IS_REQUIRED" & "," & "READ_ONLY" & "," & "PARENT_FIELD" & "," & "M_HELP" & ") " & " VALUES (" & Quoted(ReportQuestionInfo.FilterName) & "," & Quoted(ReportQuestionInfo.FilterPrompt) & "," & Quoted(ReportQuestionInfo.FieldType) & "," & Quoted(ReportQuestionInfo.FieldTable) & "," & Quoted(ReportQuestionInfo.FieldName) & "," & Quoted(ReportQuestionInfo.CompareOperator) & "," & Quoted(ReportQuestionInfo.DefaultValue) & "," & ReportQuestionInfo.ReportId & "," & ReportQuestionInfo.HelpId & "," & ReportQuestionInfo.EnvironmentVariable & "," & IIf(ReportQuestionInfo.Obligatorio, 1, 0) & "," & IIf(ReportQuestionInfo.SoloLectura, 1, 0) & "," & Quoted(ReportQuestionInfo.FiltroPadre) & "," & IIf(ReportQuestionInfo.AyudaMultiple, 1, 0) & ") SELECT SCOPE_IDENTITY()", ConnectionString)
 
             Return Id
         End Function
@@ -105,7 +105,7 @@ Namespace eBOOK.DataLayer
         ''' overwrites the stored value, so pass a fully loaded object.
         ''' </summary>
         Public Function Update(ByVal ReportQuestionInfo As CLS_ReportQuestionInfo) As Integer
-            Dim Id As Integer = Global.LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.DataAccess.SQL.SQLDisconectedSchema.ExecuteScalar("UPDATE minetra_report_field SET FIELD_ALIAS=" & Funciones.sqlEscape(ReportQuestionInfo.FilterName) & "," & "FILTER_PROMPT=" & Funciones.sqlEscape(ReportQuestionInfo.FilterPrompt) & "," & "FIELD_TYPE=" & Funciones.sqlEscape(ReportQuestionInfo.FieldType) & "," & "FIELD_TABLE=" & Funciones.sqlEscape(ReportQuestionInfo.FieldTable) & "," & "FIELD_NAME=" & Funciones.sqlEscape(ReportQuestionInfo.FieldName) & "," & "COMPARE_OPERATOR=" & Funciones.sqlEscape(ReportQuestionInfo.CompareOperator) & "," & "DEFAULT_VALUE=" & Funciones.sqlEscape(ReportQuestionInfo.DefaultValue) & "," & "REPORT_ID=" & ReportQuestionInfo.ReportId & "," & "HELP_ID=" & ReportQuestionInfo.HelpId & "," & "EVARIABLE=" & ReportQuestionInfo.EnvironmentVariable & "," & "IS_REQUIRED=" & IIf(ReportQuestionInfo.Obligatorio, 1, 0) & "," & "READ_ONLY=" & IIf(ReportQuestionInfo.SoloLectura, 1, 0) & "," & "PARENT_FIELD=" & Funciones.sqlEscape(ReportQuestionInfo.FiltroPadre) & "," & "M_HELP=" & IIf(ReportQuestionInfo.AyudaMultiple, "1", "0") & " WHERE ID=" & ReportQuestionInfo.Id & "", ConnectionString)
+            Dim Id As Integer = Global.LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.DataAccess.SQL.SQLDisconectedSchema.ExecuteScalar("UPDATE minetra_report_field SET FIELD_ALIAS=" & Quoted(ReportQuestionInfo.FilterName) & "," & "FILTER_PROMPT=" & Quoted(ReportQuestionInfo.FilterPrompt) & "," & "FIELD_TYPE=" & Quoted(ReportQuestionInfo.FieldType) & "," & "FIELD_TABLE=" & Quoted(ReportQuestionInfo.FieldTable) & "," & "FIELD_NAME=" & Quoted(ReportQuestionInfo.FieldName) & "," & "COMPARE_OPERATOR=" & Quoted(ReportQuestionInfo.CompareOperator) & "," & "DEFAULT_VALUE=" & Quoted(ReportQuestionInfo.DefaultValue) & "," & "REPORT_ID=" & ReportQuestionInfo.ReportId & "," & "HELP_ID=" & ReportQuestionInfo.HelpId & "," & "EVARIABLE=" & ReportQuestionInfo.EnvironmentVariable & "," & "IS_REQUIRED=" & IIf(ReportQuestionInfo.Obligatorio, 1, 0) & "," & "READ_ONLY=" & IIf(ReportQuestionInfo.SoloLectura, 1, 0) & "," & "PARENT_FIELD=" & Quoted(ReportQuestionInfo.FiltroPadre) & "," & "M_HELP=" & IIf(ReportQuestionInfo.AyudaMultiple, "1", "0") & " WHERE ID=" & ReportQuestionInfo.Id & " SELECT @@ROWCOUNT", ConnectionString)
 
             Return Id
         End Function
@@ -234,7 +234,7 @@ Namespace eBOOK.DataLayer
                     End If
 
                     If criteria.Trim() <> String.Empty Then
-                        criteria = " WHERE " & criteria
+                        criteria = " WHERE 1=1" & criteria
 
                         dTable = SqlHelper.ExecuteDatatable("SELECT * From minetra_report_field" & criteria, ConnectionString)
 
@@ -272,6 +272,11 @@ Namespace eBOOK.DataLayer
         ''' Doubles each single quote so the value stays inside a SQL string literal. For example,
         ''' it's becomes it''s. Nothing is returned unchanged.
         ''' </summary>
+        ''' <summary>A text value as a quoted SQL literal (Funciones.sqlEscape adds no quotes).</summary>
+        Private Shared Function Quoted(ByVal value As Object) As String
+            Return "'" & Funciones.sqlEscape(value) & "'"
+        End Function
+
         Private Shared Function EscapeLiteral(ByVal value As String) As String
             If value Is Nothing Then Return value
             Return value.Replace("'", "''")

@@ -151,7 +151,7 @@ Namespace eBOOK.DataLayer
         Public Function Update() As Integer
             Dim Result As Integer
             Try
-                Result = SQL.SQLDisconectedSchema.ExecuteScalar(GetUpdateScript() & "", PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
+                Result = SQL.SQLDisconectedSchema.ExecuteScalar(GetUpdateScript() & " SELECT @@ROWCOUNT", PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
             Catch ex As Exception
                 Dim msg As String = "Error in Create:" & ex.Message
                 Console.WriteLine(msg)

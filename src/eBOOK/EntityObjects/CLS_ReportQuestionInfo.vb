@@ -1,0 +1,22 @@
+Namespace eBOOK.EntityObjects
+    ''' <summary>
+    ''' One question (prompt) of a report, a row of minetra_report_field (CLS_ReportQuestionDAL).
+    ''' </summary>
+    Public Class CLS_ReportQuestionInfo
+        Public Property Id As Integer
+        Public Property ReportId As Integer
+        Public Property FieldName As String = String.Empty
+        Public Property CompareOperator As String = String.Empty
+        Public Property FilterPrompt As String = String.Empty
+        Public Property DefaultValue As String = String.Empty
+        Public Property FieldTable As String = String.Empty
+        Public Property FieldType As String = String.Empty
+        Public Property FilterName As String = String.Empty
+        Public Property FiltroPadre As String = String.Empty
+        Public Property HelpId As Integer
+        Public Property EnvironmentVariable As Integer
+        Public Property SoloLectura As Boolean
+        Public Property Obligatorio As Boolean
+        Public Property AyudaMultiple As Boolean
+    End Class
+End Namespace
