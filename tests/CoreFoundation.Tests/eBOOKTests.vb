@@ -324,4 +324,42 @@ Public Class ReportTests
         Assert.Throws(Of Exception)(Function() New CLS_SessWorkSpace(id2 + 1000))
     End Sub
 
+    ' J60
+    <Fact>
+    Public Sub ConfReportesDAL_RefusesBadNames_DeploysTheReportProcedureWithOneParameterPerQuestion_AndClearsQuestionsAndFiles()
+        Dim dal As New CLS_Conf_ReportesDAL With {.ConnectionString = [GLOBAL].CONFIG.SystemConnectionString}
+        Assert.Equal(LORVAVEX.MINETRA.CoreFoundation.p.Report_Name_Cant_be_empty, Assert.Throws(Of Exception)(Function() dal.Insert(New CLS_ReportInfo With {.Name = "  "})).Message)
+        dal.Insert(New CLS_ReportInfo With {.Name = "SaldosJ60", .SQLStatement = "SELECT @Cliente + '|' + CAST(@Sucursal AS varchar(10)) + '|' + CAST(@Pagado AS varchar(1)) + '|' + CONVERT(varchar(10), @Desde, 120)"})
+        dal.Insert(New CLS_ReportInfo With {.Name = "OtroJ60"})
+        Assert.Equal("Ya existe un reporte con el nombre 'SaldosJ60'.", Assert.Throws(Of Exception)(Function() dal.Insert(New CLS_ReportInfo With {.Name = "SaldosJ60"})).Message)
+
+        Dim report As CLS_ReportInfo = Assert.Single(dal.FindBy(New CLS_ReportInfo With {.Name = "SaldosJ60"}))
+        Dim questions As New CLS_ReportQuestionDAL()
+        For Each q In {"Cliente:TEXT", "Sucursal:SELECT", "Pagado:CHECKBOX", "Desde:DATE"}
+            questions.Insert(New CLS_ReportQuestionInfo With {.ReportId = report.Id, .FilterName = q.Split(":"c)(0), .FieldType = q.Split(":"c)(1)})
+        Next
+
+        Assert.True(dal.UpdateBaseStoredProcedure(report))
+        Assert.Equal("usp_RPT_SALDOSJ60", report.StoredProcedure)
+        Assert.Equal("usp_RPT_SALDOSJ60", dal.GetReport(report.Id).StoredProcedure)
+        Assert.Equal("ACME|3|1|2024-01-02", Exec("EXEC usp_RPT_SALDOSJ60 'ACME', 3, 1, '2024-01-02'"))
+        Assert.ThrowsAny(Of SqlException)(Function() Exec("EXEC usp_RPT_SALDOSJ60 'ACME', 3, 1, '2024-01-02', 5"))
+
+        Dim previousUser = [GLOBAL].gUsuario
+        Try
+            [GLOBAL].gUsuario = New Classes.CLS_USUARIO With {.Login = "jperez", .Iniciales = "JP"}
+            Assert.Equal("usp_RPT_RESUMEN__JP", dal.CreateStoredProcedure("Resumen", "SELECT 1"))
+            Assert.Equal("usp_RPT_RESUMEN__JP", dal.CreateStoredProcedure("Resumen", "SELECT 2"))
+            Assert.Equal(2, CInt(Exec("EXEC usp_RPT_RESUMEN__JP")))
+        Finally
+            [GLOBAL].gUsuario = previousUser
+        End Try
+
+        Assert.Equal(4, dal.ClearQuestions(report))
+        Assert.Empty(questions.FindBy(New CLS_ReportQuestionInfo With {.ReportId = report.Id}))
+        Exec("INSERT INTO BW_REP_ARCHIVOS (BW_REP_ID, BW_RA_NOMBRE) VALUES (@p0, 'a.pdf'), (@p0, 'b.pdf')", report.Id)
+        Assert.Equal(2, dal.CleanReportFileAttach(report.Id))
+        Assert.Equal(0, dal.CleanReportFileAttach(report.Id))
+    End Sub
+
 End Class

@@ -137,6 +137,7 @@ Partial Public Class CLS_Conf_ReportesDAL
                 If cn IsNot Nothing Then cn.Close()
             End If
         End Try
+        Return ValidateReportNAME >= 0
 
     End Function
 
