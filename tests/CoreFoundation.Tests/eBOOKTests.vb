@@ -362,4 +362,31 @@ Public Class ReportTests
         Assert.Equal(0, dal.CleanReportFileAttach(report.Id))
     End Sub
 
+    ' J77
+    <Fact>
+    Public Sub Report_DeploysItsProcedureFromItsParameters_FindsReports_AndRefusesANameWhoseProcedureExists()
+        Dim report As New CLS_Report With {.Nombre = "Inventario77", .SentenciaSql = "SELECT @Almacen + '|' + CAST(@LoteB AS varchar(10)) + '|' + CAST(@LoteA AS varchar(10)) + '|' + CONVERT(varchar(10), @ENDFecha, 120)"}
+        report.Insert()
+        Dim other As New CLS_Report With {.Nombre = "Existencias77", .SentenciaSql = "SELECT 1"}
+        other.Insert()
+        report.Id = CLS_CONF_REPORTES.GetId("Inventario77")
+        For Each parameter In {"CADENAS:Almacen", "ENTEROS:Lote", "DATE:Fecha", "OTRO:Ignorado"}
+            Exec("INSERT INTO CONF_REPORTES_PARAMETROS (ID_REPORT, PARAMETER, PARAM_NAME) VALUES (@p0, @p1, @p2)", report.Id, parameter.Split(":"c)(0), parameter.Split(":"c)(1))
+        Next
+
+        report.UpdateBaseStoredProcedure()
+        Assert.Equal("A1|5|9|2024-03-31", Exec("EXEC usp_RPT_INVENTARIO77 @Almacen = 'A1', @LoteB = 5, @LoteA = 9, @BEGINFecha = '2024-03-01', @ENDFecha = '2024-03-31'"))
+        report.SentenciaSql = "SELECT 'otra version'"
+        report.UpdateBaseStoredProcedure()
+        Assert.Equal("otra version", Exec("EXEC usp_RPT_INVENTARIO77 'A1', 1, 2, NULL, NULL"))
+
+        Dim found As CLS_Report = Assert.Single(CLS_Report.FindBy(New CLS_Report With {.Nombre = "Inventario77"}))
+        Assert.Equal(report.Id, found.Id)
+        Assert.Equal("Inventario77", found.Nombre)
+        Assert.Equal(2, CLS_Report.FindBy(New CLS_Report()).Where(Function(r) r.Nombre.EndsWith("77")).Count())
+
+        Assert.Throws(Of Exception)(Function() New CLS_Report With {.Nombre = "inventario77"}.Insert())
+        Assert.Throws(Of Exception)(Function() New CLS_Report With {.Nombre = " "}.Insert())
+    End Sub
+
 End Class

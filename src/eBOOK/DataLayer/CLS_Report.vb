@@ -18,7 +18,7 @@ Namespace eBOOK.DataLayer
 
         ''' <summary>
         ''' Either returns True or throws; it never returns False. It rejects a blank Nombre, and
-        ''' also a Nombre that already names exactly one object in SYSOBJECTS, of any type.
+        ''' also a Nombre whose procedure (SPBaseName plus the upper-cased Nombre) already exists.
         ''' </summary>
         Private Function ValidateConstrains() As Boolean
             Try
@@ -29,7 +29,7 @@ Namespace eBOOK.DataLayer
                 Dim lsSql As String
 
                 ' Quotes are doubled so a name like O'Brien stays one string literal.
-                lsSql = String.Format("SELECT count(*) FROM SYSOBJECTS WHERE NAME = '{0}'", Nombre.Replace("'", "''"))
+                lsSql = String.Format("SELECT count(*) FROM SYSOBJECTS WHERE NAME = '{0}{1}'", SPBaseName, Nombre.Trim.ToUpper.Replace("'", "''"))
                 If CInt(SQLDisconectedSchema.ExecuteScalar(lsSql, CONFIG.SystemConnectionString)) = 1 Then
                     Throw New Exception("Ya existe un Procedimiento Almacenado Basado en este reporte.")
                 End If
@@ -85,19 +85,19 @@ Namespace eBOOK.DataLayer
                                 Case "DATE"
                                     ' A separator is added only once the builder already has text.
                                     ' Names A then B give "A, B".
-                                    sbParameters.AppendFormat("{0}{1} BEGIN AND @BEGIN{1} END", IIf(sbParameters.ToString.Trim <> String.Empty, ", ", String.Empty), lRow("PARAM_NAME").ToString.Trim)
+                                    sbParameters.AppendFormat("{0}@BEGIN{1} DATETIME, @END{1} DATETIME", IIf(sbParameters.ToString.Trim <> String.Empty, ", ", String.Empty), lRow("PARAM_NAME").ToString.Trim)
                                 Case "ENTEROS"
-                                    sbParameters.AppendFormat("{0}{1}B AND @{1}A", IIf(sbParameters.ToString.Trim <> String.Empty, ", ", String.Empty), lRow("PARAM_NAME").ToString.Trim)
+                                    sbParameters.AppendFormat("{0}@{1}B INT, @{1}A INT", IIf(sbParameters.ToString.Trim <> String.Empty, ", ", String.Empty), lRow("PARAM_NAME").ToString.Trim)
                                 Case "CADENAS"
-                                    sbParameters.AppendFormat("{0}{1}", IIf(sbParameters.ToString.Trim <> String.Empty, ", ", String.Empty), lRow("PARAM_NAME").ToString.Trim)
+                                    sbParameters.AppendFormat("{0}@{1} NVARCHAR(4000)", IIf(sbParameters.ToString.Trim <> String.Empty, ", ", String.Empty), lRow("PARAM_NAME").ToString.Trim)
                                 Case "MULTI_LIST"
-                                    sbParameters.AppendFormat("{0}{1}", IIf(sbParameters.ToString.Trim <> String.Empty, ", ", String.Empty), lRow("PARAM_NAME").ToString.Trim)
+                                    sbParameters.AppendFormat("{0}@{1} NVARCHAR(4000)", IIf(sbParameters.ToString.Trim <> String.Empty, ", ", String.Empty), lRow("PARAM_NAME").ToString.Trim)
                             End Select
                         Next
                     End If
                 End If
 
-                lsSQL = "SELECT NAME FROM SYSOBJECTS WHERE NAME = 'usp_RPT_" & Nombre.Trim.ToUpper.Replace("'", "''") & "' AND XTYPE = 'P'"
+                lsSQL = "SELECT COUNT(*) FROM SYSOBJECTS WHERE NAME = 'usp_RPT_" & Nombre.Trim.ToUpper.Replace("'", "''") & "' AND XTYPE = 'P'"
                 liNext = CInt(SQLDisconectedSchema.ExecuteScalar(lsSQL, CONFIG.SystemConnectionString))
 
                 ' If a procedure of that name exists it is altered, otherwise created, under the
@@ -110,11 +110,8 @@ Namespace eBOOK.DataLayer
                     lsEndQuery = String.Format("CREATE PROCEDURE [{0}{1}]", SPBaseName.Replace("]", "]]"), Nombre.Trim.ToUpper.Replace("]", "]]"))
                 End If
 
-                sbSql.AppendLine("SET NOCOUNT ON")
                 ' The timestamp is written with the current culture's date format.
                 sbSql.AppendLine(String.Format("/*UPDATE DATE: {0}*/", Now))
-                sbSql.AppendLine("GO")
-                sbSql.AppendLine("SET ANSI_NULLS ON")
                 sbSql.AppendLine(lsEndQuery)
                 If sbParameters.ToString.Trim <> String.Empty Then
                     sbSql.AppendLine(sbParameters.ToString)
@@ -188,9 +185,9 @@ Namespace eBOOK.DataLayer
                         End If
                         If .Common_Template <> lObjVarDefault.Common_Template Then
                             If lsWhereCondition.Trim = String.Empty Then
-                                lsWhereCondition &= " COMMON_TEMPLATE = " & CStr(Reporte.Common_Template)
+                                lsWhereCondition &= " COMMON_TEMPLATE = " & IIf(Reporte.Common_Template, 1, 0)
                             Else
-                                lsWhereCondition &= " AND COMMON_TEMPLATE = " & CStr(Reporte.Common_Template)
+                                lsWhereCondition &= " AND COMMON_TEMPLATE = " & IIf(Reporte.Common_Template, 1, 0)
                             End If
                         End If
                         ' CR_STATUS is always filtered, even at its default, so the WHERE clause
@@ -291,9 +288,9 @@ Namespace eBOOK.DataLayer
                         End If
                         If .Common_Template <> lObjVarDefault.Common_Template Then
                             If lsWhereCondition.Trim = String.Empty Then
-                                lsWhereCondition &= " COMMON_TEMPLATE = " & CStr(Report.Common_Template)
+                                lsWhereCondition &= " COMMON_TEMPLATE = " & IIf(Report.Common_Template, 1, 0)
                             Else
-                                lsWhereCondition &= " AND COMMON_TEMPLATE = " & CStr(Report.Common_Template)
+                                lsWhereCondition &= " AND COMMON_TEMPLATE = " & IIf(Report.Common_Template, 1, 0)
                             End If
                         End If
                         If lsWhereCondition.Trim = String.Empty Then
