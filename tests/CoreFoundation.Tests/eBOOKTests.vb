@@ -389,4 +389,34 @@ Public Class ReportTests
         Assert.Throws(Of Exception)(Function() New CLS_Report With {.Nombre = " "}.Insert())
     End Sub
 
+    ' J84
+    <Fact>
+    Public Sub WSMaxDetail_SavesReadsAndUpdatesTheDetailOfAWorkspace_ForAKnownUserOnly()
+        Exec("INSERT INTO Gen_Usuarios (Codigo, Usuario_ID, Su_Login) VALUES ('U84', 84, 'mlopez')")
+        Dim previousUser = [GLOBAL].gUsuario
+        Try
+            [GLOBAL].gUsuario = New Classes.CLS_USUARIO With {.Login = "mlopez", .Iniciales = "ML"}
+            Dim id As Integer = New CLS_WSMAXDETAIL With {.WS_Id = 841, .DetailBookId = 5, .DetailViewId = 6, .NumDocColumn = "NUM_DOC"}.insert()
+            Dim id2 As Integer = New CLS_WSMAXDETAIL With {.WS_Id = 842, .DetailBookId = 7, .NumDocColumn = "FOLIO"}.insert()
+            Assert.True(id > 0 AndAlso id2 > id)
+
+            Dim read As New CLS_WSMAXDETAIL(841)
+            Assert.Equal(id, read.Id)
+            Assert.Equal(5, read.DetailBookId)
+            Assert.Equal("NUM_DOC", read.NumDocColumn)
+            Assert.Equal("FOLIO", New CLS_WSMAXDETAIL(842).NumDocColumn)
+
+            read.DetailViewId = 9
+            Assert.Equal(1, read.update())
+            Assert.Equal(9, New CLS_WSMAXDETAIL(841).DetailViewId)
+            Assert.Equal("U84", Exec("SELECT Reviewed_by FROM WSMaxDetail_Sist WHERE Id = @p0 AND Date_Confirmed IS NOT NULL", id))
+
+            [GLOBAL].gUsuario = New Classes.CLS_USUARIO With {.Login = "nadie", .Iniciales = "NN"}
+            Assert.Equal(0, New CLS_WSMAXDETAIL With {.WS_Id = 843}.insert())
+            Assert.Equal(2, CInt(Exec("SELECT COUNT(*) FROM WSMaxDetail_Sist WHERE WS_id IN (841, 842, 843)")))
+        Finally
+            [GLOBAL].gUsuario = previousUser
+        End Try
+    End Sub
+
 End Class

@@ -240,3 +240,47 @@ CREATE TABLE Sess_WorkSpace (
     Aditional_Info3 NVARCHAR(MAX) NULL
 )
 GO
+-- Users of the workspace books by login (CLS_WSMAXDETAIL).
+IF OBJECT_ID('Gen_Usuarios') IS NULL
+CREATE TABLE Gen_Usuarios (
+    Codigo NVARCHAR(50) NOT NULL,
+    Usuario_ID INT NOT NULL,
+    Su_Login NVARCHAR(50) NOT NULL
+)
+GO
+-- Internal catalogues by their letter N (CLS_WSMAXDETAIL.getInternalBookId, CLS_WorkSpace.GetSimpleHelpTable).
+IF OBJECT_ID('Gen_Maestro') IS NULL
+CREATE TABLE Gen_Maestro (
+    id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    N NVARCHAR(10) NULL,
+    Descripción NVARCHAR(255) NULL
+)
+GO
+-- Tables of the workspace books by scope ('E' header); CLS_WSMAXDETAIL reads its own.
+IF OBJECT_ID('BookTables') IS NULL
+CREATE TABLE BookTables (
+    Table_name NVARCHAR(128) NOT NULL,
+    table_Scope CHAR(1) NOT NULL
+)
+GO
+-- Book WSMaxDetail_Sist: the detail book, view and document-number column of each workspace (CLS_WSMAXDETAIL).
+IF OBJECT_ID('WSMaxDetail_Sist') IS NULL
+CREATE TABLE WSMaxDetail_Sist (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    UserCreate_id NVARCHAR(50) NULL,
+    Iniciales NVARCHAR(10) NULL,
+    WS_id INT NULL,
+    DetailBook_id INT NULL,
+    DetailView_id INT NULL,
+    NumDoc_Column NVARCHAR(128) NULL,
+    Reviewed_by NVARCHAR(50) NULL,
+    Date_Reviewed DATETIME NULL,
+    Confirmed_By NVARCHAR(50) NULL,
+    Confirm NVARCHAR(50) NULL,
+    Date_Confirmed DATETIME NULL,
+    DateUpdate DATETIME NULL
+)
+GO
+IF NOT EXISTS (SELECT 1 FROM BookTables WHERE Table_name = 'WSMaxDetail_Sist')
+INSERT INTO BookTables (Table_name, table_Scope) VALUES ('WSMaxDetail_Sist', 'E')
+GO

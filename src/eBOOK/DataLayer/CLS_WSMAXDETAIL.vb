@@ -124,7 +124,7 @@ Public Class CLS_WSMAXDETAIL
         Try
             If Not [GLOBAL].CONFIG Is Nothing AndAlso Not [GLOBAL].CONFIG.SystemConnectionString.Trim = String.Empty Then
                 'Obtener el codigo del usuario
-                lsSql = " Select Codigo , Usuario_ID  From Gen_Usuarios Where Usuarios.Su_Login = N''"
+                lsSql = " Select Codigo , Usuario_ID  From Gen_Usuarios Usuarios Where Usuarios.Su_Login = N'" & Replace([GLOBAL].gUsuario.Login, "'", "''") & "'"
 
                 lDS = DataAccess.SqlHelper.ExecuteDatatable(lsSql, [GLOBAL].CONFIG.SystemConnectionString)
 
@@ -144,8 +144,6 @@ Public Class CLS_WSMAXDETAIL
                         lsSql &= " ([UserCreate_id],[Iniciales],[WS_id],[DetailBook_id],[DetailView_id],[NumDoc_Column]) values (N'" & Replace(lstrCodUsuario, "'", "''") & "',N'" & Replace(lstrInicialesUsuario, "'", "''") & "'," & m_WS_id & "," & m_DetailBook_Id & "," & m_DetailView_Id & ",N'" & LORVAVEX.PROCNASA.Funciones.sqlEscape(m_NumDoc_Column) & "'"
                         lsSql &= ")"
                         lsSql &= " SELECT SCOPE_IDENTITY()"
-
-                        lsSql = "insert [WSMaxDetail_Sist] exec (N'" & lsSql & "')"
 
                         lResult = DataAccess.SqlHelper.ExecuteScalar(lsSql, [GLOBAL].CONFIG.SystemConnectionString)
                     Else
@@ -177,7 +175,7 @@ Public Class CLS_WSMAXDETAIL
         Try
             If Not [GLOBAL].CONFIG Is Nothing AndAlso Not [GLOBAL].CONFIG.SystemConnectionString.Trim = String.Empty Then
                 'Obtener el codigo del usuario
-                lsSql = " Select Codigo , Usuario_ID  From Gen_Usuarios Where Usuarios.Su_Login = N''"
+                lsSql = " Select Codigo , Usuario_ID  From Gen_Usuarios Usuarios Where Usuarios.Su_Login = N'" & Replace([GLOBAL].gUsuario.Login, "'", "''") & "'"
 
                 lDS = DataAccess.SqlHelper.ExecuteDatatable(lsSql, [GLOBAL].CONFIG.SystemConnectionString)
 
@@ -198,8 +196,6 @@ Public Class CLS_WSMAXDETAIL
 
                         lsSql &= " Update [WSMaxDetail_sist] set Confirmed_By = N'" & Replace(lstrCodUsuario, "'", "''") & "',Confirm = N'" & Replace(lstrSequenceName, "'", "''") & "',Date_Confirmed = GetDate() where [Id] = " & m_id & "; Update [WSMaxDetail_sist] set [WS_id]= " & m_WS_id & ",[DetailBook_id] = " & m_DetailBook_Id & ",[DetailView_id] = " & m_DetailView_Id & ",[NumDoc_Column] = N'" & LORVAVEX.PROCNASA.Funciones.sqlEscape(m_NumDoc_Column) & "',[DateUpdate] = GetDate() Where (Id=" & Math.Abs(m_id) & ")"
                         lsSql &= " SELECT @@ROWCOUNT"
-                        lsSql = "insert [WSMaxDetail_Sist] exec (N'" & lsSql & "')"
-
                         lResult = DataAccess.SqlHelper.ExecuteScalar(lsSql, [GLOBAL].CONFIG.SystemConnectionString)
                     Else
                         Console.WriteLine("Usuario Invalido")
@@ -231,11 +227,11 @@ Public Class CLS_WSMAXDETAIL
             ds = getWSMaxDetailEnc(WS_Id)
 
             If Not ds Is Nothing AndAlso ds.Rows.Count > 0 Then
-                If Not IsDBNull(ds.Rows(0)("S")) Then Me.m_id = ds.Rows(0)("S")
-                If Not IsDBNull(ds.Rows(0)("I")) Then Me.m_WS_id = ds.Rows(0)("I")
-                If Not IsDBNull(ds.Rows(0)("y_d_etyq")) Then Me.m_DetailBook_Id = ds.Rows(0)("y_d_etyq")
-                If Not IsDBNull(ds.Rows(0)("y_v_etyq")) Then Me.m_DetailView_Id = ds.Rows(0)("y_v_etyq")
-                Me.m_NumDoc_Column = ds.Rows(0)("Yc").ToString.Trim
+                If Not IsDBNull(ds.Rows(0)("Id")) Then Me.m_id = ds.Rows(0)("Id")
+                If Not IsDBNull(ds.Rows(0)("WS_id")) Then Me.m_WS_id = ds.Rows(0)("WS_id")
+                If Not IsDBNull(ds.Rows(0)("DetailBook_id")) Then Me.m_DetailBook_Id = ds.Rows(0)("DetailBook_id")
+                If Not IsDBNull(ds.Rows(0)("DetailView_id")) Then Me.m_DetailView_Id = ds.Rows(0)("DetailView_id")
+                Me.m_NumDoc_Column = ds.Rows(0)("NumDoc_Column").ToString.Trim
             Else
                 Console.WriteLine("Detail not found")
             End If
@@ -279,7 +275,7 @@ Public Class CLS_WSMAXDETAIL
                 lDS = DataAccess.SqlHelper.ExecuteDatatable("Select Table_name From BookTables Where table_Scope = 'E'", [GLOBAL].CONFIG.SystemConnectionString)
 
                 If Not lDS Is Nothing AndAlso lDS.Rows.Count > 0 Then
-                    lstrTableName = lDS.Rows(0)("Codigo").ToString.Trim
+                    lstrTableName = lDS.Rows(0)("Table_name").ToString.Trim
                 Else
                     lstrTableName = String.Empty
                 End If
