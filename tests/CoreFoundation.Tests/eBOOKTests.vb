@@ -419,4 +419,36 @@ Public Class ReportTests
         End Try
     End Sub
 
+    ' J85
+    <Fact>
+    Public Sub WorkSpace_BuildsAndRebuildsItsTableFromAQuery_AndListsTheWorkspaceCatalogues()
+        Exec("CREATE TABLE WS85_Ventas (Region NVARCHAR(20), Importe DECIMAL(12,2))")
+        Exec("INSERT INTO WS85_Ventas (Region, Importe) VALUES ('Norte', 10), ('Sur', 5), ('Norte', 2.5)")
+        Exec("CREATE TABLE WS85 (Id INT)")
+        Const query As String = "SELECT Region, SUM(Importe) AS Total FROM WS85_Ventas GROUP BY Region"
+
+        CLS_WorkSpace.BuildTable(query, "WS85")
+        Assert.Equal(2, CInt(Exec("SELECT COUNT(*) FROM WS85")))
+        Assert.Equal(12.5D, CDec(Exec("SELECT TOTAL FROM WS85 WHERE REGION = 'Norte'")))
+        Assert.Equal(0, CInt(Exec("SELECT COUNT(*) FROM INFORMATION_SCHEMA.COLUMNS WHERE TABLE_NAME = 'WS85' AND COLUMN_NAME = 'Id'")))
+
+        Dim previousUser = [GLOBAL].gUsuario
+        Try
+            [GLOBAL].gUsuario = New Classes.CLS_USUARIO With {.Login = "jperez", .Iniciales = "JP"}
+            Exec("INSERT INTO WS85_Ventas (Region, Importe) VALUES ('Este', 1)")
+            CLS_WorkSpace.ReBuildTable(query, "WS85")
+        Finally
+            [GLOBAL].gUsuario = previousUser
+        End Try
+        Assert.Equal(3, CInt(Exec("SELECT COUNT(*) FROM WS85")))
+        Assert.Equal(2, CInt(Exec("SELECT COUNT(*) FROM ConfigReportsColumns WHERE table_Name = 'WS85' AND column_Name IN ('REGION', 'TOTAL')")))
+        Assert.Equal(2, CInt(Exec("SELECT COUNT(*) FROM ConfigReportsColumns WHERE table_Name = 'WS85'")))
+        Assert.Throws(Of Exception)(Sub() CLS_WorkSpace.BuildTable("SELECT * FROM NoSuchTable85", "WS85"))
+
+        Exec("INSERT INTO Gen_Maestro (N, Descripción) VALUES ('6', 'Ventas'), ('F', 'Finanzas'), ('Z', 'Interno')")
+        Assert.Equal({"Finanzas", "Ventas"}, CLS_WorkSpace.GetSimpleHelpTable().Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0))).OrderBy(Function(x) x).ToArray())
+        Exec("INSERT INTO gen_WS_Name (WorkSpaceName) VALUES ('Ventas por region')")
+        Assert.Equal("Ventas por region", CLS_WorkSpace.GetWorkSpacesAvailable().Rows(0)("WorkSpaceName"))
+    End Sub
+
 End Class

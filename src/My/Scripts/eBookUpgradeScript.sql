@@ -284,3 +284,25 @@ GO
 IF NOT EXISTS (SELECT 1 FROM BookTables WHERE Table_name = 'WSMaxDetail_Sist')
 INSERT INTO BookTables (Table_name, table_Scope) VALUES ('WSMaxDetail_Sist', 'E')
 GO
+-- Workspaces (CLS_WorkSpace): their names, and the columns of each workspace table with their format.
+IF OBJECT_ID('gen_WS_Name') IS NULL
+CREATE TABLE gen_WS_Name (
+    ID INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    WorkSpaceName NVARCHAR(100) NOT NULL
+)
+GO
+IF OBJECT_ID('ConfigReportsColumns') IS NULL
+CREATE TABLE ConfigReportsColumns (
+    table_Name NVARCHAR(128) NOT NULL,
+    column_Name NVARCHAR(128) NOT NULL,
+    format NVARCHAR(10) NULL
+)
+GO
+-- Records the columns of a workspace table (all, or the one named) in ConfigReportsColumns.
+IF OBJECT_ID('SP_Table_Structure') IS NULL
+EXEC ('CREATE PROCEDURE SP_Table_Structure @TableName NVARCHAR(128), @ColumnName NVARCHAR(128) = NULL AS BEGIN SET NOCOUNT ON; INSERT INTO ConfigReportsColumns (table_Name, column_Name, format) SELECT @TableName, c.COLUMN_NAME, ''N'' FROM INFORMATION_SCHEMA.COLUMNS c WHERE c.TABLE_NAME = @TableName AND (@ColumnName IS NULL OR c.COLUMN_NAME = @ColumnName) AND NOT EXISTS (SELECT 1 FROM ConfigReportsColumns r WHERE r.table_Name = @TableName AND r.column_Name = c.COLUMN_NAME) END')
+GO
+-- Drops from ConfigReportsColumns the columns a workspace table no longer has.
+IF OBJECT_ID('SP_Update_Structure') IS NULL
+EXEC ('CREATE PROCEDURE SP_Update_Structure @TableName NVARCHAR(128), @Value NVARCHAR(128) = NULL AS BEGIN SET NOCOUNT ON; DELETE FROM ConfigReportsColumns WHERE table_Name = @TableName AND column_Name NOT IN (SELECT COLUMN_NAME FROM INFORMATION_SCHEMA.COLUMNS WHERE TABLE_NAME = @TableName) END')
+GO

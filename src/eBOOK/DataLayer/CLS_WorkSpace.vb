@@ -41,22 +41,20 @@ Public Class CLS_WorkSpace
             SBuffer = New StringBuilder()
             ' Eliminar la tabla 
             SBuffer.AppendLine("DROP TABLE " & TableName & ";")
-            ' Crear la tabla 
-            SBuffer.AppendLine("SELECT 0 AS Id INTO " & TableName & ";")
-            'Reemplaza "Select" por "Insert Into Tabla Select" pero elimina las primeras 
-            'n letras hasta el primer carácter
-            SBuffer.AppendLine(Mid(SqlStatement.Trim.ToUpper, 1, InStr(SqlStatement.Trim.ToUpper, "SELECT") - 1) & "INSERT INTO " & TableName & " " & Mid(SqlStatement.Trim.ToUpper, InStr(SqlStatement.Trim.ToUpper, "SELECT")) & ";")
+            ' Crear la tabla: una columna Id seguida de las columnas de la consulta; lo que
+            ' precede al primer "SELECT" (p. ej. un WITH) queda delante
+            SBuffer.AppendLine(Mid(SqlStatement.Trim.ToUpper, 1, InStr(SqlStatement.Trim.ToUpper, "SELECT") - 1) & "SELECT 0 AS Id, Q.* INTO " & TableName & " FROM (" & Mid(SqlStatement.Trim.ToUpper, InStr(SqlStatement.Trim.ToUpper, "SELECT")) & ") Q;")
 
             DataAccess.SqlHelper.ExecuteNonQuery(SBuffer.ToString, [GLOBAL].CONFIG.SystemConnectionString, 90)
 
             SBuffer = New StringBuilder("Select * FROM " & TableName & " ")
             drTable = DataAccess.SqlHelper.ExecuteReader(SBuffer.ToString, [GLOBAL].CONFIG.SystemConnectionString)
 
-            If drTable.HasRows Then
-                DataAccess.SqlHelper.ExecuteNonQuery("EXEC SP_Table_Structure '" & Replace(TableName, "'", "''") & "', N'" & Replace(drTable.GetValue(0).ToString.Trim, "'", "''") & "'", [GLOBAL].CONFIG.SystemConnectionString)
-                DataAccess.SqlHelper.ExecuteNonQuery("EXEC SP_Update_Structure '" & Replace(TableName, "'", "''") & "' , '" & Replace(drTable.GetValue(0).ToString.Trim(), "'", "''") & "' update ConfigReportsColumns set format =  'S' where column_Name = '" & Replace(drTable.GetValue(0).ToString.Trim(), "'", "''") & "'", [GLOBAL].CONFIG.SystemConnectionString)
+            If drTable.Read() Then
+                DataAccess.SqlHelper.ExecuteNonQuery("EXEC SP_Table_Structure '" & Replace(TableName, "'", "''") & "', N'" & Replace(drTable.GetName(0), "'", "''") & "'", [GLOBAL].CONFIG.SystemConnectionString)
+                DataAccess.SqlHelper.ExecuteNonQuery("EXEC SP_Update_Structure '" & Replace(TableName, "'", "''") & "' , '" & Replace(drTable.GetName(0), "'", "''") & "' update ConfigReportsColumns set format =  'S' where column_Name = '" & Replace(drTable.GetName(0), "'", "''") & "'", [GLOBAL].CONFIG.SystemConnectionString)
                 'Elimina la primera columna COLUMNA Id
-                DataAccess.SqlHelper.ExecuteNonQuery("alter table " & TableName & " drop column " & drTable.GetValue(0).ToString.Trim() & " delete ConfigReportsColumns where column_Name = '" & Replace(drTable.GetValue(0).ToString.Trim(), "'", "''") & "'", [GLOBAL].CONFIG.SystemConnectionString)
+                DataAccess.SqlHelper.ExecuteNonQuery("alter table " & TableName & " drop column " & drTable.GetName(0) & " delete ConfigReportsColumns where column_Name = '" & Replace(drTable.GetName(0), "'", "''") & "'", [GLOBAL].CONFIG.SystemConnectionString)
             End If
             drTable.Close()
         Catch ex As Exception
