@@ -345,6 +345,8 @@ Namespace SqlServerStandIn
                     L.Add(New Token(TK.Raw, Nothing) With {.Sql = "(" & Seq(inner) & ")", .Inner = inner})
                     i = j + 1 : Continue While
                 End If
+                Dim dc = DerivedColumnList(toks, i, L)
+                If dc >= 0 Then i = dc : Continue While
                 Dim isCall = i + 1 < toks.Count AndAlso toks(i + 1).IsOp("(") AndAlso
                     (t.Kind = TK.Name OrElse t.Kind = TK.QIdent OrElse (t.Kind = TK.Word AndAlso (Not Token.Keywords.Contains(t.Text) OrElse t.IsWord("LEFT", "RIGHT"))))
                 If isCall Then

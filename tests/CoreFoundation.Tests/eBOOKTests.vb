@@ -451,4 +451,40 @@ Public Class ReportTests
         Assert.Equal("Ventas por region", CLS_WorkSpace.GetWorkSpacesAvailable().Rows(0)("WorkSpaceName"))
     End Sub
 
+    ' J66
+    <Fact>
+    Public Sub EFCONF20_GeneratesDeploysAndRunsItsDashboardProcedure_SummingTheWorkTableByLevels()
+        Exec("INSERT INTO EFCONF20 (NOMBRE20, NOMREP20, CVEBLOQ20, DEPTO20, ESTATUS) VALUES ('Ventas66', 'EF66_CONF', 66, 3, 'A'), ('Compras66', 'EF66_CONF', 67, 4, 'A')")
+        Exec("INSERT INTO EFDT20 (CVEBLOQ20, COL_VAR) VALUES (66, 'WS66')")
+        Exec("CREATE TABLE EF66_CONF (ID INT, COL_VAR NVARCHAR(50), COLUMNA INT, ANEXO NVARCHAR(50), C100 NVARCHAR(50), CNIVELD NVARCHAR(50), D100 NVARCHAR(50), DEPARTAMENTO NVARCHAR(50), ENCABEZADO NVARCHAR(100), N_VAR INT, OPER_1 NVARCHAR(20), OPER_2 NVARCHAR(20), OPER_3 NVARCHAR(20), PRINT_ROW BIT, RENGLON INT)")
+        Exec("INSERT INTO EF66_CONF (ID, COL_VAR, COLUMNA, ENCABEZADO, N_VAR, OPER_1, PRINT_ROW, RENGLON) VALUES (1, 'CONFIG', 0, 'Total', 2, 'SUMA', 1, 1), (2, 'Importe', 1, NULL, NULL, NULL, 0, NULL), (3, 'Cantidad', 2, NULL, NULL, NULL, 0, NULL)")
+        Exec("CREATE TABLE WS66_JP (Region INT, Producto INT, Importe DECIMAL(12,2), Cantidad INT)")
+        Exec("INSERT INTO WS66_JP (Region, Producto, Importe, Cantidad) VALUES (1, 10, 5, 1), (1, 10, 2.5, 2), (1, 20, 4, 1), (2, 10, 1, 1), (2, NULL, 100, 1)")
+        Dim levels As New List(Of CLS_CONF_NIVEL) From {
+            New CLS_CONF_NIVEL With {.Columna = "Region", .Tipo = "NOMBRE", .Orden = 1},
+            New CLS_CONF_NIVEL With {.Columna = "Producto", .Tipo = "DESCRIPCION", .Orden = 2}}
+
+        Dim board As CLS_EFCONF20 = Assert.Single(CLS_EFCONF20.FindBy(New CLS_EFCONF20 With {.Nombre20 = "Ventas66"}))
+        Assert.Equal(2, CLS_EFCONF20.FindBy(New CLS_EFCONF20 With {.NomRep20 = "EF66_CONF"}).Count)
+        Dim operation As CLS_DashBoardOperationConfig = Assert.Single(board.GetOperationConfig())
+        Assert.Equal("Total", operation.Encabezado)
+        Assert.Equal("SUMA", operation.Oper1)
+        Assert.True(operation.Print_Row)
+
+        Dim previousUser = [GLOBAL].gUsuario
+        Try
+            [GLOBAL].gUsuario = New Classes.CLS_USUARIO With {.Login = "jperez", .Iniciales = "JP"}
+            Dim sums As DataTable = board.LoadSummatoriesFromStoredProcedure(levels)
+            Assert.Equal({"110|Cantidad|3", "110|Importe|7.5", "120|Cantidad|1", "120|Importe|4", "210|Cantidad|1", "210|Importe|1"},
+                         sums.Rows.Cast(Of DataRow)().Select(Function(r) r("CLAVE") & "|" & r("VARIABLE") & "|" & CDec(r("TOTAL")).ToString("0.##", Globalization.CultureInfo.InvariantCulture)).ToArray())
+
+            Exec("INSERT INTO WS66_JP (Region, Producto, Importe, Cantidad) VALUES (2, 10, 9, 4)")
+            sums = board.LoadSummatoriesFromStoredProcedure(levels)
+            Assert.Equal(10D, CDec(sums.Select("CLAVE = '210' AND VARIABLE = 'Importe'")(0)("TOTAL")))
+        Finally
+            [GLOBAL].gUsuario = previousUser
+        End Try
+        Assert.Throws(Of Exception)(Function() New CLS_EFCONF20(board.Id + 1000))
+    End Sub
+
 End Class

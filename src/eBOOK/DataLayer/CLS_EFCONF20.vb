@@ -618,8 +618,8 @@ Namespace eBook.DataLayer
                     rows = dtNiveles.Select("Tipo='NOMBRE'", "Orden", DataViewRowState.CurrentRows)
 
                     If rows.Length > 0 Then
-                        SQLQueryTYP.Append("WHERE " & QuoteName(rows(0)("Columna").ToString.Trim()) & " LIKE '%' + @TYP + '%')")
-                        SQL_Check.Append("WHERE " & QuoteName(rows(0)("Columna").ToString.Trim()) & " LIKE '%' + @TYP + '%')")
+                        SQLQueryTYP.Append(" AND " & QuoteName(rows(0)("Columna").ToString.Trim()) & " LIKE '%' + @TYP + '%')")
+                        SQL_Check.Append(" AND " & QuoteName(rows(0)("Columna").ToString.Trim()) & " LIKE '%' + @TYP + '%')")
                     End If
 
                     ' At least one DESCRIPCION column is required. Without one, the method returns
@@ -633,38 +633,42 @@ Namespace eBook.DataLayer
                         ' cursor block and SQLPasos2 in the second.
                         Dim SQLQUERY2 As String = "SELECT DISTINCT " & SQLTA.ToString() & ", " & SQLDTAs.ToString() & " FROM " & QuoteName(WSTable)
                         Dim SQLQUERY3 As String = "SELECT DISTINCT " & SQLTA.ToString() & ", " & SQLDTAs.ToString() & " FROM " & QuoteName(WSTable)
+                        ' Names of the step queries' columns: the levels' codes, then their texts.
+                        Dim Visibles As Integer = dtNiveles.Select("Ocultar = 0").Length
+                        Dim Claves As String = String.Join(", ", Enumerable.Range(1, Visibles).Select(Function(i) "C" & i))
+                        Dim Textos As String = String.Join(", ", Enumerable.Range(1, Visibles).Select(Function(i) "T" & i))
 
                         For Step_Index As Integer = 0 To rows.Length - 1
                             ' SQLSQLCMD is never cleared between iterations. Each step's text
-                            ' therefore carries the fragments of every earlier step, and step
-                            ' numbers in the text start at 1.
-                            SQLSQLCMD.Append(IIf(Step_Index = 0, "COALESCE(" & QuoteName(rows(Step_Index)("Columna").ToString.Trim()) & ",'')" & (Step_Index + 1), "WHERE " & QuoteName(rows(Step_Index)("Columna").ToString.Trim()) & ",'')" & (Step_Index + 1)))
+                            ' therefore carries the conditions of every earlier step: the levels up to
+                            ' this one are not empty.
+                            SQLSQLCMD.Append(IIf(Step_Index = 0, " WHERE COALESCE(", " AND COALESCE(") & QuoteName(rows(Step_Index)("Columna").ToString.Trim()) & ",'') <> ''")
 
                             ' When a NOMBRE column exists, each step is the unfiltered query
                             ' joined by UNION to the same query filtered on @TYP. Otherwise only
                             ' the unfiltered query is emitted.
                             If SQLQueryTYP.ToString().Trim() <> String.Empty Then
-                                SQLPasos2.AppendLine("" & (Step_Index + 1))
-                                SQLPasos2.AppendLine("")
-                                SQLPasos2.AppendLine("")
+                                SQLPasos2.AppendLine("-- Paso " & (Step_Index + 1) & ": combinaciones de niveles hasta " & QuoteName(rows(Step_Index)("Columna").ToString.Trim()))
+                                SQLPasos2.AppendLine("INSERT INTO #LASTRES (NIVEL, CLAVE)")
+                                SQLPasos2.AppendLine("SELECT " & (Step_Index + 1) & ", CONCAT(N'', " & Claves & ") FROM (")
                                 SQLPasos2.AppendLine(SQLQUERY2 + SQLSQLCMD.ToString())
                                 SQLPasos2.AppendLine("UNION")
                                 SQLPasos2.AppendLine(SQLQUERY2 + SQLSQLCMD.ToString() + SQL_Check.ToString())
-                                SQLPasos2.AppendLine("")
+                                SQLPasos2.AppendLine("AS P (" & Claves & ", " & Textos & ");")
                                 SQLPasos2.AppendLine()
-                                SQLPasos3.AppendLine("" & (Step_Index + 1))
-                                SQLPasos3.AppendLine("")
-                                SQLPasos3.AppendLine("")
+                                SQLPasos3.AppendLine("-- Paso " & (Step_Index + 1) & ": combinaciones de niveles hasta " & QuoteName(rows(Step_Index)("Columna").ToString.Trim()))
+                                SQLPasos3.AppendLine("INSERT INTO #LASTRES (NIVEL, CLAVE)")
+                                SQLPasos3.AppendLine("SELECT " & (Step_Index + 1) & ", CONCAT(N'', " & Claves & ") FROM (")
                                 SQLPasos3.AppendLine(SQLQUERY3 + SQLSQLCMD.ToString())
                                 SQLPasos3.AppendLine("UNION")
                                 SQLPasos3.AppendLine(SQLQUERY3 + SQLSQLCMD.ToString() + SQLQueryTYP.ToString())
-                                SQLPasos3.AppendLine("")
+                                SQLPasos3.AppendLine("AS P (" & Claves & ", " & Textos & ");")
                                 SQLPasos3.AppendLine()
                             Else
-                                SQLPasos2.AppendLine("" & (Step_Index + 1))
+                                SQLPasos2.AppendLine("-- Paso " & (Step_Index + 1))
                                 SQLPasos2.AppendLine(SQLQUERY2 + SQLSQLCMD.ToString())
                                 SQLPasos2.AppendLine()
-                                SQLPasos3.AppendLine("" & (Step_Index + 1))
+                                SQLPasos3.AppendLine("-- Paso " & (Step_Index + 1))
                                 SQLPasos3.AppendLine(SQLQUERY3 + SQLSQLCMD.ToString())
                                 SQLPasos3.AppendLine()
                             End If
@@ -672,7 +676,7 @@ Namespace eBook.DataLayer
                         Next
 
                     Else
-                        MessageBox.Show("No existen columnas marcadas como 'NOMBRE' definidas para consultar en el SP", "", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                        MessageBox.Show("No existen columnas marcadas como 'DESCRIPCION' definidas para consultar en el SP", "", MessageBoxButtons.OK, MessageBoxIcon.Information)
                         Return vRet
                     End If
 
@@ -690,9 +694,9 @@ Namespace eBook.DataLayer
                     ' CInt on the scalar fails if the existence query returns nothing usable. The
                     ' catch below then shows the error and 0 is returned.
                     If CInt(CoreFoundation.Common.DataLayer.DataAccess.SQL.SQLDisconectedSchema.ExecuteScalar(SQLExisteSP.ToString(), CONFIG.SystemConnectionString)) > 0 Then
-                        sCommand = "ALTER PROCEDURE [dbo]." & QuoteName(SPName) & " @TYP VARCHAR(100)"
+                        sCommand = "ALTER PROCEDURE [dbo]." & QuoteName(SPName) & " @TYP VARCHAR(100) = ''"
                     Else
-                        sCommand = "CREATE PROCEDURE [dbo]." & QuoteName(SPName) & " @TYP VARCHAR(100)"
+                        sCommand = "CREATE PROCEDURE [dbo]." & QuoteName(SPName) & " @TYP VARCHAR(100) = ''"
                     End If
 
                     '// Encabezado del SP
@@ -708,7 +712,7 @@ Namespace eBook.DataLayer
                     SQLStoredProcedure.AppendLine("AS")
                     SQLStoredProcedure.AppendLine("BEGIN")
                     SQLStoredProcedure.AppendLine("SET NOCOUNT ON;")
-                    SQLStoredProcedure.AppendLine("")
+                    SQLStoredProcedure.AppendLine("DECLARE @VAR nvarchar(128);")
                     SQLStoredProcedure.AppendLine("")
                     SQLStoredProcedure.AppendLine()
                     ' The temp tables are dropped before use so the batch does not fail if one
@@ -720,8 +724,8 @@ Namespace eBook.DataLayer
                     SQLStoredProcedure.AppendLine("DROP TABLE #LASTRES")
                     SQLStoredProcedure.AppendLine("IF OBJECT_ID('tempdb..#SQLQUERY') IS NOT NULL")
                     SQLStoredProcedure.AppendLine("DROP TABLE #SQLQUERY")
-                    SQLStoredProcedure.AppendLine("")
-                    SQLStoredProcedure.AppendLine("")
+                    SQLStoredProcedure.AppendLine("CREATE TABLE #LASTRES (NIVEL int NOT NULL, CLAVE nvarchar(400) NULL, VARIABLE nvarchar(128) NULL, TOTAL decimal(38, 6) NULL);")
+                    SQLStoredProcedure.AppendLine("CREATE TABLE #SQLQUERY (ID int IDENTITY(1, 1) NOT NULL, CMD nvarchar(MAX) NOT NULL);")
                     SQLStoredProcedure.AppendLine("")
                     SQLStoredProcedure.AppendLine("")
                     SQLStoredProcedure.AppendLine()
@@ -751,26 +755,26 @@ Namespace eBook.DataLayer
                     SQLStoredProcedure.AppendLine("")
                     SQLStoredProcedure.AppendLine("")
                     SQLStoredProcedure.AppendLine("")
-                    SQLStoredProcedure.AppendLine("")
-                    SQLStoredProcedure.AppendLine("")
+                    SQLStoredProcedure.AppendLine("-- Las filas de la tabla de trabajo con la clave de sus niveles")
+                    SQLStoredProcedure.AppendLine("SELECT CONCAT(N'', ")
                     SQLStoredProcedure.AppendLine(SQLNiveles.ToString())
+                    SQLStoredProcedure.AppendLine(") AS CLAVE, W.* INTO #RES FROM " & QuoteName(WSTable) & " AS W;")
                     SQLStoredProcedure.AppendLine("")
-                    SQLStoredProcedure.AppendLine("")
-                    SQLStoredProcedure.AppendLine("")
+                    SQLStoredProcedure.AppendLine("-- Las variables del tablero: las filas de su configuración que no son CONFIG")
                     SQLStoredProcedure.AppendLine()
                     SQLStoredProcedure.AppendLine()
                     SQLStoredProcedure.AppendLine("")
                     SQLStoredProcedure.AppendLine("")
-                    SQLStoredProcedure.AppendLine("" & QuoteTableName(ConfigTable) & "")
+                    SQLStoredProcedure.AppendLine("DECLARE crsVARS CURSOR LOCAL FOR SELECT COL_VAR FROM " & QuoteTableName(ConfigTable) & " WHERE COL_VAR <> 'CONFIG' ORDER BY COLUMNA")
                     SQLStoredProcedure.AppendLine()
-                    SQLStoredProcedure.AppendLine("")
-                    SQLStoredProcedure.AppendLine("")
-                    SQLStoredProcedure.AppendLine("")
+                    SQLStoredProcedure.AppendLine("OPEN crsVARS")
+                    SQLStoredProcedure.AppendLine("FETCH NEXT FROM crsVARS INTO @VAR")
+                    SQLStoredProcedure.AppendLine("BEGIN")
                     SQLStoredProcedure.AppendLine()
                     SQLStoredProcedure.AppendLine("WHILE @@FETCH_STATUS = 0")
                     SQLStoredProcedure.AppendLine("BEGIN")
-                    SQLStoredProcedure.AppendLine("")
-                    SQLStoredProcedure.AppendLine("")
+                    SQLStoredProcedure.AppendLine("-- La suma de la variable en cada combinación de niveles")
+                    SQLStoredProcedure.AppendLine("INSERT INTO #SQLQUERY (CMD) VALUES (N'INSERT INTO #LASTRES (NIVEL, CLAVE, VARIABLE, TOTAL) SELECT 0, CLAVE, N''' + REPLACE(@VAR, N'''', N'''''') + N''', SUM(' + QUOTENAME(@VAR) + N') FROM #RES GROUP BY CLAVE');")
                     SQLStoredProcedure.AppendLine("")
                     SQLStoredProcedure.AppendLine("")
                     SQLStoredProcedure.AppendLine("")
@@ -791,7 +795,7 @@ Namespace eBook.DataLayer
                     SQLStoredProcedure.AppendLine()
                     SQLStoredProcedure.AppendLine("")
                     SQLStoredProcedure.AppendLine("")
-                    SQLStoredProcedure.AppendLine("DECLARE crsACTLEVELS CURSOR LOCAL FOR SELECT CMD FROM (")
+                    SQLStoredProcedure.AppendLine("DECLARE crsACTLEVELS CURSOR LOCAL FOR SELECT CMD FROM #SQLQUERY ORDER BY ID")
                     SQLStoredProcedure.AppendLine("OPEN crsACTLEVELS")
                     SQLStoredProcedure.AppendLine("FETCH NEXT FROM crsACTLEVELS INTO @CMD")
                     SQLStoredProcedure.AppendLine("")
@@ -819,11 +823,11 @@ Namespace eBook.DataLayer
                     SQLStoredProcedure.AppendLine(SQLPasos3.ToString())
                     SQLStoredProcedure.AppendLine("END")
                     SQLStoredProcedure.AppendLine()
-                    SQLStoredProcedure.AppendLine("")
-                    SQLStoredProcedure.AppendLine("")
-                    SQLStoredProcedure.AppendLine("")
-                    SQLStoredProcedure.AppendLine("")
-                    SQLStoredProcedure.AppendLine("")
+                    SQLStoredProcedure.AppendLine("DELETE FROM #SQLQUERY;")
+                    SQLStoredProcedure.AppendLine("FETCH NEXT FROM crsVARS INTO @VAR")
+                    SQLStoredProcedure.AppendLine("END")
+                    SQLStoredProcedure.AppendLine("CLOSE crsVARS")
+                    SQLStoredProcedure.AppendLine("DEALLOCATE crsVARS")
                     SQLStoredProcedure.AppendLine("")
                     SQLStoredProcedure.AppendLine("")
                     SQLStoredProcedure.AppendLine("")
@@ -840,7 +844,7 @@ Namespace eBook.DataLayer
                     SQLStoredProcedure.AppendLine()
                     SQLStoredProcedure.AppendLine("")
                     SQLStoredProcedure.AppendLine("")
-                    SQLStoredProcedure.AppendLine("DECLARE crsACTLEVELS CURSOR LOCAL FOR SELECT CMD FROM (")
+                    SQLStoredProcedure.AppendLine("DECLARE crsACTLEVELS CURSOR LOCAL FOR SELECT CMD FROM #SQLQUERY ORDER BY ID")
                     SQLStoredProcedure.AppendLine("OPEN crsACTLEVELS")
                     SQLStoredProcedure.AppendLine("FETCH NEXT FROM crsACTLEVELS INTO @CMD")
                     SQLStoredProcedure.AppendLine("")
@@ -868,10 +872,10 @@ Namespace eBook.DataLayer
                     SQLStoredProcedure.AppendLine(SQLPasos2.ToString())
                     SQLStoredProcedure.AppendLine("END")
                     SQLStoredProcedure.AppendLine()
-                    SQLStoredProcedure.AppendLine("")
+                    SQLStoredProcedure.AppendLine("-- Las sumas de las combinaciones de niveles de los pasos")
                     SQLStoredProcedure.AppendLine()
-                    SQLStoredProcedure.AppendLine("")
-                    SQLStoredProcedure.AppendLine("")
+                    SQLStoredProcedure.AppendLine("SELECT R.CLAVE, R.VARIABLE, R.TOTAL FROM #LASTRES R WHERE R.NIVEL = 0 AND EXISTS (SELECT 1 FROM #LASTRES S WHERE S.NIVEL > 0 AND S.CLAVE = R.CLAVE)")
+                    SQLStoredProcedure.AppendLine("ORDER BY R.CLAVE, R.VARIABLE")
                     SQLStoredProcedure.AppendLine()
                     SQLStoredProcedure.AppendLine("END")
                     SQLStoredProcedure.AppendLine()
@@ -889,10 +893,9 @@ Namespace eBook.DataLayer
                     ' The whole script goes to the server as one batch, and CREATE or ALTER
                     ' PROCEDURE must be the first statement in its batch. Only the "--" header
                     ' lines may come before sCommand; any real statement added above it makes the
-                    ' script fail. The existence check above runs on SystemConnectionString while
-                    ' this runs on CONN_STRING_BOOK, so the CREATE/ALTER choice only holds when
-                    ' both reach the same database.
-                    vRet = CoreFoundation.Common.DataLayer.DataAccess.SQL.SQLDisconectedSchema.ExecuteNonQuery(SQLStoredProcedure.ToString, CONFIG.CONN_STRING_BOOK)
+                    ' script fail. It runs on SystemConnectionString, where the existence check above
+                    ' looked, so the CREATE/ALTER choice holds.
+                    vRet = CoreFoundation.Common.DataLayer.DataAccess.SQL.SQLDisconectedSchema.ExecuteNonQuery(SQLStoredProcedure.ToString, CONFIG.SystemConnectionString)
 
                 Else
                     MessageBox.Show("El tablero actual no cuenta con definición de columnas para generar el SP", "", MessageBoxButtons.OK, MessageBoxIcon.Information)
