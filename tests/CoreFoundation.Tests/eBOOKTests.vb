@@ -618,3 +618,299 @@ Public Class FacturakTests
     End Sub
 
 End Class
+
+' issue 12
+''' <summary>eBOOK/DataLayer: reports (BW_REPORTES, CONF_REPORTES), their questions and procedures, dashboards and workspaces.</summary>
+<Collection("StandIn")>
+Public Class ReportTests
+
+    Private ReadOnly Fixture As StandInFixture
+
+    Public Sub New(ByVal Fixture As StandInFixture)
+        Me.Fixture = Fixture
+    End Sub
+
+    ''' <summary>Runs one statement on the System database with @p0, @p1... bound to the values.</summary>
+    Private Shared Function Exec(ByVal sql As String, ByVal ParamArray values() As Object) As Object
+        Using connection As New SqlConnection([GLOBAL].CONFIG.SystemConnectionString), command As New SqlCommand(sql, connection)
+            For i As Integer = 0 To values.Length - 1
+                command.Parameters.AddWithValue("@p" & i, If(values(i), DBNull.Value))
+            Next
+            connection.Open()
+            Return command.ExecuteScalar()
+        End Using
+    End Function
+
+    ' J50
+    <Fact>
+    Public Sub BaseConfReportes_InsertsReadsUpdatesSearchesAndRetiresReports()
+        Dim dal As New CLS_BaseConf_ReportesDAL With {.ConnectionString = [GLOBAL].CONFIG.SystemConnectionString}
+        dal.Insert(New CLS_ReportInfo With {.Name = "Ventas O'Neil", .Description = "Ventas del mes", .ReportType = 2, .SQLStatement = "SELECT 1", .GenerateXls = True, .BookWorkSpaceId = 4})
+        dal.Insert(New CLS_ReportInfo With {.Name = "Compras B50", .Description = "Compras", .ReportType = 3})
+
+        Dim id As Integer = dal.GetId("Ventas O'Neil")
+        Dim byId As CLS_ReportInfo = dal.GetReport(id)
+        Assert.Equal("Ventas O'Neil", byId.Name)
+        Assert.Equal(2, byId.ReportType)
+        Assert.True(byId.GenerateXls AndAlso byId.IsActive)
+        Assert.Equal(dal.GetId("Compras B50"), dal.GetReport("Compras B50").Id)
+
+        byId.Description = "Ventas de la semana"
+        dal.Update(byId)
+        Assert.Equal(id, Assert.Single(dal.FindBy(New CLS_ReportInfo With {.Description = "semana", .BookWorkSpaceId = 4})).Id)
+
+        Assert.False(dal.HasQuestion(id))
+        Exec("INSERT INTO BW_PREGUNTASCORTAS_CAT_PREGUNTA (QCC_ID, QCC_ACTIVO) VALUES (@p0, 'A')", id)
+        Assert.True(dal.HasQuestion(id))
+
+        dal.DeleteLogic(id)
+        Assert.Null(dal.GetReport(id))
+        Assert.False(dal.GetReport("Ventas O'Neil").IsActive)
+        Assert.Equal(0, CInt(dal.GetId("Ventas O'Neil")))
+        Assert.Throws(Of Exception)(Function() dal.FindBy(Nothing))
+    End Sub
+
+    ' J58
+    <Fact>
+    Public Sub ConfReportes_KeepsLongTextsWhole_AndSearchesUpdatesAndRetiresReports()
+        Dim longText As String = New String("a"c, 4000) & New String("b"c, 4000) & "fin"
+        Dim first As New CLS_CONF_REPORTES With {.Nombre = "Cartera J58", .Cadena = longText, .SentenciaSql = "SELECT 58", .Basico = True, .StoredProc = "usp_RPT_CARTERA"}
+        first.Insert()
+        Dim second As New CLS_CONF_REPORTES With {.Nombre = "Cobranza J58", .SentenciaSql = "SELECT 59"}
+        second.Insert()
+
+        Dim id As Integer = CLS_CONF_REPORTES.GetId("Cartera J58")
+        Dim byId As New CLS_CONF_REPORTES(id)
+        Assert.Equal(longText, byId.Cadena)
+        Assert.Equal("SELECT 58", byId.SentenciaSql)
+        Assert.Equal("usp_RPT_CARTERA", byId.StoredProc)
+        Assert.Equal(CLS_CONF_REPORTES.GetId("Cobranza J58"), New CLS_CONF_REPORTES("Cobranza J58").Id)
+
+        byId.Tablero = 7
+        byId.Update()
+        Assert.Equal(id, Assert.Single(CLS_CONF_REPORTES.FindBy(New CLS_CONF_REPORTES With {.Basico = True, .Tablero = 7})).Id)
+
+        Assert.False(byId.HasQuestion())
+        Exec("INSERT INTO CONF_FORMULS (ReportId, Estatus) VALUES (@p0, 1)", id)
+        Assert.True(byId.HasQuestion())
+
+        byId.DeleteLogic()
+        Assert.Null(CLS_CONF_REPORTES.FindBy(New CLS_CONF_REPORTES With {.Nombre = "Cartera J58"}))
+        Assert.Null(CLS_CONF_REPORTES.FindBy(Nothing))
+    End Sub
+
+    ' J78
+    <Fact>
+    Public Sub ReportQuestions_AddsReadsUpdatesAndDeletesTheQuestionsOfAReport()
+        Dim dal As New CLS_ReportQuestionDAL()
+        Dim ids As New List(Of Integer)
+        For Each q In {New CLS_ReportQuestionInfo With {.ReportId = 78, .FilterName = "Cliente", .FilterPrompt = "¿Cliente?", .FieldType = "TEXT", .FieldName = "Nombre", .FieldTable = "Clientes", .CompareOperator = "LIKE"},
+                       New CLS_ReportQuestionInfo With {.ReportId = 78, .FilterName = "Sucursal", .FieldType = "SELECT", .HelpId = 5, .Obligatorio = True},
+                       New CLS_ReportQuestionInfo With {.ReportId = 78, .FilterName = "Desde", .FieldType = "DATE", .DefaultValue = "O'Day"}}
+            ids.Add(dal.Insert(q))
+        Next
+        Assert.Equal(3, ids.Distinct().Count())
+        Assert.True(ids.All(Function(i) i > 0))
+
+        Dim read As CLS_ReportQuestionInfo = dal.GetVariable(ids(2))
+        Assert.Equal("Desde", read.FilterName)
+        Assert.Equal("O'Day", read.DefaultValue)
+        Assert.True(dal.GetVariable(ids(1)).Obligatorio)
+        Assert.Equal(3, dal.FindBy(New CLS_ReportQuestionInfo With {.ReportId = 78}).Count)
+        Assert.Equal(ids(1), Assert.Single(dal.FindBy(New CLS_ReportQuestionInfo With {.FieldType = "SELECT", .HelpId = 5})).Id)
+
+        read.FilterPrompt = "¿Desde cuándo?"
+        Assert.Equal(1, dal.Update(read))
+        Assert.Equal("¿Desde cuándo?", dal.GetVariable(ids(2)).FilterPrompt)
+
+        dal.Delete(ids(0))
+        Assert.Equal(2, dal.FindBy(New CLS_ReportQuestionInfo With {.ReportId = 78}).Count)
+        Assert.Throws(Of Exception)(Function() dal.GetVariable(ids(0)))
+    End Sub
+
+    ' J79
+    <Fact>
+    Public Sub SessWorkSpace_SavesReadsUpdatesAndFindsSessions()
+        Dim longChain As String = New String("c"c, 2000) & New String("d"c, 100)
+        Dim first As New CLS_SessWorkSpace With {.WsReport_Id = 79, .User_Ini = "ABC", .Chain = longChain, .SqlStatement = "SELECT 'x'", .Actual_Prompts = "p1"}
+        Dim id As Integer = first.Insert()
+        Dim second As New CLS_SessWorkSpace With {.WsReport_Id = 79, .User_Ini = "XYZ", .Filter_Selection = "f"}
+        Dim id2 As Integer = second.Insert()
+        Assert.NotEqual(id, id2)
+
+        Dim read As New CLS_SessWorkSpace(id)
+        Assert.Equal(longChain, read.Chain)
+        Assert.Equal("SELECT 'x'", read.SqlStatement)
+
+        read.Aditional_Info1 = "revisado"
+        Assert.Equal(1, read.Update())
+        Assert.Equal("revisado", New CLS_SessWorkSpace(id).Aditional_Info1)
+        Assert.Equal(2, CLS_SessWorkSpace.FindBy(New CLS_SessWorkSpace With {.WsReport_Id = 79}).Count)
+        Assert.Equal(id2, Assert.Single(CLS_SessWorkSpace.FindBy(New CLS_SessWorkSpace With {.User_Ini = "XYZ"})).Id)
+        Assert.Throws(Of Exception)(Function() New CLS_SessWorkSpace(id2 + 1000))
+    End Sub
+
+    ' J60
+    <Fact>
+    Public Sub ConfReportesDAL_RefusesBadNames_DeploysTheReportProcedureWithOneParameterPerQuestion_AndClearsQuestionsAndFiles()
+        Dim dal As New CLS_Conf_ReportesDAL With {.ConnectionString = [GLOBAL].CONFIG.SystemConnectionString}
+        Assert.Equal(LORVAVEX.MINETRA.CoreFoundation.p.Report_Name_Cant_be_empty, Assert.Throws(Of Exception)(Function() dal.Insert(New CLS_ReportInfo With {.Name = "  "})).Message)
+        dal.Insert(New CLS_ReportInfo With {.Name = "SaldosJ60", .SQLStatement = "SELECT @Cliente + '|' + CAST(@Sucursal AS varchar(10)) + '|' + CAST(@Pagado AS varchar(1)) + '|' + CONVERT(varchar(10), @Desde, 120)"})
+        dal.Insert(New CLS_ReportInfo With {.Name = "OtroJ60"})
+        Assert.Equal("Ya existe un reporte con el nombre 'SaldosJ60'.", Assert.Throws(Of Exception)(Function() dal.Insert(New CLS_ReportInfo With {.Name = "SaldosJ60"})).Message)
+
+        Dim report As CLS_ReportInfo = Assert.Single(dal.FindBy(New CLS_ReportInfo With {.Name = "SaldosJ60"}))
+        Dim questions As New CLS_ReportQuestionDAL()
+        For Each q In {"Cliente:TEXT", "Sucursal:SELECT", "Pagado:CHECKBOX", "Desde:DATE"}
+            questions.Insert(New CLS_ReportQuestionInfo With {.ReportId = report.Id, .FilterName = q.Split(":"c)(0), .FieldType = q.Split(":"c)(1)})
+        Next
+
+        Assert.True(dal.UpdateBaseStoredProcedure(report))
+        Assert.Equal("usp_RPT_SALDOSJ60", report.StoredProcedure)
+        Assert.Equal("usp_RPT_SALDOSJ60", dal.GetReport(report.Id).StoredProcedure)
+        Assert.Equal("ACME|3|1|2024-01-02", Exec("EXEC usp_RPT_SALDOSJ60 'ACME', 3, 1, '2024-01-02'"))
+        Assert.ThrowsAny(Of SqlException)(Function() Exec("EXEC usp_RPT_SALDOSJ60 'ACME', 3, 1, '2024-01-02', 5"))
+
+        Dim previousUser = [GLOBAL].gUsuario
+        Try
+            [GLOBAL].gUsuario = New Classes.CLS_USUARIO With {.Login = "jperez", .Iniciales = "JP"}
+            Assert.Equal("usp_RPT_RESUMEN__JP", dal.CreateStoredProcedure("Resumen", "SELECT 1"))
+            Assert.Equal("usp_RPT_RESUMEN__JP", dal.CreateStoredProcedure("Resumen", "SELECT 2"))
+            Assert.Equal(2, CInt(Exec("EXEC usp_RPT_RESUMEN__JP")))
+        Finally
+            [GLOBAL].gUsuario = previousUser
+        End Try
+
+        Assert.Equal(4, dal.ClearQuestions(report))
+        Assert.Empty(questions.FindBy(New CLS_ReportQuestionInfo With {.ReportId = report.Id}))
+        Exec("INSERT INTO BW_REP_ARCHIVOS (BW_REP_ID, BW_RA_NOMBRE) VALUES (@p0, 'a.pdf'), (@p0, 'b.pdf')", report.Id)
+        Assert.Equal(2, dal.CleanReportFileAttach(report.Id))
+        Assert.Equal(0, dal.CleanReportFileAttach(report.Id))
+    End Sub
+
+    ' J77
+    <Fact>
+    Public Sub Report_DeploysItsProcedureFromItsParameters_FindsReports_AndRefusesANameWhoseProcedureExists()
+        Dim report As New CLS_Report With {.Nombre = "Inventario77", .SentenciaSql = "SELECT @Almacen + '|' + CAST(@LoteB AS varchar(10)) + '|' + CAST(@LoteA AS varchar(10)) + '|' + CONVERT(varchar(10), @ENDFecha, 120)"}
+        report.Insert()
+        Dim other As New CLS_Report With {.Nombre = "Existencias77", .SentenciaSql = "SELECT 1"}
+        other.Insert()
+        report.Id = CLS_CONF_REPORTES.GetId("Inventario77")
+        For Each parameter In {"CADENAS:Almacen", "ENTEROS:Lote", "DATE:Fecha", "OTRO:Ignorado"}
+            Exec("INSERT INTO CONF_REPORTES_PARAMETROS (ID_REPORT, PARAMETER, PARAM_NAME) VALUES (@p0, @p1, @p2)", report.Id, parameter.Split(":"c)(0), parameter.Split(":"c)(1))
+        Next
+
+        report.UpdateBaseStoredProcedure()
+        Assert.Equal("A1|5|9|2024-03-31", Exec("EXEC usp_RPT_INVENTARIO77 @Almacen = 'A1', @LoteB = 5, @LoteA = 9, @BEGINFecha = '2024-03-01', @ENDFecha = '2024-03-31'"))
+        report.SentenciaSql = "SELECT 'otra version'"
+        report.UpdateBaseStoredProcedure()
+        Assert.Equal("otra version", Exec("EXEC usp_RPT_INVENTARIO77 'A1', 1, 2, NULL, NULL"))
+
+        Dim found As CLS_Report = Assert.Single(CLS_Report.FindBy(New CLS_Report With {.Nombre = "Inventario77"}))
+        Assert.Equal(report.Id, found.Id)
+        Assert.Equal("Inventario77", found.Nombre)
+        Assert.Equal(2, CLS_Report.FindBy(New CLS_Report()).Where(Function(r) r.Nombre.EndsWith("77")).Count())
+
+        Assert.Throws(Of Exception)(Function() New CLS_Report With {.Nombre = "inventario77"}.Insert())
+        Assert.Throws(Of Exception)(Function() New CLS_Report With {.Nombre = " "}.Insert())
+    End Sub
+
+    ' J84
+    <Fact>
+    Public Sub WSMaxDetail_SavesReadsAndUpdatesTheDetailOfAWorkspace_ForAKnownUserOnly()
+        Exec("INSERT INTO Gen_Usuarios (Codigo, Usuario_ID, Su_Login) VALUES ('U84', 84, 'mlopez')")
+        Dim previousUser = [GLOBAL].gUsuario
+        Try
+            [GLOBAL].gUsuario = New Classes.CLS_USUARIO With {.Login = "mlopez", .Iniciales = "ML"}
+            Dim id As Integer = New CLS_WSMAXDETAIL With {.WS_Id = 841, .DetailBookId = 5, .DetailViewId = 6, .NumDocColumn = "NUM_DOC"}.insert()
+            Dim id2 As Integer = New CLS_WSMAXDETAIL With {.WS_Id = 842, .DetailBookId = 7, .NumDocColumn = "FOLIO"}.insert()
+            Assert.True(id > 0 AndAlso id2 > id)
+
+            Dim read As New CLS_WSMAXDETAIL(841)
+            Assert.Equal(id, read.Id)
+            Assert.Equal(5, read.DetailBookId)
+            Assert.Equal("NUM_DOC", read.NumDocColumn)
+            Assert.Equal("FOLIO", New CLS_WSMAXDETAIL(842).NumDocColumn)
+
+            read.DetailViewId = 9
+            Assert.Equal(1, read.update())
+            Assert.Equal(9, New CLS_WSMAXDETAIL(841).DetailViewId)
+            Assert.Equal("U84", Exec("SELECT Reviewed_by FROM WSMaxDetail_Sist WHERE Id = @p0 AND Date_Confirmed IS NOT NULL", id))
+
+            [GLOBAL].gUsuario = New Classes.CLS_USUARIO With {.Login = "nadie", .Iniciales = "NN"}
+            Assert.Equal(0, New CLS_WSMAXDETAIL With {.WS_Id = 843}.insert())
+            Assert.Equal(2, CInt(Exec("SELECT COUNT(*) FROM WSMaxDetail_Sist WHERE WS_id IN (841, 842, 843)")))
+        Finally
+            [GLOBAL].gUsuario = previousUser
+        End Try
+    End Sub
+
+    ' J85
+    <Fact>
+    Public Sub WorkSpace_BuildsAndRebuildsItsTableFromAQuery_AndListsTheWorkspaceCatalogues()
+        Exec("CREATE TABLE WS85_Ventas (Region NVARCHAR(20), Importe DECIMAL(12,2))")
+        Exec("INSERT INTO WS85_Ventas (Region, Importe) VALUES ('Norte', 10), ('Sur', 5), ('Norte', 2.5)")
+        Exec("CREATE TABLE WS85 (Id INT)")
+        Const query As String = "SELECT Region, SUM(Importe) AS Total FROM WS85_Ventas GROUP BY Region"
+
+        CLS_WorkSpace.BuildTable(query, "WS85")
+        Assert.Equal(2, CInt(Exec("SELECT COUNT(*) FROM WS85")))
+        Assert.Equal(12.5D, CDec(Exec("SELECT TOTAL FROM WS85 WHERE REGION = 'Norte'")))
+        Assert.Equal(0, CInt(Exec("SELECT COUNT(*) FROM INFORMATION_SCHEMA.COLUMNS WHERE TABLE_NAME = 'WS85' AND COLUMN_NAME = 'Id'")))
+
+        Dim previousUser = [GLOBAL].gUsuario
+        Try
+            [GLOBAL].gUsuario = New Classes.CLS_USUARIO With {.Login = "jperez", .Iniciales = "JP"}
+            Exec("INSERT INTO WS85_Ventas (Region, Importe) VALUES ('Este', 1)")
+            CLS_WorkSpace.ReBuildTable(query, "WS85")
+        Finally
+            [GLOBAL].gUsuario = previousUser
+        End Try
+        Assert.Equal(3, CInt(Exec("SELECT COUNT(*) FROM WS85")))
+        Assert.Equal(2, CInt(Exec("SELECT COUNT(*) FROM ConfigReportsColumns WHERE table_Name = 'WS85' AND column_Name IN ('REGION', 'TOTAL')")))
+        Assert.Equal(2, CInt(Exec("SELECT COUNT(*) FROM ConfigReportsColumns WHERE table_Name = 'WS85'")))
+        Assert.Throws(Of Exception)(Sub() CLS_WorkSpace.BuildTable("SELECT * FROM NoSuchTable85", "WS85"))
+
+        Exec("INSERT INTO Gen_Maestro (N, Descripción) VALUES ('6', 'Ventas'), ('F', 'Finanzas'), ('Z', 'Interno')")
+        Assert.Equal({"Finanzas", "Ventas"}, CLS_WorkSpace.GetSimpleHelpTable().Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0))).OrderBy(Function(x) x).ToArray())
+        Exec("INSERT INTO gen_WS_Name (WorkSpaceName) VALUES ('Ventas por region')")
+        Assert.Equal("Ventas por region", CLS_WorkSpace.GetWorkSpacesAvailable().Rows(0)("WorkSpaceName"))
+    End Sub
+
+    ' J66
+    <Fact>
+    Public Sub EFCONF20_GeneratesDeploysAndRunsItsDashboardProcedure_SummingTheWorkTableByLevels()
+        Exec("INSERT INTO EFCONF20 (NOMBRE20, NOMREP20, CVEBLOQ20, DEPTO20, ESTATUS) VALUES ('Ventas66', 'EF66_CONF', 66, 3, 'A'), ('Compras66', 'EF66_CONF', 67, 4, 'A')")
+        Exec("INSERT INTO EFDT20 (CVEBLOQ20, COL_VAR) VALUES (66, 'WS66')")
+        Exec("CREATE TABLE EF66_CONF (ID INT, COL_VAR NVARCHAR(50), COLUMNA INT, ANEXO NVARCHAR(50), C100 NVARCHAR(50), CNIVELD NVARCHAR(50), D100 NVARCHAR(50), DEPARTAMENTO NVARCHAR(50), ENCABEZADO NVARCHAR(100), N_VAR INT, OPER_1 NVARCHAR(20), OPER_2 NVARCHAR(20), OPER_3 NVARCHAR(20), PRINT_ROW BIT, RENGLON INT)")
+        Exec("INSERT INTO EF66_CONF (ID, COL_VAR, COLUMNA, ENCABEZADO, N_VAR, OPER_1, PRINT_ROW, RENGLON) VALUES (1, 'CONFIG', 0, 'Total', 2, 'SUMA', 1, 1), (2, 'Importe', 1, NULL, NULL, NULL, 0, NULL), (3, 'Cantidad', 2, NULL, NULL, NULL, 0, NULL)")
+        Exec("CREATE TABLE WS66_JP (Region INT, Producto INT, Importe DECIMAL(12,2), Cantidad INT)")
+        Exec("INSERT INTO WS66_JP (Region, Producto, Importe, Cantidad) VALUES (1, 10, 5, 1), (1, 10, 2.5, 2), (1, 20, 4, 1), (2, 10, 1, 1), (2, NULL, 100, 1)")
+        Dim levels As New List(Of CLS_CONF_NIVEL) From {
+            New CLS_CONF_NIVEL With {.Columna = "Region", .Tipo = "NOMBRE", .Orden = 1},
+            New CLS_CONF_NIVEL With {.Columna = "Producto", .Tipo = "DESCRIPCION", .Orden = 2}}
+
+        Dim board As CLS_EFCONF20 = Assert.Single(CLS_EFCONF20.FindBy(New CLS_EFCONF20 With {.Nombre20 = "Ventas66"}))
+        Assert.Equal(2, CLS_EFCONF20.FindBy(New CLS_EFCONF20 With {.NomRep20 = "EF66_CONF"}).Count)
+        Dim operation As CLS_DashBoardOperationConfig = Assert.Single(board.GetOperationConfig())
+        Assert.Equal("Total", operation.Encabezado)
+        Assert.Equal("SUMA", operation.Oper1)
+        Assert.True(operation.Print_Row)
+
+        Dim previousUser = [GLOBAL].gUsuario
+        Try
+            [GLOBAL].gUsuario = New Classes.CLS_USUARIO With {.Login = "jperez", .Iniciales = "JP"}
+            Dim sums As DataTable = board.LoadSummatoriesFromStoredProcedure(levels)
+            Assert.Equal({"110|Cantidad|3", "110|Importe|7.5", "120|Cantidad|1", "120|Importe|4", "210|Cantidad|1", "210|Importe|1"},
+                         sums.Rows.Cast(Of DataRow)().Select(Function(r) r("CLAVE") & "|" & r("VARIABLE") & "|" & CDec(r("TOTAL")).ToString("0.##", Globalization.CultureInfo.InvariantCulture)).ToArray())
+
+            Exec("INSERT INTO WS66_JP (Region, Producto, Importe, Cantidad) VALUES (2, 10, 9, 4)")
+            sums = board.LoadSummatoriesFromStoredProcedure(levels)
+            Assert.Equal(10D, CDec(sums.Select("CLAVE = '210' AND VARIABLE = 'Importe'")(0)("TOTAL")))
+        Finally
+            [GLOBAL].gUsuario = previousUser
+        End Try
+        Assert.Throws(Of Exception)(Function() New CLS_EFCONF20(board.Id + 1000))
+    End Sub
+
+End Class

@@ -1,4 +1,5 @@
 Imports Oracle.ManagedDataAccess.Client
+Imports System.Windows.Forms
 Imports System.Text
 Imports LORVAVEX.PROCNASA
 Imports LORVAVEX.PROCNASA.DataAccess
@@ -136,6 +137,7 @@ Partial Public Class CLS_Conf_ReportesDAL
                 If cn IsNot Nothing Then cn.Close()
             End If
         End Try
+        Return ValidateReportNAME >= 0
 
     End Function
 
