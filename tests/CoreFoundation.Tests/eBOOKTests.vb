@@ -192,3 +192,87 @@ Public Class eBOOKTests
     End Sub
 
 End Class
+
+' issue 11: templates, their fields, views, help tables, notes, variables and level configuration.
+<Collection("StandIn")>
+Public Class TemplateTests
+
+    Public Sub New(ByVal Fixture As StandInFixture)
+    End Sub
+
+    ''' <summary>Runs one statement on the System database with @p0, @p1... bound to the values.</summary>
+    Private Shared Function Exec(ByVal sql As String, ByVal ParamArray values() As Object) As Object
+        Using connection As New SqlConnection([GLOBAL].CONFIG.SystemConnectionString), command As New SqlCommand(sql, connection)
+            For i As Integer = 0 To values.Length - 1
+                command.Parameters.AddWithValue("@p" & i, If(values(i), DBNull.Value))
+            Next
+            connection.Open()
+            Return command.ExecuteScalar()
+        End Using
+    End Function
+
+    Private Shared Function NewTemplate(ByVal description As String, Optional ByVal bookId As Integer = 0) As Integer
+        Return New CLS_CONF_DOC With {.Desc_Doc = description, .Cve_Bloq = bookId}.Insert()
+    End Function
+
+    ' J56
+    <Fact>
+    Public Sub ConfDoc_InsertsReadsUpdatesFindsAndDeletesLogicallyTemplates()
+        Dim firstId As Integer = New CLS_CONF_DOC With {.Desc_Doc = "tFacturas O'Neil", .Reporte = "rFacturas", .Cve_Bloq = 5601, .Version = "1"}.Insert()
+        Dim secondId As Integer = NewTemplate("tRemisiones", 5601)
+        Assert.True(firstId > 0)
+        Assert.NotEqual(firstId, secondId)
+
+        Dim first As New CLS_CONF_DOC(firstId)
+        Assert.Equal("tFacturas O'Neil", first.Desc_Doc)
+        Assert.Equal("rFacturas", first.Reporte)
+        Assert.Equal("A"c, first.Estatus)
+        Assert.Equal(256, first.Alto_Pnlenc)
+        Assert.Equal(secondId, New CLS_CONF_DOC("tRemisiones").Cve_Doc)
+
+        first.Version = "2"
+        first.Update()
+        Assert.Equal("2", New CLS_CONF_DOC(firstId).Version)
+        Assert.Equal({firstId, secondId}, CLS_CONF_DOC.FindBy(New CLS_CONF_DOC With {.Cve_Bloq = 5601}).Select(Function(t) t.Cve_Doc).OrderBy(Function(i) i).ToArray())
+
+        Assert.True(first.DeleteLogic())
+        Assert.Equal(secondId, Assert.Single(CLS_CONF_DOC.FindBy(New CLS_CONF_DOC With {.Cve_Bloq = 5601})).Cve_Doc)
+        Assert.Equal("D"c, New CLS_CONF_DOC(firstId).Estatus)
+        Dim help As DataTable = CLS_CONF_DOC.GetSimpleHelpTable()
+        Assert.Equal(1, help.Select("cve_doc = " & firstId).Length)
+        Assert.Null(CLS_CONF_DOC.FindBy(Nothing))
+    End Sub
+
+    ' J65
+    <Fact>
+    Public Sub DocNum03_AddsReadsUpdatesFindsAndDeletesNumericFields()
+        Dim templateId As Integer = NewTemplate("tNumericos")
+        Dim importe As New CLS_Doc_Num03 With {.Cve_Doc = templateId, .Tipo_Sec = "E"c, .Nombre = "IMPORTE", .Nom_Col = "IMPORTE", .Dato_Num = "Importe", .Formula = "B+C", .Letra = CLS_Doc_Num03.GetLetter(0), .ActualizaChecka = False}
+        Dim importeId As Integer = importe.Insert()
+        Dim ivaId As Integer = New CLS_Doc_Num03 With {.Cve_Doc = templateId, .Tipo_Sec = "E"c, .Nombre = "IVA", .Nom_Col = "IVA", .Dato_Num = "I.V.A.", .Llave = "S", .Letra = CLS_Doc_Num03.GetLetter(26)}.Insert()
+
+        Dim loaded As New CLS_Doc_Num03(importeId)
+        Assert.Equal("Importe", loaded.Dato_Num)
+        Assert.Equal("B+C", loaded.Formula)
+        Assert.Equal("A", loaded.Letra)
+        Assert.Equal(112S, loaded.Width)
+        Assert.False(loaded.ActualizaChecka)
+        Assert.Equal("AA", New CLS_Doc_Num03(ivaId).Letra)
+
+        loaded.Dato_Num = "Importe de O'Neil"
+        loaded.Width = 80
+        Assert.Equal(1, loaded.Update())
+        Dim updated As New CLS_Doc_Num03(importeId)
+        Assert.Equal("Importe de O'Neil", updated.Dato_Num)
+        Assert.Equal(80S, updated.Width)
+
+        Assert.Equal({importeId, ivaId}, CLS_Doc_Num03.FindBy(New CLS_Doc_Num03 With {.Cve_Doc = templateId}).Select(Function(f) f.Id_Num).OrderBy(Function(i) i).ToArray())
+        Assert.Equal(ivaId, Assert.Single(CLS_Doc_Num03.FindBy(New CLS_Doc_Num03 With {.Cve_Doc = templateId, .Nom_Col = "IVA"})).Id_Num)
+
+        ' A key field (Llave 'S') is kept.
+        Assert.Equal(0, New CLS_Doc_Num03(ivaId).Delete())
+        Assert.Equal(1, updated.Delete())
+        Assert.Equal(ivaId, Assert.Single(CLS_Doc_Num03.FindBy(New CLS_Doc_Num03 With {.Cve_Doc = templateId})).Id_Num)
+    End Sub
+
+End Class

@@ -208,7 +208,7 @@ Namespace eBOOK.DataLayer
         End Function
 
         Public Overridable Function Insert(ByVal ConnString As String) As Integer
-            Dim SQLString As String = "{0}"
+            Dim SQLString As String = "{0} SELECT SCOPE_IDENTITY()"
 
             ' The script is passed as a format argument, not as the format string. Braces inside
             ' stored text therefore are not parsed as placeholders.

@@ -5,6 +5,7 @@ Imports Oracle.ManagedDataAccess.Types
 
 Imports LORVAVEX.PROCNASA.GLOBAL
 Imports LORVAVEX.PROCNASA
+Imports Funciones = LORVAVEX.MINETRA.CoreFoundation.eBOOK.QuotingFunciones
 
 Namespace eBOOK.DataLayer
 ''' <summary>
@@ -81,7 +82,7 @@ Public Class CLS_CONF_NIVEL
                         If (whr.Trim = String.Empty) Then
                             whr = whr & " col_descri = " & funciones.sqlescape(ColumnCfgItm.Col_Descri.Trim) & " "
                         Else
-                            whr = whr & " and col_descri = " & LORVAVEX.PROCNASA.Funciones.sqlEscape(ColumnCfgItm.Col_Descri.Trim) & " "
+                            whr = whr & " and col_descri = " & Funciones.sqlEscape(ColumnCfgItm.Col_Descri.Trim) & " "
                         End If
                     End If
                     If (x.Columna.Trim.ToUpper <> .Columna.Trim.ToUpper) Then

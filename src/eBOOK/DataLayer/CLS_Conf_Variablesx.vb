@@ -7,6 +7,7 @@ Namespace eBOOK.DataLayer
     ''' integers as 0, and FindBy treats those defaults as "no filter".
     ''' </summary>
     Public Class CLS_Conf_Variablesx
+        Private Shared ReadOnly sqlEscape As Func(Of Object, String) = AddressOf SqlQuote ' bare sqlEscape in this class gives a quoted literal
 
         Public Sub New()
 

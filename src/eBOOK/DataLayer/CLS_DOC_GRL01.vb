@@ -77,10 +77,6 @@ Public Class CLS_DOC_GRL01
     Public Property Llave As String = p.a(-941430352)
     Public Property Tab_Bng As Integer
     Public Property Oculto As String = p.a(-941430352)
-    ''' <summary>
-    ''' ActualizaChecka is a String. GetData assigns True to it, which stores the text "True".
-    ''' </summary>
-    Public Property ActualizaChecka As String = p.a(-941430343)
     Public Property Multiple As Char = "0"c
     Public Property SoloLectura As String = p.a(-941430352)
     Public Property CmpBase As Char = "0"c
@@ -118,7 +114,7 @@ Public Class CLS_DOC_GRL01
                                 & ModFunciones.sqlEscape(m_Nombre) & p.a(-941389452) & ModFunciones.sqlEscape(Me.Documentacion) & p.a(-941389452) & ModFunciones.sqlEscape(Me.ValidacionEsp) _
                                 & p.a(-941389452) & ModFunciones.sqlEscape(Me.FuncionEsp) & p.a(-941389452) & ModFunciones.sqlEscape(Me.FuncionAutomatica) & p.a(-941389452) & ModFunciones.sqlEscape(CStr(m_DefValue)) _
                                 & p.a(-941388318) & IIf(Me.HourType, 1, 0) & p.a(-941382249) & IIf(Me.Multilinea, 1, 0) & p.a(-941382249) & Me.Field_is_Email & p.a(-941382249) & Me.Page_Index & p.a(-941382249) & m_EnvironmentVariable & p.a(-941388396) &
-                                ModFunciones.sqlEscape(Me.m_DisplayFormat) & p.a(-941389452) & ModFunciones.sqlEscape(Me.ActualizaChecka) & p.a(-941389452) & ModFunciones.sqlEscape(Me.FunctionInParameters) & p.a(-941389452) & ModFunciones.sqlEscape(Me.FunctionOutParameters) & p.a(-941402481)
+                                ModFunciones.sqlEscape(Me.m_DisplayFormat) & p.a(-941389452) & IIf(Me.ActualizaChecka, "S", "N") & p.a(-941389452) & ModFunciones.sqlEscape(Me.FunctionInParameters) & p.a(-941389452) & ModFunciones.sqlEscape(Me.FunctionOutParameters) & p.a(-941402481)
 
             Return SQL
 

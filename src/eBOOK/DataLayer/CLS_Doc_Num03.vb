@@ -453,7 +453,7 @@ Namespace eBOOK.DataLayer
         Public Function Insert(ByVal ConnString As String) As Int32
             Try
 
-                Dim Res As Int32 = CInt(SqlHelper.ExecuteScalar(String.Format("{0} {1}", GetInsertScript, "SELECT SCOPE_IDENTITY()"), ConnString))
+                Dim Res As Int32 = CInt(SqlHelper.ExecuteScalar(String.Format("{0}{1} {2}", InsertInto, GetInsertScript, "SELECT SCOPE_IDENTITY()"), ConnString))
                 Return Res
             Catch ex As Exception
                 Dim Msg As String = String.Format("Error al insertar el Campo Numérico  {0} ", ex.Message)
@@ -513,29 +513,29 @@ Namespace eBOOK.DataLayer
                      "',FunctionInParameters='" & sqlEscape(FunctionInParameters) & _
                      "',FunctionOutParameters='" & sqlEscape(FunctionOutParameters) & _
                      "' Where Id_Num=" & m_Id_Num & _
-                     "" & "" & _
-                     "" & sqlEscape(m_Dato_Num) & _
-                     "" & m_C_Num & _
-                     "" & sqlEscape(m_Valida) & _
-                     "" & sqlEscape(m_Cmp_Padre) & _
-                     "" & sqlEscape(m_Cmp_Filtro) & _
-                     "" & sqlEscape(m_Cmp_Binding) & _
-                     "" & sqlEscape(m_Llave) & _
-                     "" & m_Tab_Bng & _
-                     "" & sqlEscape(m_Formula) & _
-                     "" & m_Ord_Calc & _
-                     "" & sqlEscape(m_Rel_Def) & _
-                     "" & sqlEscape(m_Documentacion) & _
-                     "" & sqlEscape(m_Validacion_Esp) & _
-                     "" & sqlEscape(m_Funcion_Esp) & _
-                     "" & sqlEscape(m_Funcion_Automatica) & _
-                     "" & m_Link_Book & _
-                     "" & m_Link_Vista & _
-                     "" & sqlEscape(FunctionInParameters) & _
+                     "; Update DOC_NUM Set " & _
+                     "Dato_Num='" & sqlEscape(m_Dato_Num) & _
+                     "',C_Num=" & m_C_Num & _
+                     ",Valida='" & sqlEscape(m_Valida) & _
+                     "',Cmp_Padre='" & sqlEscape(m_Cmp_Padre) & _
+                     "',Cmp_Filtro='" & sqlEscape(m_Cmp_Filtro) & _
+                     "',Cmp_Binding='" & sqlEscape(m_Cmp_Binding) & _
+                     "',Llave='" & sqlEscape(m_Llave) & _
+                     "',Tab_Bng=" & m_Tab_Bng & _
+                     ",Formula='" & sqlEscape(m_Formula) & _
+                     "',Ord_Calc=" & m_Ord_Calc & _
+                     ",Rel_Def='" & sqlEscape(m_Rel_Def) & _
+                     "',Documentacion='" & sqlEscape(m_Documentacion) & _
+                     "',Validacion_Esp='" & sqlEscape(m_Validacion_Esp) & _
+                     "',Funcion_Esp='" & sqlEscape(m_Funcion_Esp) & _
+                     "',Funcion_Automatica='" & sqlEscape(m_Funcion_Automatica) & _
+                     "',Link_Book=" & m_Link_Book & _
+                     ",Link_Vista=" & m_Link_Vista & _
+                     ",FunctionInParameters='" & sqlEscape(FunctionInParameters) & _
                      "',FunctionOutParameters='" & sqlEscape(FunctionOutParameters) & _
-                     "" & sqlEscape(m_Nombre) & _
-                     "" & sqlEscape(m_Tipo_Sec) & _
-                     "" & m_Id_Num & _
+                     "' Where Nombre='" & sqlEscape(m_Nombre) & _
+                     "' AND Tipo_Sec='" & sqlEscape(m_Tipo_Sec) & _
+                     "' AND Id_Num=" & m_Id_Num & _
                      "" & ""
 
 
@@ -596,33 +596,33 @@ Namespace eBOOK.DataLayer
                          "' Where Cve_Doc=" & TemplateId &
                          " AND Tipo_Sec='" & sqlEscape(SectionType) &
                          "' AND Nom_Col='" & sqlEscape(FieldName) &
-                         "'" & "" &
-                         "" & sqlEscape(m_Dato_Num) &
-                         "" & m_C_Num &
-                         "" & sqlEscape(m_Valida) &
-                         "" & sqlEscape(m_Cmp_Padre) &
-                         "" & sqlEscape(m_Cmp_Filtro) &
-                         "" & sqlEscape(m_Cmp_Binding) &
-                         "" & sqlEscape(m_Llave) &
-                         "" & m_Tab_Bng &
-                         "" & sqlEscape(m_Formula) &
-                         "" & m_Ord_Calc &
-                         "" & sqlEscape(m_Rel_Def) &
-                         "" & sqlEscape(m_Documentacion) &
-                         "" & sqlEscape(m_Validacion_Esp) &
-                         "" & sqlEscape(m_Funcion_Esp) &
-                         "" & sqlEscape(m_Funcion_Automatica) &
-                         "" & m_Link_Book &
-                         "" & m_Link_Vista &
-                         "" & sqlEscape(m_DisplayFormat) &
-                         "" & sqlEscape(FunctionInParameters) &
+                         "'" & "; Update DOC_NUM Set " &
+                         "Dato_Num='" & sqlEscape(m_Dato_Num) &
+                         "',C_Num=" & m_C_Num &
+                         ",Valida='" & sqlEscape(m_Valida) &
+                         "',Cmp_Padre='" & sqlEscape(m_Cmp_Padre) &
+                         "',Cmp_Filtro='" & sqlEscape(m_Cmp_Filtro) &
+                         "',Cmp_Binding='" & sqlEscape(m_Cmp_Binding) &
+                         "',Llave='" & sqlEscape(m_Llave) &
+                         "',Tab_Bng=" & m_Tab_Bng &
+                         ",Formula='" & sqlEscape(m_Formula) &
+                         "',Ord_Calc=" & m_Ord_Calc &
+                         ",Rel_Def='" & sqlEscape(m_Rel_Def) &
+                         "',Documentacion='" & sqlEscape(m_Documentacion) &
+                         "',Validacion_Esp='" & sqlEscape(m_Validacion_Esp) &
+                         "',Funcion_Esp='" & sqlEscape(m_Funcion_Esp) &
+                         "',Funcion_Automatica='" & sqlEscape(m_Funcion_Automatica) &
+                         "',Link_Book=" & m_Link_Book &
+                         ",Link_Vista=" & m_Link_Vista &
+                         ",DisplayFormat='" & sqlEscape(m_DisplayFormat) &
+                         "',FunctionInParameters='" & sqlEscape(FunctionInParameters) &
                          "',FunctionOutParameters='" & sqlEscape(FunctionOutParameters) &
-                         "" & sqlEscape(m_Nombre) &
-                         "" & sqlEscape(m_Tipo_Sec) &
-                         "" & TemplateId &
+                         "' Where Nombre='" & sqlEscape(m_Nombre) &
+                         "' AND Tipo_Sec='" & sqlEscape(m_Tipo_Sec) &
+                         "' AND Cve_Doc=" & TemplateId &
                          " AND Tipo_Sec='" & sqlEscape(SectionType) &
                          "' AND Nom_Col='" & sqlEscape(FieldName) &
-                         "" & ""
+                         "'"
 
                 Else
                     Throw New Exception("Error al obtener el script de actualización de DOC_NUM. El tipo o campo de la sección no fueron proporcionados.")
@@ -684,30 +684,30 @@ Namespace eBOOK.DataLayer
                          " AND Tipo_Sec='" & sqlEscape(SectionType) &
                          "' AND Nom_Col='" & sqlEscape(FieldName) &
                          "'" & " AND ActualizaCheka='N'" &
-                         "" & "" &
-                         "" & sqlEscape(m_Dato_Num) &
-                         "" & m_C_Num &
-                         "" & sqlEscape(m_Valida) &
-                         "" & sqlEscape(m_Cmp_Padre) &
-                         "" & sqlEscape(m_Cmp_Filtro) &
-                         "" & sqlEscape(m_Cmp_Binding) &
-                         "" & sqlEscape(m_Llave) &
-                         "" & m_Tab_Bng &
-                         "" & sqlEscape(m_Formula) &
-                         "" & m_Ord_Calc &
-                         "" & sqlEscape(m_Rel_Def) &
-                         "" & sqlEscape(m_Documentacion) &
-                         "" & sqlEscape(m_Validacion_Esp) &
-                         "" & sqlEscape(m_Funcion_Esp) &
-                         "" & sqlEscape(m_Funcion_Automatica) &
-                         "" & m_Link_Book &
-                         "" & m_Link_Vista &
-                         "" & sqlEscape(m_DisplayFormat) &
-                         "" & sqlEscape(FunctionInParameters) &
+                         "; Update DOC_NUM Set " &
+                         "Dato_Num='" & sqlEscape(m_Dato_Num) &
+                         "',C_Num=" & m_C_Num &
+                         ",Valida='" & sqlEscape(m_Valida) &
+                         "',Cmp_Padre='" & sqlEscape(m_Cmp_Padre) &
+                         "',Cmp_Filtro='" & sqlEscape(m_Cmp_Filtro) &
+                         "',Cmp_Binding='" & sqlEscape(m_Cmp_Binding) &
+                         "',Llave='" & sqlEscape(m_Llave) &
+                         "',Tab_Bng=" & m_Tab_Bng &
+                         ",Formula='" & sqlEscape(m_Formula) &
+                         "',Ord_Calc=" & m_Ord_Calc &
+                         ",Rel_Def='" & sqlEscape(m_Rel_Def) &
+                         "',Documentacion='" & sqlEscape(m_Documentacion) &
+                         "',Validacion_Esp='" & sqlEscape(m_Validacion_Esp) &
+                         "',Funcion_Esp='" & sqlEscape(m_Funcion_Esp) &
+                         "',Funcion_Automatica='" & sqlEscape(m_Funcion_Automatica) &
+                         "',Link_Book=" & m_Link_Book &
+                         ",Link_Vista=" & m_Link_Vista &
+                         ",DisplayFormat='" & sqlEscape(m_DisplayFormat) &
+                         "',FunctionInParameters='" & sqlEscape(FunctionInParameters) &
                          "',FunctionOutParameters='" & sqlEscape(FunctionOutParameters) &
-                         "" & sqlEscape(m_Nombre) &
-                         "" & sqlEscape(m_Tipo_Sec) &
-                         "" & TemplateId &
+                         "' Where Nombre='" & sqlEscape(m_Nombre) &
+                         "' AND Tipo_Sec='" & sqlEscape(m_Tipo_Sec) &
+                         "' AND Cve_Doc=" & TemplateId &
                          " AND Tipo_Sec='" & sqlEscape(SectionType) &
                          "' AND Nom_Col='" & sqlEscape(FieldName) &
                          "'" & " AND ActualizaCheka='N'" &
@@ -803,7 +803,7 @@ Namespace eBOOK.DataLayer
                     If Not CStr(Row("Llave").ToString.Trim) = String.Empty Then Me.m_Llave = Row("Llave").ToString.Trim
                     If Not IsDBNull(Row("Tab_Bng")) Then Me.m_Tab_Bng = Row("Tab_Bng")
                     If Not CStr(Row("Oculto").ToString.Trim) = String.Empty Then Me.m_Oculto = Row("Oculto").ToString.Trim
-                    If Row("ActualizaCheka").ToString.Trim.ToUpper = "S" Then Me.m_ActualizaChecka = True
+                    Me.m_ActualizaChecka = (Row("ActualizaCheka").ToString.Trim.ToUpper = "S")
                     If Not CStr(Row("Unico").ToString.Trim) = String.Empty Then m_Unico = CChar(Row("Unico").ToString.Trim)
                     Me.m_Formula = Row("Formula").ToString.Trim
                     Me.m_Letra = Row("Letra").ToString.Trim

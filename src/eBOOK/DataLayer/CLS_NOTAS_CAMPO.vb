@@ -1,6 +1,7 @@
 Imports System.Data
 Imports LORVAVEX.PROCNASA
 Imports LORVAVEX.PROCNASA.DataAccess
+Imports Funciones = LORVAVEX.MINETRA.CoreFoundation.eBOOK.QuotingFunciones
 
 
 Namespace eBook.DataLayer

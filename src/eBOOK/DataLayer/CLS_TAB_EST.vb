@@ -5,6 +5,7 @@ Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects
 
 Namespace eBook.DataLayer
     Public Class CLS_TAB_EST
+        Private Shared ReadOnly sqlEscape As Func(Of Object, String) = AddressOf SqlQuote ' bare sqlEscape in this class gives a quoted literal
         Public Sub New()
             If (PROCNASA.GLOBAL.CONFIG IsNot Nothing) Then
                 If (Not String.IsNullOrEmpty(PROCNASA.GLOBAL.CONFIG.SystemConnectionString)) Then

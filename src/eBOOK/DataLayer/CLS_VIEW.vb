@@ -6,6 +6,16 @@ Namespace eBOOK.DataLayer
 Public Class CLS_VIEW
 Inherits CLS_CONF_DOC
 
+#Region " Constructors "
+    Public Sub New()
+    End Sub
+
+    ''' <summary>The view's template: the CONF_DOC row of Cve_Doc.</summary>
+    Public Sub New(ByVal Cve_Doc As Integer)
+        MyBase.New(Cve_Doc)
+    End Sub
+#End Region
+
 #Region " Properties "
     Public Property ConnectionString As String
 #End Region
@@ -21,87 +31,87 @@ Inherits CLS_CONF_DOC
 
                 If View.Alto_Pnlenc <> vw.Alto_Pnlenc Then
                     If Where.Trim() = String.Empty Then
-                        Where &= "WHERE VIEW.Alto_Pnlenc = " & View.Alto_Pnlenc
+                        Where &= "WHERE [VIEW].Alto_Pnlenc = " & View.Alto_Pnlenc
                     Else
-                        Where &= " AND VIEW.Alto_Pnlenc = " & View.Alto_Pnlenc
+                        Where &= " AND [VIEW].Alto_Pnlenc = " & View.Alto_Pnlenc
                     End If
                 End If
 
                 If View.Common_Template <> vw.Common_Template Then
                     If Where.Trim() = String.Empty Then
-                        Where &= " WHERE VIEW.Common_Template = " & View.Common_Template
+                        Where &= " WHERE [VIEW].Common_Template = " & View.Common_Template
                     Else
-                        Where &= " AND VIEW.Common_Template = " & View.Common_Template
+                        Where &= " AND [VIEW].Common_Template = " & View.Common_Template
                     End If
                 End If
 
                 If View.Cve_Bloq <> vw.Cve_Bloq Then
                     If Where.Trim() = String.Empty Then
-                        Where &= " WHERE VIEW.Cve_Bloq = " & View.Cve_Bloq
+                        Where &= " WHERE [VIEW].Cve_Bloq = " & View.Cve_Bloq
                     Else
-                        Where &= " AND VIEW.Cve_Bloq = " & View.Cve_Bloq
+                        Where &= " AND [VIEW].Cve_Bloq = " & View.Cve_Bloq
                     End If
                 End If
 
                 If View.Cve_Doc <> vw.Cve_Doc Then
                     If Where.Trim() = String.Empty Then
-                        Where &= " WHERE VIEW.Cve_Doc = " & View.Cve_Doc
+                        Where &= " WHERE [VIEW].Cve_Doc = " & View.Cve_Doc
                     Else
-                        Where &= " AND VIEW.Cve_Doc = " & View.Cve_Doc
+                        Where &= " AND [VIEW].Cve_Doc = " & View.Cve_Doc
                     End If
                 End If
 
                 If View.Desc_Doc.Trim().ToUpper() <> vw.Desc_Doc.Trim().ToUpper() Then
                     If Where.Trim() = String.Empty Then
-                        Where &= " WHERE VIEW.Desc_Doc = '" & View.Desc_Doc.Replace("'", "''") & "'"
+                        Where &= " WHERE [VIEW].Desc_Doc = '" & View.Desc_Doc.Replace("'", "''") & "'"
                     Else
-                        Where &= " AND VIEW.Desc_Doc = '" & View.Desc_Doc.Replace("'", "''") & "'"
+                        Where &= " AND [VIEW].Desc_Doc = '" & View.Desc_Doc.Replace("'", "''") & "'"
                     End If
                 End If
 
                 If Where.Trim() = String.Empty Then
-                    Where &= " WHERE VIEW.Estatus = '" & CStr(View.Estatus).Replace("'", "''") & "'"
+                    Where &= " WHERE [VIEW].Estatus = '" & CStr(View.Estatus).Replace("'", "''") & "'"
                 Else
-                    Where &= " AND VIEW.Estatus = '" & CStr(View.Estatus).Replace("'", "''") & "'"
+                    Where &= " AND [VIEW].Estatus = '" & CStr(View.Estatus).Replace("'", "''") & "'"
                 End If
 
                 If View.PlantillaPadre <> vw.PlantillaPadre Then
                     If Where.Trim() = String.Empty Then
-                        Where &= " WHERE VIEW.PlantillaPadre = " & View.PlantillaPadre
+                        Where &= " WHERE [VIEW].PlantillaPadre = " & View.PlantillaPadre
                     Else
-                        Where &= " AND VIEW.PlantillaPadre = " & View.PlantillaPadre
+                        Where &= " AND [VIEW].PlantillaPadre = " & View.PlantillaPadre
                     End If
                 End If
 
                 If View.Reporte.Trim().ToUpper() <> vw.Reporte.Trim().ToUpper() Then
                     If Where.Trim() = String.Empty Then
-                        Where &= " WHERE VIEW.Reporte = '" & View.Reporte.Replace("'", "''") & "'"
+                        Where &= " WHERE [VIEW].Reporte = '" & View.Reporte.Replace("'", "''") & "'"
                     Else
-                        Where &= " AND VIEW.Reporte = '" & View.Reporte.Replace("'", "''") & "'"
+                        Where &= " AND [VIEW].Reporte = '" & View.Reporte.Replace("'", "''") & "'"
                     End If
                 End If
 
                 If View.Tipo_Doc <> vw.Tipo_Doc Then
                     If Where.Trim() = String.Empty Then
-                        Where &= " WHERE VIEW.Tipo_Doc = " & CInt(View.Tipo_Doc)
+                        Where &= " WHERE [VIEW].Tipo_Doc = " & CInt(View.Tipo_Doc)
                     Else
-                        Where &= " AND VIEW.Tipo_Doc = " & CInt(View.Tipo_Doc)
+                        Where &= " AND [VIEW].Tipo_Doc = " & CInt(View.Tipo_Doc)
                     End If
                 End If
 
                 If View.Ult_Acc <> vw.Ult_Acc Then
                     If Where.Trim() = String.Empty Then
-                        Where &= " WHERE VIEW.Ult_Acc = '" & CStr(View.Ult_Acc).Replace("'", "''") & "'"
+                        Where &= " WHERE [VIEW].Ult_Acc = '" & CStr(View.Ult_Acc).Replace("'", "''") & "'"
                     Else
-                        Where &= " AND VIEW.Ult_Acc = '" & CStr(View.Ult_Acc).Replace("'", "''") & "'"
+                        Where &= " AND [VIEW].Ult_Acc = '" & CStr(View.Ult_Acc).Replace("'", "''") & "'"
                     End If
                 End If
 
                 If View.Ult_Pasw.Trim().ToUpper() <> vw.Ult_Pasw.Trim().ToUpper() Then
                     If Where.Trim() = String.Empty Then
-                        Where &= " WHERE VIEW.Ult_Pasw = '" & View.Ult_Pasw.Replace("'", "''") & "'"
+                        Where &= " WHERE [VIEW].Ult_Pasw = '" & View.Ult_Pasw.Replace("'", "''") & "'"
                     Else
-                        Where &= " AND VIEW.Ult_Pasw = '" & View.Ult_Pasw.Replace("'", "''") & "'"
+                        Where &= " AND [VIEW].Ult_Pasw = '" & View.Ult_Pasw.Replace("'", "''") & "'"
                     End If
                 End If
 
@@ -111,7 +121,7 @@ Inherits CLS_CONF_DOC
                     Where = " "
                 End If
 
-                Register = LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteDatatable("SELECT VIEW.* FROM VIEWS VIEW" & Where, LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
+                Register = LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteDatatable("SELECT [VIEW].* FROM VIEWS [VIEW]" & Where, LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
 
                 If Not Register Is Nothing AndAlso Register.Rows.Count > 0 Then
                     Dim lista(-1) As CLS_VIEW
@@ -140,87 +150,87 @@ Inherits CLS_CONF_DOC
 
                 If View.Alto_Pnlenc <> vw.Alto_Pnlenc Then
                     If Where.Trim() = String.Empty Then
-                        Where &= "WHERE VIEW.Alto_Pnlenc = " & View.Alto_Pnlenc
+                        Where &= "WHERE [VIEW].Alto_Pnlenc = " & View.Alto_Pnlenc
                     Else
-                        Where &= " AND VIEW.Alto_Pnlenc = " & View.Alto_Pnlenc
+                        Where &= " AND [VIEW].Alto_Pnlenc = " & View.Alto_Pnlenc
                     End If
                 End If
 
                 If View.Common_Template <> vw.Common_Template Then
                     If Where.Trim() = String.Empty Then
-                        Where &= " WHERE VIEW.Common_Template = " & View.Common_Template
+                        Where &= " WHERE [VIEW].Common_Template = " & View.Common_Template
                     Else
-                        Where &= " AND VIEW.Common_Template = " & View.Common_Template
+                        Where &= " AND [VIEW].Common_Template = " & View.Common_Template
                     End If
                 End If
 
                 If View.Cve_Bloq <> vw.Cve_Bloq Then
                     If Where.Trim() = String.Empty Then
-                        Where &= " WHERE VIEW.Cve_Bloq = " & View.Cve_Bloq
+                        Where &= " WHERE [VIEW].Cve_Bloq = " & View.Cve_Bloq
                     Else
-                        Where &= " AND VIEW.Cve_Bloq = " & View.Cve_Bloq
+                        Where &= " AND [VIEW].Cve_Bloq = " & View.Cve_Bloq
                     End If
                 End If
 
                 If View.Cve_Doc <> vw.Cve_Doc Then
                     If Where.Trim() = String.Empty Then
-                        Where &= " WHERE VIEW.Cve_Doc = " & View.Cve_Doc
+                        Where &= " WHERE [VIEW].Cve_Doc = " & View.Cve_Doc
                     Else
-                        Where &= " AND VIEW.Cve_Doc = " & View.Cve_Doc
+                        Where &= " AND [VIEW].Cve_Doc = " & View.Cve_Doc
                     End If
                 End If
 
                 If View.Desc_Doc.Trim().ToUpper() <> vw.Desc_Doc.Trim().ToUpper() Then
                     If Where.Trim() = String.Empty Then
-                        Where &= " WHERE VIEW.Desc_Doc = '" & View.Desc_Doc.Replace("'", "''") & "'"
+                        Where &= " WHERE [VIEW].Desc_Doc = '" & View.Desc_Doc.Replace("'", "''") & "'"
                     Else
-                        Where &= " AND VIEW.Desc_Doc = '" & View.Desc_Doc.Replace("'", "''") & "'"
+                        Where &= " AND [VIEW].Desc_Doc = '" & View.Desc_Doc.Replace("'", "''") & "'"
                     End If
                 End If
 
                 If Where.Trim() = String.Empty Then
-                    Where &= " WHERE VIEW.Estatus = '" & CStr(View.Estatus).Replace("'", "''") & "'"
+                    Where &= " WHERE [VIEW].Estatus = '" & CStr(View.Estatus).Replace("'", "''") & "'"
                 Else
-                    Where &= " AND VIEW.Estatus = '" & CStr(View.Estatus).Replace("'", "''") & "'"
+                    Where &= " AND [VIEW].Estatus = '" & CStr(View.Estatus).Replace("'", "''") & "'"
                 End If
 
                 If View.PlantillaPadre <> vw.PlantillaPadre Then
                     If Where.Trim() = String.Empty Then
-                        Where &= " WHERE VIEW.PlantillaPadre = " & View.PlantillaPadre
+                        Where &= " WHERE [VIEW].PlantillaPadre = " & View.PlantillaPadre
                     Else
-                        Where &= " AND VIEW.PlantillaPadre = " & View.PlantillaPadre
+                        Where &= " AND [VIEW].PlantillaPadre = " & View.PlantillaPadre
                     End If
                 End If
 
                 If View.Reporte.Trim().ToUpper() <> vw.Reporte.Trim().ToUpper() Then
                     If Where.Trim() = String.Empty Then
-                        Where &= " WHERE VIEW.Reporte = '" & View.Reporte.Replace("'", "''") & "'"
+                        Where &= " WHERE [VIEW].Reporte = '" & View.Reporte.Replace("'", "''") & "'"
                     Else
-                        Where &= " AND VIEW.Reporte = '" & View.Reporte.Replace("'", "''") & "'"
+                        Where &= " AND [VIEW].Reporte = '" & View.Reporte.Replace("'", "''") & "'"
                     End If
                 End If
 
                 If View.Tipo_Doc <> vw.Tipo_Doc Then
                     If Where.Trim() = String.Empty Then
-                        Where &= " WHERE VIEW.Tipo_Doc = " & CInt(View.Tipo_Doc)
+                        Where &= " WHERE [VIEW].Tipo_Doc = " & CInt(View.Tipo_Doc)
                     Else
-                        Where &= " AND VIEW.Tipo_Doc = " & CInt(View.Tipo_Doc)
+                        Where &= " AND [VIEW].Tipo_Doc = " & CInt(View.Tipo_Doc)
                     End If
                 End If
 
                 If View.Ult_Acc <> vw.Ult_Acc Then
                     If Where.Trim() = String.Empty Then
-                        Where &= " WHERE VIEW.Ult_Acc = '" & CStr(View.Ult_Acc).Replace("'", "''") & "'"
+                        Where &= " WHERE [VIEW].Ult_Acc = '" & CStr(View.Ult_Acc).Replace("'", "''") & "'"
                     Else
-                        Where &= " AND VIEW.Ult_Acc = '" & CStr(View.Ult_Acc).Replace("'", "''") & "'"
+                        Where &= " AND [VIEW].Ult_Acc = '" & CStr(View.Ult_Acc).Replace("'", "''") & "'"
                     End If
                 End If
 
                 If View.Ult_Pasw.Trim().ToUpper() <> vw.Ult_Pasw.Trim().ToUpper() Then
                     If Where.Trim() = String.Empty Then
-                        Where &= " WHERE VIEW.Ult_Pasw = '" & View.Ult_Pasw.Replace("'", "''") & "'"
+                        Where &= " WHERE [VIEW].Ult_Pasw = '" & View.Ult_Pasw.Replace("'", "''") & "'"
                     Else
-                        Where &= " AND VIEW.Ult_Pasw = '" & View.Ult_Pasw.Replace("'", "''") & "'"
+                        Where &= " AND [VIEW].Ult_Pasw = '" & View.Ult_Pasw.Replace("'", "''") & "'"
                     End If
                 End If
 
@@ -230,7 +240,7 @@ Inherits CLS_CONF_DOC
                     Where = " "
                 End If
 
-                Register = LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteDatatable("SELECT VIEW.CVE_DOC, VIEW.DESC_DOC FROM VIEWS VIEW" & Where, LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
+                Register = LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteDatatable("SELECT [VIEW].CVE_DOC, [VIEW].DESC_DOC FROM VIEWS [VIEW]" & Where, LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
 
                 If Not Register Is Nothing AndAlso Register.Rows.Count > 0 Then
                     Dim lista(-1) As CLS_VIEW
@@ -252,7 +262,7 @@ Inherits CLS_CONF_DOC
     End Function
 
     Public Shared Function GetSimpleHelpTable() As DataTable
-        Return SQL.SQLDisconectedSchema.ExecuteDatatable("SELECT VIEW.CVE_DOC, VIEW.DESC_DOC FROM VIEWS VIEW WHERE VIEW.ESTATUS = 1", LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
+        Return SQL.SQLDisconectedSchema.ExecuteDatatable("SELECT [VIEW].CVE_DOC, [VIEW].DESC_DOC FROM VIEWS [VIEW] WHERE [VIEW].ESTATUS = 1", LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
     End Function
 
     Public Shared Function GetSimpleHelpTable(BookId As Integer) As DataTable
@@ -271,7 +281,7 @@ Inherits CLS_CONF_DOC
     Public Shared Function GetViewId(ViewName As String) As Integer
         Dim result As Integer
         Try
-            result = PROCNASA.DataAccess.SqlHelper.ExecuteScalar("SELECT VIEW.CVE_DOC FROM VIEWS VIEW WHERE VIEW.DESC_DOC = '" & ViewName.Trim().Replace("'", "''") & "' AND VIEW.ESTATUS = 1", LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
+            result = PROCNASA.DataAccess.SqlHelper.ExecuteScalar("SELECT [VIEW].CVE_DOC FROM VIEWS [VIEW] WHERE [VIEW].DESC_DOC = '" & ViewName.Trim().Replace("'", "''") & "' AND [VIEW].ESTATUS = 1", LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
         Catch ex As Exception
             Dim mensaje = String.Format("ERROR al buscar la vista: {0}", ex.Message)
             Console.WriteLine(mensaje)
