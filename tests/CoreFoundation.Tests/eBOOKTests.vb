@@ -275,4 +275,124 @@ Public Class TemplateTests
         Assert.Equal(ivaId, Assert.Single(CLS_Doc_Num03.FindBy(New CLS_Doc_Num03 With {.Cve_Doc = templateId})).Id_Num)
     End Sub
 
+    ' J83
+    <Fact>
+    Public Sub View_FindsListsAndNamesTheViewsOverATemplate()
+        Dim templateId As Integer = NewTemplate("tVentas")
+        Dim monthlyId As Integer = NewTemplate("vVentas por mes")
+        Dim clientId As Integer = NewTemplate("vVentas de O'Neil")
+        Dim cancelledId As Integer = NewTemplate("vVentas anuladas")
+        For Each view In {Tuple.Create(monthlyId, "vVentas por mes", "1"), Tuple.Create(clientId, "vVentas de O'Neil", "1"), Tuple.Create(cancelledId, "vVentas anuladas", "0")}
+            Exec("INSERT INTO VIEWS (CVE_DOC, DESC_DOC, PLANTILLAPADRE, ESTATUS, ALTO_PNLENC) VALUES (@p0, @p1, @p2, @p3, 256)", view.Item1, view.Item2, templateId, view.Item3)
+        Next
+
+        Dim found As CLS_VIEW() = New CLS_VIEW().FindBy(New CLS_VIEW With {.PlantillaPadre = templateId, .Estatus = "1"c})
+        Assert.Equal({monthlyId, clientId}, found.Select(Function(v) v.Cve_Doc).ToArray())
+        Assert.Equal("vVentas de O'Neil", found(1).Desc_Doc)
+        Assert.Equal({monthlyId, clientId}, CLS_VIEW.GetSimpleHelpTable(templateId).Rows.Cast(Of DataRow).Select(Function(r) CInt(r("CVE_DOC"))).ToArray())
+        Assert.Empty(CLS_VIEW.GetSimpleHelpTable().Select("CVE_DOC = " & cancelledId))
+        Assert.Equal(clientId, CLS_VIEW.GetViewId(" vVentas de O'Neil "))
+        Assert.Equal(0, CLS_VIEW.GetViewId("vVentas anuladas"))
+    End Sub
+
+    ' J57
+    <Fact>
+    Public Sub ConfNivel_ReadsALevelByIdAndFindsLevelsByExample()
+        Dim sales As Integer = CInt(Exec("INSERT INTO t_cfg_nivel (columna, col_descri, tipo, orden, tablero, ocultar, ShowPercentage, estatus) VALUES ('C1', 'Ventas de O''Neil', ' suma', 1, 5701, 1, 0, 'A'); SELECT SCOPE_IDENTITY()"))
+        Dim costs As Integer = CInt(Exec("INSERT INTO t_cfg_nivel (columna, col_descri, tipo, orden, tablero, ocultar, ShowPercentage, estatus) VALUES ('C2', 'Costos', 'resta', 2, 5701, 0, 1, 'I'); SELECT SCOPE_IDENTITY()"))
+
+        Dim level As New CLS_CONF_NIVEL(sales)
+        Assert.Equal(sales, level.IdTablero)
+        Assert.Equal("Ventas de O'Neil", level.Col_Descri)
+        Assert.Equal(" SUMA", level.Tipo)
+        Assert.Equal(5701, level.Tablero)
+        Assert.True(level.Ocultar)
+        Assert.False(level.ShowPercentage)
+
+        Assert.Equal({sales, costs}, CLS_CONF_NIVEL.FindBy(New CLS_CONF_NIVEL With {.Tablero = 5701}).Select(Function(l) l.IdTablero).ToArray())
+        Assert.Equal(sales, Assert.Single(CLS_CONF_NIVEL.FindBy(New CLS_CONF_NIVEL With {.Tablero = 5701, .Col_Descri = "Ventas de O'Neil"})).IdTablero)
+        Assert.Equal(costs, Assert.Single(CLS_CONF_NIVEL.FindBy(New CLS_CONF_NIVEL With {.Columna = "C2", .Estatus = "I"})).IdTablero)
+        Assert.Null(CLS_CONF_NIVEL.FindBy(New CLS_CONF_NIVEL With {.Tablero = 5799}))
+        Assert.Throws(Of Exception)(Function() CLS_CONF_NIVEL.FindBy(Nothing))
+    End Sub
+
+    ' J81
+    <Fact>
+    Public Sub TabEst_InsertsReadsUpdatesAndFindsHelpTables_AndBindsABookField()
+        Dim tabEst As New CLS_TAB_EST()
+        Dim clientsId As Integer = tabEst.Insert(New CLS_TabEstInfo With {.Code = "81", .Description = "Clientes de O'Neil", .TableName = "TC_CLIENTES", .Field1 = "CLAVE", .Field2 = "NOMBRE", .Header1 = "Clave", .Header2 = "Nombre", .MultipleBookId = 8101})
+        Dim suppliersId As Integer = tabEst.Insert(New CLS_TabEstInfo With {.Code = "82", .Description = "Proveedores", .TableName = "TC_PROVEEDORES", .Field1 = "CLAVE", .MultipleBookId = 8101, .Status = CLS_TabEstInfo.eStatus.Inactivo})
+
+        Dim clients As CLS_TabEstInfo = tabEst.GetTab_Est(clientsId)
+        Assert.Equal("Clientes de O'Neil", clients.Description)
+        Assert.Equal("NOMBRE", clients.Field2)
+        Assert.Equal(CLS_TabEstInfo.eStatus.Activo, clients.Status)
+        Assert.Equal(CLS_TabEstInfo.eStatus.Inactivo, tabEst.GetTab_Est(suppliersId).Status)
+        Assert.Equal(81, tabEst.GetTab_Est_("Clientes de O'Neil"))
+
+        clients.Header2 = "Razón social"
+        Assert.Equal(1, tabEst.Update(clients))
+        Assert.Equal("Razón social", tabEst.GetTab_Est(clientsId).Header2)
+        Assert.Equal({clientsId, suppliersId}, tabEst.FindBy(New CLS_TabEstInfo With {.MultipleBookId = 8101}).Select(Function(t) t.Id).ToArray())
+        Assert.Equal(suppliersId, Assert.Single(tabEst.FindBy(New CLS_TabEstInfo With {.MultipleBookId = 8101, .TableName = "tc_proveedores"})).Id)
+
+        Assert.Equal(1, tabEst.DeleteLogic(clientsId))
+        Assert.Equal(0, tabEst.GetTab_Est_("Clientes de O'Neil"))
+        Assert.Equal(1, tabEst.Delete(suppliersId))
+        Assert.Null(tabEst.GetTab_Est(suppliersId))
+
+        Dim bindingId As Integer = tabEst.GetBindingId("iSpecialEvent_Sist", "BookId", "Libro")
+        Dim binding As CLS_TabEstInfo = tabEst.GetTab_Est(bindingId)
+        Assert.Equal("iSpecialEvent_Sist_Enc", binding.TableName)
+        Assert.Equal("BookId", binding.Field1)
+        Assert.Equal(bindingId, tabEst.GetBindingId("iSpecialEvent_Sist", "BookId", "Libro"))
+        Assert.Throws(Of Exception)(Function() tabEst.GetBindingId("", "BookId", "Libro"))
+    End Sub
+
+    ' J76
+    <Fact>
+    Public Sub NotasCampo_InsertsReadsUpdatesFindsAndDeletesFieldNotes()
+        Dim firstId As Integer = New CLS_NOTAS_CAMPO With {.Cve_Bloq = 7601, .Num_Doc = 1, .Campo = "IMPORTE", .Tipo_Sec = "E"c, .Renglon = 0, .Nota = "Revisar con O'Neil"}.Insert()
+        Dim secondId As Integer = New CLS_NOTAS_CAMPO With {.Cve_Bloq = 7601, .Num_Doc = 1, .Campo = "IVA", .Tipo_Sec = "D"c, .Renglon = 2, .Nota = "Tasa"}.Insert()
+        Assert.True(firstId > 0)
+
+        Dim first As New CLS_NOTAS_CAMPO(firstId)
+        Assert.Equal("Revisar con O'Neil", first.Nota)
+        Assert.Equal("E"c, first.Tipo_Sec)
+        first.Nota = "Revisado"
+        first.Renglon = 1
+        Assert.Equal(1, first.Update())
+        Assert.Equal("Revisado", New CLS_NOTAS_CAMPO(firstId).Nota)
+
+        Assert.Equal({firstId, secondId}, CLS_NOTAS_CAMPO.findBy(New CLS_NOTAS_CAMPO With {.Cve_Bloq = 7601}).Select(Function(n) n.Id).ToArray())
+        Assert.Equal(secondId, Assert.Single(CLS_NOTAS_CAMPO.findBy(New CLS_NOTAS_CAMPO With {.Cve_Bloq = 7601, .Campo = "IVA", .Tipo_Sec = "D"c})).Id)
+
+        Assert.Equal(1, first.Delete())
+        Assert.Equal(secondId, Assert.Single(CLS_NOTAS_CAMPO.findBy(New CLS_NOTAS_CAMPO With {.Cve_Bloq = 7601})).Id)
+        Assert.Null(CLS_NOTAS_CAMPO.findBy(Nothing))
+    End Sub
+
+    ' J62
+    <Fact>
+    Public Sub ConfVariables_InsertsReadsUpdatesFindsAndDeletesVariables()
+        Dim variable As New CLS_Conf_Variablesx With {.Variable = "vCliente", .Descripcion = "Cliente de O'Neil", .Tipo_Dato = "C", .TablaDato = "TC_CLIENTES", .Campo = "CLAVE", .Comparativo = "=", .Id_Conf = 6201, .HelpId = 3}
+        variable.Insert()
+        Call New CLS_Conf_Variablesx With {.Variable = "vFecha", .Descripcion = "Fecha", .Tipo_Dato = "D", .Id_Conf = 6201}.Insert()
+
+        Dim found As List(Of CLS_Conf_Variablesx) = CLS_Conf_Variablesx.FindBy(New CLS_Conf_Variablesx With {.Id_Conf = 6201})
+        Assert.Equal({"vCliente", "vFecha"}, found.Select(Function(v) v.Variable).ToArray())
+        Dim client As New CLS_Conf_Variablesx(found(0).Id)
+        Assert.Equal("Cliente de O'Neil", client.Descripcion)
+        Assert.Equal(3, client.HelpId)
+
+        client.DefValue = "C-01"
+        client.Update()
+        Assert.Equal("C-01", New CLS_Conf_Variablesx(client.Id).DefValue)
+        Assert.Equal(client.Id, Assert.Single(CLS_Conf_Variablesx.FindBy(New CLS_Conf_Variablesx With {.Id_Conf = 6201, .Descripcion = "Cliente de O'%"})).Id)
+
+        client.Delete()
+        Assert.Equal("vFecha", Assert.Single(CLS_Conf_Variablesx.FindBy(New CLS_Conf_Variablesx With {.Id_Conf = 6201})).Variable)
+        Assert.Throws(Of Exception)(Function() New CLS_Conf_Variablesx(0))
+    End Sub
+
 End Class

@@ -119,14 +119,14 @@ Namespace eBOOK.DataLayer
         End Function
 
         ''' <summary>
-        ''' The row is not removed; only its id is set to null, so lookups by id no longer find it.
-        ''' For Id = 12 this gives "update conf_variables2 set id = null where id = 12;". The
-        ''' trailing semicolon lets the text be joined with other scripts.
+        ''' For Id = 12 this gives "delete from conf_variables2 where id = 12;" (id is the table's
+        ''' identity, which SQL Server does not let an update set to null). The trailing semicolon
+        ''' lets the text be joined with other scripts.
         ''' </summary>
         Public Function GetDeleteScript() As String
             Dim result As String
             Try
-                result = "update conf_variables2 set id = null where id = " & Me.Id & ";"
+                result = "delete from conf_variables2 where id = " & Me.Id & ";"
                 Return result
             Catch ex As Exception
                 Dim msg As String = "Error getting delete script for table conf_variables. " & ex.Message
@@ -261,8 +261,6 @@ Namespace eBOOK.DataLayer
                             If dt.Rows.Count > 0 Then
                                 Dim resultList As New List(Of CLS_Conf_Variablesx)
                                 For Each row As DataRow In dt.Rows()
-                                    ' Rows whose id was nulled by Delete are skipped here, so they
-                                    ' never come back from a search.
                                     If Not IsDBNull(row("Id")) Then
                                         resultList.Add(New CLS_Conf_Variablesx(row("Id")))
                                     End If

@@ -219,7 +219,7 @@ Namespace eBook.DataLayer
 
                 End With
 
-                where = " WHERE " + where
+                If where <> String.Empty Then where = " WHERE " + where
                 Dim dt As DataTable = SqlHelper.ExecuteDatatable("SELECT * FROM [TAB_EST_DESC]" + where, ConnectionString)
 
                 If dt IsNot Nothing Then
