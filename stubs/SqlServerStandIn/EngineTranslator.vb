@@ -161,7 +161,7 @@ Namespace SqlServerStandIn
             If p.Count = 1 Then
                 Return New Token(TK.Name, p(0)) With {.Sql = Q(p(0)), .Parts = {p(0)}, .Schema = If(p(0).StartsWith("#"), "temp", Nothing)}
             End If
-            If p.Count = 2 AndAlso Columns(Nothing, p(0)) Is Nothing AndAlso Columns(Nothing, p(1)) IsNot Nothing Then Return ResolveParts(New List(Of String) From {p(1)}, t) ' schema.table (issue 11): one SQLite schema holds every schema's tables, as CREATE TABLE puts them
+            If p.Count <= 3 AndAlso Columns(Nothing, p(0)) Is Nothing AndAlso Columns(Nothing, p(1)) IsNot Nothing Then Return ResolveParts(p.Skip(1).ToList(), t) ' schema.table[.column] (issue 11): one SQLite schema holds every schema's tables, as CREATE TABLE puts them
             Return New Token(TK.Name, p.Last()) With {.Sql = String.Join(".", p.Select(Function(x) Q(x))), .Parts = p.ToArray()}
         End Function
 

@@ -395,4 +395,45 @@ Public Class TemplateTests
         Assert.Throws(Of Exception)(Function() New CLS_Conf_Variablesx(0))
     End Sub
 
+    ' J82
+    <Fact>
+    Public Sub Template_FillsItsBooksContentTables_AndKeepsItsKeyAndNumericFieldsInStep()
+        Dim templateId As Integer = NewTemplate("tPedidos")
+        Exec(String.Format("CREATE TABLE [{0}_tit] (cve_subtit NVARCHAR(50), desc_subtit NVARCHAR(255), idioma NVARCHAR(10), cve_tit NVARCHAR(50), cve_doc NVARCHAR(50), formato_num INT)", templateId))
+        Exec(String.Format("CREATE TABLE [{0}] (cve_tit NVARCHAR(50), cve_doc NVARCHAR(50), desc_tit NVARCHAR(255), posicion INT, formato_num INT)", templateId))
+        Dim title As String = "INSERT INTO software_licenses.internationalization (language, cve_doc, cve_tit, cve_subtit, description, position) VALUES (@p0, @p1, @p2, 'KISEG_SUMARIO', @p3, @p4)"
+        Exec(title, "es", "LTEXT_KI_TOOLS", "ETIQUETAS_BASICAS", "Sumario", 1)
+        Exec(title, "en", "LTEXT_KI_TOOLS", "ETIQUETAS_BASICAS", "Summary", 1)
+        Exec(title, "es", CStr(templateId), templateId & "_kktt3", "Cuadros del pedido", 2)
+        Exec(title, "es", "tOtra", "tOtra_kktt3", "Cuadros de otra plantilla", 3)
+
+        Dim template As New CLS_Template(templateId)
+        Assert.Equal("tPedidos", template.Desc_Doc)
+        template.CheckRelatedBookStruct()
+        Assert.Equal({"en", "es", "es"}, DataAccess.SqlHelper.ExecuteDatatable(String.Format("SELECT idioma FROM [{0}_tit] WHERE cve_tit = '{0}_kktt3' AND cve_doc = '{0}' ORDER BY idioma", templateId), [GLOBAL].CONFIG.SystemConnectionString).Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))).ToArray())
+        Assert.Equal("Cuadros del pedido", Exec(String.Format("SELECT desc_tit FROM [{0}] WHERE posicion = 2 AND formato_num = 4", templateId)))
+        Assert.Equal(1, CInt(Exec(String.Format("SELECT COUNT(*) FROM [{0}]", templateId))))
+
+        Dim key As New CLS_TemplateFieldInfo With {.FieldType = "Container", .TemplateId = templateId, .SectionType = "E"c, .FieldName = "CLIENTE", .Description = "Cliente", .Coord_X = 5, .Coord_Y = 5, .TabIndex = 1}
+        Dim amount As New CLS_Doc_Num03 With {.Tipo_Sec = "E"c, .Nombre = "IMPORTE", .Nom_Col = "IMPORTE", .Dato_Num = "Importe"}
+        Dim fields As New ArrayList From {key, amount, New CLS_Doc_Num03 With {.Tipo_Sec = "E"c, .Dato_Num = "Sin nombre"}}
+        template.VerifyTemplateFields([GLOBAL].CONFIG.SystemConnectionString, fields)
+        key.Description = "Cliente de O'Neil"
+        key.Coord_Y = 25
+        amount.Dato_Num = "Importe total"
+        template.VerifyTemplateFields([GLOBAL].CONFIG.SystemConnectionString, fields)
+
+        Assert.Equal("Cliente de O'Neil", Exec("SELECT Dato_Cve FROM DOC_CVE WHERE Cve_Doc = @p0 AND Tipo_Sec = 'E' AND Nom_Col = 'CLIENTE' AND Coord_Y = 25", templateId))
+        Assert.Equal(1, CInt(Exec("SELECT COUNT(*) FROM DOC_CVE WHERE Cve_Doc = @p0", templateId)))
+        Assert.Equal("Importe total", Assert.Single(CLS_Doc_Num03.FindBy(New CLS_Doc_Num03 With {.Cve_Doc = templateId})).Dato_Num)
+
+        ' For the Checka module only fields not yet marked as updated there change: the numeric field was
+        ' inserted marked, the key field not.
+        key.Description = "Cliente final"
+        amount.Dato_Num = "Importe neto"
+        template.VerifyTemplateFields([GLOBAL].CONFIG.SystemConnectionString, fields, True)
+        Assert.Equal("Cliente final", Exec("SELECT Dato_Cve FROM DOC_CVE WHERE Cve_Doc = @p0", templateId))
+        Assert.Equal("Importe total", Assert.Single(CLS_Doc_Num03.FindBy(New CLS_Doc_Num03 With {.Cve_Doc = templateId})).Dato_Num)
+    End Sub
+
 End Class

@@ -353,3 +353,17 @@ CREATE TABLE t_cfg_nivel (
     estatus NVARCHAR(10) NULL
 )
 GO
+-- Titles of the templates' contents, by language (CLS_Template.CheckRelatedBookStruct).
+IF SCHEMA_ID('software_licenses') IS NULL
+EXEC('CREATE SCHEMA software_licenses')
+GO
+IF OBJECT_ID('software_licenses.internationalization') IS NULL
+CREATE TABLE software_licenses.internationalization (
+    language NVARCHAR(10) NOT NULL,
+    cve_doc NVARCHAR(50) NOT NULL,
+    cve_tit NVARCHAR(50) NOT NULL,
+    cve_subtit NVARCHAR(50) NULL,
+    description NVARCHAR(255) NULL,
+    position INT NULL
+)
+GO

@@ -41,20 +41,20 @@ Namespace eBook.DataLayer
         Public Function CheckRelatedBookStruct(ByVal ConnString As String) As Integer
             Try
                 Dim sqlQuery As String = _
-"insert into " & m_cve_doc & "_tit(cve_subtit,desc_subtit,idioma,cve_tit,cve_doc,formato_num ) " & _
-"select ""KISEG_SUMARIO"" as cve_subtit, 'Lista de Cuadros Insertos en ese Bloque' as desc_subtit," & _
+"insert into [" & m_cve_doc & "_tit](cve_subtit,desc_subtit,idioma,cve_tit,cve_doc,formato_num ) " & _
+"select 'KISEG_SUMARIO' as cve_subtit, 'Lista de Cuadros Insertos en ese Bloque' as desc_subtit," & _
 "       software_licenses.internationalization.language as idioma, '" & m_cve_doc & "_kktt3' as cve_tit," & _
 "       '" & m_cve_doc & "' as cve_doc, 5 as formato_num " & _
 "from software_licenses.internationalization " & _
-"WHERE cve_subtit IN(""KISEG_SUMARIO"") " & _
-"AND cve_tit IN(""ETIQUETAS_BASICAS"",'" & m_cve_doc & "_kktt3') " & _
-"AND cve_doc IN(""LTEXT_KI_TOOLS"",'" & m_cve_doc & "') " & _
-"ECHO +INSERTA TITULO Y SUBTITULO kktt3 SUMARIO BASE DE DATOS SI EXISTE; " & _
-"insert into " & m_cve_doc & "(cve_tit,cve_doc,desc_tit,posicion,formato_num) " & _
+"WHERE cve_subtit IN('KISEG_SUMARIO') " & _
+"AND cve_tit IN('ETIQUETAS_BASICAS','" & m_cve_doc & "_kktt3') " & _
+"AND cve_doc IN('LTEXT_KI_TOOLS','" & m_cve_doc & "') " & _
+"PRINT '+INSERTA TITULO Y SUBTITULO kktt3 SUMARIO BASE DE DATOS SI EXISTE'; " & _
+"insert into [" & m_cve_doc & "](cve_tit,cve_doc,desc_tit,posicion,formato_num) " & _
 "select software_licenses.internationalization.cve_tit, '" & m_cve_doc & "' as cve_doc, software_licenses.internationalization.description as " & _
 "desc_tit,software_licenses.internationalization.position as posicion, 4 as formato_num from software_licenses.internationalization " & _
 "WHERE cve_tit IN('" & m_cve_doc & "_kktt3') " & _
-"AND cve_doc IN(""LTEXT_KI_TOOLS"",'" & m_cve_doc & "') " & _
+"AND cve_doc IN('LTEXT_KI_TOOLS','" & m_cve_doc & "') " & _
 "ORDER BY position;"
                 Dim retorno As Integer = DataAccess.SqlHelper.ExecuteNonQuery(sqlQuery, ConnString)
                 Return retorno
