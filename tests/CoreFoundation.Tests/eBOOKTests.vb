@@ -436,4 +436,50 @@ Public Class TemplateTests
         Assert.Equal("Importe total", Assert.Single(CLS_Doc_Num03.FindBy(New CLS_Doc_Num03 With {.Cve_Doc = templateId})).Dato_Num)
     End Sub
 
+    ' J47, J48 (CLS_HELP, CLS_NOTAS in eBOOK/DataLayer/11_NOTAS.vb): 11_NOTAS stays out of the build until
+    ' InternalBooks/CLS_TemplateFilters (issue 17) joins it; then remove the 11_NOTAS Compile Remove line and
+    ' uncomment these two tests (they passed with 11_NOTAS compiled against a bare CLS_TemplateFilters).
+    '' J47
+    '<Fact>
+    'Public Sub Help_ReadsAHelpTablesRowsFromItsBook_AndChecksAValueIsInIt()
+    '    Dim maestra As New CLS_MAESTRA()
+    '    maestra.CreateTabEnc("eClientes_Enc", 4701)
+    '    Exec("ALTER TABLE eClientes_Enc ADD CLAVE NVARCHAR(20) NULL, NOMBRE NVARCHAR(100) NULL, ID_TAB_EST INT NULL")
+    '    Exec("INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT) VALUES (4701, 'eClientes', 'eClientes_Enc')")
+    '    Dim help As New CLS_HELP()
+    '    Dim helpId As Integer = help.Insert(New CLS_TabEstInfo With {.Code = "47", .Description = "Clientes", .TableName = "eClientes_Enc", .Field1 = "CLAVE", .Field2 = "NOMBRE", .Header1 = "Clave", .Header2 = "Nombre"})
+    '    For Each client In {Tuple.Create("C-02", "O'Neil"), Tuple.Create("C-01", "Acme")}
+    '        Functions.InsertinBook("eClientes", New List(Of CLS_FieldValues) From {
+    '            New CLS_FieldValues("CLAVE", client.Item1, ModEnums.FieldType.Texto),
+    '            New CLS_FieldValues("NOMBRE", client.Item2, ModEnums.FieldType.Texto),
+    '            New CLS_FieldValues("ID_TAB_EST", helpId, ModEnums.FieldType.Numero)})
+    '    Next
+    '
+    '    Dim helpInfo As CLS_TabEstInfo = help.GetHelp(helpId)
+    '    Assert.Equal("eClientes_Enc", helpInfo.TableName)
+    '    Dim rows As DataTable = help.GetHelpTable(helpInfo, Nothing)
+    '    Assert.Equal({"C-01", "C-02"}, rows.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("CLAVE"))).ToArray())
+    '    Assert.Equal("O'Neil", rows.Rows(1)("NOMBRE"))
+    '    Assert.Equal("C-02", Assert.Single(help.GetHelpTable(helpInfo, "WHERE NOMBRE = 'O''Neil'").Rows)("CLAVE"))
+    '    Assert.True(help.ChkifExistsinHelp(helpInfo, "C-01"))
+    '    Assert.False(help.ChkifExistsinHelp(helpInfo, "C-09"))
+    '    Assert.Throws(Of Exception)(Function() help.ChkifExistsinHelp(Nothing, "C-01"))
+    'End Sub
+    '
+    '' J48
+    '<Fact>
+    'Public Sub Notas_InsertsUpdatesAndReadsTheNotesOfADocument()
+    '    Call New CLS_NOTAS With {.TabName = "eNotas_Enc", .Num_Doc = 1, .Nota = "Entregar a O'Neil"}.Insert()
+    '    Call New CLS_NOTAS With {.TabName = "eNotas_Enc", .Num_Doc = 2, .Nota = "Otra"}.Insert()
+    '
+    '    Dim note As New CLS_NOTAS("eNotas_Enc", 1)
+    '    Assert.True(note.Id > 0)
+    '    Assert.Equal("Entregar a O'Neil", note.Nota)
+    '    note.Nota = "Entregado"
+    '    note.Update()
+    '    Assert.Equal("Entregado", New CLS_NOTAS("eNotas_Enc", 1).Nota)
+    '    Assert.Equal("Otra", New CLS_NOTAS("eNotas_Enc", 2).Nota)
+    '    Assert.Equal(0, New CLS_NOTAS("eNotas_Enc", 3).Id)
+    'End Sub
+
 End Class

@@ -26,7 +26,7 @@ Public Class CLS_HELP
             End If
             Dim exists As Integer = DataAccess.SqlHelper.ExecuteScalar(String.Concat("Select CASE WHEN (EXISTS(SELECT " & .Field1 & " FROM " & .TableName & " WHERE " & .Field1 & "='" & Funciones.sqlEscape(sOption) & "'" &
                                                       IIf(sFilter.Trim <> String.Empty, " AND " & sFilter, String.Empty),
-                                                      ")) THEN 1 ELSE 0 END From Dual"), [GLOBAL].CONFIG.SystemConnectionString)
+                                                      ")) THEN 1 ELSE 0 END"), [GLOBAL].CONFIG.SystemConnectionString)
             If exists = 1 Then
                 Return True
             Else
@@ -69,7 +69,7 @@ Public Class CLS_HELP
                         Else
                             sFilter = " WHERE "
                         End If
-                        dt_File = DataAccess.SqlHelper.ExecuteDatatable(String.Format("Select {0} From {1} {2} ORDER BY {3} ASC", sAttachedFields.Trim.ToUpper, .TableName, sFilter, .Field1), ConnectionString)
+                        dt_File = DataAccess.SqlHelper.ExecuteDatatable(String.Format("Select {0} From {1} {2}ID_TAB_EST = {4} ORDER BY {3} ASC", sAttachedFields.Trim.ToUpper, .TableName, sFilter, .Field1, .Id), ConnectionString)
                     Else
                         Exit Function
                     End If
@@ -99,7 +99,7 @@ Public Class CLS_HELP
                             sFilter = " WHERE "
                         End If
                         Dim Result As Integer = 0
-                        Result = DataAccess.SqlHelper.ExecuteScalar(String.Concat("Select ", sAttachedFields, " From ", .TableName, " ", sFilter), ConnectionString)
+                        Result = DataAccess.SqlHelper.ExecuteScalar(String.Concat("Select ", sAttachedFields, " From ", .TableName, " ", sFilter, "ID_TAB_EST = ", .Id), ConnectionString)
                         Return Result
                     End If
                 End If
@@ -334,7 +334,7 @@ Public Class CLS_NOTAS
     Public Function Insert() As Integer
         Dim iResult As Integer
         Try
-            iResult = DataAccess.SqlHelper.ExecuteScalar(String.Concat("INSERT INTO MINETRA_NOTAS (ID_NOTAS,TABLA,NUM_DOC,NOTAS) VALUES (MINETRA_S_NOTAS.NEXTVAL,",
+            iResult = DataAccess.SqlHelper.ExecuteScalar(String.Concat("INSERT INTO MINETRA_NOTAS (TABLA,NUM_DOC,NOTAS) VALUES (",
                                                          "'" & ModFunciones.sqlEscape(sTabName) & "',", Num_Doc & ",'", ModFunciones.sqlEscape(Nota), "')"), [GLOBAL].CONFIG.SystemConnectionString)
             Return iResult
         Catch ex As Exception
