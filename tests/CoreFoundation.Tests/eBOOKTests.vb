@@ -436,6 +436,19 @@ Public Class TemplateTests
         Assert.Equal("Importe total", Assert.Single(CLS_Doc_Num03.FindBy(New CLS_Doc_Num03 With {.Cve_Doc = templateId})).Dato_Num)
     End Sub
 
+    <Fact>
+    Public Sub Template_FindsTemplatesByExample_AndItsSimpleHelpGivesIdAndName()
+        Dim parentId As Integer = NewTemplate("tPadre")
+        Dim firstChild As Integer = New CLS_CONF_DOC With {.Desc_Doc = "tHija A", .PlantillaPadre = parentId}.Insert()
+        Dim secondChild As Integer = New CLS_CONF_DOC With {.Desc_Doc = "tHija B", .PlantillaPadre = parentId}.Insert()
+
+        Assert.Equal({firstChild, secondChild}, CLS_Template.FindBy(New CLS_Template With {.PlantillaPadre = parentId}).Select(Function(t) t.Cve_Doc).OrderBy(Function(i) i).ToArray())
+        Dim help As CLS_Template = Assert.Single(CLS_Template.SimpleHelp_FindBy(New CLS_Template With {.PlantillaPadre = parentId, .Desc_Doc = "tHija B"}))
+        Assert.Equal(secondChild, help.Cve_Doc)
+        Assert.Equal("tHija B", help.Desc_Doc)
+        Assert.Contains("No se proporciono un objeto template", Assert.Throws(Of Exception)(Function() CLS_Template.FindBy(Nothing)).Message)
+    End Sub
+
     ' J47, J48 (CLS_HELP, CLS_NOTAS in eBOOK/DataLayer/11_NOTAS.vb): 11_NOTAS stays out of the build until
     ' InternalBooks/CLS_TemplateFilters (issue 17) joins it; then remove the 11_NOTAS Compile Remove line and
     ' uncomment these two tests (they passed with 11_NOTAS compiled against a bare CLS_TemplateFilters).

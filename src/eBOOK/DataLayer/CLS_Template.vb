@@ -277,9 +277,9 @@ Namespace eBook.DataLayer
                     'PlantillaPadre
                     If Not Template.PlantillaPadre = TemplateDefault.PlantillaPadre Then
                         If strWhere.Trim = String.Empty Then
-                            strWhere &= " CONF_DOC.PlantillaPadre = " & Template.PlantillaPadre
+                            strWhere &= " CONF_DOC.Plantilla_Padre = " & Template.PlantillaPadre
                         Else
-                            strWhere &= " AND CONF_DOC.PlantillaPadre = " & Template.PlantillaPadre
+                            strWhere &= " AND CONF_DOC.Plantilla_Padre = " & Template.PlantillaPadre
                         End If
                     End If
 
@@ -420,9 +420,9 @@ Namespace eBook.DataLayer
                     'PlantillaPadre
                     If Not Template.PlantillaPadre = TemplateDefault.PlantillaPadre Then
                         If strWhere.Trim = String.Empty Then
-                            strWhere &= " CONF_DOC.PlantillaPadre = " & Template.PlantillaPadre
+                            strWhere &= " CONF_DOC.Plantilla_Padre = " & Template.PlantillaPadre
                         Else
-                            strWhere &= " AND CONF_DOC.PlantillaPadre = " & Template.PlantillaPadre
+                            strWhere &= " AND CONF_DOC.Plantilla_Padre = " & Template.PlantillaPadre
                         End If
                     End If
 
