@@ -115,6 +115,7 @@ CREATE TABLE [Configuration] (
     LastProductionProjectId INT NULL,
     UserName NVARCHAR(50) NULL
 )
+GO
 -- issue 10: menus (NIVMEN00 and its access, permission and screen rows), menu options and their files, menu permissions, ribbon
 CREATE TABLE NIVMEN00 (
     EstadoId INT IDENTITY(1,1) NOT NULL PRIMARY KEY,

@@ -126,6 +126,7 @@ CREATE TABLE [Configuration] (
     LastProductionProjectId INT NULL,
     UserName NVARCHAR(50) NULL
 )
+GO
 -- issue 10: menus (NIVMEN00 and its access, permission and screen rows), menu options and their files, menu permissions, ribbon
 IF OBJECT_ID('NIVMEN00') IS NULL
 CREATE TABLE NIVMEN00 (
