@@ -87,5 +87,18 @@ Namespace My.Resources
             End Get
         End Property
 
+        ' issue 17: messages of InternalBooks/CLS_ProgramParametersDAL
+        Friend ReadOnly Property ERROR_MESSAGE() As String
+            Get
+                Return ResourceManager.GetString("ERROR_MESSAGE")
+            End Get
+        End Property
+
+        Friend ReadOnly Property SQL_HEADERS_PROPERTY_MISSING() As String
+            Get
+                Return ResourceManager.GetString("SQL_HEADERS_PROPERTY_MISSING")
+            End Get
+        End Property
+
     End Module
 End Namespace

@@ -356,16 +356,16 @@ Namespace eBOOK.DataLayer.InternalBooks
 
                 ' Counts the steps defined for this cycle.
                 Dim CicloCount As Integer = SqlHelper.ExecuteScalar(String.Format("Select count(*) from {0} where IdCiclo={1}", _Tbl, CicloId.ToString), _ConnectionString)
-                ' This count reads GruposFirmantes by that literal name, not the name resolved
-                ' into _TablaGruposFirmantes.
-                Dim GrupoFirmanteCount As Integer = SqlHelper.ExecuteScalar(String.Format("Select count(*) from GruposFirmantes where CicloId={0} and Firmante=1", CicloCount), _ConnectionString)
+                ' This count reads GruposFirmantes by that literal name, the table of the
+                ' signer groups' book.
+                Dim GrupoFirmanteCount As Integer = SqlHelper.ExecuteScalar(String.Format("Select count(*) from GruposFirmantes where CicloId={0} and Firmante=1", CicloId), _ConnectionString)
 
                 Dim Ent As New ePM.CLS_PasosFlujoDeTrabajoInfo
 
                 ' The TOP limit is the count from the query above. When that count is 0, no rows
                 ' come back. Steps are listed with the highest OrdenDelPaso first, so a limit of 2
                 ' keeps only the two last steps that have a signer group.
-                Dim sql As String = String.Format("select top {3} * from (select {0}.* From {0},{1} where {0}.ClavePaso={1}.PasoFlujoTrabajo and {0}.IdCiclo={2} group by {0}.Id) A order by OrdenDelPaso  desc", _Tbl, _TablaGruposFirmantes, CicloId.ToString, GrupoFirmanteCount.ToString)
+                Dim sql As String = String.Format("select top {3} * from (select distinct {0}.* From {0},{1} where {0}.ClavePaso={1}.PasoFlujoTrabajo and {0}.IdCiclo={2}) A order by OrdenDelPaso  desc", _Tbl, _TablaGruposFirmantes, CicloId.ToString, GrupoFirmanteCount.ToString)
                 Dim _Dt As DataTable = SqlHelper.ExecuteDatatable(sql, _ConnectionString)
 
                 Return _Dt
@@ -387,10 +387,10 @@ Namespace eBOOK.DataLayer.InternalBooks
                 Dim _Tbl As String = cFun.GetHeaderTableName(BookName, Config.GLOBAL.CONFIG.SystemConnectionString)
                 Dim _TablaGruposFirmantes As String = cFun.GetHeaderTableName(ModPModuleBase.GrupoFirmantes, Config.GLOBAL.CONFIG.SystemConnectionString)
                 Dim CicloCount As Integer = SqlHelper.ExecuteScalar(String.Format("Select count(*) from {0} where IdCiclo={1}", _Tbl, CicloId.ToString), _ConnectionString)
-                Dim GrupoFirmanteCount As Integer = SqlHelper.ExecuteScalar(String.Format("Select count(*) from GruposFirmantes where CicloId={0} and Firmante=1", CicloCount), _ConnectionString)
+                Dim GrupoFirmanteCount As Integer = SqlHelper.ExecuteScalar(String.Format("Select count(*) from GruposFirmantes where CicloId={0} and Firmante=1", CicloId), _ConnectionString)
                 ' FilterId limits the join to a single signer group. Ordering and the TOP limit
                 ' work as in GetFilterSimpleHelpTable.
-                Dim sql As String = String.Format("select top {4} * from (select {0}.* From {0},{1} where {0}.ClavePaso={1}.PasoFlujoTrabajo and {0}.IdCiclo={2} and {1}.Id={3} group by {0}.ClavePaso) A order by OrdenDelPaso  desc", _Tbl, _TablaGruposFirmantes, CicloId, FilterId, GrupoFirmanteCount.ToString)
+                Dim sql As String = String.Format("select top {4} * from (select distinct {0}.* From {0},{1} where {0}.ClavePaso={1}.PasoFlujoTrabajo and {0}.IdCiclo={2} and {1}.Id={3}) A order by OrdenDelPaso  desc", _Tbl, _TablaGruposFirmantes, CicloId, FilterId, GrupoFirmanteCount.ToString)
 
                 _Dt = SqlHelper.ExecuteDatatable(sql, _ConnectionString)
             Catch

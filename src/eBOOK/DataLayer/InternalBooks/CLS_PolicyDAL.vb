@@ -214,7 +214,7 @@ Namespace eBook.DataLayer.InternalBooks
                 CollectionFieldValues.Add(New Common.DataLayer.CLS_FieldValues("IdLibro", .BookId, eBOOK.DataLayer.ModEnums.FieldType.Texto))
                 CollectionFieldValues.Add(New Common.DataLayer.CLS_FieldValues("Codigo", .Code, eBOOK.DataLayer.ModEnums.FieldType.Clave))
                 CollectionFieldValues.Add(New Common.DataLayer.CLS_FieldValues("Nombre", .Name, eBOOK.DataLayer.ModEnums.FieldType.Texto))
-                CollectionFieldValues.Add(New Common.DataLayer.CLS_FieldValues("Estatus", CStr(.Status), eBOOK.DataLayer.ModEnums.FieldType.Texto))
+                CollectionFieldValues.Add(New Common.DataLayer.CLS_FieldValues("Estatus", .Status.ToString(), eBOOK.DataLayer.ModEnums.FieldType.Texto))
                 CollectionFieldValues.Add(New Common.DataLayer.CLS_FieldValues("IdPlantilla", .TemplateId, eBOOK.DataLayer.ModEnums.FieldType.Texto))
                 CollectionFieldValues.Add(New Common.DataLayer.CLS_FieldValues("IdSistemaContable", .AccountingSystemId, eBOOK.DataLayer.ModEnums.FieldType.Numero))
             End With
@@ -229,7 +229,7 @@ Namespace eBook.DataLayer.InternalBooks
                 CollectionFieldValues.Add(New Common.DataLayer.CLS_FieldValues("IdLibro", .BookId, eBOOK.DataLayer.ModEnums.FieldType.Texto))
                 CollectionFieldValues.Add(New Common.DataLayer.CLS_FieldValues("Codigo", .Code, eBOOK.DataLayer.ModEnums.FieldType.Clave))
                 CollectionFieldValues.Add(New Common.DataLayer.CLS_FieldValues("Nombre", .Name, eBOOK.DataLayer.ModEnums.FieldType.Texto))
-                CollectionFieldValues.Add(New Common.DataLayer.CLS_FieldValues("Estatus", CStr(.Status), eBOOK.DataLayer.ModEnums.FieldType.Texto))
+                CollectionFieldValues.Add(New Common.DataLayer.CLS_FieldValues("Estatus", .Status.ToString(), eBOOK.DataLayer.ModEnums.FieldType.Texto))
                 CollectionFieldValues.Add(New Common.DataLayer.CLS_FieldValues("IdPlantilla", .TemplateId, eBOOK.DataLayer.ModEnums.FieldType.Texto))
                 ' Unlike Insert, the id column is sent along with the other fields.
                 CollectionFieldValues.Add(New Common.DataLayer.CLS_FieldValues("idManual", .Id, eBOOK.DataLayer.ModEnums.FieldType.Numero))

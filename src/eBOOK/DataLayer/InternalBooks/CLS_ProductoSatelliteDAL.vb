@@ -318,11 +318,11 @@ Public Class CLS_ProductoSatelliteDAL
             End If
 
             _sql.Append(") VALUES (")
-            _sql.AppendFormat(" '{0}' ", "LicencingDirectory")
+            _sql.AppendFormat(" '{0}' ", IdNew)
 
-            _sql.Append(",'{0}'")
+            _sql.AppendFormat(",'{0}'", SqlText(License))
 
-            _sql.AppendFormat(",'{0}'", IdNew)
+            _sql.AppendFormat(",'{0}'", SqlText(ProjectId))
             _sql.AppendFormat(",'{0}'", SqlText(SateliteInfo.Name))
             _sql.AppendFormat(",'{0}'", SqlText(SateliteInfo.Version))
             _sql.AppendFormat(",'{0}'", SqlText(SateliteInfo.Description))
@@ -335,12 +335,6 @@ Public Class CLS_ProductoSatelliteDAL
             If Not SateliteInfo.InstallationDate = Nothing Then
                 _sql.AppendFormat(",'{0}'", SateliteInfo.InstallationDate.ToString("MM/dd/yyyy"))
             End If
-
-            _sql.AppendFormat(",'{0}'", SqlText(ProjectId))
-
-            _sql.AppendFormat(",'{0}'", SqlText(License))
-
-            _sql.AppendFormat(",'{0}'", SqlText(SateliteInfo.License))
 
             _sql.Append(")"c)
 
@@ -376,7 +370,7 @@ Public Class CLS_ProductoSatelliteDAL
                 _sql.AppendFormat(" {0} = '{1}' ,", "InstallationDate", SateliteInfo.InstallationDate.ToString("MM/dd/yyyy"))
             End If
 
-            _sql.AppendFormat(" DateModified='{0}',", SqlText(License))
+            _sql.AppendFormat(" DateModified='{0}',", Date.Now.ToString("MM/dd/yyyy"))
 
             ' The WHERE clause matches on the License and ProjectId arguments, but this SET writes
             ' SateliteInfo.License. A different value therefore moves the record to another
@@ -431,10 +425,10 @@ Public Class CLS_ProductoSatelliteDAL
         Try
             Dim Result As Integer
             Dim _sql As New StringBuilder("INSERT INTO " & BookBitacora.Bitacora & " (")
-            _sql.Append("CreationDate, DateModified, UserId")
+            _sql.Append("CreationDate, InstallationDate, DateModified, UserId")
             ' LShortName, NameTable, RecordId, Action, Comments ) VALUES (...)
             _sql.Append(", LShortName, NameTable, RecordId, Action, Comments) VALUES (")
-            _sql.AppendFormat(", '{0}'", Date.Now.ToString("MM/dd/yyyy"))
+            _sql.AppendFormat("'{0}'", Date.Now.ToString("MM/dd/yyyy"))
 
             _sql.AppendFormat(", '{0}'", CDate(Status.InstallationDate).ToString("MM/dd/yyyy"))
             _sql.AppendFormat(", '{0}'", Date.Now.ToString("MM/dd/yyyy"))

@@ -449,12 +449,9 @@ Namespace eBook.DataLayer.InternalBooks
             tbResult = Nothing
             Try
 
-                ' _strTableName only decides whether the query runs; the query text does not take
-                ' the table name. When the table name is empty, Nothing is returned.
+                ' When the table name is empty, Nothing is returned.
                 If Not String.IsNullOrEmpty(_strTableName) Then
-                    ' String.Format is given no arguments here, so the query text is used as it
-                    ' stands.
-                    tbResult = PROCNASA.DataAccess.SqlHelper.ExecuteDatatable(String.Format(PROCNASATransactions.ConsultarTablaSimple), ConnectionString)
+                    tbResult = PROCNASA.DataAccess.SqlHelper.ExecuteDatatable(String.Format(PROCNASATransactions.ConsultarTablaSimple, _strTableName), ConnectionString)
 
                 End If
 

@@ -219,7 +219,6 @@ Namespace eBOOK.DataLayer.InternalBooks
                     ListadoValores.Add(New CLS_FieldValues("META", .Meta, ModEnums.FieldType.Texto))
                     ListadoValores.Add(New CLS_FieldValues("SUPERVISOR2", .Supervisor2, ModEnums.FieldType.Texto))
                     ListadoValores.Add(New CLS_FieldValues("ASIGNADO_POR", .AsignadoPor, ModEnums.FieldType.Texto))
-                    ListadoValores.Add(New CLS_FieldValues("ENTERADO", .Enterado, ModEnums.FieldType.Texto))
 
                     If ScheduleConfigInfo Is Nothing Then
                         Return Functions.InsertinBook("Agenda_Sistema", ListadoValores, Nothing, ConnectionString)
@@ -295,7 +294,6 @@ Namespace eBOOK.DataLayer.InternalBooks
                     ListadoValores.Add(New CLS_FieldValues("META", .Meta, ModEnums.FieldType.Texto))
                     ListadoValores.Add(New CLS_FieldValues("SUPERVISOR2", .Supervisor2, ModEnums.FieldType.Texto))
                     ListadoValores.Add(New CLS_FieldValues("ASIGNADO_POR", .AsignadoPor, ModEnums.FieldType.Texto))
-                    ListadoValores.Add(New CLS_FieldValues("ENTERADO", .Enterado, ModEnums.FieldType.Texto))
 
                     If ScheduleConfigInfo Is Nothing Then
                         Return Functions.UpdateinBook("Agenda_Sistema", ListadoValores, Nothing, .Id, ConnectionString)
@@ -575,7 +573,6 @@ Namespace eBOOK.DataLayer.InternalBooks
                     ListadoValores.Add(New CLS_FieldValues("META", .Meta, ModEnums.FieldType.Texto))
                     ListadoValores.Add(New CLS_FieldValues("SUPERVISOR2", .Supervisor2, ModEnums.FieldType.Texto))
                     ListadoValores.Add(New CLS_FieldValues("ASIGNADO_POR", .AsignadoPor, ModEnums.FieldType.Texto))
-                    ListadoValores.Add(New CLS_FieldValues("ENTERADO", .Enterado, ModEnums.FieldType.Texto))
                     ListadoValores.Add(New CLS_FieldValues("TODO_EL_DIA", IIf(.AllDay, 1, 0), ModEnums.FieldType.Numero))
                     ListadoValores.Add(New CLS_FieldValues("LUGAR", .Location, ModEnums.FieldType.Texto))
                     ListadoValores.Add(New CLS_FieldValues("PORCENTAJE_COMPLETADO", .PercentComplete, ModEnums.FieldType.Numero))
@@ -653,7 +650,6 @@ Namespace eBOOK.DataLayer.InternalBooks
                     ListadoValores.Add(New CLS_FieldValues("META", .Meta, ModEnums.FieldType.Texto))
                     ListadoValores.Add(New CLS_FieldValues("SUPERVISOR2", .Supervisor2, ModEnums.FieldType.Texto))
                     ListadoValores.Add(New CLS_FieldValues("ASIGNADO_POR", .AsignadoPor, ModEnums.FieldType.Texto))
-                    ListadoValores.Add(New CLS_FieldValues("ENTERADO", .Enterado, ModEnums.FieldType.Texto))
                     ListadoValores.Add(New CLS_FieldValues("TODO_EL_DIA", IIf(.AllDay, 1, 0), ModEnums.FieldType.Numero))
                     ListadoValores.Add(New CLS_FieldValues("LUGAR", .Location, ModEnums.FieldType.Texto))
                     ListadoValores.Add(New CLS_FieldValues("PORCENTAJE_COMPLETADO", .PercentComplete, ModEnums.FieldType.Numero))

@@ -370,7 +370,7 @@ Namespace eBook.DataLayer.InternalBooks
                 Dim columnName As String = detailColumns.Columns(ScheduleConfigInfo.Code).ColumnName
                 Dim sql As New Text.StringBuilder
                 sql.Append(String.Format("SELECT {0}.* ", MaestraTable))
-                sql.Append(String.Format("FROM  {0}, scheduledetailinst where {0}.{1}=scheduledetailinst.idr", "scheduledetailinst", columnName))
+                sql.Append(String.Format("FROM  {0}, scheduledetailinst where {0}.{1}=scheduledetailinst.idr", MaestraTable, columnName))
 
                 Dim viewName As String = String.Format("iView_scheduledetail_{0}", ScheduleConfigInfo.Code)
                 ' The old view is dropped first so running this again for the same Code replaces

@@ -28,7 +28,7 @@ Public Class CLS_TemplateFilters
         Dim user As String = String.Empty
         Try
             If Not [GLOBAL].CONFIG Is Nothing AndAlso [GLOBAL].CONFIG.SystemConnectionString.Trim <> String.Empty Then
-                querystring = GetHeaderTableName(bookName)
+                querystring = "SELECT '" & GetHeaderTableName(bookName) & "' AS AUTHOR_DB, '" & GetDetailTableName(bookName) & "' AS USER_DB"
                 Dim dtTiempo As DataTable = LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteDatatable(querystring, [GLOBAL].CONFIG.SystemConnectionString)
                 If Not dtTiempo Is Nothing Then
                     If dtTiempo.Rows.Count > 0 Then
@@ -46,7 +46,7 @@ Public Class CLS_TemplateFilters
                                             "(AUTHOR,TEMPLATEID,FILTERSELECTION,FILTERDESCRIPTION,MODIFIEDQUERY,BORN) " & _
                                             "VALUES('" & initials & "'," & Me.TemplateId & ",'" & Funciones.sqlEscape(Mid(Me.FilterSelection, 1, 4000)) & "','" & _
                                             Funciones.sqlEscape(Mid(Me.FilterDescription, 1, 1000)) & "'," & IIf(Me.ModifiedQuery, "1", "0") & _
-                                            ",SYSDATE);" & vbCrLf & "COMMIT;" & vbCrLf
+                                            ",GETDATE());" & vbCrLf
 
                             If Not Me.FilterCollection Is Nothing Then
                                 If Me.FilterCollection.Count > 0 Then
@@ -54,19 +54,18 @@ Public Class CLS_TemplateFilters
                                         If Not fc Is Nothing Then
 
                                             querystring &= "INSERT INTO " & user & " " & _
-                                                            "(AUTHOR,VARIABLENAME,CONCATENA,FIELDDESCRIPTION,FIELDNAME,FIELDBOOKTYPE,SECTIONTYPE," & _
+                                                            "(ID,AUTHOR,VARIABLENAME,CONCATENA,FIELDDESCRIPTION,FIELDNAME,FIELDBOOKTYPE,SECTIONTYPE," & _
                                                             "OPERATOR,DEFVALUE,ASK,ENVIROMENTVAR,FIELDHELPID,OBLIGATORIO,BORN) " & _
-                                                            "VALUES('" & initials & "','" & Funciones.sqlEscape(fc.VariableName) & "','" & Funciones.sqlEscape(fc.Concatena) & "','" & _
+                                                            "VALUES(SCOPE_IDENTITY(),'" & initials & "','" & Funciones.sqlEscape(fc.VariableName) & "','" & Funciones.sqlEscape(fc.Concatena) & "','" & _
                                                             Funciones.sqlEscape(fc.FieldDescription) & "','" & Funciones.sqlEscape(fc.FieldName) & "','" & Funciones.sqlEscape(fc.FieldBookType) & "','" & _
                                                             Funciones.sqlEscape(fc.SectionType) & "','" & Funciones.sqlEscape(fc.Operator) & "','" & Funciones.sqlEscape(fc.DefValue) & "'," & IIf(fc.Ask, "1", "0") & "," & _
-                                                            fc.EnvironmentVariable & "," & fc.FieldHelpId & "," & IIf(fc.Obligatorio, "1", "0") & ",SYSDATE);" & vbCrLf
+                                                            fc.EnvironmentVariable & "," & fc.FieldHelpId & "," & IIf(fc.Obligatorio, "1", "0") & ",GETDATE());" & vbCrLf
                                             fc = Nothing
                                         End If
                                     Next
                                 End If
                             End If
 
-                            querystring = querystring & "COMMIT;"
                             querystring = querystring & " SELECT MAX(ID) FROM TemplateFilters_Sist;"
                             querystring = "BEGIN " & querystring & " END;"
                             retval = LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteScalar(querystring, [GLOBAL].CONFIG.SystemConnectionString)
@@ -98,7 +97,7 @@ Public Class CLS_TemplateFilters
         Dim user As String = String.Empty
         Try
             If Not [GLOBAL].CONFIG Is Nothing AndAlso [GLOBAL].CONFIG.SystemConnectionString.Trim <> String.Empty Then
-                querystring = GetHeaderTableName(bookName)
+                querystring = "SELECT '" & GetHeaderTableName(bookName) & "' AS AUTHOR_DB, '" & GetDetailTableName(bookName) & "' AS USER_DB"
                 Dim dtTiempo As DataTable = LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteDatatable(querystring, [GLOBAL].CONFIG.SystemConnectionString)
                 If Not dtTiempo Is Nothing Then
                     If dtTiempo.Rows.Count > 0 Then
@@ -114,11 +113,11 @@ Public Class CLS_TemplateFilters
                             querystring = "SELECT ID FROM " & author & " WHERE ID = " & Math.Abs(Me.FilterId) & ";" & vbCrLf
 
                             querystring &= "UPDATE " & author & " SET " & _
-                                          "AUTHOR = '" & initials & "',BORN = SYSDATE," & _
+                                          "AUTHOR = '" & initials & "',BORN = GETDATE()," & _
                                           "ID = " & Me.FilterId & "," & _
                                           "FILTERSELECTION = '" & Funciones.sqlEscape(Mid(Me.FilterSelection, 1, 4000)) & "'," & _
                                           "MODIFIEDQUERY = " & IIf(Me.ModifiedQuery, "1", "0") & _
-                                          " WHERE ID = " & Math.Abs(Me.FilterId) & ";" & vbCrLf & "COMMIT;" & vbCrLf
+                                          " WHERE ID = " & Math.Abs(Me.FilterId) & ";" & vbCrLf
 
                             querystring = querystring & "DELETE FROM " & user & _
                                           " WHERE ID = " & Math.Abs(Me.FilterId) & ";" & vbCrLf
@@ -134,14 +133,14 @@ Public Class CLS_TemplateFilters
                                                             "VALUES(" & Math.Abs(Me.FilterId) & ", '" & initials & "','" & Funciones.sqlEscape(fc.VariableName) & "','" & Funciones.sqlEscape(fc.Concatena) & "','" & _
                                                             Funciones.sqlEscape(fc.FieldDescription) & "','" & Funciones.sqlEscape(fc.FieldName) & "','" & Funciones.sqlEscape(fc.FieldBookType) & "','" & _
                                                             Funciones.sqlEscape(fc.SectionType) & "','" & Funciones.sqlEscape(fc.Operator) & "','" & Funciones.sqlEscape(fc.DefValue) & "'," & IIf(fc.Ask, "1", "0") & "," & _
-                                                            fc.EnvironmentVariable & "," & fc.FieldHelpId & ", " & IIf(fc.Obligatorio, "1", "0") & ",SYSDATE);" & vbCrLf
+                                                            fc.EnvironmentVariable & "," & fc.FieldHelpId & ", " & IIf(fc.Obligatorio, "1", "0") & ",GETDATE());" & vbCrLf
                                             fc = Nothing
                                         End If
                                     Next
                                 End If
                             End If
 
-                            querystring = querystring & " SELECT 0 FROM DUAL;"
+                            querystring = querystring & " SELECT 0;"
                             querystring = "BEGIN " & querystring & " END;"
                             retval = LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteScalar(querystring, [GLOBAL].CONFIG.SystemConnectionString)
                         Else
@@ -427,9 +426,9 @@ Public Class CLS_TemplateFilters
 
                     'se arma el criterio
                     If cadena.Trim <> String.Empty Then
-                        cadena = " GROUP BY ID HAVING (" & cadena & ")"
+                        cadena = " WHERE (" & cadena & ")"
                     Else
-                        cadena = " GROUP BY ID HAVING (TEMPLATEID IS NOT NULL)"
+                        cadena = " WHERE (TEMPLATEID IS NOT NULL)"
                     End If
 
                     dt = LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteDatatable("SELECT ID FROM " & tableheader & _

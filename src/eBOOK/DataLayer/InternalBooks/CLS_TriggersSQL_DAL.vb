@@ -3,7 +3,7 @@ Imports LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer
 Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.InternalBooks
 Imports LORVAVEX.PROCNASA.DataAccess
-Imports LORVAVEX.PROCNASA.[GLOBAL].CONFIG
+Imports LORVAVEX.PROCNASA.[GLOBAL]
 Imports System.Data.SqlClient
 
 Namespace eBook.DataLayer.InternalBooks
@@ -21,7 +21,7 @@ Public Class CLS_TriggersSQL_DAL
             TableName = Functions.GetHeaderTableName(BookName)
 
             If Not String.IsNullOrEmpty(TableName) Then
-                Simple_Table = SqlHelper.ExecuteDatatable(String.Format("Select ID,Name,Description,Code from {0} ", TableName), CONN_STRING_BOOK)
+                Simple_Table = SqlHelper.ExecuteDatatable(String.Format("Select ID,Name,Description,Code from {0} ", TableName), CONFIG.CONN_STRING_BOOK)
             End If
 
         Catch ex As Exception
@@ -68,7 +68,7 @@ Public Class CLS_TriggersSQL_DAL
             Dim TableName = Functions.GetHeaderTableName(BookName)
             If Not String.IsNullOrEmpty(Code) Then
                 If Not String.IsNullOrEmpty(TableName) Then
-                    Dim dt = SqlHelper.ExecuteDatatable(String.Format("Select * from {0} where {1} ='{2}'", TableName, "Code", Code.Replace("'", "''")), CONN_STRING_BOOK)
+                    Dim dt = SqlHelper.ExecuteDatatable(String.Format("Select * from {0} where {1} ='{2}'", TableName, "Code", Code.Replace("'", "''")), CONFIG.CONN_STRING_BOOK)
 
                     If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then
                         TriggersSQL_Info = GetEntityObjects(dt.Rows(0))
@@ -91,7 +91,7 @@ Public Class CLS_TriggersSQL_DAL
             Dim TableName = Functions.GetHeaderTableName(BookName)
             If Id > 0 Then
                 If Not String.IsNullOrEmpty(TableName) Then
-                    Dim dt = SqlHelper.ExecuteDatatable($"Select * from {TableName} where ID ={Id}", CONN_STRING_BOOK)
+                    Dim dt = SqlHelper.ExecuteDatatable($"Select * from {TableName} where ID ={Id}", CONFIG.CONN_STRING_BOOK)
                     If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then
                         TriggersSQLInfo = GetEntityObjects(dt.Rows(0))
                     End If
@@ -123,7 +123,7 @@ Public Class CLS_TriggersSQL_DAL
                                                             from sysobjects inner Join
                                                             
                                                             sysusers on sysobjects.uid = sysusers.uid
-                                                             where sysobjects.type = 'TR' and sysusers.name = 'dbo'", CONN_STRING_BOOK)
+                                                             where sysobjects.type = 'TR' and sysusers.name = 'dbo'", CONFIG.CONN_STRING_BOOK)
             End If
 
         Catch ex As Exception
@@ -201,7 +201,7 @@ Public Class CLS_TriggersSQL_DAL
             Dim TableName = Functions.GetHeaderTableName(BookName)
 
             If Not String.IsNullOrEmpty(TableName) Then
-                Dim r = SqlHelper.ExecuteScalar($"Delete  {TableName} where Id={Id}", CONN_STRING_BOOK)
+                Dim r = SqlHelper.ExecuteScalar($"Delete  {TableName} where Id={Id}", CONFIG.CONN_STRING_BOOK)
                 Result = CInt(r)
             Else
                 Throw New Exception($"No se ha Encontrado el TableName para el bookName - {BookName}")
@@ -225,7 +225,7 @@ Public Class CLS_TriggersSQL_DAL
             Dim cadena2 As String = String.Empty
 
 
-            Dim Datos As DataRow() = SqlHelper.ExecuteDatatable("Select * from SysObjects Where xtype='TR'", CONN_STRING_BOOK).Select($" name = '{TriggersSQLInfo.Name}' And tablename = '{TableNameBDD_Trigger}' ")
+            Dim Datos As DataRow() = SqlHelper.ExecuteDatatable("Select * from SysObjects Where xtype='TR'", CONFIG.CONN_STRING_BOOK).Select($" name = '{TriggersSQLInfo.Name}' And tablename = '{TableNameBDD_Trigger}' ")
 
             If Datos IsNot Nothing Then
                 If Datos.Length > 0 Then
@@ -283,7 +283,7 @@ Public Class CLS_TriggersSQL_DAL
             sql.AppendLine()
             sql.AppendLine("Fake instruction")
 
-            Using myconexion As New SqlConnection(CONN_STRING_BOOK)
+            Using myconexion As New SqlConnection(CONFIG.CONN_STRING_BOOK)
                 myconexion.Open()
                 Dim mytrancs As SqlTransaction = myconexion.BeginTransaction(IsolationLevel.ReadCommitted)
                 Dim recs As Integer = 0
@@ -317,7 +317,7 @@ Public Class CLS_TriggersSQL_DAL
 
     Public Shared Function UpdateFieldTriggerScript() As Integer
         Try
-            Dim r = CInt(SqlHelper.ExecuteScalar("UPDATE tSQLTriggers SET TriggerScript = REPLACE(TriggerScript,'SET NOCOUNT ON ;', '')", CONN_STRING_BOOK))
+            Dim r = CInt(SqlHelper.ExecuteScalar("UPDATE tSQLTriggers SET TriggerScript = REPLACE(TriggerScript,'SET NOCOUNT ON ;', '')", CONFIG.CONN_STRING_BOOK))
             Return r
         Catch ex As Exception
             Return 0

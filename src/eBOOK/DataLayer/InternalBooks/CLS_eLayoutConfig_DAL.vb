@@ -39,9 +39,9 @@ Namespace eBook.DataLayer.InternalBooks
                 If String.IsNullOrWhiteSpace(tableName) Then
                     Throw New Exception(String.Format("No se encontro el libro '{0}'", BookName))
                 End If
-                ' The table queried is "Tabla_" plus the resolved name. For Id 7 the filter reads
+                ' The table queried is the resolved name. For Id 7 the filter reads
                 ' (Id = 7).
-                Dim dt = SqlHelper.ExecuteDatatable(String.Format("SELECT * FROM Tabla_{0} WHERE (Id = {1})", tableName, Id), ConnectionString)
+                Dim dt = SqlHelper.ExecuteDatatable(String.Format("SELECT * FROM {0} WHERE (Id = {1})", tableName, Id), ConnectionString)
                 If Not dt Is Nothing Then
                     If dt.Rows.Count > 0 Then
                         ' Only the first row is mapped. When no row matches, Nothing is returned

@@ -39,8 +39,8 @@ Namespace eBook.DataLayer.InternalBooks
                 If String.IsNullOrWhiteSpace(tableName) Then
                     Throw New Exception(String.Format("No se encontro el libro '{0}'", BookName))
                 End If
-                ' Reads from "Tabla_" plus the resolved name. For Id 12 the filter is (Id = 12).
-                Dim dt = SqlHelper.ExecuteDatatable(String.Format("SELECT * FROM Tabla_{0} WHERE (Id = {1})", tableName, Id), ConnectionString)
+                ' Reads from the resolved name. For Id 12 the filter is (Id = 12).
+                Dim dt = SqlHelper.ExecuteDatatable(String.Format("SELECT * FROM {0} WHERE (Id = {1})", tableName, Id), ConnectionString)
                 If Not dt Is Nothing Then
                     If dt.Rows.Count > 0 Then
                         ' Only the first row counts. No match returns Nothing.
