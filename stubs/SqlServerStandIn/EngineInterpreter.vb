@@ -363,6 +363,7 @@ Namespace SqlServerStandIn
             Dim tr As New Translator(Me)
             Dim verb = t(0).U
             Dim plan = If(verb = "INSERT", tr.Insert(t), If(verb = "UPDATE", tr.Update(t), tr.Delete(t)))
+            Dim triggers = TriggersFor(verb, plan)
             Dim n As Integer
             If plan.ExecSource IsNot Nothing Then
                 Dim saved = Output
@@ -397,6 +398,7 @@ Namespace SqlServerStandIn
                 LastIdentity = Scalar("SELECT last_insert_rowid()")
                 Scope.ScopeIdentity = LastIdentity
             End If
+            FireTriggers(triggers)
             RowCount = n
             If Not NoCount Then Output.Add(New RowCountResult With {.Count = n})
         End Sub

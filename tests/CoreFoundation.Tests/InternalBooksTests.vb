@@ -56,3 +56,90 @@ Public Class InternalBooksTests
     End Sub
 
 End Class
+
+' issue 17: InternalBooks II (workflow steps, posting configurations, parameters, satellite products,
+' schedules, traffic lights, template filters and pages, SQL triggers, file layouts).
+<Collection("StandIn")>
+Public Class InternalBooksIITests
+
+    Private ReadOnly Fixture As StandInFixture
+
+    Public Sub New(ByVal Fixture As StandInFixture)
+        Me.Fixture = Fixture
+    End Sub
+
+    Private Shared Function SystemScalar(ByVal Sql As String) As Object
+        Return DataAccess.SqlHelper.ExecuteScalar(Sql, [GLOBAL].CONFIG.SystemConnectionString)
+    End Function
+
+    ' J147-J149
+    <Fact>
+    Public Sub ELayout_OneLayoutWithTwoFieldsAndAValidation_ReadBackThroughAllThree()
+        Dim layouts As New CLS_eLayoutConfig_DAL()
+        Dim fields As New CLS_eLayoutFieldConfig_DAL()
+        Dim validations As New CLS_eLayoutFieldValidation_DAL()
+        Dim layoutId As Integer = layouts.Insert(New CLS_eLayoutConfig_Info With {.Name = "Nomina", .Description = "Layout de nomina", .FileExtention = "csv", .SeparationType = 1, .Separator = ",", .EndLine = "CRLF", .DecimalSeparator = "."})
+        Dim otherLayoutId As Integer = layouts.Insert(New CLS_eLayoutConfig_Info With {.Name = "Bancos", .SeparationType = 2})
+        Assert.NotEqual(layoutId, otherLayoutId)
+        Dim rfcId As Integer = fields.Insert(New CLS_eLayoutFieldConfig_Info With {.eLayoutBookConfigId = layoutId, .FieldName = "RFC", .ValueIndex = 1, .ValueLenght = 13, .IsMandatory = True})
+        Dim amountId As Integer = fields.Insert(New CLS_eLayoutFieldConfig_Info With {.eLayoutBookConfigId = layoutId, .FieldName = "Importe", .ValueIndex = 2, .ValueLenght = 12})
+        Dim validationId As Integer = validations.Insert(New CLS_eLayoutFieldValidation_Info With {.eLayoutFieldConfigId = rfcId, .LevelRisk = 2.5, .MessageAlert = "RFC invalido", .ComparatorType = 3, .ComparatorValue = "13", .Regex = "^[A-Z]{4}\d{6}"})
+
+        Dim layout As CLS_eLayoutConfig_Info = layouts.GetEntityObject(layoutId)
+        Assert.Equal({"Nomina", "csv", ",", "CRLF", "."}, {layout.Name, layout.FileExtention, layout.Separator, layout.EndLine, layout.DecimalSeparator})
+        Assert.Equal(1, layout.SeparationType)
+        Dim rfc As CLS_eLayoutFieldConfig_Info = fields.GetEntityObject(rfcId)
+        Assert.Equal({layoutId, 1, 13}, {rfc.eLayoutBookConfigId, rfc.ValueIndex, rfc.ValueLenght})
+        Assert.True(rfc.IsMandatory)
+        Assert.False(fields.GetEntityObject(amountId).IsMandatory)
+        Dim validation As CLS_eLayoutFieldValidation_Info = validations.GetEntityObject(validationId)
+        Assert.Equal(rfcId, validation.eLayoutFieldConfigId)
+        Assert.Equal(2.5, validation.LevelRisk)
+        Assert.Equal({"RFC invalido", "13", "^[A-Z]{4}\d{6}"}, {validation.MessageAlert, validation.ComparatorValue, validation.Regex})
+
+        layout.Description = "Layout de nomina quincenal"
+        Assert.Equal(1, layouts.Update(layout))
+        Assert.Equal("Layout de nomina quincenal", layouts.GetEntityObject(layoutId).Description)
+        rfc.ValueLenght = 12
+        Assert.Equal(1, fields.Update(rfc))
+        Assert.Equal(12, fields.GetEntityObject(rfcId).ValueLenght)
+        validation.ComparatorType = 4
+        Assert.Equal(1, validations.Update(validation))
+        Assert.Equal(4, validations.GetEntityObject(validationId).ComparatorType)
+        Assert.Null(validations.GetEntityObject(999999))
+        Assert.Equal("Nomina", layouts.GetEntityObject(layoutId).Name)
+    End Sub
+
+    <Fact>
+    Public Sub ELayout_ANothingLayout_IsRefused()
+        Dim ex = Assert.Throws(Of Exception)(Sub() Call New CLS_eLayoutConfig_DAL().Insert(Nothing))
+        Assert.Contains("Nulo", ex.Message)
+    End Sub
+
+    ' J142
+    <Fact>
+    Public Sub SemaphoreConfig_InsertsReadsUpdatesFindsAndDeletes_WithItsFilterColours()
+        Dim dal As New CLS_SemaphoreConfigDAL()
+        Dim firstId As Integer = dal.Insert(New CLS_SemaphoreConfigInfo With {.Code = "SEM1", .Name = "Cobranza", .ScheduleId = 3, .WorkspaceId = 4, .GreenFilterId = 11, .YellowFilterId = 12, .RedFilterId = 13, .DescriptionGreen = "Al corriente", .UsarAgenda = True})
+        Dim secondId As Integer = dal.Insert(New CLS_SemaphoreConfigInfo With {.Code = "SEM2", .Name = "Pagos", .GreenFilterId = 21})
+        Assert.Equal(firstId, dal.GetId("SEM1"))
+        Assert.Equal(secondId, dal.GetId("SEM2"))
+        Assert.Equal(0, dal.GetId("NOEXISTE"))
+
+        Dim read As CLS_SemaphoreConfigInfo = dal.GetEntityObject(firstId)
+        Assert.Equal({4, 11, 12, 13}, {read.WorkspaceId, read.GreenFilterId, read.YellowFilterId, read.RedFilterId})
+        Assert.Equal({"SEM1", "Cobranza", "Al corriente"}, {read.Code, read.Name, read.DescriptionGreen})
+        Assert.True(read.UsarAgenda)
+
+        read.Name = "Cobranza vencida"
+        dal.Update(read)
+        Dim updated As CLS_SemaphoreConfigInfo = dal.GetEntityObject("SEM1")
+        Assert.Equal("Cobranza vencida", updated.Name)
+        Assert.Equal(13, updated.RedFilterId)
+        Assert.Equal(secondId, Assert.Single(dal.FindBy(New CLS_SemaphoreConfigInfo With {.GreenFilterId = 21})).Id)
+
+        dal.Delete(secondId)
+        Assert.Equal(0, dal.GetId("SEM2"))
+    End Sub
+
+End Class

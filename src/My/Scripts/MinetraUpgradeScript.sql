@@ -63,3 +63,14 @@ CREATE TABLE LOCKED_MAC (
     INFO_EQUIPO NVARCHAR(200) NULL
 )
 GO
+-- issue 17: satellite products of the installations (InternalBooks/CLS_ProductoSatelliteDAL), their
+-- dates per installation, and the audit log it writes.
+IF OBJECT_ID('ProductoSatelite') IS NULL
+CREATE TABLE ProductoSatelite (ID int NOT NULL, LicencingDirectory nvarchar(100) NULL, id_Proyecto nvarchar(50) NULL, LShortName nvarchar(100) NULL, Version nvarchar(50) NULL, Description nvarchar(255) NULL, URL nvarchar(255) NULL, EXEFile nvarchar(255) NULL, Icono nvarchar(255) NULL, ExpirationDate datetime NULL, InstallationDate datetime NULL, DateModified datetime NULL)
+GO
+IF OBJECT_ID('ProductosProyecto') IS NULL
+CREATE TABLE ProductosProyecto (id_ProductoSatelite int NOT NULL, id_Instalacion nvarchar(50) NULL, ExpirationDate datetime NULL, InstallationDate datetime NULL)
+GO
+IF OBJECT_ID('Bitacora') IS NULL
+CREATE TABLE Bitacora (Id int IDENTITY(1,1) NOT NULL PRIMARY KEY, CreationDate datetime NULL, InstallationDate datetime NULL, DateModified datetime NULL, UserId nvarchar(50) NULL, LShortName nvarchar(100) NULL, NameTable nvarchar(128) NULL, RecordId nvarchar(50) NULL, Action nvarchar(50) NULL, Comments nvarchar(MAX) NULL)
+GO

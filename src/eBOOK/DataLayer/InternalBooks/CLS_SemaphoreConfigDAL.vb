@@ -108,6 +108,10 @@ Namespace eBOOK.DataLayer.InternalBooks
                         If Not IsDBNull(Row("ScheduleId")) Then
                             .ScheduleId = CInt(Row("ScheduleId"))
                         End If
+                        If Not IsDBNull(Row("WorkspaceId")) Then .WorkspaceId = CInt(Row("WorkspaceId"))
+                        If Not IsDBNull(Row("FilterVerde")) Then .GreenFilterId = CInt(Row("FilterVerde"))
+                        If Not IsDBNull(Row("FilterAmarillo")) Then .YellowFilterId = CInt(Row("FilterAmarillo"))
+                        If Not IsDBNull(Row("FilterRojo")) Then .RedFilterId = CInt(Row("FilterRojo"))
                         If Not IsDBNull(Row("GreenReportId")) Then
                             .ReportGreenId = CType(Row("GreenReportId"), Int32)
                         End If

@@ -1,0 +1,70 @@
+' issue 17: stand-in for Microsoft SQL Server's DML triggers. After an INSERT, UPDATE or DELETE on a
+' table, the AFTER/FOR triggers created on it for that action run, each in a scope of its own. An
+' INSERT trigger sees the new rows as the table "inserted"; the "inserted"/"deleted" rows of UPDATE
+' and DELETE are not kept here. A trigger does not fire itself again while it runs.
+Imports System.Collections.Generic
+Imports System.Linq
+Imports System.Text.RegularExpressions
+
+Namespace SqlServerStandIn
+
+    ''' <summary>The triggers a DML statement fires, and the last row before an INSERT.</summary>
+    Friend Class TriggerCall
+        Public Triggers As New List(Of ModuleInfo)
+        Public Schema As String
+        Public Table As String
+        Public LastRowBefore As Object
+    End Class
+
+    Partial Friend Class EngineSession
+
+        Private ReadOnly RunningTriggers As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
+
+        ''' <summary>Finds the triggers of the plan's table for the action (Nothing when there is none).</summary>
+        Friend Function TriggersFor(verb As String, plan As DmlPlan) As TriggerCall
+            If plan Is Nothing OrElse String.IsNullOrEmpty(plan.Table) OrElse plan.Table.StartsWith("#") Then Return Nothing
+            Dim raw = RunQuery("SELECT id, name, definition FROM main.__tsql_objects WHERE type = 'TR' AND parent = @p COLLATE NOCASE",
+                               New Dictionary(Of String, Object) From {{"@p", plan.Table}})
+            Dim result As New TriggerCall With {.Schema = SchemaOf(plan.Schema, plan.Table), .Table = plan.Table}
+            For Each r In raw.Rows
+                Dim m As New ModuleInfo With {.Id = CLng(r(0)), .Name = CStr(r(1)), .Definition = TextOf(r(2))}
+                Dim head = Regex.Match(m.Definition, "\bON\b\s+\S+\s+(?:WITH\s+\w+\s+)?(?:AFTER|FOR)\s+([\w\s,]+?)\s+AS\b", RegexOptions.IgnoreCase)
+                If head.Success AndAlso Regex.IsMatch(head.Groups(1).Value, "\b" & verb & "\b", RegexOptions.IgnoreCase) AndAlso Not RunningTriggers.Contains(m.Name) Then result.Triggers.Add(m)
+            Next
+            If result.Triggers.Count = 0 Then Return Nothing
+            If verb = "INSERT" Then result.LastRowBefore = Scalar("SELECT IFNULL(MAX(rowid), 0) FROM " & result.Schema & "." & Q(result.Table))
+            Return result
+        End Function
+
+        ''' <summary>Runs the triggers found before the statement; their row counts and results are not returned.</summary>
+        Friend Sub FireTriggers(fired As TriggerCall)
+            If fired Is Nothing Then Return
+            Dim inserted = fired.LastRowBefore IsNot Nothing
+            If inserted Then
+                Exec("DROP TABLE IF EXISTS temp." & Q("#inserted"))
+                Exec("CREATE TEMP TABLE " & Q("#inserted") & " AS SELECT * FROM " & fired.Schema & "." & Q(fired.Table) & " WHERE rowid > @last",
+                     New Dictionary(Of String, Object) From {{"@last", fired.LastRowBefore}})
+            End If
+            Dim savedOutput = Output
+            Dim savedCount = RowCount
+            Output = New List(Of ResultItem)
+            Try
+                For Each m In fired.Triggers
+                    Dim body = Regex.Match(m.Definition, "\b(?:AFTER|FOR)\s+[\w\s,]+?\s+AS\b(.*)$", RegexOptions.IgnoreCase Or RegexOptions.Singleline).Groups(1).Value
+                    If inserted Then body = Regex.Replace(body, "(?<![\w.#@\[])inserted\b", "[#inserted]", RegexOptions.IgnoreCase)
+                    RunningTriggers.Add(m.Name)
+                    Try
+                        RunDynamic(body, New Dictionary(Of String, Variable))
+                    Finally
+                        RunningTriggers.Remove(m.Name)
+                    End Try
+                Next
+            Finally
+                Output = savedOutput
+                RowCount = savedCount
+                If inserted Then Exec("DROP TABLE IF EXISTS temp." & Q("#inserted"))
+            End Try
+        End Sub
+
+    End Class
+End Namespace
