@@ -142,4 +142,116 @@ Public Class InternalBooksIITests
         Assert.Equal(0, dal.GetId("SEM2"))
     End Sub
 
+    ' J132
+    <Fact>
+    Public Sub Policy_InsertsReadsUpdates_AndGivesConsecutiveGroupFolios_AndKeepsAnActiveStatus()
+        Dim dal As New CLS_PolicyDAL()
+        Dim firstId As Integer = dal.Insert(New CLS_PolicyConfigInfo With {.Code = "POL1", .Name = "Polizas de ingresos", .ActualFolio = 41, .BookId = 7, .Status = CLS_PolicyConfigInfo.eStatus.Activo, .TemplateId = 2, .AccountingSystemId = 3})
+        Dim secondId As Integer = dal.Insert(New CLS_PolicyConfigInfo With {.Code = "POL2", .Name = "Polizas de egresos"})
+        Assert.NotEqual(firstId, secondId)
+
+        Dim read As CLS_PolicyConfigInfo = dal.GetPolicyInfo(firstId)
+        Assert.Equal(CLS_PolicyConfigInfo.eStatus.Activo, read.Status)
+        Assert.Equal({"POL1", "Polizas de ingresos"}, {read.Code, read.Name})
+        Assert.Equal({7, 2, 3}, {read.BookId, read.TemplateId, read.AccountingSystemId})
+        Assert.Equal(CLS_PolicyConfigInfo.eStatus.Inactivo, dal.GetPolicyInfo("POL2").Status)
+
+        Assert.Equal(42, dal.GetNextGroupFolio(firstId))
+        Assert.Equal(43, dal.GetNextGroupFolio(firstId))
+        read = dal.GetPolicyInfo(firstId)
+        Assert.Equal(43L, read.ActualFolio)
+        read.Name = "Ingresos"
+        read.Status = CLS_PolicyConfigInfo.eStatus.Inactivo
+        Assert.Equal(1L, dal.Update(read))
+        Assert.Equal(CLS_PolicyConfigInfo.eStatus.Inactivo, dal.GetPolicyInfo("POL1").Status)
+        Assert.Equal("Ingresos", dal.GetPolicyInfo(firstId).Name)
+        Assert.Null(dal.GetPolicyInfo("NOEXISTE"))
+    End Sub
+
+    ' J133
+    <Fact>
+    Public Sub PolicyFieldConfig_ReadsTheFieldsOfAConfiguration_UpdatesAndClearsThem()
+        Dim dal As New CLS_PolicyFieldConfigDAL()
+        Dim chargeId As Integer = dal.Insert(New CLS_PolicyFieldConfigInfo With {.ConfigurationId = 133, .FieldName = "CARGO", .FieldType = "Numero", .SectionType = "Detail", .IsCharge = True})
+        dal.Insert(New CLS_PolicyFieldConfigInfo With {.ConfigurationId = 133, .FieldName = "GRUPO", .SectionType = CLS_PolicyFieldConfigInfo.cSectionType.GroupInfo, .IsGroup = True, .IsIdCaptura = True})
+        dal.Insert(New CLS_PolicyFieldConfigInfo With {.ConfigurationId = 134, .FieldName = "OTRO"})
+
+        Dim fields As List(Of CLS_PolicyFieldConfigInfo) = dal.GetFieldsConfiguration("133")
+        Assert.Equal({"CARGO", "GRUPO"}, fields.Select(Function(f) f.FieldName).OrderBy(Function(n) n).ToArray())
+        Dim charge As CLS_PolicyFieldConfigInfo = fields.Single(Function(f) f.Id = chargeId)
+        Assert.True(charge.IsCharge)
+        Assert.False(charge.IsCredit)
+        Assert.True(fields.Single(Function(f) f.FieldName = "GRUPO").IsIdCaptura)
+
+        charge.IsCredit = True
+        Assert.Equal(1L, dal.Update(charge))
+        Assert.True(dal.GetFieldsConfiguration("133").Single(Function(f) f.Id = chargeId).IsCredit)
+        Assert.True(dal.ClearFields(133))
+        Assert.Empty(dal.GetFieldsConfiguration("133"))
+        Assert.Single(dal.GetFieldsConfiguration("134"))
+        Assert.Null(dal.GetFieldsConfiguration("0"))
+    End Sub
+
+    ' J145
+    <Fact>
+    Public Sub TemplateHdrPage_TwoPagesOfATemplate_InsertReadUpdateAndFind()
+        Dim firstId As Integer = CLS_Template_HDR_Page.Insert(New CLS_TemplateHeaderPageInfo With {.TemplateId = 145, .Name = "Generales", .Description = "Pagina 1", .Order = 1})
+        Dim secondId As Integer = CLS_Template_HDR_Page.Insert(New CLS_TemplateHeaderPageInfo With {.TemplateId = 145, .Name = "Importes", .Description = "Pagina 2", .Order = 2})
+        Dim read As CLS_TemplateHeaderPageInfo = CLS_Template_HDR_Page.GetEntityObject(secondId)
+        Assert.Equal({"Importes", "Pagina 2"}, {read.Name, read.Description})
+        Assert.Equal({145, 2, secondId}, {read.TemplateId, read.Order, read.Id})
+
+        read.Name = "Importes y saldos"
+        CLS_Template_HDR_Page.Update(read)
+        Assert.Equal("Importes y saldos", CLS_Template_HDR_Page.GetEntityObject(secondId).Name)
+        Dim pages As List(Of CLS_TemplateHeaderPageInfo) = CLS_Template_HDR_Page.FindBy(New CLS_TemplateHeaderPageInfo With {.TemplateId = 145})
+        Assert.Equal({firstId, secondId}, pages.Select(Function(pg) pg.Id).ToArray())
+        Assert.Equal(firstId, Assert.Single(CLS_Template_HDR_Page.FindBy(New CLS_TemplateHeaderPageInfo With {.Name = "Generales"})).Id)
+        Assert.Null(CLS_Template_HDR_Page.GetEntityObject(999999))
+    End Sub
+
+    ' J138
+    <Fact>
+    Public Sub ProgramParameters_TheParametersOfAProcedure()
+        Dim dal As New CLS_ProgramParametersDAL()
+        Dim dateId As Integer = dal.Insert(New CLS_ProgramParametersInfo With {.ProcedureId = 138, .Name = "@FechaInicial", .Description = "Fecha inicial", .FieldType = "Fecha", .Mandatory = True, .Read_Only = False, .IdHelp = 4})
+        Dim bookId As Integer = dal.Insert(New CLS_ProgramParametersInfo With {.ProcedureId = 138, .Name = "@Libro", .FieldType = "Numero", .Read_Only = True, .DefaultValue = "5"})
+        dal.Insert(New CLS_ProgramParametersInfo With {.ProcedureId = 139, .Name = "@Otro"})
+
+        Assert.Equal({dateId, bookId}, dal.GetEntityObjectsList(138).Select(Function(pp) pp.Id).ToArray())
+        Dim read As CLS_ProgramParametersInfo = dal.GetEntityObjects("@Libro", 138)
+        Assert.Equal(bookId, read.Id)
+        Assert.True(read.Read_Only)
+        Assert.False(read.Mandatory)
+        Assert.True(dal.GetEntityObjects(dateId).Mandatory)
+        read.DefaultValue = "6"
+        dal.Update(read)
+        Assert.Equal("6", dal.GetEntityObjects(bookId).DefaultValue)
+        Assert.Equal(3, dal.GetSimpleTableHelp().Rows.Count)
+        Assert.Equal(1, dal.Delete(bookId))
+        Assert.Equal(0, dal.Delete(bookId))
+        Assert.Equal({dateId}, dal.GetEntityObjectsList(138).Select(Function(pp) pp.Id).ToArray())
+    End Sub
+
+    ' J141
+    <Fact>
+    Public Sub ScheduleUserBookConfiguration_InsertsReadsAndUpdatesTheDisplaySettings()
+        Dim dal As New CLS_ScheduleUserBookConfigurationDAL()
+        Assert.Null(dal.GetEntityObject())
+        dal.Insert(New CLS_ScheduleUserConfigurationInfo With {.InitialHour = "08:00", .FinalHour = "18:00", .Interval = 30, .AnticipationDays = 2, .ViewExpiredActivities = True, .BackgroundColor = System.Drawing.Color.Red, .TextFinalizadoColor = System.Drawing.Color.FromArgb(10, 20, 30), .GroupType = 1, .ActiveViewType = 2})
+        Dim read As CLS_ScheduleUserConfigurationInfo = dal.GetEntityObject()
+        Assert.Equal({"08:00", "18:00"}, {read.InitialHour, read.FinalHour})
+        Assert.Equal({30, 2, 1, 2}, {read.Interval, read.AnticipationDays, read.GroupType, read.ActiveViewType})
+        Assert.True(read.ViewExpiredActivities)
+        Assert.Equal(System.Drawing.Color.Red.ToArgb(), read.BackgroundColor.ToArgb())
+        Assert.Equal(System.Drawing.Color.FromArgb(10, 20, 30).ToArgb(), read.TextFinalizadoColor.ToArgb())
+
+        read.FinalHour = "20:00"
+        read.Interval = 15
+        Assert.Equal(1, dal.Update(read))
+        read = dal.GetEntityObject()
+        Assert.Equal("20:00", read.FinalHour)
+        Assert.Equal(15, read.Interval)
+    End Sub
+
 End Class
