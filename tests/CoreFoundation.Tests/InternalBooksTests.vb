@@ -68,6 +68,15 @@ Public Class InternalBooksIITests
         Me.Fixture = Fixture
     End Sub
 
+    ''' <summary>Book fields from name/value pairs: text as Texto, anything else as Numero.</summary>
+    Private Shared Function BookFields(ParamArray pairs As Object()) As List(Of LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.CLS_FieldValues)
+        Dim list As New List(Of LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.CLS_FieldValues)
+        For k = 0 To pairs.Length - 1 Step 2
+            list.Add(New LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.CLS_FieldValues(CStr(pairs(k)), pairs(k + 1), If(TypeOf pairs(k + 1) Is String, ModEnums.FieldType.Texto, ModEnums.FieldType.Numero)))
+        Next
+        Return list
+    End Function
+
     Private Shared Function SystemScalar(ByVal Sql As String) As Object
         Return DataAccess.SqlHelper.ExecuteScalar(Sql, [GLOBAL].CONFIG.SystemConnectionString)
     End Function
@@ -252,6 +261,41 @@ Public Class InternalBooksIITests
         read = dal.GetEntityObject()
         Assert.Equal("20:00", read.FinalHour)
         Assert.Equal(15, read.Interval)
+    End Sub
+
+    ' J131
+    <Fact>
+    Public Sub PasosFlujo_ACycleOfTwoStepsWithItsSignerGroups()
+        Dim dal As New CLS_PasosFlujoDeTrabajoDAL()
+        Dim reviewId As Integer = dal.Insert(New CLS_PasosFlujoDeTrabajoInfo With {.IdCiclo = 131, .ClavePaso = "REV", .Nombre = "Revision", .OrdenDelPaso = 1, .DigitalizaParaFirmar = True})
+        Dim signId As Integer = dal.Insert(New CLS_PasosFlujoDeTrabajoInfo With {.IdCiclo = 131, .ClavePaso = "FIR", .Nombre = "Firma", .OrdenDelPaso = 2, .PermiteImportarDocto = True})
+        Dim reviewSigners As Integer = Functions.InsertinBook(CLS_PasosFlujoDeTrabajoDAL.ModPModuleBase.GrupoFirmantes, BookFields("CicloId", 131, "PasoFlujoTrabajo", "REV", "Firmante", 1))
+        Functions.InsertinBook(CLS_PasosFlujoDeTrabajoDAL.ModPModuleBase.GrupoFirmantes, BookFields("CicloId", 131, "PasoFlujoTrabajo", "FIR", "Firmante", 1))
+        Dim reviewGroup As Integer = Functions.InsertinBook(CLS_PasosFlujoDeTrabajoDAL.ModGrupos, BookFields("CicloId", 131, "ClavePaso", "REV", "Nombre", "Revisores"))
+        Dim signGroup As Integer = Functions.InsertinBook(CLS_PasosFlujoDeTrabajoDAL.ModGrupos, BookFields("CicloId", 131, "ClavePaso", "FIR", "Nombre", "Firmantes"))
+        Dim userId As Integer = CInt(SystemScalar("INSERT INTO Usuarios (Iniciales) VALUES ('JPR'); SELECT SCOPE_IDENTITY()"))
+        Functions.InsertinBook(CLS_PasosFlujoDeTrabajoDAL.ModGruposUsuarios, BookFields("IdGrupo", reviewGroup, "IdUsuario", userId))
+        Functions.InsertinBook(CLS_PasosFlujoDeTrabajoDAL.ModGruposUsuarios, BookFields("IdGrupo", signGroup, "IdUsuario", userId))
+
+        Dim step1 As DataRow = dal.GetEntityObject_dt(reviewId).Rows(0)
+        Assert.Equal("Revision", step1("Nombre"))
+        Dim signStep As CLS_PasosFlujoDeTrabajoInfo = dal.GetEntityObjectByOrdenPaso(2, 131)
+        Assert.Equal({signId, 131}, {signStep.Id, signStep.IdCiclo})
+        Assert.True(signStep.PermiteImportarDocto)
+        signStep.Nombre = "Firma final"
+        dal.Update(signStep)
+        Assert.Equal("Firma final", dal.GetEntityObjectByOrdenPaso(2, 131).Nombre)
+
+        Dim filtered As DataTable = dal.GetFilterByID(131, reviewSigners)
+        Assert.Equal("REV", Assert.Single(filtered.Rows.Cast(Of DataRow)())("ClavePaso"))
+        Assert.Equal({"FIR", "REV"}, dal.GetFilterSimpleHelpTable(131).Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("ClavePaso"))).ToArray())
+        Assert.Equal({"Firmantes", "Revisores"}, dal.GetGruposUsuario("JPR", 131).Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("Nombre"))).OrderBy(Function(n) n).ToArray())
+        Assert.Null(dal.GetGruposUsuario("XXX", 131))
+        Assert.True(dal.GetPermisoFirmaDigit(131, reviewGroup))
+        Assert.False(dal.GetPermisoFirmaDigit(131, signGroup))
+
+        Assert.Equal(1, dal.Delete(signId))
+        Assert.Null(dal.GetEntityObject_dt(signId))
     End Sub
 
 End Class
