@@ -298,4 +298,63 @@ Public Class InternalBooksIITests
         Assert.Null(dal.GetEntityObject_dt(signId))
     End Sub
 
+    ' J136
+    <Fact>
+    Public Sub ProductoSatellite_ProjectProducts_InsertReadUpdateVersionListAndDelete()
+        Dim dal As New CLS_ProductoSatelliteDAL()
+        Dim reportsId As Integer = dal.Insert(New CLS_ProductoSatelliteInfo With {.Name = "Reportes", .Version = "1.0", .Description = "Reportes contables", .URL = "http://host/rep", .ExeFile = "rep.exe", .Icon = "rep.ico"})
+        Dim payrollId As Integer = dal.Insert(New CLS_ProductoSatelliteInfo With {.Name = "Nomina", .Version = "2.1"})
+        Dim read As CLS_ProductoSatelliteInfo = dal.GetEntityObject(reportsId)
+        Assert.Equal({"Reportes", "1.0", "Reportes contables", "http://host/rep", "rep.exe", "rep.ico"}, {read.Name, read.Version, read.Description, read.URL, read.ExeFile, read.Icon})
+        Assert.Equal(payrollId, dal.GetEntityObjectByName("Nomina").Id)
+
+        read.Description = "Reportes financieros"
+        dal.Update(read)
+        Assert.Equal(1, dal.UpdateVersion(New CLS_ProductoSatelliteInfo With {.Id = reportsId, .Name = "Reportes", .Version = "1.1"}))
+        read = dal.GetEntityObject(reportsId)
+        Assert.Equal({"1.1", "Reportes financieros"}, {read.Version, read.Description})
+        Assert.Equal({reportsId, payrollId}, dal.GetProductos().Select(Function(pr) pr.Id).ToArray())
+        dal.Delete(payrollId)
+        Assert.Null(dal.GetEntityObject(payrollId))
+        Assert.Null(dal.GetEntityObjectByName("Nomina"))
+    End Sub
+
+    ''' <summary>What SaveBitacora reads from the status it is given (late bound).</summary>
+    Public Class SatelliteStatus
+        Public Property InstallationDate As Date
+        Public Property Codigo As String
+        Public Property Tabla As String
+        Public Property RecordId As String
+        Public Property Action As String
+        Public Property Observacion As String
+    End Class
+
+    ' J137
+    <Fact>
+    Public Sub ProductoSatellite_CentralProducts_InsertUpdateReadWithTheInstallationDates_AndTheAuditLog()
+        Dim dal As New CLS_ProductoSatelliteDAL()
+        Dim license As String = [GLOBAL].CONFIG.LicenseSerial
+        Dim project As String = [GLOBAL].CONFIG.ProjectCode
+        Dim firstId As Integer = dal.InsertInDbMinetra(New CLS_ProductoSatelliteInfo With {.Name = "Tablero", .Version = "3.0", .ExeFile = "tab.exe", .ExpirationDate = New Date(2027, 6, 30)}, project, license)
+        Dim secondId As Integer = dal.InsertInDbMinetra(New CLS_ProductoSatelliteInfo With {.Name = "Timbrado", .Version = "1.0"}, project, license)
+        Assert.Equal(firstId + 1, secondId)
+        DataAccess.SqlHelper.ExecuteNonQuery(String.Format("INSERT INTO ProductosProyecto (id_ProductoSatelite, id_Instalacion, ExpirationDate, InstallationDate) VALUES ({0}, '{1}', '20271231', '20260101')", firstId, project), [GLOBAL].CONFIG_CORP.DbMinetraConnectionString)
+
+        Dim read As CLS_ProductoSatelliteInfo = dal.GetEntityObjectByName("Tablero", project)
+        Assert.Equal({"Tablero", "3.0", "tab.exe"}, {read.Name, read.Version, read.ExeFile})
+        Assert.Equal({New Date(2027, 12, 31), New Date(2026, 1, 1)}, {read.ExpirationDate, read.InstallationDate})
+        read.Version = "3.1"
+        read.License = license
+        dal.UpdateInDbMinetra(read, project, license)
+        Assert.Equal("3.1", dal.GetEntityObjectByName("Tablero", project).Version)
+        Assert.Equal("3.1", CStr(dal.GetEntityObjectRow(firstId)("Version")))
+        Assert.Equal({"Tablero", "Timbrado"}, dal.GetProductosTable().Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("LShortName"))).ToArray())
+        dal.DeleteInDbMinetra(secondId)
+        Assert.Null(dal.GetEntityObjectByName("Timbrado", project))
+
+        Assert.Equal(1, dal.SaveBitacora(New SatelliteStatus With {.InstallationDate = New Date(2026, 1, 1), .Codigo = "Tablero", .Tabla = "ProductoSatelite", .RecordId = CStr(firstId), .Action = "UPDATE", .Observacion = "Version 3.1"}))
+        Assert.Equal("Version 3.1", DataAccess.SqlHelper.ExecuteScalar("SELECT Comments FROM Bitacora WHERE LShortName = 'Tablero'", [GLOBAL].CONFIG_CORP.DbMinetraConnectionString))
+        Assert.Throws(Of Exception)(Function() dal.SaveBitacora(New Object()))
+    End Sub
+
 End Class

@@ -198,14 +198,14 @@ GO
 CREATE TRIGGER TR_ProceduresDb_Enc_Id ON ProceduresDb_Enc AFTER INSERT AS UPDATE ProceduresDb_Enc SET Id = NUM_DOC WHERE Id IS NULL
 GO
 INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
-VALUES ('ProductoSatelite', 'Productos satelite y submodulos', 'ENABLED', 'False', 0, 0, 1, 0, 0, 'ProductoSatelite_Enc', NULL, GETDATE(), GETDATE())
+VALUES ('ProductoSatelite', 'Productos satelite y submodulos', 'ENABLED', 'False', 0, 0, 1, 0, 0, 'ProductoSatelite', NULL, GETDATE(), GETDATE())
 GO
 INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
 SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'ProductoSatelite'
 GO
-CREATE TABLE ProductoSatelite_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, ID numeric(9) NULL, LShortName nvarchar(100) NULL, Version nvarchar(50) NULL, Description nvarchar(255) NULL, URL nvarchar(255) NULL, EXEFile nvarchar(255) NULL, Icono nvarchar(255) NULL)
+CREATE TABLE ProductoSatelite (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, ID numeric(9) NULL, LShortName nvarchar(100) NULL, Version nvarchar(50) NULL, Description nvarchar(255) NULL, URL nvarchar(255) NULL, EXEFile nvarchar(255) NULL, Icono nvarchar(255) NULL)
 GO
-CREATE TRIGGER TR_ProductoSatelite_Enc_ID ON ProductoSatelite_Enc AFTER INSERT AS UPDATE ProductoSatelite_Enc SET ID = NUM_DOC WHERE ID IS NULL
+CREATE TRIGGER TR_ProductoSatelite_ID ON ProductoSatelite AFTER INSERT AS UPDATE ProductoSatelite SET ID = NUM_DOC WHERE ID IS NULL
 GO
 INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
 VALUES ('ProgramParameters', 'Parametros de los procedimientos', 'ENABLED', 'False', 0, 0, 1, 0, 0, 'ProgramParameters_Enc', NULL, GETDATE(), GETDATE())
