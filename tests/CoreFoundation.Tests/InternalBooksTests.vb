@@ -357,4 +357,66 @@ Public Class InternalBooksIITests
         Assert.Throws(Of Exception)(Function() dal.SaveBitacora(New Object()))
     End Sub
 
+    ' J139
+    <Fact>
+    Public Sub ScheduleAppointment_InsertsUpdatesAndListsAppointments()
+        Dim agendaBook As Integer = CInt(SystemScalar("SELECT dbo.GetBookId('Agenda_Sistema')"))
+        Dim schedule As New CLS_ScheduleConfigInfo With {.BookId = agendaBook, .Code = "Agenda_Sistema", .IsPublic = False}
+        Dim appointments As New CLS_ScheduleAppointment With {.ScheduleConfigInfo = schedule}
+        Dim visitId As Integer = appointments.InsertAppointment(New CLS_ScheduleAppointmentInfo With {.ActivityTypeName = "Visita", .AssignedUser = "JPR", .StartDate = New Date(2026, 12, 1), .StartHour = "09", .StartMinute = "30", .AllDay = True, .Location = "Oficina", .PercentComplete = 50, .Type = 1})
+        Dim callId As Integer = appointments.InsertAppointment(New CLS_ScheduleAppointmentInfo With {.ActivityTypeName = "Llamada", .AssignedUser = "ANA", .Supervisor = "JPR", .StartDate = New Date(2026, 12, 20), .Notify = True})
+        Dim visit As CLS_ScheduleAppointmentInfo = appointments.GetEntityObject(visitId)
+        Assert.Equal({"Visita", "JPR", "Oficina", "Agenda_Sistema", "09", "30"}, {visit.ActivityTypeName, visit.AssignedUser, visit.Location, visit.ScheduleConfigCode, visit.StartHour, visit.StartMinute})
+        Assert.Equal(New Date(2026, 12, 1), visit.StartDate)
+        Assert.True(visit.AllDay)
+        Assert.False(visit.Notify)
+        Assert.True(appointments.GetEntityObject(callId).Notify)
+
+        visit.Comment = "Llevar contrato"
+        visit.StatusId = CLS_ScheduleAppointmentInfo.eStatus.EnProceso
+        Assert.Equal(1L, appointments.UpdateAppointment(visit))
+        visit = appointments.GetEntityObject(visitId)
+        Assert.Equal("Llevar contrato", visit.Comment)
+        Assert.Equal(CLS_ScheduleAppointmentInfo.eStatus.EnProceso, visit.StatusId)
+        Assert.Equal(callId, Assert.Single(appointments.FindBy(New CLS_ScheduleAppointmentInfo With {.AssignedUser = "ANA"})).Id)
+
+        ' Before the 10th only the visit is due and not yet acknowledged.
+        Assert.Equal(1, appointments.GetExpiredActivitiesNumber(schedule, "JPR", New Date(2026, 12, 10)))
+        Assert.Equal(0, appointments.GetExpiredActivitiesNumber(schedule, "ANA", New Date(2026, 12, 10)))
+        SystemScalar("UPDATE " & Functions.GetHeaderTableName(CLS_ScheduleAppointment.BookName) & " SET Referencia_ID = ID")
+        Dim mine As DataTable = appointments.GetAppointments("JPR", New List(Of CLS_ScheduleConfigInfo) From {schedule})
+        Assert.Equal({visitId, callId}, mine.Rows.Cast(Of DataRow)().Select(Function(r) CInt(r("ID"))).OrderBy(Function(i) i).ToArray())
+        Assert.Null(appointments.GetAppointments("JPR", New List(Of CLS_ScheduleConfigInfo)))
+
+        Assert.Equal(1L, appointments.DeleteAppointment(callId))
+        Assert.Null(appointments.GetEntityObject(callId))
+    End Sub
+
+    ' J140
+    <Fact>
+    Public Sub ScheduleConfig_InsertsReadsUpdatesFinds_AndCreatesTheDetailView()
+        Dim dal As New CLS_ScheduleConfigDAL()
+        Dim agendaBook As Integer = CInt(SystemScalar("SELECT dbo.GetBookId('Agenda_Sistema')"))
+        Dim salesId As Integer = dal.Insert(New CLS_ScheduleConfigInfo With {.BookId = agendaBook, .Code = "VENTAS", .Name = "Agenda de ventas", .IsPublic = True, .Notificar = True, .ReportId1 = 5})
+        Dim supportId As Integer = dal.Insert(New CLS_ScheduleConfigInfo With {.BookId = agendaBook, .Code = "SOPORTE", .Name = "Agenda de soporte"})
+        Assert.Throws(Of Exception)(Function() dal.Insert(New CLS_ScheduleConfigInfo With {.BookId = agendaBook, .Code = "VENTAS"}))
+        Assert.Equal(salesId, dal.GetId("VENTAS"))
+        Dim sales As CLS_ScheduleConfigInfo = dal.GetScheduleConfig(salesId)
+        Assert.Equal({"VENTAS", "Agenda de ventas"}, {sales.Code, sales.Name})
+        Assert.True(sales.IsPublic)
+        Assert.True(sales.Notificar)
+        Assert.Equal({agendaBook, 5}, {sales.BookId, sales.ReportId1})
+        Assert.False(dal.GetScheduleConfig("SOPORTE").IsPublic)
+
+        SystemScalar("ALTER TABLE scheduledetailinst ADD VENTAS numeric(9) NULL")
+        SystemScalar("ALTER TABLE " & Functions.GetHeaderTableName(CLS_ScheduleAppointment.BookName) & " ADD VENTAS numeric(9) NULL")
+        dal.CreateView(sales)
+        Assert.Equal("iView_scheduledetail_VENTAS", sales.ViewName)
+        Assert.Equal(0, CInt(SystemScalar("SELECT COUNT(*) FROM iView_scheduledetail_VENTAS")))
+        dal.Update(sales)
+        Assert.Equal("iView_scheduledetail_VENTAS", dal.GetScheduleConfig("VENTAS").ViewName)
+        Assert.Equal(supportId, Assert.Single(dal.FindBy(New CLS_ScheduleConfigInfo With {.Name = "Agenda de soporte"})).Id)
+        Assert.Throws(Of Exception)(Function() dal.CreateView(New CLS_ScheduleConfigInfo With {.BookId = agendaBook, .Code = "NOEXISTE"}))
+    End Sub
+
 End Class

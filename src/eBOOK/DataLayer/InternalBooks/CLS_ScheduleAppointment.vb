@@ -493,7 +493,7 @@ Namespace eBOOK.DataLayer.InternalBooks
                 ScheduleCode = "Agenda_Sistema"
             End If
             Dim strWhere As String = String.Format("SELECT COUNT(ID) FROM {0} ", HeaderTable)
-            If ScheduleConfigInfo.IsPublic Then
+            If ScheduleConfigInfo IsNot Nothing AndAlso ScheduleConfigInfo.IsPublic Then
                 strWhere += String.Format("WHERE CONVERT(datetime,FECHA_INICIO, 101)<'{0}' AND {1} like '{2}' AND ESTADO<>2 AND ENTERADO=0",
                                           Format(ReferenceDate, "MM/dd/yyyy"), "NU_AGENDA", LORVAVEX.PROCNASA.Funciones.sqlEscape(ScheduleCode))
             Else
