@@ -419,4 +419,40 @@ Public Class InternalBooksIITests
         Assert.Throws(Of Exception)(Function() dal.CreateView(New CLS_ScheduleConfigInfo With {.BookId = agendaBook, .Code = "NOEXISTE"}))
     End Sub
 
+    ' J144
+    <Fact>
+    Public Sub TemplateFilters_AFilterWithTwoDetails_InsertLoadUpdateAndFind()
+        Dim filter As New CLS_TemplateFilters With {.TemplateId = 144, .FilterSelection = "CLIENTE = @CLIENTE AND FECHA >= @DESDE", .FilterDescription = "Ventas por cliente", .ModifiedQuery = True,
+            .FilterCollection = New List(Of CLS_TemplateFilters_Detail) From {
+                New CLS_TemplateFilters_Detail With {.VariableName = "@CLIENTE", .FieldName = "CLIENTE", .FieldDescription = "Cliente", .FieldBookType = "STRING", .Operator = "=", .DefValue = "O'Brien", .Ask = True, .FieldHelpId = 7},
+                New CLS_TemplateFilters_Detail With {.VariableName = "@DESDE", .Concatena = "AND", .FieldName = "FECHA", .FieldBookType = "DATE", .Operator = ">=", .Obligatorio = True, .EnvironmentVariable = 2}}}
+        Dim filterId As Integer = filter.Insert()
+        Dim other As Integer = New CLS_TemplateFilters With {.TemplateId = 145, .FilterDescription = "Otro filtro"}.Insert()
+        Assert.Equal(filterId + 1, other)
+
+        Dim details As List(Of CLS_TemplateFilters_Detail) = CLS_TemplateFilters.GetFilterCollection(filterId)
+        Assert.Equal({"@CLIENTE", "@DESDE"}, details.Select(Function(d) d.VariableName).ToArray())
+        Assert.Equal({filterId, filterId}, details.Select(Function(d) d.Id).ToArray())
+        Assert.Equal({"O'Brien", "STRING", "="}, {details(0).DefValue, details(0).FieldBookType, details(0).Operator})
+        Assert.True(details(0).Ask)
+        Assert.True(details(1).Obligatorio)
+        Assert.Equal({7, 2}, {details(0).FieldHelpId, details(1).EnvironmentVariable})
+
+        Dim loaded As New CLS_TemplateFilters(filterId)
+        Assert.Equal({"CLIENTE = @CLIENTE AND FECHA >= @DESDE", "Ventas por cliente"}, {loaded.FilterSelection, loaded.FilterDescription})
+        Assert.Equal(144, loaded.TemplateId)
+        Assert.True(loaded.ModifiedQuery)
+        loaded.FilterSelection = "CLIENTE = @CLIENTE"
+        loaded.FilterCollection.RemoveAt(1)
+        loaded.Update()
+        Assert.Equal("CLIENTE = @CLIENTE", New CLS_TemplateFilters(filterId).FilterSelection)
+        Assert.Single(CLS_TemplateFilters.GetFilterCollection(filterId))
+
+        Assert.Equal(filterId, Assert.Single(CLS_TemplateFilters.FindBy(New CLS_TemplateFilters With {.TemplateId = 144})).FilterId)
+        Assert.Equal(other, Assert.Single(CLS_TemplateFilters.FindBy(New CLS_TemplateFilters With {.FilterDescription = "filtro"})).FilterId)
+        Assert.Equal(other, CLS_TemplateFilters.GetFilterId("Otro filtro"))
+        Assert.Null(CLS_TemplateFilters.GetFilterCollection(other))
+        Assert.Null(CLS_TemplateFilters.FindBy(New CLS_TemplateFilters With {.TemplateId = 999}))
+    End Sub
+
 End Class
