@@ -127,7 +127,7 @@ Namespace SqlServerStandIn
                 End While
                 If parts.Count = 1 AndAlso t.Kind = TK.Word AndAlso Not t.Text.StartsWith("#") Then
                     If Catalog.IsCatalogName(t.Text) AndAlso Not (i + 1 < toks.Count AndAlso toks(i + 1).IsOp("(")) AndAlso Not (i > 0 AndAlso toks(i - 1).IsOp(".")) Then
-                        res.Add(CatalogTok(Nothing, t.Text))
+                        res.Add(CatalogAliased(CatalogTok(Nothing, t.Text), toks, i))
                     Else
                         res.Add(t)
                     End If

@@ -68,3 +68,25 @@ Namespace SqlServerStandIn
 
     End Class
 End Namespace
+
+Namespace SqlServerStandIn
+
+    Partial Friend Class Translator
+
+        Private Shared ReadOnly AfterTableWords As String() = {"WHERE", "INNER", "LEFT", "RIGHT", "FULL", "CROSS", "JOIN", "ON", "ORDER", "GROUP", "HAVING", "UNION", "EXCEPT", "INTERSECT", "OPTION"}
+
+        ''' <summary>
+        ''' issue 17: a catalog view named bare and without an alias (FROM sysobjects INNER JOIN sysusers
+        ''' ON sysobjects.uid = sysusers.uid) keeps its own name as the alias, so its columns can be
+        ''' qualified by it.
+        ''' </summary>
+        Private Shared Function CatalogAliased(tok As Token, toks As List(Of Token), i As Integer) As Token
+            Dim nxt = If(i + 1 < toks.Count, toks(i + 1), Nothing)
+            If nxt Is Nothing OrElse nxt.IsOp(")") OrElse nxt.IsOp(",") OrElse nxt.IsOp(";") OrElse nxt.IsWord(AfterTableWords) Then
+                tok.Sql &= " AS " & Q(tok.Text)
+            End If
+            Return tok
+        End Function
+
+    End Class
+End Namespace

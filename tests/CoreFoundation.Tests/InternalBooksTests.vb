@@ -455,4 +455,35 @@ Public Class InternalBooksIITests
         Assert.Null(CLS_TemplateFilters.FindBy(New CLS_TemplateFilters With {.TemplateId = 999}))
     End Sub
 
+    ' J146
+    <Fact>
+    Public Sub TriggersSQL_DefinitionsAreKept_AndADeployedTriggerFiresOnAnInsert()
+        Dim audit As New CLS_TriggersSQL_Info With {.Name = "trAuditaTriggers", .Code = "AUD", .Description = "Sin auditar", .BookNameTrigger = CLS_TriggersSQL_DAL.BookName, .IsTriggerInserted = 1,
+            .TriggerScript = "UPDATE tSQLTriggers SET Description = 'Auditado' WHERE CVE_ENC IN (SELECT CVE_ENC FROM inserted)"}
+        Dim auditId As Integer = CLS_TriggersSQL_DAL.Insert(audit)
+        Dim otherId As Integer = CLS_TriggersSQL_DAL.Insert(New CLS_TriggersSQL_Info With {.Name = "trOtro", .Code = "OTRO", .TriggerScript = "SET NOCOUNT ON ; PRINT 'x'", .IsTriggerUpdated = 1})
+        Dim read As CLS_TriggersSQL_Info = CLS_TriggersSQL_DAL.GetEntityObjects(auditId)
+        Assert.Equal({"trAuditaTriggers", "AUD", CLS_TriggersSQL_DAL.BookName}, {read.Name, read.Code, read.BookNameTrigger})
+        Assert.Equal({1, 0, 0}, {read.IsTriggerInserted, read.IsTriggerUpdated, read.IsTriggerDeleted})
+        Assert.Equal(otherId, CLS_TriggersSQL_DAL.GetEntityObjectsByCode("OTRO").Id)
+        Assert.Equal(0, CLS_TriggersSQL_DAL.UpdateFieldTriggerScript())
+        Assert.Equal(" PRINT 'x'", CLS_TriggersSQL_DAL.GetEntityObjects(otherId).TriggerScript)
+
+        CLS_TriggersSQL_DAL.UpdateSQLBDD_Trigger(read)
+        ' Deployed again, the trigger is dropped and created anew.
+        CLS_TriggersSQL_DAL.UpdateSQLBDD_Trigger(read)
+        Assert.Contains("TRAUDITATRIGGERS", CLS_TriggersSQL_DAL.GetSimpleHelpTable_TriggersBDDSQL().Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("name")).ToUpperInvariant()))
+        Dim firedId As Integer = CLS_TriggersSQL_DAL.Insert(New CLS_TriggersSQL_Info With {.Name = "trNuevo", .Code = "NUEVO", .Description = "Sin auditar"})
+        Assert.Equal("Auditado", CLS_TriggersSQL_DAL.GetEntityObjects(firedId).Description)
+        Assert.Equal("Sin auditar", CLS_TriggersSQL_DAL.GetEntityObjects(auditId).Description)
+
+        read.Description = "Audita las altas"
+        CLS_TriggersSQL_DAL.Update(read)
+        Assert.Equal("Audita las altas", CLS_TriggersSQL_DAL.GetEntityObjectsByCode("AUD").Description)
+        CLS_TriggersSQL_DAL.Delete(otherId)
+        Assert.Null(CLS_TriggersSQL_DAL.GetEntityObjects(otherId))
+        Assert.Null(CLS_TriggersSQL_DAL.GetEntityObjects(0))
+        SystemScalar("DROP TRIGGER TRAUDITATRIGGERS")
+    End Sub
+
 End Class

@@ -225,34 +225,35 @@ Public Class CLS_TriggersSQL_DAL
             Dim cadena2 As String = String.Empty
 
 
-            Dim Datos As DataRow() = SqlHelper.ExecuteDatatable("Select * from SysObjects Where xtype='TR'", CONFIG.CONN_STRING_BOOK).Select($" name = '{TriggersSQLInfo.Name}' And tablename = '{TableNameBDD_Trigger}' ")
+            Dim Datos As DataRow() = SqlHelper.ExecuteDatatable("Select * from SysObjects Where xtype='TR'", CONFIG.CONN_STRING_BOOK).Select($" name = '{TriggersSQLInfo.Name}' ")
 
             If Datos IsNot Nothing Then
                 If Datos.Length > 0 Then
                     cadena2 = $"DROP TRIGGER [{TriggersSQLInfo.Name.Trim.ToUpper}]"
                 Else
-                    cadena2 = $"Fake instruction {TriggersSQLInfo.Name.Trim.ToUpper}"
+                    cadena2 = $"-- Nuevo trigger {TriggersSQLInfo.Name.Trim.ToUpper}"
                 End If
             Else
 
-                cadena2 = $"Fake instruction {TriggersSQLInfo.Name.Trim.ToUpper}"
+                cadena2 = $"-- Nuevo trigger {TriggersSQLInfo.Name.Trim.ToUpper}"
 
             End If
 
-            sql = New Text.StringBuilder("Fake instruction")
+            sql = New Text.StringBuilder("-- Trigger de libro")
             sql.AppendLine()
-            sql.AppendLine($"    Execute On: {Now}    ")
+            sql.AppendLine($"--    Execute On: {Now}    ")
             sql.AppendLine("")
             sql.AppendLine("    ")
-            sql.AppendLine(cadena2)
-            sql.AppendLine($"Fake instruction {TableNameBDD_Trigger}")
+            ' CREATE TRIGGER must open its batch: a DROP runs first, in the same transaction.
+            If Not cadena2.StartsWith("DROP") Then sql.AppendLine(cadena2)
+            sql.AppendLine($"CREATE TRIGGER [{TriggersSQLInfo.Name.Trim.ToUpper}] ON {TableNameBDD_Trigger}")
             Dim cadena3 As String = String.Empty
 
 
             Dim havdata As Boolean = False
 
             If TriggersSQLInfo.IsTriggerInserted = 1 Then
-                cadena3 += "Fake instruction"
+                cadena3 += "INSERT"
                 havdata = True
             End If
 
@@ -262,7 +263,7 @@ Public Class CLS_TriggersSQL_DAL
                     cadena3 += " , "
                 End If
 
-                cadena3 += "Fake instruction"
+                cadena3 += "UPDATE"
                 havdata = True
             End If
             If TriggersSQLInfo.IsTriggerDeleted = 1 Then
@@ -271,23 +272,28 @@ Public Class CLS_TriggersSQL_DAL
                     cadena3 += " , "
                 End If
 
-                cadena3 += "Fake instruction"
+                cadena3 += "DELETE"
                 havdata = True
 
             End If
 
-            sql.AppendLine($"Fake instruction {cadena3}")
+            sql.AppendLine($"AFTER {cadena3}")
             sql.AppendLine("AS")
-            sql.AppendLine("Fake instruction")
+            sql.AppendLine("BEGIN SET NOCOUNT ON ;")
             sql.Append(TriggersSQLInfo.TriggerScript)
             sql.AppendLine()
-            sql.AppendLine("Fake instruction")
+            sql.AppendLine("END")
 
             Using myconexion As New SqlConnection(CONFIG.CONN_STRING_BOOK)
                 myconexion.Open()
                 Dim mytrancs As SqlTransaction = myconexion.BeginTransaction(IsolationLevel.ReadCommitted)
                 Dim recs As Integer = 0
                 Try
+                    If cadena2.StartsWith("DROP") Then
+                        Using dropCMD As New SqlCommand(cadena2, myconexion, mytrancs)
+                            dropCMD.ExecuteNonQuery()
+                        End Using
+                    End If
                     Using myCMD As New SqlCommand(sql.ToString(), myconexion, mytrancs)
                         recs = myCMD.ExecuteNonQuery()
                         recs = 1
