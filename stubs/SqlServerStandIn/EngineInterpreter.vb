@@ -363,6 +363,7 @@ Namespace SqlServerStandIn
             Dim tr As New Translator(Me)
             Dim verb = t(0).U
             Dim plan = If(verb = "INSERT", tr.Insert(t), If(verb = "UPDATE", tr.Update(t), tr.Delete(t)))
+            ResolveUpdatableView(plan)
             Dim triggers = TriggersFor(verb, plan)
             Dim n As Integer
             If plan.ExecSource IsNot Nothing Then

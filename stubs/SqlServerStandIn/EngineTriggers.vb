@@ -20,6 +20,21 @@ Namespace SqlServerStandIn
 
         Private ReadOnly RunningTriggers As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
 
+        ''' <summary>
+        ''' An INSERT, UPDATE or DELETE through a view that selects every column of one table
+        ''' (CREATE VIEW v AS SELECT * FROM t) changes that table, as SQL Server's updatable views do.
+        ''' </summary>
+        Friend Sub ResolveUpdatableView(plan As DmlPlan)
+            If plan Is Nothing OrElse String.IsNullOrEmpty(plan.Table) OrElse plan.Sql Is Nothing OrElse plan.Table.StartsWith("#") Then Return
+            Dim view = FindModule(plan.Table, "V")
+            If view Is Nothing Then Return
+            Dim source = Regex.Match(view.Definition, "^\s*CREATE\s+VIEW\s+\S+\s+AS\s+SELECT\s+\*\s+FROM\s+([\w\[\]\.]+)\s*;?\s*$", RegexOptions.IgnoreCase)
+            If Not source.Success Then Return
+            Dim baseTable = source.Groups(1).Value.Split("."c).Last().Trim("["c, "]"c)
+            plan.Sql = New Regex("(?<![\w""])""?" & Regex.Escape(plan.Table) & """?(?![\w""])", RegexOptions.IgnoreCase).Replace(plan.Sql, Q(baseTable), 1)
+            plan.Table = baseTable
+        End Sub
+
         ''' <summary>Finds the triggers of the plan's table for the action (Nothing when there is none).</summary>
         Friend Function TriggersFor(verb As String, plan As DmlPlan) As TriggerCall
             If plan Is Nothing OrElse String.IsNullOrEmpty(plan.Table) OrElse plan.Table.StartsWith("#") Then Return Nothing

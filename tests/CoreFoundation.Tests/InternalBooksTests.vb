@@ -417,6 +417,8 @@ Public Class InternalBooksIITests
         Assert.Equal("iView_scheduledetail_VENTAS", dal.GetScheduleConfig("VENTAS").ViewName)
         Assert.Equal(supportId, Assert.Single(dal.FindBy(New CLS_ScheduleConfigInfo With {.Name = "Agenda de soporte"})).Id)
         Assert.Throws(Of Exception)(Function() dal.CreateView(New CLS_ScheduleConfigInfo With {.BookId = agendaBook, .Code = "NOEXISTE"}))
+        dal.Delete(supportId)
+        Assert.Equal(0, dal.GetId("SOPORTE"))
     End Sub
 
     ' J144
