@@ -279,6 +279,7 @@ Public Class InternalBooksIITests
 
         Dim step1 As DataRow = dal.GetEntityObject_dt(reviewId).Rows(0)
         Assert.Equal("Revision", step1("Nombre"))
+        Assert.True(dal.GetEntityObject_dr(step1).DigitalizaParaFirmar)
         Dim signStep As CLS_PasosFlujoDeTrabajoInfo = dal.GetEntityObjectByOrdenPaso(2, 131)
         Assert.Equal({signId, 131}, {signStep.Id, signStep.IdCiclo})
         Assert.True(signStep.PermiteImportarDocto)

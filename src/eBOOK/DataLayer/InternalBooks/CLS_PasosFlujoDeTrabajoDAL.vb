@@ -237,16 +237,17 @@ Namespace eBOOK.DataLayer.InternalBooks
 
             With Ent
                 If Not IsDBNull(Row(COL_Id)) Then .Id = Row(COL_Id)
-                ' A DBNull cycle or key falls back to String.Empty, order to 1, and both flags to
-                ' False. DigitalizaParaFirmar is not read here, so it keeps the entity default.
-                .IdCiclo = If(Not IsDBNull(Row(COL_IdCiclo)), Row(COL_IdCiclo), String.Empty)
+                ' A DBNull cycle falls back to 0, a key or text to String.Empty, order to 1, and
+                ' both flags to False.
+                .IdCiclo = If(Not IsDBNull(Row(COL_IdCiclo)), Row(COL_IdCiclo), 0)
 
                 .ClavePaso = If(Not IsDBNull(Row(COL_ClavePaso)), Row(COL_ClavePaso), String.Empty)
                 .Nombre = If(Not IsDBNull(Row(COL_Nombre)), Row(COL_Nombre), String.Empty)
                 .Descripcion = If(Not IsDBNull(Row(COL_Descripcion)), Row(COL_Descripcion), String.Empty)
                 .OrdenDelPaso = If(Not IsDBNull(Row(COL_OrdenPaso)), Row(COL_OrdenPaso), 1)
                 .PermiteImportarDocto = If(Not IsDBNull(Row(COL_PermiteImportarDocto)), Row(COL_PermiteImportarDocto), False)
-                .ReglasPaso = If(Not IsDBNull(Row(COL_ReglasPaso)), Row(COL_ReglasPaso), False)
+                .DigitalizaParaFirmar = If(Not IsDBNull(Row(COL_DigitalizaParaFirmarDocto)), Row(COL_DigitalizaParaFirmarDocto), False)
+                .ReglasPaso = If(Not IsDBNull(Row(COL_ReglasPaso)), Row(COL_ReglasPaso), String.Empty)
             End With
             Return Ent
         End Function
