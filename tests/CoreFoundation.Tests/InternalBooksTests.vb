@@ -380,6 +380,12 @@ Public Class InternalBooksIITests
         Assert.Equal("Llevar contrato", visit.Comment)
         Assert.Equal(CLS_ScheduleAppointmentInfo.eStatus.EnProceso, visit.StatusId)
         Assert.Equal(callId, Assert.Single(appointments.FindBy(New CLS_ScheduleAppointmentInfo With {.AssignedUser = "ANA"})).Id)
+        Dim taskId As Integer = appointments.Insert(New CLS_ScheduleAppointmentInfo With {.ActivityTypeName = "Tarea", .AssignedUser = "LUZ", .StartDate = New Date(2026, 12, 5), .Notify = True})
+        Dim task As CLS_ScheduleAppointmentInfo = appointments.GetEntityObject(taskId)
+        Assert.True(task.Notify)
+        task.Resultado = "Hecho"
+        Assert.Equal(1L, appointments.Update(task))
+        Assert.Equal("Hecho", appointments.GetEntityObject(taskId).Resultado)
 
         ' Before the 10th only the visit is due and not yet acknowledged.
         Assert.Equal(1, appointments.GetExpiredActivitiesNumber(schedule, "JPR", New Date(2026, 12, 10)))
