@@ -1,7 +1,9 @@
 ' issue 17: stand-in for Microsoft SQL Server's DML triggers. After an INSERT, UPDATE or DELETE on a
 ' table, the AFTER/FOR triggers created on it for that action run, each in a scope of its own. An
 ' INSERT trigger sees the new rows as the table "inserted"; the "inserted"/"deleted" rows of UPDATE
-' and DELETE are not kept here. A trigger does not fire itself again while it runs.
+' and DELETE are not kept here. A trigger does not fire itself again while it runs. Also: DML
+' through a view of one whole table (updatable view), and a catalog view named bare keeps its name
+' as its alias.
 Imports System.Collections.Generic
 Imports System.Linq
 Imports System.Text.RegularExpressions
