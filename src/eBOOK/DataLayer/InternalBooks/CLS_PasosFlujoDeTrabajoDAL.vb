@@ -237,16 +237,17 @@ Namespace eBOOK.DataLayer.InternalBooks
 
             With Ent
                 If Not IsDBNull(Row(COL_Id)) Then .Id = Row(COL_Id)
-                ' A DBNull cycle or key falls back to String.Empty, order to 1, and both flags to
-                ' False. DigitalizaParaFirmar is not read here, so it keeps the entity default.
-                .IdCiclo = If(Not IsDBNull(Row(COL_IdCiclo)), Row(COL_IdCiclo), String.Empty)
+                ' A DBNull cycle falls back to 0, a key or text to String.Empty, order to 1, and
+                ' both flags to False.
+                .IdCiclo = If(Not IsDBNull(Row(COL_IdCiclo)), Row(COL_IdCiclo), 0)
 
                 .ClavePaso = If(Not IsDBNull(Row(COL_ClavePaso)), Row(COL_ClavePaso), String.Empty)
                 .Nombre = If(Not IsDBNull(Row(COL_Nombre)), Row(COL_Nombre), String.Empty)
                 .Descripcion = If(Not IsDBNull(Row(COL_Descripcion)), Row(COL_Descripcion), String.Empty)
                 .OrdenDelPaso = If(Not IsDBNull(Row(COL_OrdenPaso)), Row(COL_OrdenPaso), 1)
                 .PermiteImportarDocto = If(Not IsDBNull(Row(COL_PermiteImportarDocto)), Row(COL_PermiteImportarDocto), False)
-                .ReglasPaso = If(Not IsDBNull(Row(COL_ReglasPaso)), Row(COL_ReglasPaso), False)
+                .DigitalizaParaFirmar = If(Not IsDBNull(Row(COL_DigitalizaParaFirmarDocto)), Row(COL_DigitalizaParaFirmarDocto), False)
+                .ReglasPaso = If(Not IsDBNull(Row(COL_ReglasPaso)), Row(COL_ReglasPaso), String.Empty)
             End With
             Return Ent
         End Function
@@ -356,16 +357,16 @@ Namespace eBOOK.DataLayer.InternalBooks
 
                 ' Counts the steps defined for this cycle.
                 Dim CicloCount As Integer = SqlHelper.ExecuteScalar(String.Format("Select count(*) from {0} where IdCiclo={1}", _Tbl, CicloId.ToString), _ConnectionString)
-                ' This count reads GruposFirmantes by that literal name, not the name resolved
-                ' into _TablaGruposFirmantes.
-                Dim GrupoFirmanteCount As Integer = SqlHelper.ExecuteScalar(String.Format("Select count(*) from GruposFirmantes where CicloId={0} and Firmante=1", CicloCount), _ConnectionString)
+                ' This count reads GruposFirmantes by that literal name, the table of the
+                ' signer groups' book.
+                Dim GrupoFirmanteCount As Integer = SqlHelper.ExecuteScalar(String.Format("Select count(*) from GruposFirmantes where CicloId={0} and Firmante=1", CicloId), _ConnectionString)
 
                 Dim Ent As New ePM.CLS_PasosFlujoDeTrabajoInfo
 
                 ' The TOP limit is the count from the query above. When that count is 0, no rows
                 ' come back. Steps are listed with the highest OrdenDelPaso first, so a limit of 2
                 ' keeps only the two last steps that have a signer group.
-                Dim sql As String = String.Format("select top {3} * from (select {0}.* From {0},{1} where {0}.ClavePaso={1}.PasoFlujoTrabajo and {0}.IdCiclo={2} group by {0}.Id) A order by OrdenDelPaso  desc", _Tbl, _TablaGruposFirmantes, CicloId.ToString, GrupoFirmanteCount.ToString)
+                Dim sql As String = String.Format("select top {3} * from (select distinct {0}.* From {0},{1} where {0}.ClavePaso={1}.PasoFlujoTrabajo and {0}.IdCiclo={2}) A order by OrdenDelPaso  desc", _Tbl, _TablaGruposFirmantes, CicloId.ToString, GrupoFirmanteCount.ToString)
                 Dim _Dt As DataTable = SqlHelper.ExecuteDatatable(sql, _ConnectionString)
 
                 Return _Dt
@@ -387,10 +388,10 @@ Namespace eBOOK.DataLayer.InternalBooks
                 Dim _Tbl As String = cFun.GetHeaderTableName(BookName, Config.GLOBAL.CONFIG.SystemConnectionString)
                 Dim _TablaGruposFirmantes As String = cFun.GetHeaderTableName(ModPModuleBase.GrupoFirmantes, Config.GLOBAL.CONFIG.SystemConnectionString)
                 Dim CicloCount As Integer = SqlHelper.ExecuteScalar(String.Format("Select count(*) from {0} where IdCiclo={1}", _Tbl, CicloId.ToString), _ConnectionString)
-                Dim GrupoFirmanteCount As Integer = SqlHelper.ExecuteScalar(String.Format("Select count(*) from GruposFirmantes where CicloId={0} and Firmante=1", CicloCount), _ConnectionString)
+                Dim GrupoFirmanteCount As Integer = SqlHelper.ExecuteScalar(String.Format("Select count(*) from GruposFirmantes where CicloId={0} and Firmante=1", CicloId), _ConnectionString)
                 ' FilterId limits the join to a single signer group. Ordering and the TOP limit
                 ' work as in GetFilterSimpleHelpTable.
-                Dim sql As String = String.Format("select top {4} * from (select {0}.* From {0},{1} where {0}.ClavePaso={1}.PasoFlujoTrabajo and {0}.IdCiclo={2} and {1}.Id={3} group by {0}.ClavePaso) A order by OrdenDelPaso  desc", _Tbl, _TablaGruposFirmantes, CicloId, FilterId, GrupoFirmanteCount.ToString)
+                Dim sql As String = String.Format("select top {4} * from (select distinct {0}.* From {0},{1} where {0}.ClavePaso={1}.PasoFlujoTrabajo and {0}.IdCiclo={2} and {1}.Id={3}) A order by OrdenDelPaso  desc", _Tbl, _TablaGruposFirmantes, CicloId, FilterId, GrupoFirmanteCount.ToString)
 
                 _Dt = SqlHelper.ExecuteDatatable(sql, _ConnectionString)
             Catch

@@ -219,7 +219,6 @@ Namespace eBOOK.DataLayer.InternalBooks
                     ListadoValores.Add(New CLS_FieldValues("META", .Meta, ModEnums.FieldType.Texto))
                     ListadoValores.Add(New CLS_FieldValues("SUPERVISOR2", .Supervisor2, ModEnums.FieldType.Texto))
                     ListadoValores.Add(New CLS_FieldValues("ASIGNADO_POR", .AsignadoPor, ModEnums.FieldType.Texto))
-                    ListadoValores.Add(New CLS_FieldValues("ENTERADO", .Enterado, ModEnums.FieldType.Texto))
 
                     If ScheduleConfigInfo Is Nothing Then
                         Return Functions.InsertinBook("Agenda_Sistema", ListadoValores, Nothing, ConnectionString)
@@ -295,7 +294,6 @@ Namespace eBOOK.DataLayer.InternalBooks
                     ListadoValores.Add(New CLS_FieldValues("META", .Meta, ModEnums.FieldType.Texto))
                     ListadoValores.Add(New CLS_FieldValues("SUPERVISOR2", .Supervisor2, ModEnums.FieldType.Texto))
                     ListadoValores.Add(New CLS_FieldValues("ASIGNADO_POR", .AsignadoPor, ModEnums.FieldType.Texto))
-                    ListadoValores.Add(New CLS_FieldValues("ENTERADO", .Enterado, ModEnums.FieldType.Texto))
 
                     If ScheduleConfigInfo Is Nothing Then
                         Return Functions.UpdateinBook("Agenda_Sistema", ListadoValores, Nothing, .Id, ConnectionString)
@@ -495,7 +493,7 @@ Namespace eBOOK.DataLayer.InternalBooks
                 ScheduleCode = "Agenda_Sistema"
             End If
             Dim strWhere As String = String.Format("SELECT COUNT(ID) FROM {0} ", HeaderTable)
-            If ScheduleConfigInfo.IsPublic Then
+            If ScheduleConfigInfo IsNot Nothing AndAlso ScheduleConfigInfo.IsPublic Then
                 strWhere += String.Format("WHERE CONVERT(datetime,FECHA_INICIO, 101)<'{0}' AND {1} like '{2}' AND ESTADO<>2 AND ENTERADO=0",
                                           Format(ReferenceDate, "MM/dd/yyyy"), "NU_AGENDA", LORVAVEX.PROCNASA.Funciones.sqlEscape(ScheduleCode))
             Else
@@ -575,7 +573,6 @@ Namespace eBOOK.DataLayer.InternalBooks
                     ListadoValores.Add(New CLS_FieldValues("META", .Meta, ModEnums.FieldType.Texto))
                     ListadoValores.Add(New CLS_FieldValues("SUPERVISOR2", .Supervisor2, ModEnums.FieldType.Texto))
                     ListadoValores.Add(New CLS_FieldValues("ASIGNADO_POR", .AsignadoPor, ModEnums.FieldType.Texto))
-                    ListadoValores.Add(New CLS_FieldValues("ENTERADO", .Enterado, ModEnums.FieldType.Texto))
                     ListadoValores.Add(New CLS_FieldValues("TODO_EL_DIA", IIf(.AllDay, 1, 0), ModEnums.FieldType.Numero))
                     ListadoValores.Add(New CLS_FieldValues("LUGAR", .Location, ModEnums.FieldType.Texto))
                     ListadoValores.Add(New CLS_FieldValues("PORCENTAJE_COMPLETADO", .PercentComplete, ModEnums.FieldType.Numero))
@@ -653,7 +650,6 @@ Namespace eBOOK.DataLayer.InternalBooks
                     ListadoValores.Add(New CLS_FieldValues("META", .Meta, ModEnums.FieldType.Texto))
                     ListadoValores.Add(New CLS_FieldValues("SUPERVISOR2", .Supervisor2, ModEnums.FieldType.Texto))
                     ListadoValores.Add(New CLS_FieldValues("ASIGNADO_POR", .AsignadoPor, ModEnums.FieldType.Texto))
-                    ListadoValores.Add(New CLS_FieldValues("ENTERADO", .Enterado, ModEnums.FieldType.Texto))
                     ListadoValores.Add(New CLS_FieldValues("TODO_EL_DIA", IIf(.AllDay, 1, 0), ModEnums.FieldType.Numero))
                     ListadoValores.Add(New CLS_FieldValues("LUGAR", .Location, ModEnums.FieldType.Texto))
                     ListadoValores.Add(New CLS_FieldValues("PORCENTAJE_COMPLETADO", .PercentComplete, ModEnums.FieldType.Numero))
