@@ -1,6 +1,7 @@
 Option Strict Off
 
 Imports System.Text
+Imports System.Windows.Forms
 
 Imports LORVAVEX.PROCNASA.Constantes
 Imports LORVAVEX.PROCNASA.DataAccess
