@@ -152,4 +152,52 @@ Public Class CRMTests
         End Using
     End Sub
 
+    ' issue 14: J20, in the build now that DefaultBooks.State compiles
+    <Fact>
+    Public Sub BasicReports_ScriptsAndTheContactsViewRunOverTheCompanyBooks()
+        For Each values As Object() In {New Object() {1, 1, "Activo"}, New Object() {2, 2, "Cerrado"}}
+            Book("eStatus", {"IDSTATUS", "IDESTADO", "ES_05"}, values)
+        Next
+        Book("eCompany", {"IDORGCOMPANY", "NOMBREORGCOMPANY", "IDSTATUS"}, {1, "Acme", 1})
+        Book("eCompany", {"IDORGCOMPANY", "NOMBREORGCOMPANY", "IDSTATUS"}, {2, "Beta", 2})
+        Book("ePerson", {"IDPERSONA", "Nombre", "TELEFONOPERSONA", "MAILPERSONA"}, {1, "Ana Pérez", "555-1", "ana@acme"})
+        Book("ePerson", {"IDPERSONA", "Nombre", "TELEFONOPERSONA", "MAILPERSONA"}, {2, "Luis Gómez", "555-2", "luis@beta"})
+        Book("eContact", {"IDCONTACT", "IDSTATUS", "CODIGOCONTACTO"}, {1, 1, "C01"})
+        Book("eContact", {"IDCONTACT", "IDSTATUS", "CODIGOCONTACTO"}, {2, 2, "C02"})
+        Book("eCompanyContact", {"IDCOMPANYCONTACT", "IDORGCOMPANY", "IDPERSONACONTACTO", "IDCONTACT", "IDSTATUS", "NOMBRECARGO"}, {1, 1, 1, 1, 1, "Ejecutivo de ventas"})
+        Book("eCompanyContact", {"IDCOMPANYCONTACT", "IDORGCOMPANY", "IDPERSONACONTACTO", "IDCONTACT", "IDSTATUS", "NOMBRECARGO"}, {2, 2, 2, 2, 2, "Gerente"})
+        Book("eActivity", {"IDACTIVITY", "Nombre", "PRIMER_NOMBRE", "PRIMER_APELLIDO", "EJECUTIVO"}, {1, "Visita", "Ana", "Pérez", "Ana"})
+        Book("eActivity", {"IDACTIVITY", "Nombre", "PRIMER_NOMBRE", "PRIMER_APELLIDO", "EJECUTIVO"}, {2, "Llamada", "Luis", "Gómez", "Luis"})
+        Using connection As New SqlConnection([GLOBAL].CONFIG.SystemConnectionString),
+              command As New SqlCommand("INSERT INTO MINETRA_ACTIVITIES_X_STATES (IDACTIVITY, IDORGCOMPANY, IDSTATUS) VALUES (@Id, @Id, @Id)", connection)
+            command.Parameters.Add("@Id", SqlDbType.Int)
+            connection.Open()
+            For Each id As Integer In {1, 2}
+                command.Parameters("@Id").Value = id
+                command.ExecuteNonQuery()
+            Next
+        End Using
+
+        Dim pending As DataRow = Assert.Single(Report(CLS_BasicReportsDAL.GetPendingActivitiesReportScript()))
+        Assert.Equal({"Visita", "1", "Activo", "Acme"}, {CStr(pending("NOMBRE")), CStr(pending("FICHA")), CStr(pending("ACTIVIDAD")), CStr(pending("EMPRESA"))})
+        Assert.Equal("Luis  Gómez ", CStr(Assert.Single(Report(CLS_BasicReportsDAL.GetCompletedActivitiesReportScript()))("NOMBRE")))
+        Assert.Equal({"Ana", "Acme"}, Assert.Single(Report(CLS_BasicReportsDAL.GetPendingsByExecutivesReportScript())).ItemArray.Skip(2).Take(2).Select(Function(v) CStr(v)).ToArray())
+        Assert.Equal(2, Report(CLS_BasicReportsDAL.GetCompaniesAndContactsReportScript()).Count)
+
+        CLS_BasicReportsDAL.GetCompanyContactsViewScript()
+        CLS_BasicReportsDAL.GetCompanyContactsViewScript()
+        Assert.Equal({"Acme", "Beta"}, Report(CLS_BasicReportsDAL.GetAllCompaniesReportScript()).Select(Function(r) CStr(r("empresa"))).ToArray())
+        Dim executive As DataRow = Assert.Single(Report(CLS_BasicReportsDAL.GetCompaniesByExecutivesReportScript()))
+        Assert.Equal({"Ana Pérez", "Activo", "ana@acme", "C01"}, {CStr(executive("nombre")), CStr(executive("status")), CStr(executive("mail")), CStr(executive("contacto"))})
+        Assert.Equal({"Activo", "Cerrado"}, Report(CLS_BasicReportsDAL.GetCompaniesByCoreBusinessReportScript()).Select(Function(r) CStr(r("status"))).ToArray())
+    End Sub
+
+    Private Shared Sub Book(ByVal BookName As String, ByVal Fields As String(), ByVal Values As Object())
+        eBOOK.DataLayer.Functions.InsertinBook(BookName, Fields.Select(Function(f, i) New CLS_FieldValues(f, Values(i), If(TypeOf Values(i) Is String, ModEnums.FieldType.Texto, ModEnums.FieldType.Numero))).ToList())
+    End Sub
+
+    Private Shared Function Report(ByVal Script As String) As List(Of DataRow)
+        Return DataAccess.SqlHelper.ExecuteDatatable(Script, [GLOBAL].CONFIG.SystemConnectionString).Rows.Cast(Of DataRow).ToList()
+    End Function
+
 End Class
