@@ -424,3 +424,189 @@ GO
 IF OBJECT_ID('MINETRA_ACTIVITIES_X_STATES') IS NULL
 CREATE TABLE MINETRA_ACTIVITIES_X_STATES (IDACTIVITY numeric(9) NULL, IDORGCOMPANY numeric(9) NULL, IDSTATUS numeric(9) NULL)
 GO
+-- issue 14: DefaultBooks I books.
+IF NOT EXISTS (SELECT 1 FROM CONF_BLOQ WHERE Name = 'eCountry')
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('eCountry', 'Paises', 'ENABLED', 'False', 0, 0, 0, 0, 0, 'eCountry_Enc', 'eCountry_Det', GETDATE(), GETDATE())
+GO
+IF NOT EXISTS (SELECT 1 FROM p_Bloques WHERE Nombre_bloq = 'eCountry')
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT 1000, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'eCountry'
+GO
+IF OBJECT_ID('eCountry_Enc') IS NULL
+CREATE TABLE eCountry_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, Id numeric(9) NULL, Name04 nvarchar(100) NULL, Abbreviation04 nvarchar(50) NULL, CBID numeric(9) NULL)
+GO
+IF OBJECT_ID('eCountry_Det') IS NULL
+CREATE TABLE eCountry_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+IF NOT EXISTS (SELECT 1 FROM CONF_BLOQ WHERE Name = 'eEstate')
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('eEstate', 'Estados', 'ENABLED', 'False', 0, 0, 0, 0, 0, 'eEstate_Enc', 'eEstate_Det', GETDATE(), GETDATE())
+GO
+IF NOT EXISTS (SELECT 1 FROM p_Bloques WHERE Nombre_bloq = 'eEstate')
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'eEstate'
+GO
+IF OBJECT_ID('eEstate_Enc') IS NULL
+CREATE TABLE eEstate_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, Id numeric(9) NULL, ES_05 nvarchar(100) NULL, ES_02 nvarchar(50) NULL, ES_03 numeric(9) NULL)
+GO
+IF OBJECT_ID('eEstate_Det') IS NULL
+CREATE TABLE eEstate_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+IF NOT EXISTS (SELECT 1 FROM CONF_BLOQ WHERE Name = 'eSucurOrders')
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('eSucurOrders', 'Sucursales', 'ENABLED', 'False', 0, 0, 0, 0, 0, 'eSucurOrders_Enc', 'eSucurOrders_Det', GETDATE(), GETDATE())
+GO
+IF NOT EXISTS (SELECT 1 FROM p_Bloques WHERE Nombre_bloq = 'eSucurOrders')
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'eSucurOrders'
+GO
+IF OBJECT_ID('eSucurOrders_Enc') IS NULL
+CREATE TABLE eSucurOrders_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, ID numeric(9) NULL, STREET nvarchar(150) NULL, LOCALITY nvarchar(100) NULL, POSTAL_CODE numeric(9) NULL, EMAIL nvarchar(150) NULL, FAX nvarchar(50) NULL, SETTLEMENT nvarchar(100) NULL, STATE nvarchar(100) NULL, NO_EXTERIOR nvarchar(20) NULL, NO_INTERIOR nvarchar(20) NULL, SUCURSAL nvarchar(150) NULL, IDESTADO numeric(9) NULL, PHONE_1 nvarchar(50) NULL, PHONE_2 nvarchar(50) NULL)
+GO
+IF OBJECT_ID('eSucurOrders_Det') IS NULL
+CREATE TABLE eSucurOrders_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+IF NOT EXISTS (SELECT 1 FROM CONF_BLOQ WHERE Name = 'eVisit')
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('eVisit', 'Visitas', 'ENABLED', 'False', 0, 0, 0, 0, 0, 'eVisit_Enc', 'eVisit_Det', GETDATE(), GETDATE())
+GO
+IF NOT EXISTS (SELECT 1 FROM p_Bloques WHERE Nombre_bloq = 'eVisit')
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'eVisit'
+GO
+IF OBJECT_ID('eVisit_Enc') IS NULL
+CREATE TABLE eVisit_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, VISIT_ID numeric(9) NULL, USER_ID07 numeric(9) NULL, IP_ADDRESS07 nvarchar(50) NULL)
+GO
+IF OBJECT_ID('eVisit_Det') IS NULL
+CREATE TABLE eVisit_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+IF NOT EXISTS (SELECT 1 FROM CONF_BLOQ WHERE Name = 'eClient')
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('eClient', 'Clientes', 'ENABLED', 'False', 0, 0, 0, 0, 0, 'BOOK$eClient', 'BOOK$eClient_Det', GETDATE(), GETDATE())
+GO
+IF NOT EXISTS (SELECT 1 FROM p_Bloques WHERE Nombre_bloq = 'eClient')
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'eClient'
+GO
+IF OBJECT_ID('BOOK$eClient') IS NULL
+CREATE TABLE BOOK$eClient (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, Id numeric(9) NULL, cli_id numeric(9) NULL, cli_clave nvarchar(50) NULL, rfc nvarchar(20) NULL, razon_social nvarchar(255) NULL, nombre_comercial nvarchar(255) NULL, calle nvarchar(150) NULL, codigo_postal numeric(9) NULL, colonia nvarchar(100) NULL, giro_id numeric(9) NULL, email nvarchar(150) NULL, estado nvarchar(100) NULL, ejecutivo numeric(9) NULL, empr_padre numeric(9) NULL, estado_id numeric(9) NULL, activo int NULL, localidad nvarchar(100) NULL, segmento_id numeric(9) NULL, municipio nvarchar(100) NULL, no_exterior nvarchar(20) NULL, no_interior nvarchar(20) NULL, pais nvarchar(100) NULL, referencia nvarchar(255) NULL, rfc_tipo int NULL, status_id numeric(9) NULL, web nvarchar(255) NULL, Observaciones nvarchar(MAX) NULL, DiasCredito int NULL, Telefono nvarchar(50) NULL, Fax nvarchar(50) NULL, Pais2 numeric(9) NULL, Telefono2 nvarchar(50) NULL, ControlInterno nvarchar(50) NULL, DescDepartamento nvarchar(150) NULL, Departamento nvarchar(50) NULL, DescCtaContable nvarchar(150) NULL, ClaveCliente nvarchar(50) NULL, ClaveProveedor nvarchar(50) NULL, CveCtaContable nvarchar(50) NULL, cxpFormaPago nvarchar(50) NULL, CtaDestSAT nvarchar(50) NULL, BancoDestNalSAT nvarchar(100) NULL, BancoDestExtranjeroSAT nvarchar(100) NULL, NumCtaPago nvarchar(50) NULL, ValidaCtaContable int NULL, Grupo nvarchar(50) NULL, CveFlujoPagosClientes int NULL, CveFlujoPagosProv int NULL, ValInterna nvarchar(50) NULL, TagId numeric(9) NULL, name nvarchar(150) NULL, sincuenta int NULL, tieneasientos int NULL)
+GO
+IF OBJECT_ID('BOOK$eClient_Det') IS NULL
+CREATE TABLE BOOK$eClient_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+IF NOT EXISTS (SELECT 1 FROM CONF_BLOQ WHERE Name = 'eTrabajador')
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('eTrabajador', 'Trabajadores', 'ENABLED', 'False', 0, 0, 0, 0, 0, 'rstProcnasa_cfgCatalogo_eTrabajador_Nuevo', 'rstProcnasa_cfgCatalogo_eTrabajador_Nuevo_Det', GETDATE(), GETDATE())
+GO
+IF NOT EXISTS (SELECT 1 FROM p_Bloques WHERE Nombre_bloq = 'eTrabajador')
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'eTrabajador'
+GO
+IF OBJECT_ID('rstProcnasa_cfgCatalogo_eTrabajador_Nuevo') IS NULL
+CREATE TABLE rstProcnasa_cfgCatalogo_eTrabajador_Nuevo (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, Id numeric(9) NULL, Calle nvarchar(150) NULL, Clave nvarchar(50) NULL, CodigoPostal numeric(9) NULL, Colonia nvarchar(100) NULL, CoreBusinessId numeric(9) NULL, Email nvarchar(150) NULL, Estado nvarchar(100) NULL, ExecutiveId numeric(9) NULL, FatherId numeric(9) NULL, IdEstado numeric(9) NULL, IsActive int NULL, Localidad nvarchar(100) NULL, MarketSegmentId numeric(9) NULL, Municipio nvarchar(100) NULL, NoExterior nvarchar(20) NULL, NoInterior nvarchar(20) NULL, NombreComercial nvarchar(255) NULL, Pais nvarchar(100) NULL, RazonSocial nvarchar(255) NULL, Referencia nvarchar(255) NULL, RFC nvarchar(20) NULL, RFCType int NULL, StatusId numeric(9) NULL, Web nvarchar(255) NULL, Observaciones nvarchar(MAX) NULL, CreditDays int NULL, StateType nvarchar(50) NULL, IdPais numeric(9) NULL, Telefono nvarchar(50) NULL)
+GO
+IF OBJECT_ID('rstProcnasa_cfgCatalogo_eTrabajador_Nuevo_Det') IS NULL
+CREATE TABLE rstProcnasa_cfgCatalogo_eTrabajador_Nuevo_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+IF NOT EXISTS (SELECT 1 FROM CONF_BLOQ WHERE Name = 'eContacto')
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('eContacto', 'Contactos de trabajadores', 'ENABLED', 'False', 0, 0, 0, 0, 0, 'eContacto_Enc', 'eContacto_Det', GETDATE(), GETDATE())
+GO
+IF NOT EXISTS (SELECT 1 FROM p_Bloques WHERE Nombre_bloq = 'eContacto')
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'eContacto'
+GO
+IF OBJECT_ID('eContacto_Enc') IS NULL
+CREATE TABLE eContacto_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, Id numeric(9) NULL, TrabajadorId numeric(9) NULL, Nombre nvarchar(150) NULL)
+GO
+IF OBJECT_ID('eContacto_Det') IS NULL
+CREATE TABLE eContacto_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+IF NOT EXISTS (SELECT 1 FROM CONF_BLOQ WHERE Name = 'eLineaNegocio')
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('eLineaNegocio', 'Lineas de negocio', 'ENABLED', 'False', 0, 0, 0, 0, 0, 'eLineaNegocio_Enc', 'eLineaNegocio_Det', GETDATE(), GETDATE())
+GO
+IF NOT EXISTS (SELECT 1 FROM p_Bloques WHERE Nombre_bloq = 'eLineaNegocio')
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'eLineaNegocio'
+GO
+IF OBJECT_ID('eLineaNegocio_Enc') IS NULL
+CREATE TABLE eLineaNegocio_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, Id numeric(9) NULL, Nombre nvarchar(100) NULL)
+GO
+IF OBJECT_ID('eLineaNegocio_Det') IS NULL
+CREATE TABLE eLineaNegocio_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+IF NOT EXISTS (SELECT 1 FROM CONF_BLOQ WHERE Name = 'eEjecutivoCuenta')
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('eEjecutivoCuenta', 'Ejecutivos de cuenta', 'ENABLED', 'False', 0, 0, 0, 0, 0, 'eEjecutivoCuenta_Enc', 'eEjecutivoCuenta_Det', GETDATE(), GETDATE())
+GO
+IF NOT EXISTS (SELECT 1 FROM p_Bloques WHERE Nombre_bloq = 'eEjecutivoCuenta')
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'eEjecutivoCuenta'
+GO
+IF OBJECT_ID('eEjecutivoCuenta_Enc') IS NULL
+CREATE TABLE eEjecutivoCuenta_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, Id numeric(9) NULL, Codigo nvarchar(50) NULL, IdEjecutivo numeric(9) NULL, Nombre nvarchar(150) NULL, Descripcion nvarchar(255) NULL)
+GO
+IF OBJECT_ID('eEjecutivoCuenta_Det') IS NULL
+CREATE TABLE eEjecutivoCuenta_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+IF NOT EXISTS (SELECT 1 FROM CONF_BLOQ WHERE Name = 'eRamoNegocio')
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('eRamoNegocio', 'Ramos de negocio', 'ENABLED', 'False', 0, 0, 0, 0, 0, 'eRamoNegocio_Enc', 'eRamoNegocio_Det', GETDATE(), GETDATE())
+GO
+IF NOT EXISTS (SELECT 1 FROM p_Bloques WHERE Nombre_bloq = 'eRamoNegocio')
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'eRamoNegocio'
+GO
+IF OBJECT_ID('eRamoNegocio_Enc') IS NULL
+CREATE TABLE eRamoNegocio_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, Id numeric(9) NULL, Nombre nvarchar(100) NULL)
+GO
+IF OBJECT_ID('eRamoNegocio_Det') IS NULL
+CREATE TABLE eRamoNegocio_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+IF NOT EXISTS (SELECT 1 FROM CONF_BLOQ WHERE Name = 'eEmployee')
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('eEmployee', 'Empleados', 'ENABLED', 'False', 0, 0, 0, 0, 0, 'eEmployee', 'eEmployee_Det', GETDATE(), GETDATE())
+GO
+IF NOT EXISTS (SELECT 1 FROM p_Bloques WHERE Nombre_bloq = 'eEmployee')
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'eEmployee'
+GO
+IF OBJECT_ID('eEmployee') IS NULL
+CREATE TABLE eEmployee (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, PK_eEmployee numeric(9) NULL, RFC nvarchar(20) NULL, RazonSocial nvarchar(255) NULL, Nombre nvarchar(255) NULL, RFCEmpresa nvarchar(20) NULL, RegistroPatronal nvarchar(50) NULL, Curp nvarchar(20) NULL, NumEmpleado nvarchar(50) NULL, NumSeguridadSocial nvarchar(50) NULL, Departamento nvarchar(100) NULL, Puesto nvarchar(100) NULL, RiesgoPuesto nvarchar(50) NULL, TipoRegimen nvarchar(50) NULL, TipoContrato nvarchar(50) NULL, TipoJornada nvarchar(50) NULL, Sindicalizado nvarchar(10) NULL, Antiguedad nvarchar(50) NULL, FechaInicioRelLaboral datetime NULL, SalarioBaseCotApor numeric(18,2) NULL, SalarioDiarioIntegrado numeric(18,2) NULL, PeriodicidadPago nvarchar(50) NULL, MetodoDePago nvarchar(50) NULL, Banco nvarchar(100) NULL, CuentaBancaria nvarchar(50) NULL, ClaveEntFed nvarchar(10) NULL, AgrupadorSAT nvarchar(50) NULL, EstatusMigracionEspirit bit NULL, CLAVE_EMPRESA nvarchar(50) NULL, CLAVE_SUCURSAL nvarchar(50) NULL, CLAVE_DEPARTAMENTO nvarchar(50) NULL, CLAVE_PUESTO nvarchar(50) NULL, CLAVE_CENTROC nvarchar(50) NULL)
+GO
+IF OBJECT_ID('eEmployee_Det') IS NULL
+CREATE TABLE eEmployee_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+IF NOT EXISTS (SELECT 1 FROM CONF_BLOQ WHERE Name = 'eEmployeeUser')
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('eEmployeeUser', 'Empleados usuarios finales', 'ENABLED', 'False', 0, 0, 0, 0, 0, 'eEmployeeUser_Enc', 'eEmployeeUser_Det', GETDATE(), GETDATE())
+GO
+IF NOT EXISTS (SELECT 1 FROM p_Bloques WHERE Nombre_bloq = 'eEmployeeUser')
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'eEmployeeUser'
+GO
+IF OBJECT_ID('eEmployeeUser_Enc') IS NULL
+CREATE TABLE eEmployeeUser_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, Id numeric(9) NULL, ClientId numeric(9) NULL, StateId numeric(9) NULL, IsActive int NULL, IsWhoDecides int NULL, City nvarchar(100) NULL, RFC nvarchar(20) NULL, NumEmpleado nvarchar(50) NULL, District nvarchar(100) NULL, Email nvarchar(150) NULL, Extension nvarchar(20) NULL, Fax nvarchar(50) NULL, FaxExtension nvarchar(20) NULL, Name nvarchar(150) NULL, Password nvarchar(100) NULL, Position nvarchar(100) NULL, PostCode nvarchar(10) NULL, Street nvarchar(150) NULL, Telephone nvarchar(50) NULL, Telephone2 nvarchar(50) NULL, UserName nvarchar(100) NULL, DirectoryCode nvarchar(50) NULL, Empresa nvarchar(150) NULL, Notas nvarchar(MAX) NULL, AdminUser int NULL)
+GO
+IF OBJECT_ID('eEmployeeUser_Det') IS NULL
+CREATE TABLE eEmployeeUser_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+IF NOT EXISTS (SELECT 1 FROM CONF_BLOQ WHERE Name = 'eEndUserCompany')
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('eEndUserCompany', 'Empresas de usuarios finales', 'ENABLED', 'False', 0, 0, 0, 0, 0, 'eEndUserCompany_Enc', 'eEndUserCompany_Det', GETDATE(), GETDATE())
+GO
+IF NOT EXISTS (SELECT 1 FROM p_Bloques WHERE Nombre_bloq = 'eEndUserCompany')
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'eEndUserCompany'
+GO
+IF OBJECT_ID('eEndUserCompany_Enc') IS NULL
+CREATE TABLE eEndUserCompany_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, Id numeric(9) NULL, ClientId numeric(9) NULL, CompanyName nvarchar(150) NULL)
+GO
+IF OBJECT_ID('eEndUserCompany_Det') IS NULL
+CREATE TABLE eEndUserCompany_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+IF COL_LENGTH('eStatus_Enc', 'Id') IS NULL
+ALTER TABLE eStatus_Enc ADD Id numeric(9) NULL
+GO

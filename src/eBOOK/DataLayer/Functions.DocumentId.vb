@@ -5,9 +5,9 @@ Namespace eBOOK.DataLayer
 
         ''' <summary>
         ''' Header columns under which the book classes read a document's number as the row's key
-        ''' (CRM: Id, icCliente). The book assigns the number, so the insert leaves them empty.
+        ''' (CRM: Id, icCliente; DefaultBooks: cli_id, VISIT_ID, PK_eEmployee). The book assigns the number, so the insert leaves them empty.
         ''' </summary>
-        Private ReadOnly DocumentIdFields As String() = {"Id", "icCliente"}
+        Private ReadOnly DocumentIdFields As String() = {"Id", "icCliente", "cli_id", "VISIT_ID", "PK_eEmployee"}
 
         ''' <summary>Writes the document's number (NUM_DOC) into the header's key columns left empty.</summary>
         Private Sub SetDocumentId(ByVal TableName As String, ByVal NumDoc As Integer, ByVal Connection As SqlConnection, ByVal Transaction As SqlTransaction)

@@ -15,10 +15,10 @@ Namespace eBOOK.DataLayer
 
         ''' <summary>
         ''' Default books reached by id. Each value must be the book's id in the catalogue
-        ''' (p_Bloques.Cve_bloq); eCountry gets its id when the create script registers that book.
+        ''' (p_Bloques.Cve_bloq), as the create script registers that book.
         ''' </summary>
         Public Enum DefaultBooks
-            eCountry
+            eCountry = 1000
         End Enum
 
         ''' <summary>Kind of a relational help (CLS_IDRELACIONAL.Tipo_Ayuda).</summary>

@@ -971,7 +971,7 @@ Namespace eBOOK.DataLayer.DefaultBooks
             ' ExecuteScalar reads only the first column of the first row. No matching row gives
             ' Nothing and a NULL gives DBNull, and both yield False. IsNumeric keeps CInt from
             ' running on anything that is not a number.
-            If response IsNot Nothing AndAlso Not IsDBNull(response) AndAlso IsNumeric(response) AndAlso CInt(response) = 1 Then
+            If response IsNot Nothing AndAlso Not IsDBNull(response) AndAlso IsNumeric(response) AndAlso CInt(response) > 0 Then
                 result = True
             Else
                 result = False

@@ -417,7 +417,7 @@ Public Class CLS_EmployeeDAL
         Dim Table As String = BookModel.GetHeaderTableName(BookName)
 
         Dim Exists As Object = DataAccess.SqlHelper.ExecuteScalar(String.Format("SELECT COUNT(*) FROM {0} WHERE RFC = '{1}'", Table, Replace(RFC, "'", "''")), ConnectionString)
-        If Exists IsNot Nothing AndAlso Not IsDBNull(Exists) AndAlso IsNumeric(Exists) AndAlso CInt(Exists) = 1 Then
+        If Exists IsNot Nothing AndAlso Not IsDBNull(Exists) AndAlso IsNumeric(Exists) AndAlso CInt(Exists) > 0 Then
             Return True
         End If
         Return False

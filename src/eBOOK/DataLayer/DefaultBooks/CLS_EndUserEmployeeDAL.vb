@@ -297,7 +297,7 @@ Public Class CLS_EndUserEmployeeDAL
                 Fields.Add(New CLS_FieldValues(FieldNames.Name, .Name, ModEnums.FieldType.Texto))
                 Fields.Add(New CLS_FieldValues(FieldNames.Password, .Password, ModEnums.FieldType.Texto))
                 Fields.Add(New CLS_FieldValues(FieldNames.Position, .Position, ModEnums.FieldType.Texto))
-                Fields.Add(New CLS_FieldValues(FieldNames.PostCode, .PostCode, ModEnums.FieldType.Numero))
+                Fields.Add(New CLS_FieldValues(FieldNames.PostCode, .PostCode, ModEnums.FieldType.Texto))
                 Fields.Add(New CLS_FieldValues(FieldNames.StateId, .StateId, ModEnums.FieldType.Numero))
                 Fields.Add(New CLS_FieldValues(FieldNames.Street, .Street, ModEnums.FieldType.Texto))
                 Fields.Add(New CLS_FieldValues(FieldNames.Telephone, .Telephone, ModEnums.FieldType.Texto))

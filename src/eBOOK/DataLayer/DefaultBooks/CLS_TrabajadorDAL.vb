@@ -482,8 +482,7 @@ Public Class CLS_TrabajadorDAL
     End Function
 
     ''' <summary>
-    ''' Trabajador rows here come from the "eCliente" book, not from BookName. Only five of the nine
-    ''' table names are required before the query is built.
+    ''' Only five of the nine table names are required before the query is built.
     ''' </summary>
     Public Function GetSimpleSearchTable(ByVal ComercialName As String, ByVal RFC As String, ByVal Code As String, ByVal CoreBusinessId As Integer, ByVal ExecutiveId As Integer, ByVal MarketSegmentId As Integer, ByVal StatusId As Integer, ByVal ContactName As String, ByVal CountryId As Integer, ByVal StateId As Integer, ByVal Phone As String, ByVal CampainId As Integer) As DataTable
         Try
@@ -498,14 +497,14 @@ Public Class CLS_TrabajadorDAL
             Dim CampainTable As String
 
             With New CLS_MAESTRA With {.ConnectionString = Me.ConnectionString}
-                TrabajadorTable = .GetHeaderTableName("eCliente")
+                TrabajadorTable = .GetHeaderTableName(BookName)
                 ContactTable = .GetHeaderTableName("eContacto")
                 CoreBusinessTable = .GetHeaderTableName("eLineaNegocio")
                 ExecutiveTable = .GetHeaderTableName("eEjecutivoCuenta")
                 MarketSegmentTable = .GetHeaderTableName("eRamoNegocio")
                 StatusTable = .GetHeaderTableName("eStatus")
-                CountryTable = .GetHeaderTableName("ePais")
-                StateTable = .GetHeaderTableName("eEstado")
+                CountryTable = .GetHeaderTableName(Country.BookName)
+                StateTable = .GetHeaderTableName(State.BookName)
                 CampainTable = .GetHeaderTableName("eConfiguracionCampaniaMKT")
             End With
 
@@ -646,7 +645,7 @@ Public Class CLS_TrabajadorDAL
             Dim ReservationTable As String
             Dim ExecutiveTable As String
             With New CLS_MAESTRA With {.ConnectionString = Me.ConnectionString}
-                ClientTable = .GetHeaderTableName("eCliente")
+                ClientTable = .GetHeaderTableName(BookName)
                 ReservationTable = .GetHeaderTableName(objConfig.FR240010BookId)
                 ExecutiveTable = .GetHeaderTableName("eEjecutivoCuenta")
             End With
@@ -718,7 +717,7 @@ Public Class CLS_TrabajadorDAL
                     .AppendLine(String.Format(" FROM {0} Trabajador", Functions.GetHeaderTableName(CLS_TrabajadorDAL.BookName)))
                     .AppendLine(String.Format(" LEFT JOIN {0} Ejecutivo ON Trabajador.{1}=Ejecutivo.{2}", ExecutiveTable, "ExecutiveId", "IdEjecutivo"))
                     .AppendLine(String.Format(" LEFT JOIN {0} CoreBusiness ON Trabajador.{1}=CoreBusiness.{2}", Functions.GetHeaderTableName("eLineaNegocio"), "CoreBusinessId", "Id"))
-                    .AppendLine(String.Format(" LEFT JOIN {0} Estado ON Trabajador.{1}=Estado.{2}", Functions.GetHeaderTableName("eEstado"), "IdEstado", "Id"))
+                    .AppendLine(String.Format(" LEFT JOIN {0} Estado ON Trabajador.{1}=Estado.{2}", Functions.GetHeaderTableName(State.BookName), "IdEstado", "Id"))
                     ' Rows with Id 0 or below and rows with IsActive -2 are left out. The rest are
                     ' ordered by trade name.
                     .AppendLine(String.Format(" WHERE Trabajador.{0}>0 AND Trabajador.{1}<>-2 ORDER BY Trabajador.{2}", "Id", "IsActive", "NombreComercial"))

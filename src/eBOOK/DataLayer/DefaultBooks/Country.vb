@@ -289,13 +289,9 @@ Public Class Country
                     sbMainSQL.AppendLine(String.Format("WHEN NOT MATCHED THEN INSERT ({0},CBID) VALUES ({1},{2})", HeaderTable, (New CLS_Conf_Bloq).GetBookId(ModEnums.DefaultBooks.eCountry)))
 
                     Dim Sb As System.Text.StringBuilder
-                    Sb = New System.Text.StringBuilder("SET DEFINE OFF")
-                    Sb.AppendLine()
+                    Sb = New System.Text.StringBuilder()
                     Sb.Append(sbMainSQL.ToString)
-                    Sb.AppendLine("commit;")
-                    Sb.AppendLine("SET DEFINE ON")
-                    Sb.AppendLine("")
-                    Sb.AppendLine("/")
+                    Sb.AppendLine(";")
 
                     ' Result is the value ExecuteNonQuery reports for the whole script.
                     Result = SqlHelper.ExecuteNonQuery(Sb.ToString, LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)

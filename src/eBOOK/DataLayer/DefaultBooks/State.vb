@@ -36,6 +36,8 @@ Namespace eBOOK.DataLayer.DefaultBooks
         Public Shared AbbreviationField As String = "ES_02"
         Public Shared CountryIdField As String = "ES_03"
 
+        Private Shared ReadOnly sqlEscape As Func(Of Object, String) = AddressOf SqlQuote ' bare sqlEscape in this class gives a quoted literal
+
 
         Public Sub New()
             MyBase.New()

@@ -117,7 +117,7 @@ Namespace eBOOK.DataLayer.DefaultBooks
                         Estado = Row(PostalCodeField)
                     End If
                     If Not IsDBNull(Row(StateIdField)) Then
-                        Estado = Row(StateIdField)
+                        IdEstado = Row(StateIdField)
                     End If
                     Me.Localidad = Row.Item(LocalityField).ToString.Trim
                     Me.Municipio = Row.Item(CityField).ToString.Trim

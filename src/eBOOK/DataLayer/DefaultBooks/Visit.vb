@@ -74,7 +74,7 @@ Namespace eBOOK.DataLayer.DefaultBooks
 			Dim lis As List(Of Visit) = Nothing
 			Try
 				If Visit IsNot Nothing Then
-					Dim bookname As String = GetHeaderTableName(BookName)
+					Dim bookname As String = GetHeaderTableName(Visit.BookName)
 					sql = New StringBuilder
 					If bookname IsNot Nothing AndAlso bookname.Trim <> String.Empty Then
 						Row = New Visit()

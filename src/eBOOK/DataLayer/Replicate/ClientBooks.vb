@@ -92,19 +92,19 @@ Namespace eBOOK.DataLayer.Replicate
     End Class
 
     Public NotInheritable Class CoreBusinessDAL
-        Public Const BookName As String = "eCoreBusiness"
+        Public Const BookName As String = "eLineaNegocio"
         Private Sub New()
         End Sub
     End Class
 
     Public NotInheritable Class TeamDAL
-        Public Const BookName As String = "eTeam"
+        Public Const BookName As String = "eEjecutivoCuenta"
         Private Sub New()
         End Sub
     End Class
 
     Public NotInheritable Class MarketSegmentDAL
-        Public Const BookName As String = "eMarketSegment"
+        Public Const BookName As String = "eRamoNegocio"
         Private Sub New()
         End Sub
     End Class
