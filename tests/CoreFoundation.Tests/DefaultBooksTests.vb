@@ -98,6 +98,13 @@ Public Class DefaultBooksTests
         Dim found As DataRow = Assert.Single(dal.GetSimpleSearchTable("Brien", "", "", 0, 0, 0, 0, "", 0, 0, "", 0).Rows.Cast(Of DataRow))
         Assert.Equal({CStr(obrienId), "C01", "Colima"}, {CStr(found("Id")), CStr(found("Clave")), CStr(found("State"))})
         Assert.Equal(betaId, CInt(Assert.Single(dal.GetSimpleSearchTable("", "BET", "", 0, 0, 0, 0, "", 0, 0, "", 0).Rows.Cast(Of DataRow))("Id")))
+
+        Dim tree As DataTable = dal.GetSimpleTreeReport()
+        Assert.Equal("Colima", CStr(tree.Rows.Cast(Of DataRow).Single(Function(r) CInt(r("Id")) = obrienId)("Pais")))
+        Dim betaRow As DataRow = tree.Rows.Cast(Of DataRow).Single(Function(r) CInt(r("Id")) = betaId)
+        betaRow("EmpresaPadre") = obrienId
+        Assert.True(dal.UpdateClientTree({betaRow}))
+        Assert.Equal(obrienId, dal.GetClient(CLng(betaId)).EmpresaPadre)
         Assert.Throws(Of Exception)(Function() dal.Insert(Nothing))
     End Sub
 

@@ -1283,7 +1283,7 @@ Namespace eBOOK.DataLayer.DefaultBooks
                     Sb_Comando.AppendLine(String.Format(", cli.{0} AS NombreLegal", ClientFieldName.LegalName))
                     Sb_Comando.AppendLine(String.Format(", cli.{0} AS RFC", EntityName.RFC))
                     Sb_Comando.AppendLine(String.Format(", cli.{0} AS Referencia", EntityName.TagId))
-                    Sb_Comando.AppendLine(String.Format(", bus.{0} AS Pais", State.NameField))
+                    Sb_Comando.AppendLine(String.Format(", sta.{0} AS Pais", State.NameField))
                     ' Table names here come from Functions.GetHeaderTableName rather than the
                     ' CLS_MAESTRA instance, so ConnectionString does not affect which tables are
                     ' used.
