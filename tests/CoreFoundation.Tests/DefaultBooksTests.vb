@@ -126,6 +126,7 @@ Public Class DefaultBooksTests
         Dim found As DataRow = Assert.Single(dal.GetSimpleSearchTable("O'Neil", "", "", 0, 0, 0, 0, "", 0, 0, "", 0).Rows.Cast(Of DataRow))
         Assert.Equal({CStr(anaId), "Durango"}, {CStr(found("Id")), CStr(found("Estado"))})
         Assert.Equal(luisId, CInt(Assert.Single(dal.GetSimpleSearchTable("", "", "T02", 0, 0, 0, 0, "", 0, 0, "", 0).Rows.Cast(Of DataRow))("Id")))
+        Assert.Equal("Durango", CStr(dal.GetSimpleTreeReport().Rows.Cast(Of DataRow).Single(Function(r) CInt(r("Code")) = anaId)("Estado")))
         Assert.Throws(Of Exception)(Function() dal.GetTrabajador(luisId + 100))
     End Sub
 
