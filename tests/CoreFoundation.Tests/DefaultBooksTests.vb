@@ -94,6 +94,7 @@ Public Class DefaultBooksTests
         Assert.Equal("obrien.mx", dal.GetClient("OBR010101AAA").Web)
         Assert.True(dal.ClientExists("BET020202BBB"))
         Assert.False(dal.ClientExists("NOEXISTE"))
+        Assert.Equal(betaId, Assert.Single(dal.FindBy(New CLS_ClientInfo With {.Clave = "C02"})).Id)
 
         Dim found As DataRow = Assert.Single(dal.GetSimpleSearchTable("Brien", "", "", 0, 0, 0, 0, "", 0, 0, "", 0).Rows.Cast(Of DataRow))
         Assert.Equal({CStr(obrienId), "C01", "Colima"}, {CStr(found("Id")), CStr(found("Clave")), CStr(found("State"))})
@@ -122,6 +123,7 @@ Public Class DefaultBooksTests
         read.Email = "ana@correo"
         Assert.Equal(1, dal.Update(read))
         Assert.Equal("ana@correo", dal.GetTrabajador(anaId).Email)
+        Assert.Equal(luisId, Assert.Single(dal.FindBy(New CLS_ClientInfo With {.RFC = "GOL810202"})).Id)
 
         Dim found As DataRow = Assert.Single(dal.GetSimpleSearchTable("O'Neil", "", "", 0, 0, 0, 0, "", 0, 0, "", 0).Rows.Cast(Of DataRow))
         Assert.Equal({CStr(anaId), "Durango"}, {CStr(found("Id")), CStr(found("Estado"))})

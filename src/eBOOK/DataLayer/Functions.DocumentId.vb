@@ -5,7 +5,8 @@ Namespace eBOOK.DataLayer
 
         ''' <summary>
         ''' Header columns under which the book classes read a document's number as the row's key
-        ''' (CRM: Id, icCliente; DefaultBooks: cli_id, VISIT_ID, PK_eEmployee). The book assigns the number, so the insert leaves them empty.
+        ''' (CRM: Id, icCliente; DefaultBooks: cli_id, VISIT_ID, PK_eEmployee). The book assigns the
+        ''' number, so the insert leaves them empty.
         ''' </summary>
         Private ReadOnly DocumentIdFields As String() = {"Id", "icCliente", "cli_id", "VISIT_ID", "PK_eEmployee"}
 
