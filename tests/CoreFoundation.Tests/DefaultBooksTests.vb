@@ -95,6 +95,7 @@ Public Class DefaultBooksTests
         Assert.True(dal.ClientExists("BET020202BBB"))
         Assert.False(dal.ClientExists("NOEXISTE"))
         Assert.Equal(betaId, Assert.Single(dal.FindBy(New CLS_ClientInfo With {.Clave = "C02"})).Id)
+        Assert.Equal("O'Brien y Asociados", CStr(Assert.Single(dal.GetClientsByClave("C01").Rows.Cast(Of DataRow))("razon_social")))
 
         Dim found As DataRow = Assert.Single(dal.GetSimpleSearchTable("Brien", "", "", 0, 0, 0, 0, "", 0, 0, "", 0).Rows.Cast(Of DataRow))
         Assert.Equal({CStr(obrienId), "C01", "Colima"}, {CStr(found("Id")), CStr(found("Clave")), CStr(found("State"))})
@@ -124,6 +125,7 @@ Public Class DefaultBooksTests
         Assert.Equal(1, dal.Update(read))
         Assert.Equal("ana@correo", dal.GetTrabajador(anaId).Email)
         Assert.Equal(luisId, Assert.Single(dal.FindBy(New CLS_ClientInfo With {.RFC = "GOL810202"})).Id)
+        Assert.Equal({"T01", "T02"}, dal.GetClientsByClave("T0").Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Clave"))).ToArray())
 
         Dim found As DataRow = Assert.Single(dal.GetSimpleSearchTable("O'Neil", "", "", 0, 0, 0, 0, "", 0, 0, "", 0).Rows.Cast(Of DataRow))
         Assert.Equal({CStr(anaId), "Durango"}, {CStr(found("Id")), CStr(found("Estado"))})
