@@ -27,6 +27,7 @@ Public Class DefaultBooksTests
         Assert.Equal(1, read.Update())
         Assert.Equal("Reino de España", New Country(spainId).Name04)
         Assert.Equal(franceId, Assert.Single(Country.FindBy(New Country With {.Abbreviation04 = "FR"})).Id)
+        Assert.Equal(CInt(ModEnums.DefaultBooks.eCountry), New CLS_Conf_Bloq().GetBookId(Country.BookName))
         Assert.Null(Country.FindBy(New Country))
         Assert.Null(Country.FindBy(Nothing))
     End Sub

@@ -365,12 +365,14 @@ GO
 -- issue 14: DefaultBooks I (eBOOK/DataLayer/DefaultBooks): countries, states, branches, visits, clients,
 -- workers, employees, end-user employees and the books their searches and reports join, laid out as
 -- CLS_MAESTRA makes them; the book writes the document number into the key columns (Functions.DocumentId).
--- eCountry is reached by id (ModEnums.DefaultBooks.eCountry = 1000), so its catalogue row carries that id.
-INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
-VALUES ('eCountry', 'Paises', 'ENABLED', 'False', 0, 0, 0, 0, 0, 'eCountry_Enc', 'eCountry_Det', GETDATE(), GETDATE())
+-- eCountry is reached by id (ModEnums.DefaultBooks.eCountry = 1000), so its catalogue row is given that id.
+SET IDENTITY_INSERT CONF_BLOQ ON
+INSERT INTO CONF_BLOQ (ID_BLOQ, Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES (1000, 'eCountry', 'Paises', 'ENABLED', 'False', 0, 0, 0, 0, 0, 'eCountry_Enc', 'eCountry_Det', GETDATE(), GETDATE())
+SET IDENTITY_INSERT CONF_BLOQ OFF
 GO
 INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
-SELECT 1000, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'eCountry'
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'eCountry'
 GO
 CREATE TABLE eCountry_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, Id numeric(9) NULL, Name04 nvarchar(100) NULL, Abbreviation04 nvarchar(50) NULL, CBID numeric(9) NULL)
 GO

@@ -426,12 +426,16 @@ CREATE TABLE MINETRA_ACTIVITIES_X_STATES (IDACTIVITY numeric(9) NULL, IDORGCOMPA
 GO
 -- issue 14: DefaultBooks I books.
 IF NOT EXISTS (SELECT 1 FROM CONF_BLOQ WHERE Name = 'eCountry')
-INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
-VALUES ('eCountry', 'Paises', 'ENABLED', 'False', 0, 0, 0, 0, 0, 'eCountry_Enc', 'eCountry_Det', GETDATE(), GETDATE())
+BEGIN
+SET IDENTITY_INSERT CONF_BLOQ ON
+INSERT INTO CONF_BLOQ (ID_BLOQ, Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES (1000, 'eCountry', 'Paises', 'ENABLED', 'False', 0, 0, 0, 0, 0, 'eCountry_Enc', 'eCountry_Det', GETDATE(), GETDATE())
+SET IDENTITY_INSERT CONF_BLOQ OFF
+END
 GO
 IF NOT EXISTS (SELECT 1 FROM p_Bloques WHERE Nombre_bloq = 'eCountry')
 INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
-SELECT 1000, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'eCountry'
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'eCountry'
 GO
 IF OBJECT_ID('eCountry_Enc') IS NULL
 CREATE TABLE eCountry_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, Id numeric(9) NULL, Name04 nvarchar(100) NULL, Abbreviation04 nvarchar(50) NULL, CBID numeric(9) NULL)

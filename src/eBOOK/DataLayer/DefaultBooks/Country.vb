@@ -282,11 +282,11 @@ Public Class Country
                 If HeaderTable IsNot Nothing AndAlso HeaderTable.Trim <> String.Empty Then
 
                     ' Prepare the MERGE sentence
-                    Dim MERGESelectDocument_P As String = String.Format("SELECT {0},{1} FROM (" & CLS_Book.MinetraWrite(CStr((New CLS_Conf_Bloq).GetBookId(ModEnums.DefaultBooks.eCountry))) & ") WHERE {2}={0} ", HeaderTable, CLS_Book.MinetraVariables(), NameField)
+                    Dim MERGESelectDocument_P As String = String.Format("SELECT {0},{1} FROM (" & CLS_Book.MinetraWrite(CStr((New CLS_Conf_Bloq).GetBookId(BookName))) & ") WHERE {2}={0} ", HeaderTable, CLS_Book.MinetraVariables(), NameField)
                     ' Add the MERGE statement to Select the information in the correct format.
                     sbMainSQL.AppendLine(String.Format("MERGE INTO {0} USING ({1}) u ON ({0}.{2}=u.{2})", MERGESelectDocument_P.ToString, LORVAVEX.PROCNASA.Funciones.sqlEscape("")))
                     sbMainSQL.AppendLine(String.Format("WHEN MATCHED THEN UPDATE SET {0}.{1}=u.{1}", HeaderTable))
-                    sbMainSQL.AppendLine(String.Format("WHEN NOT MATCHED THEN INSERT ({0},CBID) VALUES ({1},{2})", HeaderTable, (New CLS_Conf_Bloq).GetBookId(ModEnums.DefaultBooks.eCountry)))
+                    sbMainSQL.AppendLine(String.Format("WHEN NOT MATCHED THEN INSERT ({0},CBID) VALUES ({1},{2})", HeaderTable, (New CLS_Conf_Bloq).GetBookId(BookName)))
 
                     Dim Sb As System.Text.StringBuilder
                     Sb = New System.Text.StringBuilder()
