@@ -971,7 +971,7 @@ Namespace eBOOK.DataLayer.DefaultBooks
             ' ExecuteScalar reads only the first column of the first row. No matching row gives
             ' Nothing and a NULL gives DBNull, and both yield False. IsNumeric keeps CInt from
             ' running on anything that is not a number.
-            If response IsNot Nothing AndAlso Not IsDBNull(response) AndAlso IsNumeric(response) AndAlso CInt(response) = 1 Then
+            If response IsNot Nothing AndAlso Not IsDBNull(response) AndAlso IsNumeric(response) AndAlso CInt(response) > 0 Then
                 result = True
             Else
                 result = False
@@ -1283,7 +1283,7 @@ Namespace eBOOK.DataLayer.DefaultBooks
                     Sb_Comando.AppendLine(String.Format(", cli.{0} AS NombreLegal", ClientFieldName.LegalName))
                     Sb_Comando.AppendLine(String.Format(", cli.{0} AS RFC", EntityName.RFC))
                     Sb_Comando.AppendLine(String.Format(", cli.{0} AS Referencia", EntityName.TagId))
-                    Sb_Comando.AppendLine(String.Format(", bus.{0} AS Pais", State.NameField))
+                    Sb_Comando.AppendLine(String.Format(", sta.{0} AS Pais", State.NameField))
                     ' Table names here come from Functions.GetHeaderTableName rather than the
                     ' CLS_MAESTRA instance, so ConnectionString does not affect which tables are
                     ' used.
