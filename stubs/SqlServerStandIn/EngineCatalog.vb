@@ -261,6 +261,10 @@ Namespace SqlServerStandIn
             Dim defs As String
             Dim rows As New List(Of Object())
             Dim objs = If(key.Contains("databases"), Nothing, ObjectsOf(s))
+            ' A catalogue view is built again only when the database's schema or objects changed since this session built it.
+            Dim stamp = If(objs Is Nothing, Nothing, TextOf(Scalar("PRAGMA " & s & ".schema_version")) & "|" & String.Join(";", objs.Select(Function(o) TextOf(o(0)) & ":" & TextOf(o(6)))))
+            Dim built As String = Nothing
+            If stamp IsNot Nothing AndAlso CatalogStamps.TryGetValue(tname, built) AndAlso built = stamp Then Return tname
             Dim idOf = Function(n As String) objs.FirstOrDefault(Function(o) CStr(o(2)) = "U" AndAlso CStr(o(1)).Equals(n, StringComparison.OrdinalIgnoreCase))?(0)
             Dim objCols = "name nvarchar(128), object_id int, principal_id int, schema_id int, parent_object_id int, type char(2), type_desc nvarchar(60), create_date datetime, modify_date datetime, is_ms_shipped bit, is_published bit, is_schema_published bit"
             Dim objRow = Function(o As Object()) New Object() {o(1), o(0), DBNull.Value, 1L, If(NullOrDb(o(3)), 0L, If(idOf(CStr(o(3))), 0L)), o(2), TypeDesc(CStr(o(2))), o(5), o(6), 0L, 0L, 0L}
@@ -374,8 +378,12 @@ Namespace SqlServerStandIn
                     Throw New TsqlError(208, "Invalid object name '" & name & "'.")
             End Select
             MaterializeTemp(tname, defs.Split(","c).Select(Function(d) d.Trim().Split({" "c}, 2)).Select(Function(p) Tuple.Create(p(0), TypeSpec.Parse(p(1)))).ToList(), rows)
+            If stamp IsNot Nothing Then CatalogStamps(tname) = stamp
             Return tname
         End Function
+
+        ''' <summary>The catalogue views this session's connection holds, each with the state of the database it was built from.</summary>
+        Private ReadOnly CatalogStamps As New Dictionary(Of String, String)
 
         ''' <summary>(Re)creates a temporary table with the given columns and rows.</summary>
         Friend Sub MaterializeTemp(tname As String, cols As List(Of Tuple(Of String, TypeSpec)), rows As IEnumerable(Of Object()))

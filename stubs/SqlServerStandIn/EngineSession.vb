@@ -114,6 +114,7 @@ Namespace SqlServerStandIn
             If TranDepth > 0 Then Throw New TsqlError(3902, "USE is not allowed while a transaction is open in the stand-in.")
             If Conn IsNot Nothing Then Conn.Dispose()
             attached.Clear()
+            CatalogStamps.Clear()
             Conn = New SqliteConnection("Data Source=" & p & ";Version=3")
             Conn.Open()
             seenDrops = Engine.DropCount
