@@ -58,7 +58,7 @@ Namespace CHK_NET.DataLayer
 					QueryEntity = localLicenseInfo
 				End If
 			Catch ex As Exception
-				Dim ErrMsg As String = String.Format("clases_datos/CLS_LocalLicense.GetEntityObject() - Error: {0}", ex.Message)
+				Dim ErrMsg As String = String.Format("clases_datos/CLS_LocalLicense.QueryEntity() - Error: {0}", ex.Message)
 				Console.WriteLine(ErrMsg)
 				Throw New Exception(ErrMsg)
 			End Try
@@ -79,16 +79,16 @@ Namespace CHK_NET.DataLayer
 					Dim sSQL As New StringBuilder
 
 					With LicenseInfo
-						sSQL.AppendLine(String.Format("INSERT OR REPLACE INTO DBMINETRA_CLIENT_INFO({0}, {1}, {2})", "CLIENT_ID", "CLIENT_TYPE", "EXPIRATION_DATE"))
-						sSQL.AppendLine(String.Format("VALUES({0}, {1}, {2})", "IS_LIBRARY", "LAST_VERIFICATION", "LICENSE_CODE"))
-						sSQL.AppendLine(String.Format("VALUES({0}, {1}, {2})", "LICENSE_ID", "LICENSE_STATUS", "LICENSE_TYPE"))
-						sSQL.AppendLine(String.Format("VALUES({0}, {1}, {2})", "MAX_PROJECTS", "MAX_USERS", "PROD_VERSION"))
-						sSQL.AppendLine(String.Format("VALUES({0}, {1})", "PROJECT_ID", "PROJECT_NAME"))
-						sSQL.AppendLine(String.Format("VALUES({0}, {1}, {2})", BusinessLayer.CLS_Encryption.Encrypt(.ClientId), BusinessLayer.CLS_Encryption.Encrypt(.ClientType), BusinessLayer.CLS_Encryption.Encrypt(DateToStr(.ExpirationDate))))
-						sSQL.AppendLine(String.Format("VALUES({0}, {1}, {2})", BusinessLayer.CLS_Encryption.Encrypt(IIf(.IsLibrary, 1, 0)), BusinessLayer.CLS_Encryption.Encrypt(DateToStr(.LastVerification)), BusinessLayer.CLS_Encryption.Encrypt(.LicenseCode)))
-						sSQL.AppendLine(String.Format("VALUES({0}, {1}, {2})", BusinessLayer.CLS_Encryption.Encrypt(.LicenseId), BusinessLayer.CLS_Encryption.Encrypt(.LicenseStatus), BusinessLayer.CLS_Encryption.Encrypt(.LicenseType)))
-						sSQL.AppendLine(String.Format("VALUES({0}, {1}, {2})", BusinessLayer.CLS_Encryption.Encrypt(.MaxProjects), BusinessLayer.CLS_Encryption.Encrypt(.MaxUsers), BusinessLayer.CLS_Encryption.Encrypt(.ProductVersion)))
-						sSQL.AppendLine(String.Format("VALUES({0}, {1})", BusinessLayer.CLS_Encryption.Encrypt(.ProjectId), BusinessLayer.CLS_Encryption.Encrypt(.ProjectName)))
+						sSQL.AppendLine(String.Format("INSERT INTO DBMINETRA_CLIENT_INFO({0}, {1}, {2},", "CLIENT_ID", "CLIENT_TYPE", "EXPIRATION_DATE"))
+						sSQL.AppendLine(String.Format("{0}, {1}, {2},", "IS_LIBRARY", "LAST_VERIFICATION", "LICENSE_CODE"))
+						sSQL.AppendLine(String.Format("{0}, {1}, {2},", "LICENSE_ID", "LICENSE_STATUS", "LICENSE_TYPE"))
+						sSQL.AppendLine(String.Format("{0}, {1}, {2},", "MAX_PROJECTS", "MAX_USERS", "PROD_VERSION"))
+						sSQL.AppendLine(String.Format("{0}, {1})", "PROJECT_ID", "PROJECT_NAME"))
+						sSQL.AppendLine(String.Format("VALUES('{0}', '{1}', '{2}',", BusinessLayer.CLS_Encryption.Encrypt(.ClientId), BusinessLayer.CLS_Encryption.Encrypt(.ClientType), BusinessLayer.CLS_Encryption.Encrypt(DateToStr(.ExpirationDate))))
+						sSQL.AppendLine(String.Format("'{0}', '{1}', '{2}',", BusinessLayer.CLS_Encryption.Encrypt(IIf(.IsLibrary, 1, 0)), BusinessLayer.CLS_Encryption.Encrypt(DateToStr(.LastVerification)), BusinessLayer.CLS_Encryption.Encrypt(.LicenseCode)))
+						sSQL.AppendLine(String.Format("'{0}', '{1}', '{2}',", BusinessLayer.CLS_Encryption.Encrypt(.LicenseId), BusinessLayer.CLS_Encryption.Encrypt(.LicenseStatus), BusinessLayer.CLS_Encryption.Encrypt(.LicenseType)))
+						sSQL.AppendLine(String.Format("'{0}', '{1}', '{2}',", BusinessLayer.CLS_Encryption.Encrypt(.MaxProjects), BusinessLayer.CLS_Encryption.Encrypt(.MaxUsers), BusinessLayer.CLS_Encryption.Encrypt(.ProductVersion)))
+						sSQL.AppendLine(String.Format("'{0}', '{1}')", BusinessLayer.CLS_Encryption.Encrypt(.ProjectId), BusinessLayer.CLS_Encryption.Encrypt(.ProjectName)))
 						sSQL.AppendLine("")
 						ValidEntity = sSQL.ToString
 					End With
@@ -106,17 +106,7 @@ Namespace CHK_NET.DataLayer
 				If LocalLicenseInfo IsNot Nothing Then
 					Dim sSQL As New StringBuilder
 					With LocalLicenseInfo
-						sSQL.AppendLine(String.Format("INSERT OR REPLACE INTO DBMINETRA_CLIENT_INFO({0}, {1}, {2})", "CLIENT_ID", "CLIENT_TYPE", "EXPIRATION_DATE"))
-						sSQL.AppendLine(String.Format("VALUES({0}, {1}, {2})", "IS_LIBRARY", "LAST_VERIFICATION", "LICENSE_CODE"))
-						sSQL.AppendLine(String.Format("VALUES({0}, {1}, {2})", "LICENSE_ID", "LICENSE_STATUS", "LICENSE_TYPE"))
-						sSQL.AppendLine(String.Format("VALUES({0}, {1}, {2})", "MAX_PROJECTS", "MAX_USERS", "PROD_VERSION"))
-						sSQL.AppendLine(String.Format("VALUES({0}, {1})", "PROJECT_ID", "PROJECT_NAME"))
-						sSQL.AppendLine(String.Format("VALUES({0}, {1}, {2})", BusinessLayer.CLS_Encryption.Encrypt(.ClientId), BusinessLayer.CLS_Encryption.Encrypt(.ClientType), BusinessLayer.CLS_Encryption.Encrypt(DateToStr(.ExpirationDate))))
-						sSQL.AppendLine(String.Format("VALUES({0}, {1}, {2})", BusinessLayer.CLS_Encryption.Encrypt(IIf(.IsLibrary, 1, 0)), BusinessLayer.CLS_Encryption.Encrypt(DateToStr(.LastVerification)), BusinessLayer.CLS_Encryption.Encrypt(.LicenseCode)))
-						sSQL.AppendLine(String.Format("VALUES({0}, {1}, {2})", BusinessLayer.CLS_Encryption.Encrypt(.LicenseId), BusinessLayer.CLS_Encryption.Encrypt(.LicenseStatus), BusinessLayer.CLS_Encryption.Encrypt(.LicenseType)))
-						sSQL.AppendLine(String.Format("VALUES({0}, {1}, {2})", BusinessLayer.CLS_Encryption.Encrypt(.MaxProjects), BusinessLayer.CLS_Encryption.Encrypt(.MaxUsers), BusinessLayer.CLS_Encryption.Encrypt(.ProductVersion)))
-						sSQL.AppendLine(String.Format("VALUES({0}, {1})", BusinessLayer.CLS_Encryption.Encrypt(.ProjectId), BusinessLayer.CLS_Encryption.Encrypt(.ProjectName)))
-						sSQL.AppendLine("")
+						sSQL.Append(ValidEntity(LocalLicenseInfo))
 						SqlHelper.ExecuteScalar(sSQL.ToString, [GLOBAL].CONFIG.SystemConnectionString)
 						Insert = 1
 					End With
@@ -133,21 +123,22 @@ Namespace CHK_NET.DataLayer
 				If LocalLicenseInfo IsNot Nothing Then
 					Dim sSQL As New StringBuilder
 					With LocalLicenseInfo
-						sSQL.AppendLine(String.Format("UPDATE DBMINETRA_CLIENT_INFO{0}, {1})", "CLIENT_ID", BusinessLayer.CLS_Encryption.Encrypt(.ClientId)))
-						sSQL.AppendLine(String.Format("SET {0} = {1},", "CLIENT_TYPE", BusinessLayer.CLS_Encryption.Encrypt(.ClientType)))
-						sSQL.AppendLine(String.Format("SET {0} = {1},", "EXPIRATION_DATE", BusinessLayer.CLS_Encryption.Encrypt((DateToStr(.ExpirationDate)))))
-						sSQL.AppendLine(String.Format("SET {0} = {1},", "IS_LIBRARY", BusinessLayer.CLS_Encryption.Encrypt(IIf(.IsLibrary, 1, 0))))
-						sSQL.AppendLine(String.Format("SET {0} = {1},", "LAST_VERIFICATION", BusinessLayer.CLS_Encryption.Encrypt(DateToStr(.LastVerification))))
-						sSQL.AppendLine(String.Format("SET {0} = {1},", "LICENSE_CODE", BusinessLayer.CLS_Encryption.Encrypt(.LicenseCode)))
-						sSQL.AppendLine(String.Format("SET {0} = {1},", "LICENSE_ID", BusinessLayer.CLS_Encryption.Encrypt(.LicenseId)))
-						sSQL.AppendLine(String.Format("SET {0} = {1},", "LICENSE_STATUS", BusinessLayer.CLS_Encryption.Encrypt(.LicenseStatus)))
-						sSQL.AppendLine(String.Format("SET {0} = {1},", "LICENSE_TYPE", BusinessLayer.CLS_Encryption.Encrypt(.LicenseType)))
-						sSQL.AppendLine(String.Format("SET {0} = {1},", "MAX_PROJECTS", BusinessLayer.CLS_Encryption.Encrypt(.MaxProjects)))
-						sSQL.AppendLine(String.Format("SET {0} = {1},", "MAX_USERS", BusinessLayer.CLS_Encryption.Encrypt(.MaxUsers)))
-						sSQL.AppendLine(String.Format("SET {0} = {1},", "PROD_VERSION", BusinessLayer.CLS_Encryption.Encrypt(.ProductVersion)))
-						sSQL.AppendLine(String.Format("SET {0} = {1},", "PROJECT_ID", BusinessLayer.CLS_Encryption.Encrypt(.ProjectId)))
-						sSQL.AppendLine(String.Format("SET {0} = {1}", "PROJECT_NAME", BusinessLayer.CLS_Encryption.Encrypt(.ProjectName)))
-						sSQL.AppendLine("")
+						sSQL.AppendLine(String.Format("UPDATE DBMINETRA_CLIENT_INFO SET {0} = '{1}',", "CLIENT_ID", BusinessLayer.CLS_Encryption.Encrypt(.ClientId)))
+						sSQL.AppendLine(String.Format("{0} = '{1}',", "CLIENT_TYPE", BusinessLayer.CLS_Encryption.Encrypt(.ClientType)))
+						sSQL.AppendLine(String.Format("{0} = '{1}',", "EXPIRATION_DATE", BusinessLayer.CLS_Encryption.Encrypt((DateToStr(.ExpirationDate)))))
+						sSQL.AppendLine(String.Format("{0} = '{1}',", "IS_LIBRARY", BusinessLayer.CLS_Encryption.Encrypt(IIf(.IsLibrary, 1, 0))))
+						sSQL.AppendLine(String.Format("{0} = '{1}',", "LAST_VERIFICATION", BusinessLayer.CLS_Encryption.Encrypt(DateToStr(.LastVerification))))
+						sSQL.AppendLine(String.Format("{0} = '{1}',", "LICENSE_CODE", BusinessLayer.CLS_Encryption.Encrypt(.LicenseCode)))
+						sSQL.AppendLine(String.Format("{0} = '{1}',", "LICENSE_ID", BusinessLayer.CLS_Encryption.Encrypt(.LicenseId)))
+						sSQL.AppendLine(String.Format("{0} = '{1}',", "LICENSE_STATUS", BusinessLayer.CLS_Encryption.Encrypt(.LicenseStatus)))
+						sSQL.AppendLine(String.Format("{0} = '{1}',", "LICENSE_TYPE", BusinessLayer.CLS_Encryption.Encrypt(.LicenseType)))
+						sSQL.AppendLine(String.Format("{0} = '{1}',", "MAX_PROJECTS", BusinessLayer.CLS_Encryption.Encrypt(.MaxProjects)))
+						sSQL.AppendLine(String.Format("{0} = '{1}',", "MAX_USERS", BusinessLayer.CLS_Encryption.Encrypt(.MaxUsers)))
+						sSQL.AppendLine(String.Format("{0} = '{1}',", "PROD_VERSION", BusinessLayer.CLS_Encryption.Encrypt(.ProductVersion)))
+						sSQL.AppendLine(String.Format("{0} = '{1}',", "PROJECT_ID", BusinessLayer.CLS_Encryption.Encrypt(.ProjectId)))
+						sSQL.AppendLine(String.Format("{0} = '{1}'", "PROJECT_NAME", BusinessLayer.CLS_Encryption.Encrypt(.ProjectName)))
+						sSQL.AppendLine(String.Format("WHERE {0} = '{1}'", "CLIENT_ID", BusinessLayer.CLS_Encryption.Encrypt(.ClientId)))
+						sSQL.AppendLine("SELECT @@ROWCOUNT")
 						Update = SqlHelper.ExecuteScalar(sSQL.ToString, [GLOBAL].CONFIG.SystemConnectionString)
 					End With
 				End If
@@ -160,7 +151,7 @@ Namespace CHK_NET.DataLayer
 
 		Public Function Save(LocalLicenseInfo As EntityObjects.CLS_LocalLicenseInfo) As Integer
 			Try
-				Dim builder As New StringBuilder("DELETE FROM DBMINETRA_CLIENT_INFO WHERE true;")
+				Dim builder As New StringBuilder("DELETE FROM DBMINETRA_CLIENT_INFO;")
 
 				builder.AppendLine()
 				builder.AppendLine(ValidEntity(LocalLicenseInfo))
@@ -178,7 +169,7 @@ Namespace CHK_NET.DataLayer
 				Dim sSQL As New StringBuilder
 
 				sSQL.AppendFormat("DELETE FROM dbminetra_local WHERE clientid = '{0}';", Replace(LicenseInfo.SerialKey, "'", "''"))
-				sSQL.Append("INSERT OR REPLACE INTO dbminetra_local ( clientid, clienttype, expirationdate, islibrary, license_code, license_id, license_status, license_type, project_id, projectname, maxprojects, maxusers, productversion ) ")
+				sSQL.Append("INSERT INTO dbminetra_local ( project_id, clientid, maxprojects, maxusers, expirationdate ) ")
 				sSQL.Append("VALUES (")
 				sSQL.Append(" 0,")
 				sSQL.AppendFormat(" '{0}',", Replace(LicenseInfo.SerialKey, "'", "''"))
@@ -186,12 +177,12 @@ Namespace CHK_NET.DataLayer
 				sSQL.AppendFormat(" '{0}',", LicenseInfo.MaximumUsers)
 				Dim dtTime As DateTime
 				dtTime = LicenseInfo.ExpirationDate
-				sSQL.AppendFormat(" '{0}',", dtTime.ToString("yyyy-MM-dd HH:mm:ss"))
+				sSQL.AppendFormat(" '{0}'", dtTime.ToString("yyyy-MM-dd HH:mm:ss"))
 				sSQL.Append(" );")
 
 				Return SqlHelper.ExecuteScalar(sSQL.ToString, [GLOBAL].CONFIG_CORP.DbMinetraConnectionString)
 			Catch ex As Exception
-				Throw New Exception(Format("clases_datos/CLS_LocalLicense.SaveDbMinetraLocal() - Error: {0}", ex.Message))
+				Throw New Exception(String.Format("clases_datos/CLS_LocalLicense.SaveDbMinetraLocal() - Error: {0}", ex.Message))
 			End Try
 		End Function
 

@@ -53,9 +53,9 @@ Public Class CLS_Project
 
             adminCommand.Connection.Open()
 
-            ' Single quotes are doubled and closing brackets are doubled before the name is placed
-            ' in the command text.
-            adminCommand.CommandText = String.Format("If Not Exists(select * from sys.databases where name = '{0}') Then Create Database [{0}] ElseEnd If", Replace(Replace(Database, "'", "''"), "]", "]]"))
+            ' Single quotes are doubled in the name's literal and closing brackets in its bracketed
+            ' identifier.
+            adminCommand.CommandText = String.Format("If Not Exists(select * from sys.databases where name = '{0}') Create Database [{1}]", Replace(Database, "'", "''"), Replace(Database, "]", "]]"))
             adminCommand.ExecuteNonQuery()
             adminCommand.Connection.Close()
 
@@ -133,7 +133,7 @@ Public Class CLS_Project
 
             adminCommand.Connection.Open()
 
-            adminCommand.CommandText = String.Format("If Not Exists(select * from sys.databases where name = '{0}') Then Create Database [{0}] ElseEnd If", Replace(Replace(Database, "'", "''"), "]", "]]"))
+            adminCommand.CommandText = String.Format("If Not Exists(select * from sys.databases where name = '{0}') Create Database [{1}]", Replace(Database, "'", "''"), Replace(Database, "]", "]]"))
             adminCommand.ExecuteNonQuery()
             adminCommand.Connection.Close()
 
@@ -282,7 +282,7 @@ Public Class CLS_Project
             ' The relative file name is resolved against the process working directory, not the
             ' executable's folder. If the file is not found, both logo steps are skipped silently.
             If File.Exists("logo_print.png") Then
-                Dim config99Dal As New CLS_CONFIG99
+                Dim config99Dal As New Welravia.DataLayer.CLS_CONFIG99
                 config99Dal.ConnectionString = ConnectionString
                 Dim logo_data() As Byte = config99Dal.GetLogoFileData()
                 ' Both a missing logo and a zero-length logo count as empty and get filled.
@@ -438,7 +438,7 @@ Public Class CLS_Project
             End If
             Return lstProjects
         Catch ex As Exception
-            Throw New Exception(Format("FATAL ERROR.. ", ex.Message))
+            Throw New Exception(String.Format("FATAL ERROR.. {0}", ex.Message))
         End Try
     End Function
 

@@ -28,15 +28,15 @@ Public Class CLS_SatelliteDAL
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Function GetSatellite(ByVal Row As DataRow) As CLS_SatelliteInfo
-        ' Returns Nothing for a Nothing row. The row must contain PROGRAMCODE, SERIALKEY,
-        ' CREATIONDATE, ISACTIVE and EXPIRATIONDATE, or indexing it throws; only VERSION is
-        ' optional.
+        ' Returns Nothing for a Nothing row. The row must contain PROGRAMCODE, CREATIONDATE,
+        ' ISACTIVE and EXPIRATIONDATE, or indexing it throws; SERIALKEY (left out by GetSatellites)
+        ' and VERSION are optional.
         Dim Result As CLS_SatelliteInfo = Nothing
         If Row IsNot Nothing Then
             Result = New CLS_SatelliteInfo With
                 {
                     .ProgramCode = Row("PROGRAMCODE").ToString.Trim,
-                    .SerialKey = CLS_Encryption.Decrypt(Row("SERIALKEY").ToString.Trim)
+                    .SerialKey = If(Row.Table.Columns.Contains("SERIALKEY"), CLS_Encryption.Decrypt(Row("SERIALKEY").ToString.Trim), String.Empty)
                 }
             ' A DBNull date or flag leaves the property at its default value.
             If Not IsDBNull(Row("CREATIONDATE")) Then
@@ -90,7 +90,7 @@ Public Class CLS_SatelliteDAL
     Public Function GetSatellites() As List(Of CLS_SatelliteInfo)
         ' Reads the global configuration, not the ConnectionString property, and throws when
         ' CONFIG is Nothing. An empty table gives an empty list, never Nothing.
-        Dim dt As DataTable = SqlHelper.ExecuteDatatable("SELECT PROGRAMCODE,CREATIONDATE,VERSION,ISACTIVE FROM MINETRA_SATELLITES", [GLOBAL].CONFIG.SystemConnectionString)
+        Dim dt As DataTable = SqlHelper.ExecuteDatatable("SELECT PROGRAMCODE,CREATIONDATE,VERSION,ISACTIVE,EXPIRATIONDATE FROM MINETRA_SATELLITES", [GLOBAL].CONFIG.SystemConnectionString)
         Dim Result As New List(Of CLS_SatelliteInfo)
         If dt IsNot Nothing Then
             If dt.Rows.Count > 0 Then
@@ -110,7 +110,7 @@ Public Class CLS_SatelliteDAL
     Public Function GetSatellites(ByVal ConnectionString As String) As List(Of CLS_SatelliteInfo)
         ' The parameter hides the ConnectionString property, so only the given connection is
         ' queried.
-        Dim dt As DataTable = SqlHelper.ExecuteDatatable("SELECT PROGRAMCODE,CREATIONDATE,VERSION,ISACTIVE FROM MINETRA_SATELLITES", ConnectionString)
+        Dim dt As DataTable = SqlHelper.ExecuteDatatable("SELECT PROGRAMCODE,CREATIONDATE,VERSION,ISACTIVE,EXPIRATIONDATE FROM MINETRA_SATELLITES", ConnectionString)
         Dim Result As New List(Of CLS_SatelliteInfo)
         If dt IsNot Nothing Then
             If dt.Rows.Count > 0 Then
@@ -133,7 +133,7 @@ Public Class CLS_SatelliteDAL
         If Not String.IsNullOrEmpty(ProgramCode) Then
             Dim Result As Boolean = False
             ' Expiration is one month after the current local time, encrypted in the
-            ' yyyyMMddhhmmss layout.
+            ' yyyy-MM-dd HH:mm:ss layout that GetSatellite parses back.
             Dim ExpirationDate As Date = Now
             Dim sql As New Text.StringBuilder
             ' Deleting first means re-registering replaces the row. The serial key is left empty
@@ -141,7 +141,7 @@ Public Class CLS_SatelliteDAL
             sql.AppendLine(String.Format("DELETE FROM MINETRA_SATELLITES WHERE PROGRAMCODE = '{0}'", Funciones.sqlEscape(ProgramCode)))
             sql.AppendLine("GO")
             sql.AppendLine("INSERT MINETRA_SATELLITES(PROGRAMCODE,SERIALKEY,EXPIRATIONDATE,VERSION)")
-            sql.AppendLine(String.Format("VALUES ('{0}','','{1}','{2}')", Funciones.sqlEscape(ProgramCode), CLS_Encryption.Encrypt(Format(ExpirationDate.AddMonths(1), "yyyyMMddhhmmss")), Funciones.sqlEscape(If(Version, String.Empty))))
+            sql.AppendLine(String.Format("VALUES ('{0}','','{1}','{2}')", Funciones.sqlEscape(ProgramCode), CLS_Encryption.Encrypt(Format(ExpirationDate.AddMonths(1), "yyyy-MM-dd HH:mm:ss")), Funciones.sqlEscape(If(Version, String.Empty))))
             sql.AppendLine("GO")
             sql.AppendLine(String.Empty)
             ' Also stamps version and update time in SOFTWARE_INFO; nothing changes there if that
@@ -169,10 +169,10 @@ Public Class CLS_SatelliteDAL
             sql.AppendLine(String.Format("DELETE FROM MINETRA_SATELLITES WHERE PROGRAMCODE = '{0}'", Funciones.sqlEscape(ProgramCode)))
             sql.AppendLine("GO")
             sql.AppendLine("INSERT MINETRA_SATELLITES(PROGRAMCODE,SERIALKEY,EXPIRATIONDATE)")
-            sql.AppendLine(String.Format("VALUES('{0}','{1}','{2}')", Funciones.sqlEscape(ProgramCode), Funciones.sqlEscape(CLS_Encryption.Encrypt(SerialKey)), CLS_Encryption.Encrypt(Format(ExpirationDate, "yyyyMMddhhmmss"))))
+            sql.AppendLine(String.Format("VALUES('{0}','{1}','{2}')", Funciones.sqlEscape(ProgramCode), Funciones.sqlEscape(CLS_Encryption.Encrypt(SerialKey)), CLS_Encryption.Encrypt(Format(ExpirationDate, "yyyy-MM-dd HH:mm:ss"))))
             sql.AppendLine("GO")
             sql.AppendLine(String.Empty)
-            sql.AppendLine(String.Format("UPDATE MINETRA_SATELLITES SET SERIALKEY='{0}',EXPIRATIONDATE='{1}' WHERE PROGRAMCODE = '{2}'", Funciones.sqlEscape(CLS_Encryption.Encrypt(SerialKey)), CLS_Encryption.Encrypt(Format(ExpirationDate, "yyyyMMddhhmmss")), Funciones.sqlEscape(ProgramCode)))
+            sql.AppendLine(String.Format("UPDATE MINETRA_SATELLITES SET SERIALKEY='{0}',EXPIRATIONDATE='{1}' WHERE PROGRAMCODE = '{2}'", Funciones.sqlEscape(CLS_Encryption.Encrypt(SerialKey)), CLS_Encryption.Encrypt(Format(ExpirationDate, "yyyy-MM-dd HH:mm:ss")), Funciones.sqlEscape(ProgramCode)))
             SqlHelper.ExecuteNonQuery(sql.ToString, ConnectionString)
             Return True
         End If
@@ -190,10 +190,10 @@ Public Class CLS_SatelliteDAL
             sql.AppendLine(String.Format("DELETE FROM MINETRA_SATELLITES WHERE PROGRAMCODE = '{0}'", Funciones.sqlEscape(ProgramCode)))
             sql.AppendLine("GO")
             sql.AppendLine("INSERT MINETRA_SATELLITES(PROGRAMCODE,SERIALKEY,EXPIRATIONDATE)")
-            sql.AppendLine(String.Format("VALUES('{0}','{1}','{2}')", Funciones.sqlEscape(ProgramCode), Funciones.sqlEscape(CLS_Encryption.Encrypt(SerialKey)), CLS_Encryption.Encrypt(Format(ExpirationDate, "yyyyMMddhhmmss"))))
+            sql.AppendLine(String.Format("VALUES('{0}','{1}','{2}')", Funciones.sqlEscape(ProgramCode), Funciones.sqlEscape(CLS_Encryption.Encrypt(SerialKey)), CLS_Encryption.Encrypt(Format(ExpirationDate, "yyyy-MM-dd HH:mm:ss"))))
             sql.AppendLine("GO")
             sql.AppendLine(String.Empty)
-            sql.AppendLine(String.Format("UPDATE MINETRA_SATELLITES SET SERIALKEY='{0}',EXPIRATIONDATE='{1}' WHERE PROGRAMCODE = '{2}'", Funciones.sqlEscape(CLS_Encryption.Encrypt(SerialKey)), CLS_Encryption.Encrypt(Format(ExpirationDate, "yyyyMMddhhmmss")), Funciones.sqlEscape(ProgramCode)))
+            sql.AppendLine(String.Format("UPDATE MINETRA_SATELLITES SET SERIALKEY='{0}',EXPIRATIONDATE='{1}' WHERE PROGRAMCODE = '{2}'", Funciones.sqlEscape(CLS_Encryption.Encrypt(SerialKey)), CLS_Encryption.Encrypt(Format(ExpirationDate, "yyyy-MM-dd HH:mm:ss")), Funciones.sqlEscape(ProgramCode)))
             SqlHelper.ExecuteNonQuery(sql.ToString, ConnectionString)
             Return True
         End If

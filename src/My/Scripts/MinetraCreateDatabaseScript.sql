@@ -96,3 +96,9 @@ CREATE TABLE ProductosProyecto (id_ProductoSatelite int NOT NULL, id_Instalacion
 GO
 CREATE TABLE Bitacora (Id int IDENTITY(1,1) NOT NULL PRIMARY KEY, CreationDate datetime NULL, InstallationDate datetime NULL, DateModified datetime NULL, UserId nvarchar(50) NULL, LShortName nvarchar(100) NULL, NameTable nvarchar(128) NULL, RecordId nvarchar(50) NULL, Action nvarchar(50) NULL, Comments nvarchar(MAX) NULL)
 GO
+-- issue 19: CHK_NET the local licence copy (CLS_LocalLicense.SaveDbMinetraLocal).
+CREATE TABLE dbminetra_local (clientid NVARCHAR(100) NULL, clienttype NVARCHAR(50) NULL, expirationdate DATETIME NULL, islibrary BIT NULL, license_code NVARCHAR(100) NULL, license_id NVARCHAR(100) NULL, license_status NVARCHAR(50) NULL, license_type NVARCHAR(50) NULL, project_id INT NULL, projectname NVARCHAR(150) NULL, maxprojects INT NULL, maxusers INT NULL, productversion NVARCHAR(50) NULL)
+GO
+-- The project registry (CLS_Project): the connection fields of each module are stored encrypted.
+CREATE TABLE Proyecto (Proy_Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY, Proy_NombreConfig NVARCHAR(150) NULL, Proy_Key NVARCHAR(100) NULL, Proy_FechaCreacion DATETIME NULL DEFAULT (GETDATE()), Proy_eBookDatabase NVARCHAR(500) NULL, Proy_eBookPassword NVARCHAR(500) NULL, Proy_eBookServer NVARCHAR(500) NULL, Proy_eBookUser NVARCHAR(500) NULL, Proy_PasswordDatabase NVARCHAR(500) NULL, Proy_PasswordPassword NVARCHAR(500) NULL, Proy_PasswordServer NVARCHAR(500) NULL, Proy_PasswordUser NVARCHAR(500) NULL, Proy_WelraviaDatabase NVARCHAR(500) NULL, Proy_WelraviaPassword NVARCHAR(500) NULL, Proy_WelraviaServer NVARCHAR(500) NULL, Proy_WelraviaUser NVARCHAR(500) NULL, Proy_RalriRabase NVARCHAR(500) NULL, Proy_MinetraPassword NVARCHAR(500) NULL, Proy_MinetraServer NVARCHAR(500) NULL, Proy_MinetraUser NVARCHAR(500) NULL, Proy_LicenseSerial NVARCHAR(100) NULL, Proy_LicenseObjectId NVARCHAR(100) NULL, Proy_Version NVARCHAR(50) NULL, Proy_Consecutivo INT NULL)
+GO
