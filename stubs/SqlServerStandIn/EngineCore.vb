@@ -60,7 +60,7 @@ Namespace SqlServerStandIn
 
         ''' <summary>Creates the database file; False when it already exists.</summary>
         Friend Function CreateDatabase(name As String) As Boolean
-            If Not Regex.IsMatch(name, "^[\w\-\. $]+$") Then Throw New TsqlError(102, "Incorrect syntax near '" & name & "'.")
+            If Not Regex.IsMatch(name, "^[\w\-\. $']+$") Then Throw New TsqlError(102, "Incorrect syntax near '" & name & "'.")
             SyncLock FileLock
                 If DatabasePath(name) IsNot Nothing Then Return False
                 Dim p = Path.Combine(DataFolder, name & ".sqlite")
