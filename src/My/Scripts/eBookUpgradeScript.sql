@@ -1551,3 +1551,113 @@ GO
 IF OBJECT_ID('scheduledetailinst') IS NULL
 CREATE TABLE scheduledetailinst (idr numeric(9) NOT NULL)
 GO
+-- issue 15: DefaultBooks II. Default books of sales and accounting, registered in the catalogue with
+-- CLS_MAESTRA's layout; the key column the classes read is computed from the document number.
+-- Products (CLS_ProductDAO): ID is the document number; CLS_ProductDAO's constants name the columns.
+IF NOT EXISTS (SELECT 1 FROM CONF_BLOQ WHERE Name = 'eProduct')
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('eProduct', 'Productos', 'ENABLED', 'False', 0, 0, 0, 0, 0, 'eProduct_Enc', 'eProduct_Det', GETDATE(), GETDATE())
+GO
+IF NOT EXISTS (SELECT 1 FROM p_Bloques WHERE Nombre_bloq = 'eProduct')
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'eProduct'
+GO
+IF OBJECT_ID('eProduct_Enc') IS NULL
+CREATE TABLE eProduct_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, ID AS (NUM_DOC), CATEGORY_ID numeric(9) NULL, CODE nvarchar(50) NULL, NAME nvarchar(200) NULL, DESCRIPTION nvarchar(500) NULL, PRICE decimal(18,4) NULL, TAX decimal(18,4) NULL, CURRENCY_ID numeric(9) NULL, ACCOUNT_NUMBER nvarchar(50) NULL, BAR_CODE nvarchar(50) NULL, MEASURE_UNIT nvarchar(50) NULL, FACTOR_CONVERSION nvarchar(50) NULL, CLAVE_INGREDIENTE nvarchar(50) NULL, PRECIO_MIN decimal(18,4) NULL, PRECIO_MAX decimal(18,4) NULL, IEPS_PROD decimal(18,4) NULL, AfectaExist int NULL, CLAVE_PROD_SERV nvarchar(20) NULL, CLAVE_UNIDAD nvarchar(20) NULL, DESCUENTO decimal(18,4) NULL, VALIDA_CTA_CONTABLE bit NULL, PROVEEDOR nvarchar(20) NULL, NAME_PROVEEDOR nvarchar(255) NULL)
+GO
+IF OBJECT_ID('eProduct_Det') IS NULL
+CREATE TABLE eProduct_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+-- Product categories (CLS_ProductCategoryDAO): CategoryId is the document number; Activo 1 active.
+IF NOT EXISTS (SELECT 1 FROM CONF_BLOQ WHERE Name = 'eProductCategory')
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('eProductCategory', 'Categorias de productos', 'ENABLED', 'False', 0, 0, 0, 0, 0, 'eProductCategory_Enc', 'eProductCategory_Det', GETDATE(), GETDATE())
+GO
+IF NOT EXISTS (SELECT 1 FROM p_Bloques WHERE Nombre_bloq = 'eProductCategory')
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'eProductCategory'
+GO
+IF OBJECT_ID('eProductCategory_Enc') IS NULL
+CREATE TABLE eProductCategory_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, CategoryId AS (NUM_DOC), Code nvarchar(50) NULL, Description nvarchar(500) NULL, Nombre nvarchar(200) NULL, ParentCategoryId numeric(9) NULL, Activo int NULL)
+GO
+IF OBJECT_ID('eProductCategory_Det') IS NULL
+CREATE TABLE eProductCategory_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+-- The company profile, read and written by CLS_CompanyDAO and CLS_CompaniaDAO, each under its own names
+-- for the exterior and interior numbers and the phones; Id and doc are the document number, st 1 an active row.
+IF NOT EXISTS (SELECT 1 FROM CONF_BLOQ WHERE Name = 'eFact_CompanyInfo')
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('eFact_CompanyInfo', 'Datos de la empresa', 'ENABLED', 'False', 0, 0, 0, 0, 0, 'eFact_CompanyInfo_Enc', 'eFact_CompanyInfo_Det', GETDATE(), GETDATE())
+GO
+IF NOT EXISTS (SELECT 1 FROM p_Bloques WHERE Nombre_bloq = 'eFact_CompanyInfo')
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'eFact_CompanyInfo'
+GO
+IF OBJECT_ID('eFact_CompanyInfo_Enc') IS NULL
+CREATE TABLE eFact_CompanyInfo_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, Id AS (NUM_DOC), doc AS (NUM_DOC), st int NOT NULL DEFAULT (1), RFC nvarchar(20) NULL, RazonSocial nvarchar(255) NULL, NombreComercial nvarchar(255) NULL, Calle nvarchar(255) NULL, NoExterior nvarchar(50) NULL, NoInterior nvarchar(50) NULL, NumeroExterior nvarchar(50) NULL, NumeroInterior nvarchar(50) NULL, Colonia nvarchar(100) NULL, Localidad nvarchar(100) NULL, Municipio nvarchar(100) NULL, Estado nvarchar(100) NULL, Pais nvarchar(100) NULL, CodigoPostal nvarchar(10) NULL, Referencia nvarchar(255) NULL, Telefono nvarchar(50) NULL, Telefono1 nvarchar(50) NULL, Telefono2 nvarchar(50) NULL, Fax nvarchar(50) NULL, Correo nvarchar(150) NULL, Web nvarchar(255) NULL)
+GO
+IF OBJECT_ID('eFact_CompanyInfo_Det') IS NULL
+CREATE TABLE eFact_CompanyInfo_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+-- Chart of accounts (CLS_CuentaContableDAL): NivelSum 8 a detail account; sumoDetalle 's' summary, 'd' detail
+-- (procedure actualiza_niveles_ctacont writes it, with the NivelN/TextoNivelN of each account's ancestors).
+IF NOT EXISTS (SELECT 1 FROM CONF_BLOQ WHERE Name = 'eCuentaContable')
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('eCuentaContable', 'Catalogo de cuentas contables', 'ENABLED', 'False', 0, 0, 0, 0, 0, 'eCuentaContable_Enc', 'eCuentaContable_Det', GETDATE(), GETDATE())
+GO
+IF NOT EXISTS (SELECT 1 FROM p_Bloques WHERE Nombre_bloq = 'eCuentaContable')
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'eCuentaContable'
+GO
+IF OBJECT_ID('eCuentaContable_Enc') IS NULL
+CREATE TABLE eCuentaContable_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, Id AS (NUM_DOC), CveCtaContable nvarchar(50) NULL, Descripcion nvarchar(255) NULL, TipoCuenta smallint NULL, NivelSum smallint NULL, CategoriaCuenta nvarchar(50) NULL, CveCtaEquivalencia nvarchar(50) NULL, CodAgrupacionSAT nvarchar(50) NULL, CodigoBancoSAT nvarchar(50) NULL, CtaBeneficiario nvarchar(50) NULL, IdCuentaPadre numeric(9) NULL, Nivel1 nvarchar(50) NULL, Nivel2 nvarchar(50) NULL, Nivel3 nvarchar(50) NULL, Nivel4 nvarchar(50) NULL, Nivel5 nvarchar(50) NULL, Nivel6 nvarchar(50) NULL, Nivel7 nvarchar(50) NULL, Nivel8 nvarchar(50) NULL, TextoNivel1 nvarchar(255) NULL, TextoNivel2 nvarchar(255) NULL, TextoNivel3 nvarchar(255) NULL, TextoNivel4 nvarchar(255) NULL, TextoNivel5 nvarchar(255) NULL, TextoNivel6 nvarchar(255) NULL, TextoNivel7 nvarchar(255) NULL, TextoNivel8 nvarchar(255) NULL, EsDolares bit NULL, CveCtaComplementaria nvarchar(50) NULL, sumoDetalle char(1) NULL)
+GO
+IF OBJECT_ID('eCuentaContable_Det') IS NULL
+CREATE TABLE eCuentaContable_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+-- Journal entries (CLS_PolizaDAL writes its rows itself): one row per line of an entry, Id the row's key,
+-- Folio the entry's folio (CLS_MatriculaDal), ModSource the book, Debe/Haber its amounts.
+IF NOT EXISTS (SELECT 1 FROM CONF_BLOQ WHERE Name = 'ePoliza')
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('ePoliza', 'Polizas contables', 'ENABLED', 'False', 0, 0, 0, 0, 0, 'ePoliza', 'ePoliza_Det', GETDATE(), GETDATE())
+GO
+IF NOT EXISTS (SELECT 1 FROM p_Bloques WHERE Nombre_bloq = 'ePoliza')
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'ePoliza'
+GO
+IF OBJECT_ID('ePoliza') IS NULL
+CREATE TABLE ePoliza (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, Id AS (CVE_ENC), FechaCap datetime NULL, ModSource numeric(9) NULL, FechaMod datetime NULL, UsuarioMod nvarchar(50) NULL, HoraCap nvarchar(20) NULL, HoraMod nvarchar(20) NULL, IdCorreoFactura numeric(9) NULL, CveEmpresa nvarchar(20) NULL, CveBusqueda1 nvarchar(50) NULL, CveBusqueda2 nvarchar(50) NULL, Estatus nvarchar(20) NULL, CveCtaContable nvarchar(50) NULL, CveDepartamento nvarchar(20) NULL, Serie_Referencia nvarchar(20) NULL, EstatusDet nvarchar(20) NULL, TipoMovto nvarchar(20) NULL, CveFlujo nvarchar(20) NULL, RFC nvarchar(20) NULL, Config nvarchar(20) NULL, Moneda nvarchar(10) NULL, DescripCuenta nvarchar(255) NULL, ReferenciaMovto nvarchar(100) NULL, ReferPoliza nvarchar(255) NULL, UUID_Timbre nvarchar(100) NULL, FechaPoliza datetime NULL, FechaMovto datetime NULL, FechaDocto datetime NULL, Folio int NULL, NumPoliza int NULL, IdCapturaContable numeric(9) NULL, NumMovto int NULL, Debe decimal(18,2) NULL, Haber decimal(18,2) NULL, [Factura-Referencia] nvarchar(50) NULL, YearInt int NULL, MonthInt int NULL, MesSinfExport int NULL, INV_TipoDoc int NULL, INV_NoDoc int NULL, INV_IdSupplier int NULL, IdGuardata int NULL, TotalXML decimal(18,2) NULL, IdGrupoXMLs int NULL, IdProcesoImportacion int NULL, Paridad decimal(18,4) NULL, CopaConceptoServicio nvarchar(100) NULL, _nombre_archivo nvarchar(255) NULL, Status nvarchar(20) NULL)
+GO
+IF OBJECT_ID('ePoliza_Det') IS NULL
+CREATE TABLE ePoliza_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+-- Banks (CLS_BankDAL).
+IF NOT EXISTS (SELECT 1 FROM CONF_BLOQ WHERE Name = 'eBank')
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('eBank', 'Bancos', 'ENABLED', 'False', 0, 0, 0, 0, 0, 'eBank_Enc', 'eBank_Det', GETDATE(), GETDATE())
+GO
+IF NOT EXISTS (SELECT 1 FROM p_Bloques WHERE Nombre_bloq = 'eBank')
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'eBank'
+GO
+IF OBJECT_ID('eBank_Enc') IS NULL
+CREATE TABLE eBank_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, Id AS (NUM_DOC))
+GO
+IF OBJECT_ID('eBank_Det') IS NULL
+CREATE TABLE eBank_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+-- The accounting schema contactual (CLS_CuentaContableDAL.DeleteCuenta and its account queries): the chart's
+-- table under that schema, the financial statements' lines (cat_tabest_det: an account's key as fieldvalue)
+-- and their detail (det_tab_est: idfiel 24 an account's id as cantidad).
+IF SCHEMA_ID('contactual') IS NULL
+EXEC ('CREATE SCHEMA contactual')
+GO
+IF OBJECT_ID('contactual.eCuentaContable_Enc') IS NULL
+CREATE SYNONYM contactual.eCuentaContable_Enc FOR dbo.eCuentaContable_Enc
+GO
+IF OBJECT_ID('contactual.cat_tabest_det') IS NULL
+CREATE TABLE contactual.cat_tabest_det (nombre nvarchar(255) NULL, fieldvalue nvarchar(255) NULL)
+GO
+IF OBJECT_ID('contactual.det_tab_est') IS NULL
+CREATE TABLE contactual.det_tab_est (nombre nvarchar(255) NULL, idfiel int NULL, cantidad decimal(18,2) NULL)
+GO

@@ -268,27 +268,27 @@ Namespace eBook.DataLayer.DefaultBooks
             Try
                 Dim TableName As String = CStr(eBOOK.DataLayer.Functions.TransObtenerHeaderName(IIf(BookId > 0, BookId, "eCuentaContable"), [GLOBAL].CONFIG.SystemConnectionString))
                 'VERIFICA SI TIENE SUBCUENTAS
-                If CInt(SqlHelper.ExecuteScalar(String.Format("select nivelsum from contactual." & HeaderTableName & " where cvectacontable = '{0}'", Replace(CveCtaContable, "'", "''")), [GLOBAL].CONFIG.SystemConnectionString)) = 8 Then
+                If CInt(SqlHelper.ExecuteScalar(String.Format("select nivelsum from contactual." & TableName & " where cvectacontable = '{0}'", Replace(CveCtaContable, "'", "''")), [GLOBAL].CONFIG.SystemConnectionString)) = 8 Then
                     'BUSCA SI ESTA EN ESTADOS FINANCIEROS
-                    Dim dt As DataTable = SqlHelper.ExecuteDatatable(String.Format("select nombre from contactual.cat_tabest_det where fieldvalue = '{0}'", Replace(CveCtaContable, "'", "''")), [GLOBAL].CONFIG.SystemConnectionString)
+                    Dim dt As DataTable = SqlHelper.ExecuteDatatable(String.Format("select nombre, fieldvalue from contactual.cat_tabest_det where fieldvalue = '{0}'", Replace(CveCtaContable, "'", "''")), [GLOBAL].CONFIG.SystemConnectionString)
                     If dt Is Nothing Or dt.Rows.Count <= 0 Then
-                        TotalRows = SqlHelper.ExecuteNonQuery(String.Format("delete from contactual." & HeaderTableName & " where cvectacontable = '{0}'", Replace(CveCtaContable, "'", "''")), [GLOBAL].CONFIG.SystemConnectionString)
+                        TotalRows = SqlHelper.ExecuteNonQuery(String.Format("delete from contactual." & TableName & " where cvectacontable = '{0}'", Replace(CveCtaContable, "'", "''")), [GLOBAL].CONFIG.SystemConnectionString)
                     Else
                         Dim sb As New StringBuilder
                         For Each dr As DataRow In dt.Rows
-                            sb.AppendLine(String.Format("{0} - {1}", dr("CveCtaContable"), dr("FieldValue")))
+                            sb.AppendLine(String.Format("{0} - {1}", dr("nombre"), dr("FieldValue")))
                         Next
                         Throw New Exception(String.Format("{0}{1}", "LA CUENTA SE UTILIZA EN ESTADOS FINANCIEROS: ", sb.ToString))
                     End If
                 Else
                     'ESTA EN ESTADOS FINANCIEROS
-                    Dim Id_Cta As Integer = CInt(SqlHelper.ExecuteScalar(String.Format("select id from contactual." & HeaderTableName & " where cvectacontable = '{0}'", Replace(CveCtaContable, "'", "''")), [GLOBAL].CONFIG.SystemConnectionString))
+                    Dim Id_Cta As Integer = CInt(SqlHelper.ExecuteScalar(String.Format("select id from contactual." & TableName & " where cvectacontable = '{0}'", Replace(CveCtaContable, "'", "''")), [GLOBAL].CONFIG.SystemConnectionString))
                     Dim dt As DataTable = SqlHelper.ExecuteDatatable(String.Format("select nombre from contactual.det_tab_est where idfiel = 24 and cantidad = {0}", Id_Cta), [GLOBAL].CONFIG.SystemConnectionString)
                     If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then
                         Throw New Exception(String.Format("LA CUENTA SE UTILIZA EN ESTADOS FINANCIEROS"))
                     End If
                     'NO ESTA EN ESTADOS FINANCIEROS, SE BORRA
-                    TotalRows = SqlHelper.ExecuteNonQuery(String.Format("delete from contactual." & HeaderTableName & " where cvectacontable = '{0}'", Replace(CveCtaContable, "'", "''")), [GLOBAL].CONFIG.SystemConnectionString)
+                    TotalRows = SqlHelper.ExecuteNonQuery(String.Format("delete from contactual." & TableName & " where cvectacontable = '{0}'", Replace(CveCtaContable, "'", "''")), [GLOBAL].CONFIG.SystemConnectionString)
                 End If
             Catch ex As Exception
                 Dim MsgError As String = String.Format("ERROR BORRAR CUENTA: {0}", ex.Message)

@@ -119,7 +119,7 @@ Namespace eBOOK.DataLayer.DefaultBooks
 
         Public Function GetSaldoFactura(CveCtaCliente As String, NumeroReferencia As String) As Decimal
             Dim Value As Decimal
-            Dim OValue As Object = SqlHelper.ExecuteScalar(String.Format("select TOP 1 1 Saldo FROM ePoliza where ReferenciaMovto = '{0}' AND [Factura-Referencia] = '' ", Funciones.sqlEscape(CveCtaCliente), Funciones.sqlEscape(NumeroReferencia)), Me.ConnectionString)
+            Dim OValue As Object = SqlHelper.ExecuteScalar(String.Format("select TOP 1 1 Saldo FROM ePoliza where ReferenciaMovto = '{0}' AND [Factura-Referencia] = '{1}' ", Funciones.sqlEscape(CveCtaCliente), Funciones.sqlEscape(NumeroReferencia)), Me.ConnectionString)
 
             If OValue IsNot Nothing Then
                 If IsNumeric(OValue) Then
@@ -264,7 +264,7 @@ Namespace eBOOK.DataLayer.DefaultBooks
             fields += String.Format("{0}, {1}, {2}, {3}, ", "[RFC]", "[Config]", "[Moneda]", "[DescripCuenta]")
             fields += String.Format("{0}, {1}, {2}, {3}, {4}, ", "[ReferenciaMovto]", "[ReferPoliza]", "[UUID_Timbre]", "[FechaPoliza]", "[FechaMovto]")
             fields += String.Format("{0}, {1}, {2}, {3}, {4}, ", "[FechaDocto]", "[Folio]", "[NumPoliza]", "[IdCapturaContable]", "[NumMovto]")
-            fields += String.Format("{0}, {1}, {2}, {3}, {4}, ", "[Debe]", "[Haber]", "[Factura-Referencia]", "[YearInt]", "[MonthInt]")
+            fields += String.Format("{0}, {1}, {2}, {3}, {4}, ", "[Debe]", "[Haber]", "[Factura-Referencia]", "[MonthInt]", "[YearInt]")
             fields += String.Format("{0}, {1}, {2}, {3}, {4}, ", "[MesSinfExport]", "[INV_TipoDoc]", "[INV_NoDoc]", "[INV_IdSupplier]", "[IdGuardata]")
             fields += String.Format("{0}, {1}, {2}, {3}, {4} ", "[TotalXML]", "[IdGrupoXMLs]", "[IdProcesoImportacion]", "[Paridad]", "[CopaConceptoServicio]")
 
@@ -304,7 +304,7 @@ Namespace eBOOK.DataLayer.DefaultBooks
             Set_values += String.Format(" {0}  = {1}, {2}  = {3},", "[Folio]", IIf(PolizaDetalleInfo.FolioPoliza.ToString IsNot Nothing, PolizaDetalleInfo.FolioPoliza, "Null"), "[NumPoliza]", IIf(PolizaDetalleInfo.NumPoliza.ToString IsNot Nothing, PolizaDetalleInfo.NumPoliza, "Null"))
             Set_values += String.Format(" {0}  = {1}, {2}  = {3},", "[IdCapturaContable]", IIf(PolizaDetalleInfo.IdCapturaContable.ToString IsNot Nothing, PolizaDetalleInfo.IdCapturaContable, "Null"), "[Debe]", IIf(PolizaDetalleInfo.Cargo.ToString IsNot Nothing, PolizaDetalleInfo.Cargo, "Null"))
             Set_values += String.Format(" {0}  = {1}, {2}  = {3},", "[Haber]", IIf(PolizaDetalleInfo.Credito.ToString IsNot Nothing, PolizaDetalleInfo.Credito, "Null"), "[Factura-Referencia]", If(PolizaDetalleInfo.NumReferencia IsNot Nothing, String.Format("'{0}'", Funciones.sqlEscape(PolizaDetalleInfo.NumReferencia)), "Null"))
-            Set_values += String.Format(" {0}  = {1}, {2} = {3},", "[YearInt]", IIf(PolizaDetalleInfo.MesProceso.ToString IsNot Nothing, PolizaDetalleInfo.MesProceso, "Null"), "[MonthInt]", IIf(PolizaDetalleInfo.AnioProceso.ToString IsNot Nothing, PolizaDetalleInfo.AnioProceso, "Null"))
+            Set_values += String.Format(" {0}  = {1}, {2} = {3},", "[MonthInt]", IIf(PolizaDetalleInfo.MesProceso.ToString IsNot Nothing, PolizaDetalleInfo.MesProceso, "Null"), "[YearInt]", IIf(PolizaDetalleInfo.AnioProceso.ToString IsNot Nothing, PolizaDetalleInfo.AnioProceso, "Null"))
             Set_values += String.Format(" {0}  = {1}, {2}  = {3},", "[MesSinfExport]", IIf(PolizaDetalleInfo.MesSinfExport.ToString IsNot Nothing, PolizaDetalleInfo.MesSinfExport, "Null"), "[INV_TipoDoc]", IIf(PolizaDetalleInfo.INV_TipoDoc.ToString IsNot Nothing, PolizaDetalleInfo.INV_TipoDoc, "Null"))
             Set_values += String.Format(" {0}  = {1}, {2}  = {3},", "[INV_NoDoc]", IIf(PolizaDetalleInfo.INV_NoDoc.ToString IsNot Nothing, PolizaDetalleInfo.INV_NoDoc, "Null"), "[INV_IdSupplier]", IIf(PolizaDetalleInfo.INV_IdSupplier.ToString IsNot Nothing, PolizaDetalleInfo.INV_IdSupplier, "Null"))
             Set_values += String.Format(" {0}  = {1}, {2}  = {3},", "[IdGuardata]", IIf(PolizaDetalleInfo.IdGuardata.ToString IsNot Nothing, PolizaDetalleInfo.IdGuardata, "Null"), "[TotalXML]", IIf(PolizaDetalleInfo.MontoXML.ToString IsNot Nothing, PolizaDetalleInfo.MontoXML, "Null"))
@@ -312,7 +312,7 @@ Namespace eBOOK.DataLayer.DefaultBooks
             Set_values += String.Format(" {0}  = {1} ", "[Paridad]", IIf(PolizaDetalleInfo.Paridad IsNot Nothing, PolizaDetalleInfo.Paridad, "Null"))
             Set_values += String.Format(", {0}  = {1} ", "[CopaConceptoServicio]", If(PolizaDetalleInfo.CopaConceptoServicio IsNot Nothing, String.Format("'{0}'", Funciones.sqlEscape(PolizaDetalleInfo.CopaConceptoServicio.ToString)), "Null"))
 
-            Return String.Format("UPDATE {0} SET {1} WHERE [Id]= {2};", Me.HeaderTableName, Set_values, Me.IdBookPolizas)
+            Return String.Format("UPDATE {0} SET {1} WHERE [Id]= {2};", Me.HeaderTableName, Set_values, PolizaDetalleInfo.Id)
         End Function
 
         Public Function ActualizaPolizasExistentes(ListaPolizaInvert As List(Of CLS_PolizaInfo)) As String

@@ -26,7 +26,7 @@ Namespace eBOOK.DataLayer.DefaultBooks
                 If tableDatos IsNot Nothing AndAlso tableDatos.Trim() <> String.Empty Then
                     table =
                         SqlHelper.ExecuteDatatable(
-                            String.Format("Select * From {0} Where SubCategoryId={2}", tableDatos, "CategoryId", Id),
+                            String.Format("Select * From {0} Where {1}={2}", tableDatos, "CategoryId", Id),
                             Me.ConnectionString)
                     If table IsNot Nothing Then
                         If table.Rows.Count > 0 Then
@@ -126,7 +126,7 @@ Namespace eBOOK.DataLayer.DefaultBooks
                         CType(
                             SqlHelper.ExecuteScalar(
                                 String.Format(
-                                    "DELETE FROM {0} where CategoryId={1}",
+                                    "DELETE FROM {0} where CategoryId={1}; SELECT @@ROWCOUNT",
                                     tableName, CategoryId), ConnectionString), Integer)
                     Return ct
                 End If
