@@ -370,6 +370,8 @@ Namespace SqlServerStandIn
                     For Each o In objs.Where(Function(x) CStr(x(2)) = "V")
                         rows.Add({catName, "dbo", o(1), o(4), "NONE", "NO"})
                     Next
+                Case "information_schema.parameters" ' issue 15
+                    defs = ParameterColumns : rows = ParameterRows(objs, catName)
                 Case Else
                     Throw New TsqlError(208, "Invalid object name '" & name & "'.")
             End Select

@@ -347,6 +347,7 @@ Namespace SqlServerStandIn
                     ' IN () is a syntax error on SQL Server (SQLite takes it as an empty list).
                     If inner.Count = 0 AndAlso L.Count > 0 AndAlso L.Last().IsWord("IN") Then Throw New TsqlError(102, "Incorrect syntax near ')'.", 15)
                     Dim sql = Seq(inner)
+                    If IsSetOperand(L, inner) Then L.Add(New Token(TK.Raw, Nothing) With {.Sql = "SELECT * FROM (" & sql & ")", .Inner = inner}) : i = j + 1 : Continue While ' issue 15
                     If ScalarSubquery(L, inner) Then sql = "CASE WHEN (SELECT COUNT(*) FROM (" & sql & ")) > 1 THEN tsql_many_rows() ELSE (" & sql & ") END"
                     L.Add(New Token(TK.Raw, Nothing) With {.Sql = "(" & sql & ")", .Inner = inner})
                     i = j + 1 : Continue While

@@ -44,6 +44,10 @@ Public Class DefaultBooksIITests
         Assert.Equal({"P-01", "P-02"}, dao.FindByCodes(New List(Of String) From {"P-02", "P-01", "P-99"}).Select(Function(p) p.Code).ToArray())
         Assert.Equal(secondId, Assert.Single(dao.FindBy(New CLS_ProductInfo With {.CategoryId = 7, .Name = "Te O'Hara"})).Id)
         Assert.Null(dao.GetEntityObject("P-99"))
+
+        Functions.InsertinBook("ePurchaseDetails", New List(Of LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.CLS_FieldValues) From {New LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.CLS_FieldValues("Id", secondId, FieldType.Numero)})
+        Dim report As DataTable = dao.GetReport()
+        Assert.Equal({"Cafe|P-01", "Te O'Hara|P-02"}, report.Rows.Cast(Of DataRow)().Where(Function(r) CInt(r("Id")) >= firstId).Select(Function(r) r("NAME") & "|" & r("CODE")).ToArray())
     End Sub
 
     ' J92
@@ -146,12 +150,21 @@ Public Class DefaultBooksIITests
             .FechaPoliza = #3/10/2026#, .FechaMovto = #3/10/2026#, .FechaDocumento = #3/10/2026#, .ReferenciaMovto = "CLI-01", .SerieReferencia = "A", .NumReferencia = "F-100"}
     End Function
 
-    ' J100
-    <Fact>
-    Public Sub JournalEntry_IsSavedWithAFolio_AlsoInsideATransaction_AndChecked()
+    ''' <summary>Runs the work with a signed-in user (a journal entry records the user's initials).</summary>
+    Private Shared Sub AsUser(ByVal Work As Action)
         Dim signedIn = [GLOBAL].gUsuario
         [GLOBAL].gUsuario = New Classes.CLS_USUARIO With {.Login = "ana", .Iniciales = "AN"}
         Try
+            Work()
+        Finally
+            [GLOBAL].gUsuario = signedIn
+        End Try
+    End Sub
+
+    ' J100
+    <Fact>
+    Public Sub JournalEntry_IsSavedWithAFolio_AlsoInsideATransaction_AndChecked()
+        AsUser(Sub()
             Dim dal As New CLS_PolizaDAL()
             Dim entry As New List(Of CLS_PolizaInfo) From {Line("1100-01", 116, 0), Line("4100", 0, 100), Line("2100", 0, 16)}
             Assert.True(dal.PolizaEsValida(entry))
@@ -176,10 +189,40 @@ Public Class DefaultBooksIITests
             Assert.Equal(CInt(folio) + 1, CInt(second))
             Assert.Equal(2, CInt(Scalar("SELECT COUNT(*) FROM ePoliza WHERE Folio = " & CInt(second))))
             Assert.Throws(Of Exception)(Function() dal.Save(New List(Of CLS_PolizaInfo) From {Line("1100-01", 50, 0), Line("4100", 0, 10)}))
-            Assert.Equal(5, CInt(Scalar("SELECT COUNT(*) FROM ePoliza")))
-        Finally
-            [GLOBAL].gUsuario = signedIn
-        End Try
+            Assert.Equal(5, CInt(Scalar("SELECT COUNT(*) FROM ePoliza WHERE YearInt = 2026")))
+        End Sub)
+    End Sub
+
+    ' J101
+    <Fact>
+    Public Sub Balances_TrialBalanceOfAPeriod_AndYearlyBalances_AreComputedFromTheEntries()
+        AsUser(Sub()
+            Dim polizas As New CLS_PolizaDAL()
+            Dim enero As New List(Of CLS_PolizaInfo) From {Line("1100-01", 300, 0), Line("4100", 0, 300)}
+            Dim febrero As New List(Of CLS_PolizaInfo) From {Line("1100-01", 0, 120), Line("5100", 120, 0)}
+            For Each item In enero.Concat(febrero)
+                item.AnioProceso = 2025
+            Next
+            enero.ForEach(Sub(item) item.MesProceso = 1)
+            febrero.ForEach(Sub(item) item.MesProceso = 2)
+            polizas.Save(enero)
+            polizas.Save(febrero)
+
+            Dim dal As New CLS_SaldoDAL("eSaldo")
+            For Each procedure As String In {"SP_BalanzaComprobacion", String.Empty}
+                Dim balanza As DataTable = dal.BalanzaDeComprobacion(2, 2025, procedure)
+                Dim banco As DataRow = balanza.Rows.Cast(Of DataRow)().Single(Function(r) CStr(r("CveCtaContable")) = "1100-01")
+                Assert.Equal({300D, 0D, 120D, 180D}, {CDec(banco("SaldoInicial")), CDec(banco("Cargos")), CDec(banco("Abonos")), CDec(banco("SaldoFinal"))})
+                Assert.Equal({"1100-01", "4100", "5100"}, balanza.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("CveCtaContable"))).ToArray())
+            Next
+            Assert.Equal(300D, CDec(dal.BalanzaDeComprobacion(1, 2025, "SP_BalanzaComprobacion").Rows(0)("SaldoFinal")))
+
+            Assert.Equal(3, dal.BalanzaDeComprobacionCierre(2, 2025).Rows.Count)
+            Assert.Equal(3, dal.BalanzaDeComprobacionCierre(2, 2025).Rows.Count)
+            Dim saldos As DataTable = dal.GetSaldosInvert(dal.eSaldosHeaderTableName, 2025)
+            Assert.Equal({"1100-01|180", "4100|-300", "5100|120"}, saldos.Rows.Cast(Of DataRow)().OrderBy(Function(r) CStr(r("CveCtaContable"))).Select(Function(r) r("CveCtaContable") & "|" & CDec(r("Saldo")).ToString("0")).ToArray())
+            Assert.Empty(dal.GetSaldosInvert(dal.eSaldosHeaderTableName, 2024).Rows)
+        End Sub)
     End Sub
 
 End Class

@@ -1361,3 +1361,72 @@ CREATE TABLE contactual.cat_tabest_det (nombre nvarchar(255) NULL, fieldvalue nv
 GO
 CREATE TABLE contactual.det_tab_est (nombre nvarchar(255) NULL, idfiel int NULL, cantidad decimal(18,2) NULL)
 GO
+-- Yearly balances by account (CLS_SaldoDAL.GetSaldosInvert reads a year's; sp_Arma_Restructura writes them).
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('eSaldo', 'Saldos contables', 'ENABLED', 'False', 0, 0, 0, 0, 0, 'eSaldo_Enc', 'eSaldo_Det', GETDATE(), GETDATE())
+GO
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'eSaldo'
+GO
+CREATE TABLE eSaldo_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, Id AS (CVE_ENC), [Año] int NULL, Mes int NULL, CveCtaContable nvarchar(50) NULL, Cargos decimal(18,2) NULL, Abonos decimal(18,2) NULL, Saldo decimal(18,2) NULL)
+GO
+CREATE TABLE eSaldo_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+-- Trial balance of a period (CLS_SaldoDAL.BalanzaDeComprobacion) over the journal entries (ePoliza): per account,
+-- its balance before month @Mes of year @Anio, the month's debits (Cargos) and credits (Abonos) and its balance
+-- at the month's end; @CtaContable keeps the accounts under that key. The report variants the other
+-- parameters choose (@Ejecutar, @Edo, @SHCP, @Concepto, @Catalogo) have no form here.
+CREATE PROCEDURE SP_BalanzaComprobacion @Mes INT, @Anio INT, @Ejecutar NVARCHAR(50) = '', @Edo INT = 0, @SHCP INT = 0, @Concepto NVARCHAR(255) = '', @CtaContable NVARCHAR(50) = '', @Catalogo NVARCHAR(50) = ''
+AS
+BEGIN
+    SET NOCOUNT ON
+    SELECT p.CveCtaContable, MAX(c.Descripcion) AS Descripcion,
+        SUM(CASE WHEN p.MonthInt < @Mes THEN ISNULL(p.Debe, 0) - ISNULL(p.Haber, 0) ELSE 0 END) AS SaldoInicial,
+        SUM(CASE WHEN p.MonthInt = @Mes THEN ISNULL(p.Debe, 0) ELSE 0 END) AS Cargos,
+        SUM(CASE WHEN p.MonthInt = @Mes THEN ISNULL(p.Haber, 0) ELSE 0 END) AS Abonos,
+        SUM(ISNULL(p.Debe, 0) - ISNULL(p.Haber, 0)) AS SaldoFinal
+    FROM ePoliza p LEFT JOIN eCuentaContable_Enc c ON c.CveCtaContable = p.CveCtaContable
+    WHERE p.YearInt = @Anio AND p.MonthInt <= @Mes AND (ISNULL(@CtaContable, '') = '' OR p.CveCtaContable LIKE @CtaContable + '%')
+    GROUP BY p.CveCtaContable
+    ORDER BY p.CveCtaContable
+END
+GO
+-- Closing of a period (CLS_SaldoDAL.BalanzaDeComprobacionCierre): writes the year's balances up to month @Mes
+-- into the eSaldo book, one row per account, and gives them.
+CREATE PROCEDURE sp_Arma_Restructura @Mes INT, @Anio INT
+AS
+BEGIN
+    SET NOCOUNT ON
+    DELETE FROM eSaldo_Enc WHERE [Año] = @Anio
+    INSERT INTO eSaldo_Enc (CVE_BLOQ, [Año], Mes, CveCtaContable, Cargos, Abonos, Saldo)
+    SELECT (SELECT Cve_bloq FROM p_Bloques WHERE Nombre_bloq = 'eSaldo'), @Anio, @Mes, p.CveCtaContable, SUM(ISNULL(p.Debe, 0)), SUM(ISNULL(p.Haber, 0)), SUM(ISNULL(p.Debe, 0) - ISNULL(p.Haber, 0))
+    FROM ePoliza p
+    WHERE p.YearInt = @Anio AND p.MonthInt <= @Mes
+    GROUP BY p.CveCtaContable
+    SELECT [Año], Mes, CveCtaContable, Cargos, Abonos, Saldo FROM eSaldo_Enc WHERE [Año] = @Anio ORDER BY CveCtaContable
+END
+GO
+-- Purchases and their lines (CLS_ProductDAO.GetReport lists the products bought: a line's Id is its product's),
+-- and the product list (eProductList) that report starts from.
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('ePurchases', 'Compras', 'ENABLED', 'False', 0, 0, 0, 0, 0, 'ePurchases_Enc', 'ePurchases_Det', GETDATE(), GETDATE())
+GO
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'ePurchases'
+GO
+CREATE TABLE ePurchases_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, Id AS (NUM_DOC))
+GO
+CREATE TABLE ePurchases_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('ePurchaseDetails', 'Partidas de compras', 'ENABLED', 'False', 0, 0, 0, 0, 0, 'ePurchaseDetails_Enc', 'ePurchaseDetails_Det', GETDATE(), GETDATE())
+GO
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'ePurchaseDetails'
+GO
+CREATE TABLE ePurchaseDetails_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL, Id numeric(9) NULL)
+GO
+CREATE TABLE ePurchaseDetails_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
+GO
+CREATE VIEW eProductList AS SELECT ID AS Id, NAME, CODE FROM eProduct_Enc
+GO

@@ -405,7 +405,7 @@ Namespace eBOOK.DataLayer.DefaultBooks
             Dim thisName As String = GetHeaderTableName("ePurchaseDetails")
             If Not String.IsNullOrEmpty(productName) Then
                 Dim sql As String = String.Format("SELECT Id AS Id, {1}, {2} FROM {0} ", "eProductList", NAME, CODE) &
-                                     String.Format(" UNION (SELECT {0}.Id AS Id, {0}.{2}, {0}.{1} FROM {0} INNER JOIN " & prcName & " ON ({0}.Id = " & thisName & ".Id) ORDER BY {1});", productName, NAME, CODE)
+                                     String.Format(" UNION (SELECT {0}.Id AS Id, {0}.{1}, {0}.{2} FROM {0} INNER JOIN " & thisName & " ON ({0}.Id = " & thisName & ".Id)) ORDER BY {1};", productName, NAME, CODE)
                 Dim t As DataTable = SqlHelper.ExecuteDatatable(sql, ConnectionString)
                 If t IsNot Nothing AndAlso t.Rows.Count > 0 Then
                     result = t

@@ -60,7 +60,7 @@ Public Class CLS_SaldoDAL
         Dim dtCount As DataTable
         ' This reads [GLOBAL].CONFIG directly, so CONFIG must be set before this is called. The
         ' constructors allow it to be missing.
-        dtCount = ExecuteDatatable("SELECT * FROM " & QuoteObjectName(Sp_BalanzaComprobacion) & " WHERE Año = 2015", [GLOBAL].CONFIG.SystemConnectionString)
+        dtCount = ExecuteDatatable("SELECT * FROM INFORMATION_SCHEMA.PARAMETERS WHERE OBJECT_ID(SPECIFIC_SCHEMA + '.' + SPECIFIC_NAME) = OBJECT_ID('" & Replace(Sp_BalanzaComprobacion, "'", "''") & "')", [GLOBAL].CONFIG.SystemConnectionString)
         If Not dtCount Is Nothing Then
             contador = dtCount.Rows.Count
         End If
@@ -74,7 +74,7 @@ Public Class CLS_SaldoDAL
         ht.Add("SHCP", 0)
         ht.Add("Concepto", String.Empty)
         ht.Add("CtaContable", String.Empty)
-        ' The Catalogo parameter is added only when the earlier query returns exactly 8 rows.
+        ' The Catalogo parameter is added only when the procedure takes 8 parameters.
         If (contador = 8) Then
             ht.Add("Catalogo", String.Empty)
         End If
