@@ -44,6 +44,7 @@ Public Class DefaultBooksIITests
         Assert.Equal({"P-01", "P-02"}, dao.FindByCodes(New List(Of String) From {"P-02", "P-01", "P-99"}).Select(Function(p) p.Code).ToArray())
         Assert.Equal(secondId, Assert.Single(dao.FindBy(New CLS_ProductInfo With {.CategoryId = 7, .Name = "Te O'Hara"})).Id)
         Assert.Null(dao.GetEntityObject("P-99"))
+        Assert.Throws(Of Exception)(Function() dao.Insert(Nothing))
 
         Functions.InsertinBook("ePurchaseDetails", New List(Of LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.CLS_FieldValues) From {New LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.CLS_FieldValues("Id", secondId, FieldType.Numero)})
         Dim report As DataTable = dao.GetReport()
@@ -77,6 +78,7 @@ Public Class DefaultBooksIITests
         Assert.Null(dao.GetEntityObject(secondId))
         Assert.Equal(0, dao.Delete(bookId, secondId))
         Assert.NotNull(dao.GetEntityObject(firstId))
+        Assert.Throws(Of Exception)(Function() dao.Insert(Nothing))
     End Sub
 
     ' J89, J95
@@ -135,13 +137,17 @@ Public Class DefaultBooksIITests
         Assert.Equal({"1100", "1100"}, detalle.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("Nivel1"))).ToArray())
         Assert.Equal(2, dal.GetCuentasNivel8(New CLS_Conf_Bloq().GetBookId(CLS_CuentaContableDAL.BookName)).Rows.Count)
         Assert.Equal("BANCO SUR", Assert.Single(dal.GetCuentaByDescripcion("SUR").Rows.Cast(Of DataRow)())("Descripcion"))
+        Assert.True(dal.AltaCuentaBySCR("17, 18", "1100"))
+        Assert.True(dal.AltaCuentaBySCR("18", "1100"))
+        Assert.Equal(bancos, dal.GetCuentaInfo("1100-18").IdCuentaPadre)
+        Assert.Equal(4, dal.GetCuentasNivel8(New CLS_Conf_Bloq().GetBookId(CLS_CuentaContableDAL.BookName)).Rows.Count)
 
         DataAccess.SqlHelper.ExecuteNonQuery("INSERT INTO contactual.cat_tabest_det (nombre, fieldvalue) VALUES ('BALANCE GENERAL', '1100-02')", [GLOBAL].CONFIG.SystemConnectionString)
         Dim used As Exception = Assert.Throws(Of Exception)(Function() dal.DeleteCuenta("1100-02"))
         Assert.Contains("BALANCE GENERAL - 1100-02", used.Message)
         Assert.Equal(1, dal.DeleteCuenta("1100-01"))
         Assert.Null(dal.GetCuentaInfo("1100-01"))
-        Assert.Equal(2, dal.GetSimpleHelpTable().Rows.Count)
+        Assert.Equal(4, dal.GetSimpleHelpTable().Rows.Count)
     End Sub
 
     ''' <summary>A line of a journal entry of March 2026 on the account, in department 100.</summary>
