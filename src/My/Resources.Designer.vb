@@ -100,5 +100,18 @@ Namespace My.Resources
             End Get
         End Property
 
+        ' issue 21: virtual books
+        Friend ReadOnly Property CONFIG_ADD() As String
+            Get
+                Return ResourceManager.GetString("CONFIG_ADD")
+            End Get
+        End Property
+
+        Friend ReadOnly Property CONFIG_HDR() As String
+            Get
+                Return ResourceManager.GetString("CONFIG_HDR")
+            End Get
+        End Property
+
     End Module
 End Namespace

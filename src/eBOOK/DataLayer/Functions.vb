@@ -86,7 +86,7 @@ Namespace eBOOK.DataLayer
         End Property
 
         Public Function isReservedName(ByVal FieldName As String) As Boolean
-            Return ReservedNames.Contains(If(FieldName, String.Empty).Trim(), StringComparer.OrdinalIgnoreCase)
+            Return CLS_Book.isReservedName(FieldName)
         End Function
 
 #End Region
