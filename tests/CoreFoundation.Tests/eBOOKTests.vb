@@ -1215,3 +1215,117 @@ Public Class TemplateTests
     End Sub
 
 End Class
+
+' issue 21: virtual books and file imports
+''' <summary>eBOOK/DataLayer: virtual books' sources and import settings, Excel files, header-detail imports, capture-field help links.</summary>
+<Collection("StandIn")>
+Public Class VirtualBookTests
+
+    Private ReadOnly Fixture As StandInFixture
+
+    Public Sub New(ByVal Fixture As StandInFixture)
+        Me.Fixture = Fixture
+    End Sub
+
+    Private Shared Function Exec(ByVal sql As String, ByVal ParamArray values() As Object) As Object
+        Using connection As New SqlConnection([GLOBAL].CONFIG.SystemConnectionString), command As New SqlCommand(sql, connection)
+            For i As Integer = 0 To values.Length - 1
+                command.Parameters.AddWithValue("@p" & i, If(values(i), DBNull.Value))
+            Next
+            connection.Open()
+            Return command.ExecuteScalar()
+        End Using
+    End Function
+
+    ' J61
+    <Fact>
+    Public Sub ConfTransfVirtual_InsertsReadsUpdatesFindsAndDeletesABooksSources()
+        Dim first As New CLS_Conf_TransfVirtual With {.UCve_bloq = 6101, .UServidor = "srv1", .UUsuario = "sa", .UPassword = "pw", .UDatabase = "Origen", .UTableSchema = "dbo", .UTable = "Clientes", .UKeyCol = "CLAVE", .UTabEquiv = "eq1", .UStoredProcedure = "usp_b", .UAvanceAct = 3, .UseFile = 1, .FileName = "C:\datos\o'neil.xls", .WorkSheet = "Hoja1", .Protocolo = "TCP", .Puerto = 1521, .Service_Name = "ORCL", .ProveedorBD = 1}
+        Dim firstId As Integer = first.Insert()
+        Dim secondId As Integer = New CLS_Conf_TransfVirtual With {.UCve_bloq = 6101, .UServidor = "srv2", .UTable = "Proveedores", .UKeyCol = "RFC", .UStoredProcedure = "usp_a"}.Insert()
+        Assert.True(firstId > 0 AndAlso secondId > firstId)
+
+        Dim read As New CLS_Conf_TransfVirtual(firstId)
+        Assert.Equal({"srv1", "Origen", "dbo", "Clientes", "CLAVE", "eq1", "usp_b", "C:\datos\o'neil.xls", "Hoja1", "TCP", "ORCL"},
+                     {read.UServidor, read.UDatabase, read.UTableSchema, read.UTable, read.UKeyCol, read.UTabEquiv, read.UStoredProcedure, read.FileName, read.WorkSheet, read.Protocolo, read.Service_Name})
+        Assert.Equal({6101, 3, 1, 1521, 1}, {read.UCve_bloq, read.UAvanceAct, read.UseFile, read.Puerto, read.ProveedorBD})
+
+        read.UServidor = "srv9"
+        read.Puerto = 1522
+        read.Update()
+        Assert.Equal("srv9", New CLS_Conf_TransfVirtual(firstId).UServidor)
+        Assert.Equal(1522, New CLS_Conf_TransfVirtual(firstId).Puerto)
+        Assert.Equal("srv2", New CLS_Conf_TransfVirtual(secondId).UServidor)
+
+        Dim both = CLS_Conf_TransfVirtual.findBy(New CLS_Conf_TransfVirtual With {.UCve_bloq = 6101})
+        Assert.Equal({secondId, firstId}, both.Select(Function(c) c.UId).ToArray())
+        Assert.Equal(firstId, Assert.Single(CLS_Conf_TransfVirtual.findBy(New CLS_Conf_TransfVirtual With {.UCve_bloq = 6101, .UStoredProcedure = "usp_b", .UTabEquiv = "eq1", .UTableSchema = "dbo"})).UId)
+        Assert.Null(CLS_Conf_TransfVirtual.findBy(New CLS_Conf_TransfVirtual With {.UCve_bloq = 6199}))
+
+        Exec("UPDATE MINETRA_CONF_TRANSF_VIRTUAL SET UVOLADMIN_PADRE = 6100 WHERE UID = @p0", secondId)
+        Assert.Equal(secondId, CLS_Conf_TransfVirtual.getObjectFromBookId(6100).UId)
+
+        first.Delete(firstId)
+        Assert.Equal(0, New CLS_Conf_TransfVirtual(firstId).UId)
+        Assert.Equal(secondId, Assert.Single(CLS_Conf_TransfVirtual.findBy(New CLS_Conf_TransfVirtual With {.UCve_bloq = 6101})).UId)
+    End Sub
+
+    ' J71
+    <Fact>
+    Public Sub FileVirtualConf_InsertsReadsUpdatesAndFindsAFilesColumns()
+        Dim imported As New Date(2026, 3, 1, 10, 30, 0)
+        Dim firstId As Integer = New CLS_FileVirtualConf With {.Cve_Bloq = 7101, .Id_Doc = 71, .Hoja_Trabajo = "Hoja1", .Des_Bloq = "Ventas", .Ult_Import = imported, .Ult_Archivo = "ventas.xls", .Inc_Col = "SI", .Nom_Col = "CLIENTE", .Tip_Col = "CHAR", .Key_Col = "SI", .Org_Col = "Cliente"}.Insert()
+        Dim secondId As Integer = New CLS_FileVirtualConf With {.Cve_Bloq = 7101, .Id_Doc = 71, .Hoja_Trabajo = "Hoja1", .Des_Bloq = "Ventas", .Inc_Col = "SI", .Nom_Col = "IMPORTE", .Tip_Col = "NUMERIC", .Key_Col = "NO", .Org_Col = "Importe"}.Insert()
+        Assert.True(firstId > 0 AndAlso secondId > firstId)
+
+        Dim read As New CLS_FileVirtualConf(firstId)
+        Assert.Equal({"Hoja1", "Ventas", "ventas.xls", "SI", "CLIENTE", "CHAR", "SI", "Cliente"}, {read.Hoja_Trabajo, read.Des_Bloq, read.Ult_Archivo, read.Inc_Col, read.Nom_Col, read.Tip_Col, read.Key_Col, read.Org_Col})
+        Assert.Equal(imported, read.Ult_Import)
+
+        read.Org_Col = "Cliente O'Neil"
+        read.Des_Bloq = "Ventas 2026"
+        Assert.Equal(1, read.Update())
+        Assert.Equal("Cliente O'Neil", New CLS_FileVirtualConf(firstId).Org_Col)
+        Assert.Equal(0, New CLS_FileVirtualConf With {.Id = 99999}.Update())
+
+        Assert.Equal(2, CLS_FileVirtualConf.FindBy(New CLS_FileVirtualConf With {.Cve_Bloq = 7101}).Count)
+        Assert.Equal(secondId, Assert.Single(CLS_FileVirtualConf.FindBy(New CLS_FileVirtualConf With {.Cve_Bloq = 7101, .Tip_Col = "NUMERIC", .Hoja_Trabajo = "Hoja1"})).Id)
+        Assert.Equal(firstId, Assert.Single(CLS_FileVirtualConf.FindBy(New CLS_FileVirtualConf With {.Org_Col = "Cliente O'Neil"})).Id)
+        Assert.Null(CLS_FileVirtualConf.FindBy(New CLS_FileVirtualConf With {.Cve_Bloq = 7199}))
+        Assert.Throws(Of Exception)(Function() CLS_FileVirtualConf.FindBy(Nothing))
+    End Sub
+
+    ' J68
+    <Fact>
+    Public Sub FileVirtualCnfData_SavesReadsAndReplacesTheImportSettings()
+        Dim conf As New CLS_FILE_VIRTUAL_CNF_DATA With {.bookCode = 6801, .templateCode = 68, .BookName = "Ventas", .WorkSheetName = "Hoja1", .lastFileImported = "ventas.xls",
+            .IncludeColumn = {"Y", "N", "Y"}, .ColumnName = {"CLIENTE", "NOTA", "IMPORTE"}, .OriginalName = {"Cliente", "Nota", "Importe"}, .ColumnType = {"CHAR", "CHAR", "NUMERIC"}, .KeyColumn = {"Y", "N", "N"}}
+        conf.saveConf()
+        conf.saveConf()
+
+        Dim read As New CLS_FILE_VIRTUAL_CNF_DATA(6801)
+        Assert.Equal({"Hoja1", "Ventas", "ventas.xls"}, {read.WorkSheetName, read.BookName, read.lastFileImported})
+        Assert.Equal(68, read.templateCode)
+        Assert.Equal({"CLIENTE", "NOTA", "IMPORTE"}, read.ColumnName)
+        Assert.Equal({"Cliente", "Nota", "Importe"}, read.OriginalName)
+        Assert.Equal({"CHAR", "CHAR", "NUMERIC"}, read.ColumnType)
+        Assert.Equal({"Y", "N", "N"}, read.KeyColumn)
+        Assert.Equal({0, 2}, read.ColumnCode)
+        Assert.Equal(3, New CLS_FILE_VIRTUAL_CNF_DATA(6801, 68, "Ventas").ColumnName.Length)
+
+        Dim info As DataTable = CLS_FILE_VIRTUAL_CNF_DATA.getConfigInfo(68)
+        Assert.Equal(3, info.Rows.Count)
+        Assert.Equal("Hoja1", info.Rows(0)("worksheet_name_tx"))
+
+        Dim replacement As New DataTable()
+        For Each column In {"WORKSHEET_NAME_TX", "IMPORT_FILE_TX", "INCLUDE_YN", "COLUMN_NAME_TX", "COLUMN_TYPE_TX"}
+            replacement.Columns.Add(column)
+        Next
+        replacement.Rows.Add("Hoja2", "compras.xls", "Y", "PROVEEDOR", "CHAR")
+        Assert.Equal(0, CLS_FILE_VIRTUAL_CNF_DATA.replaceConfigInfo(68, replacement))
+        Assert.Equal(1, CInt(Exec("SELECT COUNT(*) FROM SYS_DYNAMIC_IMPORT WHERE TEMPLATE_CODE_NU = 68")))
+        Assert.Equal("Hoja2|compras.xls|Y|PROVEEDOR|CHAR", Exec("SELECT WORKSHEET_NAME_TX + '|' + IMPORT_FILE_TX + '|' + INCLUDE_YN + '|' + COLUMN_NAME_TX + '|' + COLUMN_TYPE_TX FROM SYS_DYNAMIC_IMPORT WHERE TEMPLATE_CODE_NU = 68"))
+        Assert.Equal(-1, CLS_FILE_VIRTUAL_CNF_DATA.replaceConfigInfo(68, Nothing))
+    End Sub
+
+End Class

@@ -1279,3 +1279,40 @@ CREATE VIEW iScheduleConfig_EncInst AS SELECT * FROM iScheduleConfig_Enc
 GO
 CREATE TABLE scheduledetailinst (idr numeric(9) NOT NULL)
 GO
+-- issue 21: virtual books and file imports
+-- Source of a virtual book (CLS_Conf_TransfVirtual): the server, database and table it is read from,
+-- or its file (FILENAME, WORKSHET), or its Oracle service (PROTOCOLO, PUERTO, SERVICE_NAME).
+CREATE TABLE MINETRA_CONF_TRANSF_VIRTUAL (UID int IDENTITY(1,1) NOT NULL PRIMARY KEY, UCVE_BLOQ int NULL, USERVIDOR nvarchar(128) NULL, UUSUARIO nvarchar(128) NULL, UPASSWORD nvarchar(128) NULL, UDATABASE nvarchar(128) NULL, UTABSCHEMA nvarchar(128) NULL, UTABLE nvarchar(128) NULL, UKEYCOL nvarchar(128) NULL, UTABEQUI nvarchar(128) NULL, USTOREDPRO nvarchar(128) NULL, UAVANCEACT int NULL, USEFILE int NULL, FILENAME nvarchar(500) NULL, WORKSHET nvarchar(128) NULL, PROTOCOLO nvarchar(20) NULL, PUERTO int NULL, SERVICE_NAME nvarchar(128) NULL, PROVEEDORBD int NULL, UVOLADMIN_PADRE int NULL)
+GO
+-- Columns of a virtual book's file (CLS_FileVirtualConf).
+CREATE TABLE TB_FILES_VIRTUAL_CONF (ID_TB_FILES_VIRTUAL_CONF int IDENTITY(1,1) NOT NULL PRIMARY KEY, CVE_BLOQ int NULL, ID_DOCUMENTO int NULL, HOJA_TRABAJO nvarchar(128) NULL, DES_BLOQ nvarchar(255) NULL, ULT_IMPORT datetime NULL, ULT_ARCHIVO nvarchar(500) NULL, INC_COL nvarchar(10) NULL, NOM_COL nvarchar(128) NULL, TIP_COL nvarchar(30) NULL, KEY_COL nvarchar(10) NULL, ORIGINATOR_COL nvarchar(128) NULL)
+GO
+-- Import settings of a file's columns (CLS_FILE_VIRTUAL_CNF_DATA), one row a column.
+CREATE TABLE SYS_DYNAMIC_IMPORT (BOOK_CODE_NU int NULL, TEMPLATE_CODE_NU int NULL, BOOK_NAME_TX nvarchar(255) NULL, WORKSHEET_NAME_TX nvarchar(128) NULL, IMPORT_FILE_TX nvarchar(500) NULL, INCLUDE_YN nvarchar(10) NULL, COLUMN_NAME_TX nvarchar(128) NULL, ORIGINAL_NAME_TX nvarchar(128) NULL, COLUMN_TYPE_TX nvarchar(30) NULL, KEY_COLUMN_YN nvarchar(10) NULL, LENGTH_NU int NULL, IMPORT_DATE_DT datetime NULL)
+GO
+-- saveConf starts a book's settings afresh: the rows it writes replace the book's earlier ones.
+CREATE PROCEDURE SP_GEN_CONFIG_FILE @BOOK_CODE int, @TEMPLATE_CODE int, @BOOK_NAME nvarchar(255)
+AS
+DELETE FROM SYS_DYNAMIC_IMPORT WHERE BOOK_CODE_NU = @BOOK_CODE AND TEMPLATE_CODE_NU = @TEMPLATE_CODE AND BOOK_NAME_TX = @BOOK_NAME
+GO
+-- Header-detail import setups (CLS_HEADERDETAIL_IMPORT): the internal book HdrDetImport_Sist, its
+-- header a setup (Id is its key) and its detail the setup's field mappings.
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('HdrDetImport_Sist', 'Importaciones encabezado-detalle', 'ENABLED', 'False', 0, 0, 1, 0, 0, 'HdrDetImport_Sist_Enc', 'HdrDetImport_Sist_Det', GETDATE(), GETDATE())
+GO
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'HdrDetImport_Sist'
+GO
+CREATE TABLE HdrDetImport_Sist_Enc (HdrDetImport_SistId int IDENTITY(1,1) NOT NULL PRIMARY KEY, Id AS (HdrDetImport_SistId), Actualizb_Usuario nvarchar(50) NULL, Actualizb_RegistroId int NULL, Actualizb_AtributoId int NULL, Actualizb_FormatoCampoDinamicoId int NULL, Actualizb_LibroImportacionId int NULL, Actualizb_BorradoId int NULL)
+GO
+CREATE TABLE HdrDetImport_Sist_Det (HdrDetImport_Sist_DetId int IDENTITY(1,1) NOT NULL PRIMARY KEY, HdrDetImport_SistId int NULL, Actualizb_Usuario nvarchar(50) NULL, ConfigType nvarchar(20) NULL, SourceField nvarchar(128) NULL, TargetField nvarchar(128) NULL, Actualizb_BorradoId int NULL)
+GO
+-- The books an import writes into (Libro) and reads from (Super_Libros), by id.
+CREATE TABLE Libro (Libro1Id int NOT NULL PRIMARY KEY, Nombre nvarchar(255) NULL, Actualizb_BorradoId int NULL)
+GO
+CREATE TABLE Super_Libros (SUPER_LibrosId int NOT NULL PRIMARY KEY, Nombre nvarchar(255) NULL)
+GO
+-- Help links of capture fields (CLS_IDRELACIONAL): field Campo of document Num_Doc of book Cve_Bloq
+-- (table Tab_Bloq) holds Dato, a value of field Campo_Ayuda of help table Tab_Ayuda.
+CREATE TABLE CAT_AYUDACAPTURA (ID int IDENTITY(1,1) NOT NULL PRIMARY KEY, Tab_Ayuda nvarchar(128) NULL, Campo_Ayuda nvarchar(128) NULL, Enc_DetAyuda int NULL, Tipo_Ayuda nvarchar(20) NULL, Cve_Bloq int NULL, Tab_Bloq nvarchar(128) NULL, Num_Doc int NULL, TipoSec nvarchar(128) NULL, Enc_Det int NULL, Campo nvarchar(128) NULL, Dato int NULL)
+GO

@@ -1551,3 +1551,41 @@ GO
 IF OBJECT_ID('scheduledetailinst') IS NULL
 CREATE TABLE scheduledetailinst (idr numeric(9) NOT NULL)
 GO
+-- issue 21: virtual books and file imports
+IF OBJECT_ID('MINETRA_CONF_TRANSF_VIRTUAL') IS NULL
+CREATE TABLE MINETRA_CONF_TRANSF_VIRTUAL (UID int IDENTITY(1,1) NOT NULL PRIMARY KEY, UCVE_BLOQ int NULL, USERVIDOR nvarchar(128) NULL, UUSUARIO nvarchar(128) NULL, UPASSWORD nvarchar(128) NULL, UDATABASE nvarchar(128) NULL, UTABSCHEMA nvarchar(128) NULL, UTABLE nvarchar(128) NULL, UKEYCOL nvarchar(128) NULL, UTABEQUI nvarchar(128) NULL, USTOREDPRO nvarchar(128) NULL, UAVANCEACT int NULL, USEFILE int NULL, FILENAME nvarchar(500) NULL, WORKSHET nvarchar(128) NULL, PROTOCOLO nvarchar(20) NULL, PUERTO int NULL, SERVICE_NAME nvarchar(128) NULL, PROVEEDORBD int NULL, UVOLADMIN_PADRE int NULL)
+GO
+IF OBJECT_ID('TB_FILES_VIRTUAL_CONF') IS NULL
+CREATE TABLE TB_FILES_VIRTUAL_CONF (ID_TB_FILES_VIRTUAL_CONF int IDENTITY(1,1) NOT NULL PRIMARY KEY, CVE_BLOQ int NULL, ID_DOCUMENTO int NULL, HOJA_TRABAJO nvarchar(128) NULL, DES_BLOQ nvarchar(255) NULL, ULT_IMPORT datetime NULL, ULT_ARCHIVO nvarchar(500) NULL, INC_COL nvarchar(10) NULL, NOM_COL nvarchar(128) NULL, TIP_COL nvarchar(30) NULL, KEY_COL nvarchar(10) NULL, ORIGINATOR_COL nvarchar(128) NULL)
+GO
+IF OBJECT_ID('SYS_DYNAMIC_IMPORT') IS NULL
+CREATE TABLE SYS_DYNAMIC_IMPORT (BOOK_CODE_NU int NULL, TEMPLATE_CODE_NU int NULL, BOOK_NAME_TX nvarchar(255) NULL, WORKSHEET_NAME_TX nvarchar(128) NULL, IMPORT_FILE_TX nvarchar(500) NULL, INCLUDE_YN nvarchar(10) NULL, COLUMN_NAME_TX nvarchar(128) NULL, ORIGINAL_NAME_TX nvarchar(128) NULL, COLUMN_TYPE_TX nvarchar(30) NULL, KEY_COLUMN_YN nvarchar(10) NULL, LENGTH_NU int NULL, IMPORT_DATE_DT datetime NULL)
+GO
+IF OBJECT_ID('SP_GEN_CONFIG_FILE') IS NULL
+EXEC ('CREATE PROCEDURE SP_GEN_CONFIG_FILE @BOOK_CODE int, @TEMPLATE_CODE int, @BOOK_NAME nvarchar(255)
+AS
+DELETE FROM SYS_DYNAMIC_IMPORT WHERE BOOK_CODE_NU = @BOOK_CODE AND TEMPLATE_CODE_NU = @TEMPLATE_CODE AND BOOK_NAME_TX = @BOOK_NAME')
+GO
+IF NOT EXISTS (SELECT 1 FROM CONF_BLOQ WHERE Name = 'HdrDetImport_Sist')
+INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
+VALUES ('HdrDetImport_Sist', 'Importaciones encabezado-detalle', 'ENABLED', 'False', 0, 0, 1, 0, 0, 'HdrDetImport_Sist_Enc', 'HdrDetImport_Sist_Det', GETDATE(), GETDATE())
+GO
+IF NOT EXISTS (SELECT 1 FROM p_Bloques WHERE Nombre_bloq = 'HdrDetImport_Sist')
+INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET)
+SELECT ID_BLOQ, Name, HeaderTableName, DetailTableName FROM CONF_BLOQ WHERE Name = 'HdrDetImport_Sist'
+GO
+IF OBJECT_ID('HdrDetImport_Sist_Enc') IS NULL
+CREATE TABLE HdrDetImport_Sist_Enc (HdrDetImport_SistId int IDENTITY(1,1) NOT NULL PRIMARY KEY, Id AS (HdrDetImport_SistId), Actualizb_Usuario nvarchar(50) NULL, Actualizb_RegistroId int NULL, Actualizb_AtributoId int NULL, Actualizb_FormatoCampoDinamicoId int NULL, Actualizb_LibroImportacionId int NULL, Actualizb_BorradoId int NULL)
+GO
+IF OBJECT_ID('HdrDetImport_Sist_Det') IS NULL
+CREATE TABLE HdrDetImport_Sist_Det (HdrDetImport_Sist_DetId int IDENTITY(1,1) NOT NULL PRIMARY KEY, HdrDetImport_SistId int NULL, Actualizb_Usuario nvarchar(50) NULL, ConfigType nvarchar(20) NULL, SourceField nvarchar(128) NULL, TargetField nvarchar(128) NULL, Actualizb_BorradoId int NULL)
+GO
+IF OBJECT_ID('Libro') IS NULL
+CREATE TABLE Libro (Libro1Id int NOT NULL PRIMARY KEY, Nombre nvarchar(255) NULL, Actualizb_BorradoId int NULL)
+GO
+IF OBJECT_ID('Super_Libros') IS NULL
+CREATE TABLE Super_Libros (SUPER_LibrosId int NOT NULL PRIMARY KEY, Nombre nvarchar(255) NULL)
+GO
+IF OBJECT_ID('CAT_AYUDACAPTURA') IS NULL
+CREATE TABLE CAT_AYUDACAPTURA (ID int IDENTITY(1,1) NOT NULL PRIMARY KEY, Tab_Ayuda nvarchar(128) NULL, Campo_Ayuda nvarchar(128) NULL, Enc_DetAyuda int NULL, Tipo_Ayuda nvarchar(20) NULL, Cve_Bloq int NULL, Tab_Bloq nvarchar(128) NULL, Num_Doc int NULL, TipoSec nvarchar(128) NULL, Enc_Det int NULL, Campo nvarchar(128) NULL, Dato int NULL)
+GO

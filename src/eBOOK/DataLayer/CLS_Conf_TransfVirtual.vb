@@ -241,25 +241,25 @@ Public Class CLS_Conf_TransfVirtual
     Public Function GetInsertScript() As String
         Dim sql As String = String.Empty
         Try
-            Dim sb As New System.Text.StringBuilder("INSERT INTO MINETRA_CONF_TRANSF_VIRTUAL (UCVE_BLOQ ,USERVIDOR ,UUSUARIO ,UPASSWORD ,UDATABASE ,UTABSCHEMA ,UTABLE ,UKEYCOL ,UTABEQUI ,USTOREDPRO, Filename,Workshet, Protocolo,Puerto,Service_Name, ProveedorBD) VALUES (")
+            Dim sb As New System.Text.StringBuilder("INSERT INTO MINETRA_CONF_TRANSF_VIRTUAL (UCVE_BLOQ ,USERVIDOR ,UUSUARIO ,UPASSWORD ,UDATABASE ,UTABSCHEMA ,UTABLE ,UKEYCOL ,UTABEQUI ,USTOREDPRO, UAVANCEACT, USEFILE, Filename,Workshet, Service_Name,Protocolo,Puerto, ProveedorBD) VALUES (")
             sb.Append(m_Ucve_bloq & ",")
-            sb.Append(Funciones.sqlEscape(m_uservidor) & ",")
-            sb.Append(Funciones.sqlEscape(m_uusuario) & ",")
-            sb.Append(Funciones.sqlEscape(m_upassword) & ",")
-            sb.Append(Funciones.sqlEscape(m_udatabase) & ",")
-            sb.Append(Funciones.sqlEscape(m_utableschema) & ",")
-            sb.Append(Funciones.sqlEscape(m_utable) & ",")
-            sb.Append(Funciones.sqlEscape(m_ukeycol) & ",")
-            sb.Append(Funciones.sqlEscape(m_utabequiv) & ",")
-            sb.Append(Funciones.sqlEscape(m_ustoredprocedure) & ",")
+            sb.Append(SqlQuote(m_uservidor) & ",")
+            sb.Append(SqlQuote(m_uusuario) & ",")
+            sb.Append(SqlQuote(m_upassword) & ",")
+            sb.Append(SqlQuote(m_udatabase) & ",")
+            sb.Append(SqlQuote(m_utableschema) & ",")
+            sb.Append(SqlQuote(m_utable) & ",")
+            sb.Append(SqlQuote(m_ukeycol) & ",")
+            sb.Append(SqlQuote(m_utabequiv) & ",")
+            sb.Append(SqlQuote(m_ustoredprocedure) & ",")
             sb.Append(Me.m_UAvanceAct & ",")
             sb.Append(Me.m_UseFile & ",")
-            sb.Append(Funciones.sqlEscape(m_Filename) & ",")
-            sb.Append(Funciones.sqlEscape(m_workshet) & ",")
-            sb.Append(Funciones.sqlEscape(Me.m_servicename) & ",")
-            sb.Append(Funciones.sqlEscape(m_Protocolo) & ",")
-            sb.Append(Funciones.sqlEscape(Me.m_Puerto) & ",")
-            sb.Append(Funciones.sqlEscape(CStr(Me.m_ProveedorBD)) & ")")
+            sb.Append(SqlQuote(m_Filename) & ",")
+            sb.Append(SqlQuote(m_workshet) & ",")
+            sb.Append(SqlQuote(Me.m_servicename) & ",")
+            sb.Append(SqlQuote(m_Protocolo) & ",")
+            sb.Append(SqlQuote(Me.m_Puerto) & ",")
+            sb.Append(SqlQuote(CStr(Me.m_ProveedorBD)) & ")")
 
 
             sql = sb.ToString
@@ -277,7 +277,7 @@ Public Class CLS_Conf_TransfVirtual
     ''' </summary>
     Public Overloads Function Insert() As Integer
         Try
-            Dim id As Integer = SqlHelper.ExecuteScalar(Me.GetInsertScript, [GLOBAL].CONFIG.SystemConnectionString)
+            Dim id As Integer = SqlHelper.ExecuteScalar(Me.GetInsertScript & "; SELECT SCOPE_IDENTITY()", [GLOBAL].CONFIG.SystemConnectionString)
 
             Return id
         Catch ex As Exception
@@ -293,23 +293,23 @@ Public Class CLS_Conf_TransfVirtual
         Try
             Dim sb As New System.Text.StringBuilder("UPDATE MINETRA_CONF_TRANSF_VIRTUAL SET ")
             sb.Append("UCVE_BLOQ=" & m_Ucve_bloq & ",")
-            sb.Append("USERVIDOR=" & Funciones.sqlEscape(m_uservidor) & ",")
-            sb.Append("UUSUARIO=" & Funciones.sqlEscape(m_uusuario) & ",")
-            sb.Append("UPASSWORD=" & Funciones.sqlEscape(m_upassword) & ",")
-            sb.Append("UDATABASE=" & Funciones.sqlEscape(m_udatabase) & ",")
-            sb.Append("UTABSCHEMA=" & Funciones.sqlEscape(m_utableschema) & ",")
-            sb.Append("UTABLE=" & Funciones.sqlEscape(m_utable) & ",")
-            sb.Append("UKEYCOL=" & Funciones.sqlEscape(m_ukeycol) & ",")
-            sb.Append("UTABEQUI=" & Funciones.sqlEscape(m_utabequiv) & ",")
-            sb.Append("USTOREDPRO=" & Funciones.sqlEscape(m_ustoredprocedure) & ",")
+            sb.Append("USERVIDOR=" & SqlQuote(m_uservidor) & ",")
+            sb.Append("UUSUARIO=" & SqlQuote(m_uusuario) & ",")
+            sb.Append("UPASSWORD=" & SqlQuote(m_upassword) & ",")
+            sb.Append("UDATABASE=" & SqlQuote(m_udatabase) & ",")
+            sb.Append("UTABSCHEMA=" & SqlQuote(m_utableschema) & ",")
+            sb.Append("UTABLE=" & SqlQuote(m_utable) & ",")
+            sb.Append("UKEYCOL=" & SqlQuote(m_ukeycol) & ",")
+            sb.Append("UTABEQUI=" & SqlQuote(m_utabequiv) & ",")
+            sb.Append("USTOREDPRO=" & SqlQuote(m_ustoredprocedure) & ",")
             sb.Append("UAVANCEACT=" & Me.m_UAvanceAct & ",")
             sb.Append("USEFILE=" & Me.m_UseFile & ",")
-            sb.Append("FILENAME=" & Funciones.sqlEscape(m_Filename) & ",")
-            sb.Append("WORKSHET=" & Funciones.sqlEscape(m_workshet) & ",")
-            sb.Append("SERVICE_NAME=" & Funciones.sqlEscape(Me.m_servicename) & ",")
-            sb.Append("PROTOCOLO=" & Funciones.sqlEscape(m_Protocolo) & ",")
-            sb.Append("PUERTO=" & Funciones.sqlEscape(m_Puerto) & ",")
-            sb.Append("PROVEEDORBD=" & Funciones.sqlEscape(CStr(Me.m_ProveedorBD)))
+            sb.Append("FILENAME=" & SqlQuote(m_Filename) & ",")
+            sb.Append("WORKSHET=" & SqlQuote(m_workshet) & ",")
+            sb.Append("SERVICE_NAME=" & SqlQuote(Me.m_servicename) & ",")
+            sb.Append("PROTOCOLO=" & SqlQuote(m_Protocolo) & ",")
+            sb.Append("PUERTO=" & SqlQuote(m_Puerto) & ",")
+            sb.Append("PROVEEDORBD=" & SqlQuote(CStr(Me.m_ProveedorBD)))
             sb.Append(" WHERE UID=" & Me.m_uid & ";")
 
 
@@ -458,15 +458,15 @@ Public Class CLS_Conf_TransfVirtual
     Public Function GetInsertScriptOracle(ByVal m_uservidor As String, ByVal m_uusuario As String, ByVal m_upassword As String, ByVal m_udatabase As String, ByVal m_ustoredprocedure As String, ByVal m_Service_Name As String, ByVal m_Protocolo As String, ByVal m_Puerto As String, ByVal m_ProveedorBD As String)
         Try
             Dim sb As New System.Text.StringBuilder("INSERT INTO MINETRA_CONF_TRANSF_VIRTUAL (USERVIDOR ,UUSUARIO ,UPASSWORD ,UDATABASE ,USTOREDPRO, Service_Name, Protocolo, Puerto, ProveedorBD) VALUES (")
-            sb.Append(Funciones.sqlEscape(m_uservidor) & ",")
-            sb.Append(Funciones.sqlEscape(m_uusuario) & ",")
-            sb.Append(Funciones.sqlEscape(m_upassword) & ",")
-            sb.Append(Funciones.sqlEscape(m_udatabase) & ",")
-            sb.Append(Funciones.sqlEscape(m_ustoredprocedure) & ",")
-            sb.Append(Funciones.sqlEscape(m_Service_Name) & ",")
-            sb.Append(Funciones.sqlEscape(m_Protocolo) & ",")
-            sb.Append(Funciones.sqlEscape(m_Puerto) & ",")
-            sb.Append(Funciones.sqlEscape(m_ProveedorBD) & ")")
+            sb.Append(SqlQuote(m_uservidor) & ",")
+            sb.Append(SqlQuote(m_uusuario) & ",")
+            sb.Append(SqlQuote(m_upassword) & ",")
+            sb.Append(SqlQuote(m_udatabase) & ",")
+            sb.Append(SqlQuote(m_ustoredprocedure) & ",")
+            sb.Append(SqlQuote(m_Service_Name) & ",")
+            sb.Append(SqlQuote(m_Protocolo) & ",")
+            sb.Append(SqlQuote(m_Puerto) & ",")
+            sb.Append(SqlQuote(m_ProveedorBD) & ")")
             SqlHelper.ExecuteNonQuery(sb.ToString, [GLOBAL].CONFIG.SystemConnectionString)
         Catch ex As Exception
             Dim errMsg As String = "Error al Generar el Script de alta de Datos ! : " & ex.Message
@@ -483,15 +483,15 @@ Public Class CLS_Conf_TransfVirtual
     Public Function GetUpdateScriptOracle(ByVal m_uservidor As String, ByVal m_uusuario As String, ByVal m_upassword As String, ByVal m_udatabase As String, ByVal m_ustoredprocedure As String, ByVal m_Service_Name As String, ByVal m_Protocolo As String, ByVal m_Puerto As String, ByVal m_ProveedorBD As String, ByVal ID As Integer)
         Try
             Dim sb As New System.Text.StringBuilder("UPDATE MINETRA_CONF_TRANSF_VIRTUAL SET ")
-            sb.Append("USERVIDOR=" & Funciones.sqlEscape(m_uservidor) & ",")
-            sb.Append("UUSUARIO=" & Funciones.sqlEscape(m_uusuario) & ",")
-            sb.Append("UPASSWORD=" & Funciones.sqlEscape(m_upassword) & ",")
-            sb.Append("UDATABASE=" & Funciones.sqlEscape(m_udatabase) & ",")
-            sb.Append("USTOREDPRO=" & Funciones.sqlEscape(m_ustoredprocedure) & ",")
-            sb.Append("SERVICE_NAME=" & Funciones.sqlEscape(m_Service_Name) & ",")
-            sb.Append("PROTOCOLO=" & Funciones.sqlEscape(m_Protocolo) & ",")
-            sb.Append("PUERTO=" & Funciones.sqlEscape(m_Puerto) & ",")
-            sb.Append("PROVEEDORBD=" & Funciones.sqlEscape(m_ProveedorBD))
+            sb.Append("USERVIDOR=" & SqlQuote(m_uservidor) & ",")
+            sb.Append("UUSUARIO=" & SqlQuote(m_uusuario) & ",")
+            sb.Append("UPASSWORD=" & SqlQuote(m_upassword) & ",")
+            sb.Append("UDATABASE=" & SqlQuote(m_udatabase) & ",")
+            sb.Append("USTOREDPRO=" & SqlQuote(m_ustoredprocedure) & ",")
+            sb.Append("SERVICE_NAME=" & SqlQuote(m_Service_Name) & ",")
+            sb.Append("PROTOCOLO=" & SqlQuote(m_Protocolo) & ",")
+            sb.Append("PUERTO=" & SqlQuote(m_Puerto) & ",")
+            sb.Append("PROVEEDORBD=" & SqlQuote(m_ProveedorBD))
             sb.Append(String.Format(" WHERE USTOREDPRO = '{0}' AND UID = {1}", Replace(m_ustoredprocedure, "'", "''"), ID))
             SqlHelper.ExecuteNonQuery(sb.ToString, [GLOBAL].CONFIG.SystemConnectionString)
         Catch ex As Exception
@@ -597,16 +597,16 @@ Public Class CLS_Conf_TransfVirtual
                 End If
                 If Conf.UStoredProcedure <> origen.UStoredProcedure Then
                     If (where.Trim = String.Empty) Then
-                        where &= " UStoredProcedure = '" & Replace(Conf.UStoredProcedure, "'", "''") & "'"
+                        where &= " USTOREDPRO = '" & Replace(Conf.UStoredProcedure, "'", "''") & "'"
                     Else
-                        where &= " and UStoredProcedure = '" & Replace(Conf.UStoredProcedure, "'", "''") & "'"
+                        where &= " and USTOREDPRO = '" & Replace(Conf.UStoredProcedure, "'", "''") & "'"
                     End If
                 End If
                 If Conf.UTabEquiv <> origen.UTabEquiv Then
                     If (where.Trim = String.Empty) Then
-                        where &= " UTabEquiv = '" & Replace(Conf.UTabEquiv, "'", "''") & "'"
+                        where &= " UTABEQUI = '" & Replace(Conf.UTabEquiv, "'", "''") & "'"
                     Else
-                        where &= " and UTabEquiv = '" & Replace(Conf.UTabEquiv, "'", "''") & "'"
+                        where &= " and UTABEQUI = '" & Replace(Conf.UTabEquiv, "'", "''") & "'"
                     End If
                 End If
                 If Conf.UTable <> origen.UTable Then
@@ -618,9 +618,9 @@ Public Class CLS_Conf_TransfVirtual
                 End If
                 If Conf.UTableSchema <> origen.UTableSchema Then
                     If (where.Trim = String.Empty) Then
-                        where &= " UTableSchema = '" & Replace(Conf.UTableSchema, "'", "''") & "'"
+                        where &= " UTABSCHEMA = '" & Replace(Conf.UTableSchema, "'", "''") & "'"
                     Else
-                        where &= " and UTableSchema = '" & Replace(Conf.UTableSchema, "'", "''") & "'"
+                        where &= " and UTABSCHEMA = '" & Replace(Conf.UTableSchema, "'", "''") & "'"
                     End If
                 End If
                 If Conf.UUsuario <> origen.UUsuario Then

@@ -165,7 +165,7 @@ Public Class CLS_FILE_VIRTUAL_CNF_DATA
         Dim rowCount As Integer, i As Integer, j As Integer = 0
 
         WorkSheetName = String.Empty
-        BookName = String.Empty
+        Me.BookName = String.Empty
         ReDim IncludeColumn(0)
         ReDim ColumnName(0)
         ReDim OriginalName(0)
@@ -245,7 +245,7 @@ Public Class CLS_FILE_VIRTUAL_CNF_DATA
                 BookName = ds.Tables("CONFIGURATION_TABLE").Rows(0).Item("BOOK_NAME_TX").ToString.Trim()
 
                 Me.bookCode = BookId
-                Me.templateCode = templateCode
+                Me.templateCode = ds.Tables("CONFIGURATION_TABLE").Rows(0).Item("TEMPLATE_CODE_NU")
                 Me.lastImportDate = ds.Tables("CONFIGURATION_TABLE").Rows(0).Item("IMPORT_DATE_DT")
                 Me.lastFileImported = ds.Tables("CONFIGURATION_TABLE").Rows(0).Item("IMPORT_FILE_TX")
 
@@ -293,8 +293,8 @@ Public Class CLS_FILE_VIRTUAL_CNF_DATA
             rowCount = Me.IncludeColumn.Length
 
             For i = 1 To rowCount
-                sql = sql & header & Me.bookCode & ",'" & Me.templateCode & "','" & Replace(Me.WorkSheetName, "'", "''") & "','" &
-                            Replace(Me.BookName, "'", "''") & "','" & Replace(Me.lastFileImported, "'", "''") & "','" & Replace(Me.IncludeColumn(i - 1), "'", "''") & "','" & Replace(Me.ColumnName(i - 1), "'", "''") & "','" & Replace(Me.ColumnType(i - 1), "'", "''") & "','" & Replace(Me.KeyColumn(i - 1), "'", "''") & "','" & Replace(Me.OriginalName(i - 1), "'", "''") & "',50,GETDATE());"
+                sql = sql & header & Me.bookCode & ",'" & Me.templateCode & "','" & Replace(Me.BookName, "'", "''") & "','" &
+                            Replace(Me.WorkSheetName, "'", "''") & "','" & Replace(Me.lastFileImported, "'", "''") & "','" & Replace(Me.IncludeColumn(i - 1), "'", "''") & "','" & Replace(Me.ColumnName(i - 1), "'", "''") & "','" & Replace(Me.OriginalName(i - 1), "'", "''") & "','" & Replace(Me.ColumnType(i - 1), "'", "''") & "','" & Replace(Me.KeyColumn(i - 1), "'", "''") & "',50,GETDATE());"
             Next i
 
             PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery(sql, globalConfig.CONN_STRING_BOOK)
@@ -321,7 +321,7 @@ Public Class CLS_FILE_VIRTUAL_CNF_DATA
         Try
             If IsNothing(dt) Then Return -1
             sql = "DELETE sys_dynamic_import WHERE template_code_nu = " & templateId & ";"
-            Dim header As String = "INSERT INTO sys_dynamic_import (BOOK_CODE_NU, TEMPLATE_CODE_NU, WORKSHEET_NAME_TX, include_yn, column_name_tx, original_name_tx, COLUMN_TYPE_TX, KEY_COLUMN_YN) "
+            Dim header As String = "INSERT INTO sys_dynamic_import (TEMPLATE_CODE_NU, WORKSHEET_NAME_TX, IMPORT_FILE_TX, include_yn, column_name_tx, COLUMN_TYPE_TX) "
             Dim totalRows As Integer = dt.Rows.Count
             Dim i As Integer
 

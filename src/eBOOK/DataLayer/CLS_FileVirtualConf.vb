@@ -139,19 +139,19 @@ Namespace eBOOK.DataLayer
         Public Function GetUpdateScript() As String
             Dim StrSQL As String
             Try
-                ' Unlike the insert, numbers here are unquoted and text passes through sqlEscape.
+                ' Unlike the insert, numbers here are unquoted and text passes through SqlQuote.
                 StrSQL = "UPDATE TB_FILES_VIRTUAL_CONF SET" +
                     " CVE_BLOQ = " + CStr(Cve_Bloq) + "," +
                     " ID_DOCUMENTO = " + CStr(Id_Doc) + "," +
-                    " HOJA_TRABAJO = " + sqlEscape(Hoja_Trabajo) + "," +
-                    " DES_BLOQ = " + sqlEscape(Des_Bloq) + "," +
+                    " HOJA_TRABAJO = " + SqlQuote(Hoja_Trabajo) + "," +
+                    " DES_BLOQ = " + SqlQuote(Des_Bloq) + "," +
                     " ULT_IMPORT = '" + Format(Ult_Import, "yyyy-MM-dd HH:mm:ss") + "'," +
-                    " ULT_ARCHIVO = " + sqlEscape(Ult_Archivo) + "," +
-                    " INC_COL = " + sqlEscape(Inc_Col) + "," +
-                    " NOM_COL = " + sqlEscape(Nom_Col) + "," +
-                    " TIP_COL = " + sqlEscape(Tip_Col) + "," +
-                    " KEY_COL = " + sqlEscape(Key_Col) + "," +
-                    " ORIGINATOR_COL = " + sqlEscape(Org_Col) +
+                    " ULT_ARCHIVO = " + SqlQuote(Ult_Archivo) + "," +
+                    " INC_COL = " + SqlQuote(Inc_Col) + "," +
+                    " NOM_COL = " + SqlQuote(Nom_Col) + "," +
+                    " TIP_COL = " + SqlQuote(Tip_Col) + "," +
+                    " KEY_COL = " + SqlQuote(Key_Col) + "," +
+                    " ORIGINATOR_COL = " + SqlQuote(Org_Col) +
                     " WHERE ID_TB_FILES_VIRTUAL_CONF = " + CStr(Math.Abs(Id)) + ""
             Catch ex As Exception
                 Dim msg = "Hubo un error al ejecutar el Metodo GetUpdateScript de la Clase FileVirtualConf. " & ex.Message
@@ -206,17 +206,17 @@ Namespace eBOOK.DataLayer
                             ' Des_Bloq and Hoja_Trabajo are trimmed before matching. The column
                             ' fields below are matched with their spaces kept, so " A " is
                             ' searched for as " A ".
-                            strWhere = strWhere + " AND DES_BLOQ = " + sqlEscape(ObjFileVirtualConf.Des_Bloq.Trim) + ""
+                            strWhere = strWhere + " AND DES_BLOQ = " + SqlQuote(ObjFileVirtualConf.Des_Bloq.Trim) + ""
                         Else
-                            strWhere = strWhere + " AND DES_BLOQ = " + sqlEscape(ObjFileVirtualConf.Des_Bloq.Trim) + ""
+                            strWhere = strWhere + " AND DES_BLOQ = " + SqlQuote(ObjFileVirtualConf.Des_Bloq.Trim) + ""
                         End If
                     End If
                     If ObjFileVirtualConf.Hoja_Trabajo.Trim.ToUpper = emptyFileVirtualConf.Hoja_Trabajo.Trim.ToUpper Then
                     Else
                         If strWhere.Trim = String.Empty Then
-                            strWhere = strWhere + " AND HOJA_TRABAJO = " + sqlEscape(ObjFileVirtualConf.Hoja_Trabajo.Trim) + ""
+                            strWhere = strWhere + " AND HOJA_TRABAJO = " + SqlQuote(ObjFileVirtualConf.Hoja_Trabajo.Trim) + ""
                         Else
-                            strWhere = strWhere + " AND HOJA_TRABAJO = " + sqlEscape(ObjFileVirtualConf.Hoja_Trabajo.Trim) + ""
+                            strWhere = strWhere + " AND HOJA_TRABAJO = " + SqlQuote(ObjFileVirtualConf.Hoja_Trabajo.Trim) + ""
                         End If
                     End If
                     If ObjFileVirtualConf.Id = emptyFileVirtualConf.Id Then
@@ -238,49 +238,49 @@ Namespace eBOOK.DataLayer
                     If ObjFileVirtualConf.Inc_Col.Trim.ToUpper = emptyFileVirtualConf.Inc_Col.Trim.ToUpper Then
                     Else
                         If strWhere.Trim = String.Empty Then
-                            strWhere = strWhere + " AND INC_COL = " + sqlEscape(ObjFileVirtualConf.Inc_Col) + ""
+                            strWhere = strWhere + " AND INC_COL = " + SqlQuote(ObjFileVirtualConf.Inc_Col) + ""
                         Else
-                            strWhere = strWhere + " AND INC_COL = " + sqlEscape(ObjFileVirtualConf.Inc_Col) + ""
+                            strWhere = strWhere + " AND INC_COL = " + SqlQuote(ObjFileVirtualConf.Inc_Col) + ""
                         End If
                     End If
                     If ObjFileVirtualConf.Key_Col.Trim.ToUpper = emptyFileVirtualConf.Key_Col.Trim.ToUpper Then
                     Else
                         If strWhere.Trim = String.Empty Then
-                            strWhere = strWhere + " AND KEY_COL = " + sqlEscape(ObjFileVirtualConf.Key_Col) + ""
+                            strWhere = strWhere + " AND KEY_COL = " + SqlQuote(ObjFileVirtualConf.Key_Col) + ""
                         Else
-                            strWhere = strWhere + " AND KEY_COL = " + sqlEscape(ObjFileVirtualConf.Key_Col) + ""
+                            strWhere = strWhere + " AND KEY_COL = " + SqlQuote(ObjFileVirtualConf.Key_Col) + ""
                         End If
                     End If
                     If ObjFileVirtualConf.Nom_Col.Trim.ToUpper = emptyFileVirtualConf.Nom_Col.Trim.ToUpper Then
                     Else
                         If strWhere.Trim = String.Empty Then
-                            strWhere = strWhere + " AND NOM_COL = " + sqlEscape(ObjFileVirtualConf.Nom_Col) + ""
+                            strWhere = strWhere + " AND NOM_COL = " + SqlQuote(ObjFileVirtualConf.Nom_Col) + ""
                         Else
-                            strWhere = strWhere + " AND NOM_COL = " + sqlEscape(ObjFileVirtualConf.Nom_Col) + ""
+                            strWhere = strWhere + " AND NOM_COL = " + SqlQuote(ObjFileVirtualConf.Nom_Col) + ""
                         End If
                     End If
                     If ObjFileVirtualConf.Org_Col.Trim.ToUpper = emptyFileVirtualConf.Org_Col.Trim.ToUpper Then
                     Else
                         If strWhere.Trim = String.Empty Then
-                            strWhere = strWhere + " AND ORIGINATOR_COL = " + sqlEscape(ObjFileVirtualConf.Org_Col) + ""
+                            strWhere = strWhere + " AND ORIGINATOR_COL = " + SqlQuote(ObjFileVirtualConf.Org_Col) + ""
                         Else
-                            strWhere = strWhere + " AND ORIGINATOR_COL = " + sqlEscape(ObjFileVirtualConf.Org_Col) + ""
+                            strWhere = strWhere + " AND ORIGINATOR_COL = " + SqlQuote(ObjFileVirtualConf.Org_Col) + ""
                         End If
                     End If
                     If ObjFileVirtualConf.Tip_Col.Trim.ToUpper = emptyFileVirtualConf.Tip_Col.Trim.ToUpper Then
                     Else
                         If strWhere.Trim = String.Empty Then
-                            strWhere = strWhere + " AND TIP_COL = " + sqlEscape(ObjFileVirtualConf.Tip_Col) + ""
+                            strWhere = strWhere + " AND TIP_COL = " + SqlQuote(ObjFileVirtualConf.Tip_Col) + ""
                         Else
-                            strWhere = strWhere + " AND TIP_COL = " + sqlEscape(ObjFileVirtualConf.Tip_Col) + ""
+                            strWhere = strWhere + " AND TIP_COL = " + SqlQuote(ObjFileVirtualConf.Tip_Col) + ""
                         End If
                     End If
                     If ObjFileVirtualConf.Ult_Archivo.Trim.ToUpper = emptyFileVirtualConf.Ult_Archivo.Trim.ToUpper Then
                     Else
                         If strWhere.Trim = String.Empty Then
-                            strWhere = strWhere + " AND ULT_ARCHIVO = " + sqlEscape(ObjFileVirtualConf.Ult_Archivo) + ""
+                            strWhere = strWhere + " AND ULT_ARCHIVO = " + SqlQuote(ObjFileVirtualConf.Ult_Archivo) + ""
                         Else
-                            strWhere = strWhere + " AND ULT_ARCHIVO = " + sqlEscape(ObjFileVirtualConf.Ult_Archivo) + ""
+                            strWhere = strWhere + " AND ULT_ARCHIVO = " + SqlQuote(ObjFileVirtualConf.Ult_Archivo) + ""
                         End If
                     End If
                     ' With no filter set, no WHERE clause is added and every row in the table is

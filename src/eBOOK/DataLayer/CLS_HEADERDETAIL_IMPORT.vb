@@ -67,19 +67,18 @@ Partial Public Class CLS_HEADERDETAIL_IMPORT
                             Script = "Set NOCOUNT on"
                             ' Text values pass through sqlEscape. The book ids are Integers and
                             ' are concatenated as numbers.
-                            Script &= vbCrLf & "insert into " & HeaderFieldReference & " (Actualizb_Usuario, Actualizb_AtributoId, Actualizb_FormatoCampoDinamicoId, Actualizb_LibroImportacionId) values ('" & sqlEscape(Login) & "', " & Me.HeaderBook & ", " & Me.DetailBook & ", " & Me.ImportBook & ")"
+                            Script &= vbCrLf & "insert into " & HeaderFieldReference & " (Actualizb_Usuario, Actualizb_AtributoId, Actualizb_FormatoCampoDinamicoId, Actualizb_LibroImportacionId) values ('" & sqlEscape(Login) & "', " & Me.HeaderBook & ", " & Me.DetailBook & ", " & Me.ImportBook & ")" & vbCrLf & "declare @HeaderId int = SCOPE_IDENTITY()"
                             If Me.FieldConfig IsNot Nothing AndAlso Me.FieldConfig.Count > 0 Then
                                 For Each Fld In Me.FieldConfig
                                     If Fld IsNot Nothing Then
                                         With Fld
-                                            Script &= vbCrLf & "insert into " & DetailFieldReference & " (" & BookName & "Id, Actualizb_Usuario, ConfigType, SourceField, TargetField) values (@@IDENTITY, '" & sqlEscape(Login) & "', '" & sqlEscape(.ConfigType) & "', '" & sqlEscape(.SourceField) & "', '" & sqlEscape(.TargetField) & "')"
+                                            Script &= vbCrLf & "insert into " & DetailFieldReference & " (" & BookName & "Id, Actualizb_Usuario, ConfigType, SourceField, TargetField) values (@HeaderId, '" & sqlEscape(Login) & "', '" & sqlEscape(.ConfigType) & "', '" & sqlEscape(.SourceField) & "', '" & sqlEscape(.TargetField) & "')"
                                         End With
                                     End If
                                 Next
                             End If
-                            ' Resp receives this value. With an empty FieldConfig no detail insert
-                            ' runs, and the value is the new header's identity.
-                            Script &= vbCrLf & "Select @@IDENTITY"
+                            ' Resp receives the new header's identity, which the detail rows carry.
+                            Script &= vbCrLf & "Select @HeaderId"
                             Script &= vbCrLf & "Set NOCOUNT off"
                             ' The whole batch is enclosed in one transaction so the header and its
                             ' detail rows are committed together.
@@ -147,7 +146,7 @@ Partial Public Class CLS_HEADERDETAIL_IMPORT
                                     For Each Fld In Me.FieldConfig
                                         If Fld IsNot Nothing Then
                                             With Fld
-                                                Script &= vbCrLf & "insert into " & DetailFieldReference & " (" & BookName & "Id, Actualizb_Usuario, ConfigType, SourceField, TargetField) values (@@IDENTITY, '" & sqlEscape(Login) & "', '" & sqlEscape(.ConfigType) & "', '" & sqlEscape(.SourceField) & "', '" & sqlEscape(.TargetField) & "')"
+                                                Script &= vbCrLf & "insert into " & DetailFieldReference & " (" & BookName & "Id, Actualizb_Usuario, ConfigType, SourceField, TargetField) values (" & Math.Abs(Me.Id) & ", '" & sqlEscape(Login) & "', '" & sqlEscape(.ConfigType) & "', '" & sqlEscape(.SourceField) & "', '" & sqlEscape(.TargetField) & "')"
                                             End With
                                         End If
                                     Next

@@ -264,7 +264,7 @@ Public Class CLS_IDRELACIONAL
 
                 ' When no property differs, AND 1 = 0 makes the query return no rows.
                 strWhere = IIf(strWhere.Trim = String.Empty, " AND 1 = 0",
-                             "(" & strWhere & ")")
+                             " AND (" & Mid(strWhere, 6) & ")")
 
                 result = SqlHelper.ExecuteDatatable("SELECT ID FROM CAT_AYUDACAPTURA WHERE 1=1" & strWhere, CONFIG.SystemConnectionString)
 
