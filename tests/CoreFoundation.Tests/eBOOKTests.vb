@@ -1328,4 +1328,112 @@ Public Class VirtualBookTests
         Assert.Equal(-1, CLS_FILE_VIRTUAL_CNF_DATA.replaceConfigInfo(68, Nothing))
     End Sub
 
+    ''' <summary>Writes a one-sheet workbook in the .xlsx format (cells as inline text, numbers as numbers) at path.</summary>
+    Friend Shared Sub WriteWorkbook(ByVal path As String, ByVal sheetName As String, ByVal rows As Object()())
+        Dim cells As New System.Text.StringBuilder()
+        For r As Integer = 0 To rows.Length - 1
+            cells.Append("<row r=""" & (r + 1) & """>")
+            For c As Integer = 0 To rows(r).Length - 1
+                Dim ref As String = ChrW(AscW("A"c) + c) & (r + 1)
+                If TypeOf rows(r)(c) Is String Then
+                    cells.Append("<c r=""" & ref & """ t=""inlineStr""><is><t>" & System.Security.SecurityElement.Escape(CStr(rows(r)(c))) & "</t></is></c>")
+                Else
+                    cells.Append("<c r=""" & ref & """><v>" & Convert.ToString(rows(r)(c), Globalization.CultureInfo.InvariantCulture) & "</v></c>")
+                End If
+            Next
+            cells.Append("</row>")
+        Next
+        Dim parts As New Dictionary(Of String, String) From {
+            {"[Content_Types].xml", "<?xml version=""1.0"" encoding=""UTF-8""?><Types xmlns=""http://schemas.openxmlformats.org/package/2006/content-types""><Default Extension=""rels"" ContentType=""application/vnd.openxmlformats-package.relationships+xml""/><Default Extension=""xml"" ContentType=""application/xml""/><Override PartName=""/xl/workbook.xml"" ContentType=""application/vnd.openxmlformats-officedocument.spreadsheetml.sheet.main+xml""/><Override PartName=""/xl/worksheets/sheet1.xml"" ContentType=""application/vnd.openxmlformats-officedocument.spreadsheetml.worksheet+xml""/></Types>"},
+            {"_rels/.rels", "<?xml version=""1.0"" encoding=""UTF-8""?><Relationships xmlns=""http://schemas.openxmlformats.org/package/2006/relationships""><Relationship Id=""rId1"" Type=""http://schemas.openxmlformats.org/officeDocument/2006/relationships/officeDocument"" Target=""xl/workbook.xml""/></Relationships>"},
+            {"xl/workbook.xml", "<?xml version=""1.0"" encoding=""UTF-8""?><workbook xmlns=""http://schemas.openxmlformats.org/spreadsheetml/2006/main"" xmlns:r=""http://schemas.openxmlformats.org/officeDocument/2006/relationships""><sheets><sheet name=""" & sheetName & """ sheetId=""1"" r:id=""rId1""/></sheets></workbook>"},
+            {"xl/_rels/workbook.xml.rels", "<?xml version=""1.0"" encoding=""UTF-8""?><Relationships xmlns=""http://schemas.openxmlformats.org/package/2006/relationships""><Relationship Id=""rId1"" Type=""http://schemas.openxmlformats.org/officeDocument/2006/relationships/worksheet"" Target=""worksheets/sheet1.xml""/></Relationships>"},
+            {"xl/worksheets/sheet1.xml", "<?xml version=""1.0"" encoding=""UTF-8""?><worksheet xmlns=""http://schemas.openxmlformats.org/spreadsheetml/2006/main""><sheetData>" & cells.ToString() & "</sheetData></worksheet>"}}
+        Using file As New IO.FileStream(path, IO.FileMode.Create), zip As New IO.Compression.ZipArchive(file, IO.Compression.ZipArchiveMode.Create)
+            For Each part In parts
+                Using writer As New IO.StreamWriter(zip.CreateEntry(part.Key).Open())
+                    writer.Write(part.Value)
+                End Using
+            Next
+        End Using
+    End Sub
+
+    ' J67
+    <Fact>
+    Public Sub ExcelSupportData_TellsWorkbooksFromOtherFiles()
+        Dim folder As String = IO.Path.Combine(Fixture.DataFolder, "j67")
+        IO.Directory.CreateDirectory(folder)
+        Dim workbook As String = IO.Path.Combine(folder, "ventas.xls")
+        WriteWorkbook(workbook, "Hoja1", {New Object() {"CLAVE", "IMPORTE"}, New Object() {"C-01", 10.5}})
+        IO.File.Copy(workbook, IO.Path.Combine(folder, "ventas.xlsx"))
+        Dim text As String = IO.Path.Combine(folder, "notas.xls")
+        IO.File.WriteAllText(text, "esto no es un libro")
+
+        Assert.True(CLS_EXCEL_SUPPORT_DATA.isValidExcelOrDbfFile(workbook))
+        Assert.False(CLS_EXCEL_SUPPORT_DATA.isValidExcelOrDbfFile(text))
+        Assert.False(CLS_EXCEL_SUPPORT_DATA.isValidExcelOrDbfFile(IO.Path.Combine(folder, "ventas.xlsx")))
+        Assert.False(CLS_EXCEL_SUPPORT_DATA.isValidExcelOrDbfFile(IO.Path.Combine(folder, "falta.xls")))
+        Assert.True(CLS_EXCEL_SUPPORT_DATA.isValidExcelOrDbfFile(IO.Path.Combine(folder, "clientes.DBF")))
+
+        Dim length As Long = -1
+        Assert.True(CLS_EXCEL_SUPPORT_DATA.ValidaArchivoExista(" " & text & " ", length))
+        Assert.Equal(New IO.FileInfo(text).Length, length)
+        Assert.False(CLS_EXCEL_SUPPORT_DATA.ValidaArchivoExista(IO.Path.Combine(folder, "falta.xls"), length))
+        Assert.Equal(0L, length)
+        Assert.True(CLS_EXCEL_SUPPORT_DATA.ValidaArchivoExista("", length))
+
+        Assert.Equal("O''Neil''s", CLS_EXCEL_SUPPORT_DATA.sqlEscape("O'Neil's"))
+    End Sub
+
+    ' J72
+    <Fact>
+    Public Sub HeaderDetailImport_KeepsItsSetupAndCopiesABookIntoAHeaderAndItsDetail()
+        Dim mapping = Function(kind As String, source As String, target As String) New CLS_HeaderDetailImportFieldConfiguration With {.ConfigType = kind, .SourceField = source, .TargetField = target}
+        Dim setup As New CLS_HEADERDETAIL_IMPORT With {.HeaderBook = 7201, .DetailBook = 7202, .ImportBook = 7203,
+            .FieldConfig = New List(Of CLS_HeaderDetailImportFieldConfiguration) From {mapping("FromSource", "CLAVE", "CLAVE"), mapping("AtSource", "IMPORTE", "IMPORTE")}}
+        setup.Id = setup.Insert()
+        Dim other As Integer = New CLS_HEADERDETAIL_IMPORT With {.HeaderBook = 7291, .DetailBook = 7292, .ImportBook = 7293, .FieldConfig = New List(Of CLS_HeaderDetailImportFieldConfiguration) From {mapping("FromSource", "A", "B")}}.Insert()
+        Assert.True(setup.Id > 0 AndAlso other > setup.Id)
+
+        Dim read As New CLS_HEADERDETAIL_IMPORT(setup.Id)
+        Assert.Equal({7201, 7202, 7203}, {read.HeaderBook, read.DetailBook, read.ImportBook})
+        Assert.Equal({"FromSource|CLAVE|CLAVE", "AtSource|IMPORTE|IMPORTE"}, read.FieldConfig.Select(Function(f) f.ConfigType & "|" & f.SourceField & "|" & f.TargetField).ToArray())
+        Assert.Equal(1, New CLS_HEADERDETAIL_IMPORT(other).FieldConfig.Count)
+
+        read.FieldConfig.Add(mapping("FromSource", "NOMBRE", "NOMBRE"))
+        read.FieldConfig.Add(mapping("JoinSource", "CLAVE", "CLAVE"))
+        read.Update()
+        Assert.Equal(4, New CLS_HEADERDETAIL_IMPORT(setup.Id).FieldConfig.Count)
+        Assert.Equal(setup.Id, Assert.Single(CLS_HEADERDETAIL_IMPORT.FindBy(New CLS_HEADERDETAIL_IMPORT With {.HeaderBook = 7201, .ImportBook = 7203})).Id)
+
+        ' The books: the header rows to import, the detail rows to import, and the book they go into.
+        Exec("CREATE TABLE hdi_Origen (Actualizb_BorradoId int NULL, CLAVE nvarchar(10), NOMBRE nvarchar(50))")
+        Exec("CREATE TABLE hdi_OrigenDet (Actualizb_BorradoId int NULL, CLAVE nvarchar(10), IMPORTE decimal(10,2))")
+        Exec("CREATE TABLE hdi_Destino (Id int IDENTITY(1,1) PRIMARY KEY, Actualizb_ImportacionId int NULL, Actualizb_Usuario nvarchar(50) NULL, Actualizb_BorradoId int NULL, CLAVE nvarchar(10), NOMBRE nvarchar(50))")
+        Exec("CREATE TABLE hdi_DestinoDet (Actualizb_RegistroId int, Actualizb_ImportacionId int, Actualizb_UsuarioOrigen nvarchar(50), Actualizb_Usuario nvarchar(50), IMPORTE decimal(10,2))")
+        Exec("INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET) VALUES (7201, 'hdiOrigen', 'hdi_Origen', NULL), (7202, 'hdiOrigenDet', 'hdi_OrigenDet', NULL), (7203, 'hdiDestino', 'hdi_Destino', 'hdi_DestinoDet')")
+        Exec("INSERT INTO Libro (Libro1Id, Nombre, Actualizb_BorradoId) VALUES (7203, 'hdiDestino', 1)")
+        Exec("INSERT INTO hdi_Origen (Actualizb_BorradoId, CLAVE, NOMBRE) VALUES (NULL, 'C-01', 'Acme'), (NULL, 'C-02', 'O''Neil'), (1, 'C-03', 'Borrado')")
+        Exec("INSERT INTO hdi_OrigenDet (Actualizb_BorradoId, CLAVE, IMPORTE) VALUES (NULL, 'C-01', 10), (NULL, 'C-02', 20), (NULL, 'C-02', 5), (1, 'C-01', 99)")
+        Dim signedIn = [GLOBAL].gUsuario
+        [GLOBAL].gUsuario = New Classes.CLS_USUARIO With {.Login = "ana", .Iniciales = "AN"}
+        Try
+            Dim import As New CLS_HEADERDETAIL_IMPORT(setup.Id)
+            import.UpdateBook(False)
+            import.UpdateBook(True)
+        Finally
+            [GLOBAL].gUsuario = signedIn
+        End Try
+        Dim headers As DataTable = DataAccess.SqlHelper.ExecuteDatatable("SELECT Id, CLAVE, NOMBRE, Actualizb_Usuario, Actualizb_ImportacionId FROM hdi_Destino ORDER BY CLAVE", [GLOBAL].CONFIG.SystemConnectionString)
+        Assert.Equal({"C-01 Acme ana 7203", "C-02 O'Neil ana 7203"}, headers.Rows.Cast(Of DataRow).Select(Function(r) r("CLAVE") & " " & r("NOMBRE") & " " & r("Actualizb_Usuario") & " " & r("Actualizb_ImportacionId")).ToArray())
+        Dim details As DataTable = DataAccess.SqlHelper.ExecuteDatatable("SELECT h.CLAVE, d.IMPORTE, d.Actualizb_UsuarioOrigen, d.Actualizb_ImportacionId FROM hdi_DestinoDet d JOIN hdi_Destino h ON h.Id = d.Actualizb_RegistroId ORDER BY d.IMPORTE", [GLOBAL].CONFIG.SystemConnectionString)
+        Assert.Equal({"C-02 5.00 ana 7203", "C-01 10.00 ana 7203", "C-02 20.00 ana 7203"}, details.Rows.Cast(Of DataRow).Select(Function(r) r("CLAVE") & " " & CDec(r("IMPORTE")).ToString("0.00", Globalization.CultureInfo.InvariantCulture) & " " & r("Actualizb_UsuarioOrigen") & " " & r("Actualizb_ImportacionId")).ToArray())
+        Assert.True(IsDBNull(Exec("SELECT Actualizb_BorradoId FROM Libro WHERE Libro1Id = 7203")))
+
+        read.DeleteLogic()
+        Assert.Null(CLS_HEADERDETAIL_IMPORT.FindBy(New CLS_HEADERDETAIL_IMPORT With {.HeaderBook = 7201}))
+        Assert.Equal(other, Assert.Single(CLS_HEADERDETAIL_IMPORT.FindBy(New CLS_HEADERDETAIL_IMPORT With {.ImportBook = 7293})).Id)
+        Assert.Throws(Of Exception)(Function() New CLS_HEADERDETAIL_IMPORT().UpdateBook(False))
+    End Sub
+
 End Class
