@@ -210,7 +210,7 @@ Namespace SqlServerStandIn
         End Function
 
         Private Sub DoDeclare(rest As List(Of Token))
-            For Each it In Translator.SplitTop(rest)
+            For Each it In If(rest.Count > 1 AndAlso rest(1).IsWord("CURSOR", "INSENSITIVE", "SCROLL"), {rest}.ToList(), Translator.SplitTop(rest))
                 If it.Count = 0 Then Continue For
                 Dim name = it(0).Text
                 Dim k = 1

@@ -1436,4 +1436,46 @@ Public Class VirtualBookTests
         Assert.Throws(Of Exception)(Function() New CLS_HEADERDETAIL_IMPORT().UpdateBook(False))
     End Sub
 
+    ' J73
+    <Fact>
+    Public Sub IdRelacional_LinksADocumentsCaptureFieldsToTheirHelpRows()
+        DataAccess.SqlHelper.ExecuteNonQuery(LORVAVEX.MINETRA.CoreFoundation.CHK_NET.DataLayer.ModGlobal.SPSaveRelationalCreateScript, [GLOBAL].CONFIG.SystemConnectionString)
+        DataAccess.SqlHelper.ExecuteNonQuery(LORVAVEX.MINETRA.CoreFoundation.CHK_NET.DataLayer.ModGlobal.SPUpdateRelationalCreateScript, [GLOBAL].CONFIG.SystemConnectionString)
+        Dim maestra As New CLS_MAESTRA()
+        ' The help book and its rows.
+        maestra.CreateTabEnc("ayClientes_Enc", 7301)
+        Exec("ALTER TABLE ayClientes_Enc ADD CLAVE NVARCHAR(20) NULL")
+        Exec("INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT) VALUES (7301, 'ayClientes', 'ayClientes_Enc')")
+        For Each key In {"C-01", "C-02"}
+            Functions.InsertinBook("ayClientes", New List(Of CLS_FieldValues) From {New CLS_FieldValues("CLAVE", key, ModEnums.FieldType.Texto)})
+        Next
+        Dim helpId As Integer = New CLS_HELP().Insert(New CLS_TabEstInfo With {.Code = "73", .Description = "Clientes", .TableName = "ayClientes_Enc", .Field1 = "CLAVE", .Header1 = "Clave"})
+        ' The capture book: its template binds CLIENTE and ENTREGA to the help.
+        Dim bookId As Integer = CInt(Exec("INSERT INTO CONF_BLOQ (Name, TemplateId, HeaderTableName) VALUES ('ayPedidos', 7300, 'ayPedidos_Enc'); SELECT SCOPE_IDENTITY()"))
+        maestra.CreateTabEnc("ayPedidos_Enc", bookId)
+        Exec("ALTER TABLE ayPedidos_Enc ADD CLIENTE NVARCHAR(20) NULL, ENTREGA NVARCHAR(20) NULL")
+        Exec("INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT) VALUES (@p0, 'ayPedidos', 'ayPedidos_Enc')", bookId)
+        Exec("INSERT INTO DOC_GRL (Cve_Doc, Tipo_Sec, Nom_Col, Tab_Bng) VALUES (7300, 'E', 'CLIENTE', @p0)", helpId)
+        Exec("INSERT INTO DOC_NUM (Cve_Doc, Tipo_Sec, Nom_Col, Tab_Bng) VALUES (7300, 'E', 'ENTREGA', @p0)", helpId)
+        Dim numDoc As Integer = Functions.InsertinBook("ayPedidos", New List(Of CLS_FieldValues) From {
+            New CLS_FieldValues("CLIENTE", "C-02", ModEnums.FieldType.Texto), New CLS_FieldValues("ENTREGA", "C-99", ModEnums.FieldType.Texto)})
+        Dim row As Integer = CInt(Exec("SELECT CVE_ENC FROM ayPedidos_Enc WHERE NUM_DOC = @p0", numDoc))
+        Dim client = Function(key As String) CInt(Exec("SELECT CVE_ENC FROM ayClientes_Enc WHERE CLAVE = @p0", key))
+
+        CLS_IDRELACIONAL.GUARDAR_(bookId, numDoc)
+        Dim link As CLS_IDRELACIONAL = Assert.Single(CLS_IDRELACIONAL.FindBy(New CLS_IDRELACIONAL With {.Cve_Bloq = bookId}))
+        Assert.Equal({"CLIENTE", "ayClientes_Enc", "CLAVE", "ayPedidos_Enc", "E"}, {link.Campo, link.Tab_Ayuda, link.Campo_Ayuda, link.Tab_Bloq, link.TipoSec})
+        Assert.Equal({client("C-02"), numDoc, row}, {link.Enc_DetAyuda, link.Num_Doc, link.Enc_Det})
+
+        Exec("UPDATE ayPedidos_Enc SET ENTREGA = 'C-01' WHERE CVE_ENC = @p0", row)
+        CLS_IDRELACIONAL.ACTUALIZAR_(bookId, numDoc, row)
+        Assert.Equal(2, CLS_IDRELACIONAL.FindBy(New CLS_IDRELACIONAL With {.Cve_Bloq = bookId}).Count)
+        Dim delivery As CLS_IDRELACIONAL = Assert.Single(CLS_IDRELACIONAL.FindBy(New CLS_IDRELACIONAL With {.Campo = "ENTREGA", .Tab_Ayuda = "ayClientes_Enc"}).Where(Function(l) l.Campo = "ENTREGA"))
+        Assert.Equal(client("C-01"), delivery.Enc_DetAyuda)
+        Assert.Equal(client("C-02"), Assert.Single(CLS_IDRELACIONAL.FindBy(New CLS_IDRELACIONAL With {.Campo = "CLIENTE"})).Enc_DetAyuda)
+        Assert.Equal(delivery.Id, New CLS_IDRELACIONAL(delivery.Id).Id)
+        Assert.Null(CLS_IDRELACIONAL.FindBy(New CLS_IDRELACIONAL()))
+        Assert.Throws(Of Exception)(Function() CLS_IDRELACIONAL.FindBy(Nothing))
+    End Sub
+
 End Class
