@@ -1478,4 +1478,40 @@ Public Class VirtualBookTests
         Assert.Throws(Of Exception)(Function() CLS_IDRELACIONAL.FindBy(Nothing))
     End Sub
 
+    ' J54
+    <Fact>
+    Public Sub BookVirtual_ImportsAnExcelFileIntoTheBook_AndRunsItsProcedure()
+        Dim bookId As Integer = CInt(Exec("INSERT INTO CONF_BLOQ (Name, TemplateId, HeaderTableName, IsVirtualBook, Status) VALUES ('vtVentas', 5400, 'vtVentas_Enc', 1, 'ENABLED'); SELECT SCOPE_IDENTITY()"))
+        Exec("CREATE TABLE vtVentas_Enc (ihcodo int IDENTITY(1,1) PRIMARY KEY, ihstpr int NULL, CVE_BLOQ int NULL, USUARIO nvarchar(20) NULL, CLIENTE nvarchar(20) NULL, NOMBRE nvarchar(50) NULL, IMPORTE decimal(12,2) NULL)")
+        Dim file As String = IO.Path.Combine(Fixture.DataFolder, "vtventas.xls")
+        Call New CLS_Conf_TransfVirtual With {.UCve_bloq = bookId, .UKeyCol = "CLIENTE", .UseFile = 1, .FileName = file, .WorkSheet = "Ventas"}.Insert()
+        Call New CLS_FILE_VIRTUAL_CNF_DATA With {.bookCode = bookId, .templateCode = 5400, .BookName = "vtVentas", .WorkSheetName = "Ventas", .lastFileImported = file,
+            .IncludeColumn = {"Y", "Y", "Y"}, .ColumnName = {"CLIENTE", "NOMBRE", "IMPORTE"}, .OriginalName = {"Cliente", "Nombre", "Importe"}, .ColumnType = {"CHAR", "CHAR", "NUMERIC"}, .KeyColumn = {"Y", "N", "N"}}.saveConf()
+        Dim book As New CLS_BookVirtual(bookId)
+        Dim rows = Function() DataAccess.SqlHelper.ExecuteDatatable("SELECT ihcodo, CLIENTE, NOMBRE, IMPORTE, USUARIO, ihstpr FROM vtVentas_Enc ORDER BY CLIENTE", [GLOBAL].CONFIG.SystemConnectionString).Rows.Cast(Of DataRow).Select(Function(r) r("CLIENTE") & " " & r("NOMBRE") & " " & CDec(r("IMPORTE")).ToString("0.00", Globalization.CultureInfo.InvariantCulture) & " " & r("USUARIO") & " " & r("ihstpr")).ToArray()
+        Dim signedIn = [GLOBAL].gUsuario
+        [GLOBAL].gUsuario = New Classes.CLS_USUARIO With {.Login = "ana", .Iniciales = "AN"}
+        Try
+            VirtualBookTests.WriteWorkbook(file, "Ventas", {New Object() {"Cliente", "Nombre", "Importe"}, New Object() {"C-01", "Acme", 10.5}, New Object() {"C-02", "O'Neil", 20}, New Object() {"C-03", "Beta", 30}})
+            Assert.Equal(0, CLS_BookVirtual.UpdateFileVirtualBook(bookId, 1, book.KeyCols, New CLS_FILE_VIRTUAL_CNF_DATA(bookId)))
+            Assert.Equal({"C-01 Acme 10.50 AN 0", "C-02 O'Neil 20.00 AN 0", "C-03 Beta 30.00 AN 0"}, rows())
+            Dim firstKey As Object = Exec("SELECT ihcodo FROM vtVentas_Enc WHERE CLIENTE = 'C-02'")
+
+            VirtualBookTests.WriteWorkbook(file, "Ventas", {New Object() {"Cliente", "Nombre", "Importe"}, New Object() {"C-01", "Acme", 10.5}, New Object() {"C-02", "O'Neil", 25}, New Object() {"C-03", "Beta", 30}})
+            Assert.Equal(0, CLS_BookVirtual.UpdateFileVirtualBook(bookId, 1, book.KeyCols, New CLS_FILE_VIRTUAL_CNF_DATA(bookId)))
+            Assert.Equal({"C-01 Acme 10.50 AN 0", "C-02 O'Neil 25.00 AN 0", "C-03 Beta 30.00 AN 0"}, rows())
+            Assert.Equal(firstKey, Exec("SELECT ihcodo FROM vtVentas_Enc WHERE CLIENTE = 'C-02'"))
+
+            book.KeyCols(0).WorkSheet = "Compras"
+            Assert.Equal(-1, CLS_BookVirtual.UpdateFileVirtualBook(bookId, 1, book.KeyCols, New CLS_FILE_VIRTUAL_CNF_DATA(bookId)))
+        Finally
+            [GLOBAL].gUsuario = signedIn
+        End Try
+
+        Exec("CREATE TABLE vtCorridas (bloq int, periodo int)")
+        Exec("CREATE PROCEDURE usp_vtVentas @bloq int, @cperiodo int AS INSERT INTO vtCorridas (bloq, periodo) VALUES (@bloq, @cperiodo)")
+        Assert.Equal(0, CLS_BookVirtual.UpdateBookVirtual(bookId, 202603, "usp_vtVentas"))
+        Assert.Equal(202603, Exec("SELECT periodo FROM vtCorridas WHERE bloq = @p0", bookId))
+    End Sub
+
 End Class

@@ -632,7 +632,7 @@ Public Class CLS_BookVirtual
 
             End If
 
-            sSql = "Select * From " & Book.Book.HeaderTableName & " Where 1=0"
+            sSql = "Select * From " & Book.Book.HeaderTableName & " Where ihstpr = 0"
             dtHdr = SqlHelper.ExecuteDatatable(sSql, CONFIG.SystemConnectionString)
             Dim keys(keyCols.Length - 1) As String
             Dim colIndex(keyCols.Length - 1) As String
@@ -656,12 +656,12 @@ Public Class CLS_BookVirtual
                         Case eColType.DATE_STR
                         Case eColType.NUMERIC_STR
                     End Select
-                    SQLSET = SQLSET & "" & ColConf.ColumnName(iFor - 1) & ""
+                    SQLSET = SQLSET & ", " & ColConf.ColumnName(iFor - 1)
                 End If
             Next
 
-            sIncludeCol = "" & Book.Book.HeaderTableName & "" & SQLSET & "" & Book.Book.Id & "" & gUsuario.Iniciales & ""
-            sKey = "Update " & Book.Book.HeaderTableName & "" & gUsuario.Iniciales & ""
+            sIncludeCol = "Insert Into " & Book.Book.HeaderTableName & " (CVE_BLOQ, USUARIO" & SQLSET & ") Values (" & Book.Book.Id & ", '" & sqlEscape(gUsuario.Iniciales) & "'"
+            sKey = "Update " & Book.Book.HeaderTableName & " Set USUARIO = '" & sqlEscape(gUsuario.Iniciales) & "', "
             sSql = ""
 
             For iFor = 1 To dt.Rows.Count
@@ -673,7 +673,7 @@ Public Class CLS_BookVirtual
 
                 If GetVirtualKey(keys, col, dtHdr, keyValue) Then
                     sInclude = GetUpdData(dt.Rows(iFor - 1), ColConf)
-                    sSql += sKey & sInclude & " Where ihcodo = " & keyValue & ""
+                    sSql += sKey & sInclude & " Where ihcodo = " & keyValue & ";" & Chr(13)
                     Call AddVirPos(keyValue, KeyValFound)
                 Else
                     sInclude = GetData(dt.Rows(iFor - 1), ColConf)
@@ -689,8 +689,8 @@ Public Class CLS_BookVirtual
                 End If
             Next
 
-            sSql += "Update " & Book.Book.HeaderTableName & ""
-            sSql += "" & ADIFRegs & "" & Book.Book.Id & ""
+            sSql += "Update " & Book.Book.HeaderTableName & " Set ihstpr = 0"
+            sSql += " Where ihstpr Is Null And " & ADIFRegs & " > 0 And CVE_BLOQ = " & Book.Book.Id & ";"
             sSql += ""
             SqlHelper.ExecuteNonQuery(sSql, CONFIG.SystemConnectionString)
             Return 0
@@ -766,23 +766,23 @@ Public Class CLS_BookVirtual
                     tipoDato = fcnf.ColumnType(i - 1)
                     If tipoDato = eColType.CHAR_STR Then
                         If Not IsDBNull(DR(i - 1)) Then
-                            aux = aux & "" & CLS_EXCEL_SUPPORT_DATA.sqlEscape(CStr(DR(i - 1))) & "'"
+                            aux = aux & ", '" & CLS_EXCEL_SUPPORT_DATA.sqlEscape(CStr(DR(i - 1))) & "'"
                         Else
-                            aux = aux & ""
+                            aux = aux & ", NULL"
                         End If
                     End If
                     If tipoDato = eColType.NUM_STR Then
                         If Not IsDBNull(DR(i - 1)) Then
-                            aux = aux & "" & CLS_EXCEL_SUPPORT_DATA.sqlEscape(CStr(DR(i - 1))) & "'"
+                            aux = aux & ", '" & CLS_EXCEL_SUPPORT_DATA.sqlEscape(CStr(DR(i - 1))) & "'"
                         Else
-                            aux = aux & ""
+                            aux = aux & ", NULL"
                         End If
                     End If
                     If tipoDato = eColType.DATE_STR Then
                         bError = False
                         If Not IsDBNull(DR(i - 1)) Then
                             If IsDate(DR(i - 1)) Then
-                                sFecha = Format(DR(i - 1), "")
+                                sFecha = Format(DR(i - 1), "MM/dd/yyyy")
                             Else
                                 sFecha = CLS_EXCEL_SUPPORT_DATA.sqlEscape(CStr(DR(i - 1)))
                             End If
@@ -790,12 +790,12 @@ Public Class CLS_BookVirtual
                             sFecha = String.Empty
                         End If
                         If sFecha.Length > 0 Then
-                            nPos1 = InStr(sFecha, "")
+                            nPos1 = InStr(sFecha, "/")
                             If nPos1 <= 0 Then
                                 bError = True
                             Else
                                 sMes = sFecha.Substring(0, nPos1 - 1)
-                                nPos2 = InStr(nPos1 + 1, sFecha, "")
+                                nPos2 = InStr(nPos1 + 1, sFecha, "/")
                                 If nPos2 <= 0 Then
                                     bError = True
                                 Else
@@ -821,12 +821,12 @@ Public Class CLS_BookVirtual
                                 End If
                             End If
                             If Not bError Then
-                                aux = aux & "" & Format(dFecha, "") & "'"
+                                aux = aux & ", '" & Format(dFecha, "yyyyMMdd") & "'"
                             Else
-                                aux += ""
+                                aux += ", NULL"
                             End If
                         Else
-                            aux += ""
+                            aux += ", NULL"
                         End If
                     End If
                     If tipoDato = eColType.NUMERIC_STR Then
@@ -839,7 +839,7 @@ Public Class CLS_BookVirtual
                             Dim dValor As Double = CDbl(sValor)
                             aux += ", " & dValor
                         Else
-                            aux += ""
+                            aux += ", NULL"
                         End If
                     End If
                 End If
@@ -874,27 +874,27 @@ Public Class CLS_BookVirtual
                 Else
                     aux += ", "
                 End If
-                aux = aux & fcnf.ColumnName(i - 1) & ""
+                aux = aux & fcnf.ColumnName(i - 1) & " = "
                 tipoDato = fcnf.ColumnType(i - 1)
                 If tipoDato = eColType.CHAR_STR Then
                     If Not IsDBNull(DR(i - 1)) Then
                         aux = aux & "'" & CLS_EXCEL_SUPPORT_DATA.sqlEscape(CStr(DR(i - 1))) & "'"
                     Else
-                        aux += ""
+                        aux += "NULL"
                     End If
                 End If
                 If tipoDato = eColType.NUM_STR Then
                     If Not IsDBNull(DR(i - 1)) Then
                         aux = aux & "'" & CLS_EXCEL_SUPPORT_DATA.sqlEscape(CStr(DR(i - 1))) & "'"
                     Else
-                        aux += ""
+                        aux += "NULL"
                     End If
                 End If
                 If tipoDato = eColType.DATE_STR Then
                     bError = False
                     If Not IsDBNull(DR(i - 1)) Then
                         If IsDate(DR(i - 1)) Then
-                            sFecha = Format(DR(i - 1), "")
+                            sFecha = Format(DR(i - 1), "MM/dd/yyyy")
                         Else
                             sFecha = CLS_EXCEL_SUPPORT_DATA.sqlEscape(CStr(DR(i - 1)))
                         End If
@@ -902,12 +902,12 @@ Public Class CLS_BookVirtual
                         sFecha = String.Empty
                     End If
                     If sFecha.Length > 0 Then
-                        nPos1 = InStr(sFecha, "")
+                        nPos1 = InStr(sFecha, "/")
                         If nPos1 <= 0 Then
                             bError = True
                         Else
                             sMes = sFecha.Substring(0, nPos1 - 1)
-                            nPos2 = InStr(nPos1 + 1, sFecha, "")
+                            nPos2 = InStr(nPos1 + 1, sFecha, "/")
                             If nPos2 <= 0 Then
                                 bError = True
                             Else
@@ -933,12 +933,12 @@ Public Class CLS_BookVirtual
                             End If
                         End If
                         If Not bError Then
-                            aux = aux & "'" & Format(dFecha, "") & "'"
+                            aux = aux & "'" & Format(dFecha, "yyyyMMdd") & "'"
                         Else
-                            aux += ""
+                            aux += "NULL"
                         End If
                     Else
-                        aux += ""
+                        aux += "NULL"
                     End If
                 End If
                 If tipoDato = eColType.NUMERIC_STR Then
@@ -951,7 +951,7 @@ Public Class CLS_BookVirtual
                         Dim dValor As Double = CDbl(sValor)
                         aux &= CStr(dValor)
                     Else
-                        aux += ""
+                        aux += "NULL"
                     End If
                 End If
             End If
