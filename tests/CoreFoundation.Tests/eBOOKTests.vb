@@ -1514,4 +1514,36 @@ Public Class VirtualBookTests
         Assert.Equal(202603, Exec("SELECT periodo FROM vtCorridas WHERE bloq = @p0", bookId))
     End Sub
 
+    ' J53
+    <Fact>
+    Public Sub BookVirtual_CreatesAVirtualBookInOneTransaction()
+        Dim baseId As Integer = CInt(Exec("INSERT INTO CONF_BLOQ (Name, TemplateId, HeaderTableName, IsVirtualBook, Status) VALUES ('vtBase', 5300, 'vtBase_Enc', 1, 'ENABLED'); SELECT SCOPE_IDENTITY()"))
+        Call New CLS_Conf_TransfVirtual With {.UCve_bloq = baseId, .UKeyCol = "CLAVE", .UseFile = 1, .FileName = "clientes.xls", .WorkSheet = "Clientes"}.Insert()
+        Dim book As New CLS_BookVirtual(baseId)
+        book.Book.Name = "vtClientes"
+        book.Book.HeaderTableName = "vtClientes_Enc"
+        book.FieldConfigurations = New List(Of CLS_FileVirtualConf) From {
+            New CLS_FileVirtualConf With {.Hoja_Trabajo = "Clientes", .Inc_Col = "SI", .Nom_Col = "Clave", .Org_Col = "CLAVE", .Tip_Col = "CHAR", .Key_Col = "SI"},
+            New CLS_FileVirtualConf With {.Hoja_Trabajo = "Clientes", .Inc_Col = "SI", .Nom_Col = "Nombre", .Org_Col = "NOMBRE", .Tip_Col = "char"},
+            New CLS_FileVirtualConf With {.Hoja_Trabajo = "Clientes", .Inc_Col = "NO", .Nom_Col = "Nota", .Org_Col = "NOTA", .Tip_Col = "CHAR"}}
+
+        Dim templateId As Integer = book.CreateVirtualBook()
+        Assert.True(templateId > 0)
+        Dim bookId As Integer = CInt(Exec("SELECT ID_BLOQ FROM CONF_BLOQ WHERE Name = 'vtClientes'"))
+        Assert.Equal(templateId, Exec("SELECT TemplateId FROM CONF_BLOQ WHERE ID_BLOQ = @p0 AND IsVirtualBook = 1", bookId))
+        Assert.Equal("vtClientes", Exec("SELECT DESC_DOC FROM CONF_DOC WHERE CVE_DOC = @p0", templateId))
+        Assert.Equal("CLAVE", Assert.Single(CLS_Conf_TransfVirtual.findBy(New CLS_Conf_TransfVirtual With {.UCve_bloq = bookId})).UKeyCol)
+        Assert.Equal({"CLAVE", "NOMBRE", "NOTA"}, CLS_FileVirtualConf.FindBy(New CLS_FileVirtualConf With {.Cve_Bloq = bookId, .Id_Doc = templateId}).Select(Function(c) c.Org_Col).ToArray())
+        Dim fields As DataTable = DataAccess.SqlHelper.ExecuteDatatable("SELECT Nom_Col, Dato_Cve, Tipo_Sec FROM DOC_CVE WHERE Cve_Doc = " & templateId & " ORDER BY Idx_Tab", [GLOBAL].CONFIG.SystemConnectionString)
+        Assert.Equal({"CLAVE Clave E", "NOMBRE Nombre E"}, fields.Rows.Cast(Of DataRow).Select(Function(r) r(0) & " " & r(1) & " " & r(2)).ToArray())
+        Assert.Equal("vtClientes_Enc", Functions.GetHeaderTableName(bookId))
+        Exec("INSERT INTO vtClientes_Enc (ihstpr, CVE_BLOQ, USUARIO, CLAVE, NOMBRE) VALUES (0, @p0, 'AN', 'C-01', 'Acme')", bookId)
+
+        ' Its header table exists now, so a second creation fails and leaves nothing behind.
+        Assert.Throws(Of Exception)(Function() book.CreateVirtualBook())
+        Assert.Equal(1, CInt(Exec("SELECT COUNT(*) FROM CONF_BLOQ WHERE Name = 'vtClientes'")))
+        Assert.Equal(1, CInt(Exec("SELECT COUNT(*) FROM CONF_DOC WHERE DESC_DOC = 'vtClientes'")))
+        Assert.Throws(Of Exception)(Function() New CLS_BookVirtual(0))
+    End Sub
+
 End Class

@@ -379,7 +379,7 @@ Public Class CLS_BookVirtual
             Using connection As New SqlConnection(CONFIG.SystemConnectionString)
                 connection.Open()
                 Dim tran As SqlTransaction = connection.BeginTransaction(IsolationLevel.ReadCommitted)
-                sqlHdr = (New CLS_CONF_DOC With {.Desc_Doc = Book.Name, .Estatus = "A"c}).GetInsertScript & ";"
+                sqlHdr = (New CLS_CONF_DOC With {.Desc_Doc = Book.Name, .Estatus = "A"c}).GetInsertScript & "; SELECT SCOPE_IDENTITY()"
 
                 Try
                     Using sqlCmd As New SqlCommand(sqlHdr, connection, tran)
