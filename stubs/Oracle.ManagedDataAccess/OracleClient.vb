@@ -1,10 +1,11 @@
 ' Stand-in for Oracle's managed client (Oracle.ManagedDataAccess.Client), which no registry serves.
 ' It holds the members the library calls: OracleConnection (New, New(connectionString), Open, Close)
 ' and OracleDataAdapter (New(sql, connection), Fill(DataSet, table)). The connection string's
-' Data Source names a SQLite file (read through Mono.Data.Sqlite) that plays the Oracle database;
+' Data Source (or the SERVICE_NAME of its connect descriptor) names a SQLite file (read through
+' Mono.Data.Sqlite) that plays the Oracle database;
 ' the user named by "User Id" is its schema, so "select * from USER.TABLE" reads TABLE of that file.
 Imports System.Data
-Imports System.Data.Common
+Imports System.Text.RegularExpressions
 Imports Mono.Data.Sqlite
 
 Namespace Oracle.ManagedDataAccess.Client
@@ -28,17 +29,28 @@ Namespace Oracle.ManagedDataAccess.Client
             End Get
         End Property
 
-        ''' <summary>Opens the SQLite file the Data Source names; a missing file is refused, as an unknown service is.</summary>
+        ''' <summary>
+        ''' Opens the SQLite file the Data Source names: the Data Source itself, or, for a connect
+        ''' descriptor "(DESCRIPTION=...(CONNECT_DATA=(SERVICE_NAME=x)))", its service name. A missing
+        ''' file is refused, as an unknown service is.
+        ''' </summary>
         Public Sub Open()
-            Dim builder As New DbConnectionStringBuilder()
-            builder.ConnectionString = ConnectionString
-            Dim file As String = If(builder.ContainsKey("Data Source"), builder("Data Source").ToString(), String.Empty)
+            Dim settings As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+            For Each part As String In ConnectionString.Split(";"c)
+                Dim eq As Integer = part.IndexOf("="c)
+                If eq > 0 Then settings(part.Substring(0, eq).Trim()) = part.Substring(eq + 1).Trim()
+            Next
+            Dim file As String = String.Empty
+            settings.TryGetValue("Data Source", file)
+            Dim service = Regex.Match(If(file, String.Empty), "SERVICE_NAME\s*=\s*([^)]*)\)", RegexOptions.IgnoreCase)
+            If service.Success Then file = service.Groups(1).Value.Trim()
             If Not IO.File.Exists(file) Then Throw New InvalidOperationException("ORA-12514: the service named by Data Source is not known: " & file)
             Connection = New SqliteConnection("Data Source=" & file)
             Connection.Open()
-            If builder.ContainsKey("User Id") Then
+            Dim user As String = Nothing
+            If settings.TryGetValue("User Id", user) Then
                 Using cmd As SqliteCommand = Connection.CreateCommand()
-                    cmd.CommandText = "ATTACH DATABASE @file AS """ & builder("User Id").ToString().Replace("""", """""") & """"
+                    cmd.CommandText = "ATTACH DATABASE @file AS """ & user.Replace("""", """""") & """"
                     cmd.Parameters.AddWithValue("@file", file)
                     cmd.ExecuteNonQuery()
                 End Using

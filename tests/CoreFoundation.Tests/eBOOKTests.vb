@@ -1544,6 +1544,10 @@ Public Class VirtualBookTests
         Assert.Equal(1, CInt(Exec("SELECT COUNT(*) FROM CONF_BLOQ WHERE Name = 'vtClientes'")))
         Assert.Equal(1, CInt(Exec("SELECT COUNT(*) FROM CONF_DOC WHERE DESC_DOC = 'vtClientes'")))
         Assert.Throws(Of Exception)(Function() New CLS_BookVirtual(0))
+
+        Exec("INSERT INTO PROCNASA.sic_conf_tab (tnombre, tnom_tab) VALUES ('Clientes', 'vtClientes_Enc')")
+        Exec("INSERT INTO PROCNASA.sic_conf_tab (tnombre, tnom_tab) VALUES ('Base', 'vtBase_Enc')")
+        Assert.Equal({"Clientes vtClientes_Enc", "Base vtBase_Enc"}, book.GetSimpleHelpTable().Rows.Cast(Of DataRow).Select(Function(r) r("tnombre") & " " & r("tnom_tab")).ToArray())
     End Sub
 
 End Class

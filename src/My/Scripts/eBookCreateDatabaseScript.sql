@@ -1316,3 +1316,11 @@ GO
 -- (table Tab_Bloq) holds Dato, a value of field Campo_Ayuda of help table Tab_Ayuda.
 CREATE TABLE CAT_AYUDACAPTURA (ID int IDENTITY(1,1) NOT NULL PRIMARY KEY, Tab_Ayuda nvarchar(128) NULL, Campo_Ayuda nvarchar(128) NULL, Enc_DetAyuda int NULL, Tipo_Ayuda nvarchar(20) NULL, Cve_Bloq int NULL, Tab_Bloq nvarchar(128) NULL, Num_Doc int NULL, TipoSec nvarchar(128) NULL, Enc_Det int NULL, Campo nvarchar(128) NULL, Dato int NULL)
 GO
+-- The legacy catalogues CLS_BookVirtual reads: the help sources (GetSimpleHelpTable) and each book's
+-- generated procedure (GenerateStoredProcedure, by the book's number ccomi).
+CREATE TABLE sic_conf_bloq (ccomi int NOT NULL PRIMARY KEY, bnombre_procedimiento nvarchar(128) NULL)
+GO
+CREATE SCHEMA PROCNASA
+GO
+CREATE TABLE PROCNASA.sic_conf_tab (tcons int IDENTITY(1,1) NOT NULL PRIMARY KEY, tnombre nvarchar(255) NULL, tnom_tab nvarchar(128) NULL)
+GO

@@ -1589,3 +1589,12 @@ GO
 IF OBJECT_ID('CAT_AYUDACAPTURA') IS NULL
 CREATE TABLE CAT_AYUDACAPTURA (ID int IDENTITY(1,1) NOT NULL PRIMARY KEY, Tab_Ayuda nvarchar(128) NULL, Campo_Ayuda nvarchar(128) NULL, Enc_DetAyuda int NULL, Tipo_Ayuda nvarchar(20) NULL, Cve_Bloq int NULL, Tab_Bloq nvarchar(128) NULL, Num_Doc int NULL, TipoSec nvarchar(128) NULL, Enc_Det int NULL, Campo nvarchar(128) NULL, Dato int NULL)
 GO
+IF OBJECT_ID('sic_conf_bloq') IS NULL
+CREATE TABLE sic_conf_bloq (ccomi int NOT NULL PRIMARY KEY, bnombre_procedimiento nvarchar(128) NULL)
+GO
+IF SCHEMA_ID('PROCNASA') IS NULL
+EXEC ('CREATE SCHEMA PROCNASA')
+GO
+IF OBJECT_ID('PROCNASA.sic_conf_tab') IS NULL
+CREATE TABLE PROCNASA.sic_conf_tab (tcons int IDENTITY(1,1) NOT NULL PRIMARY KEY, tnombre nvarchar(255) NULL, tnom_tab nvarchar(128) NULL)
+GO
