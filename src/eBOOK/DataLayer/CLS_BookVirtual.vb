@@ -108,7 +108,7 @@ Public Class CLS_BookVirtual
 
                                 If dt2 IsNot Nothing Then
 
-                                    sProcHeader = "Create Or Replace Procedure " & Me.Book.HeaderTableName
+                                    sProcHeader = "Create Or Alter Procedure " & Me.Book.HeaderTableName
                                     For Each oKeyCol As CLS_Conf_TransfVirtual In Me.KeyCols
                                         sKeyCol = oKeyCol.UKeyCol
                                         If sKeyCol.Trim <> String.Empty Then
@@ -122,7 +122,7 @@ Public Class CLS_BookVirtual
                                                 If sTipoCol = eColType.NUM_STR Or sTipoCol = eColType.NUMERIC_STR Or sTipoCol = eColType.CHAR_STR Then
                                                     sWhere += " and h." & sKeyCol & "=v" & sKeyCol & ""
                                                 Else
-                                                    sWhere += " and h." & sKeyCol & "=:v" & sKeyCol & ""
+                                                    sWhere += " and h." & sKeyCol & "=@v" & sKeyCol & ""
                                                 End If
                                             Else
                                                 Console.WriteLine("No se encontro la columna")
@@ -166,7 +166,7 @@ Public Class CLS_BookVirtual
                                                             sUpdNomColAdd += " " & x("FIELDNAME").ToString.Trim & " = v" & x("FIELDNAME").ToString.Trim & ", "
                                                             sNomColIns += "v" & x("FIELDNAME").ToString.Trim & ", "
                                                             sUpdNomCol &= "v" & x("FIELDNAME").ToString.Trim & ", "
-                                                            sNomColInsAdd += " :v" & x("FIELDNAME").ToString.Trim & "" & x("FIELDNAME").ToString.Trim & ""
+                                                            sNomColInsAdd += " @v" & x("FIELDNAME").ToString.Trim & "" & x("FIELDNAME").ToString.Trim & ""
                                                         End If
                                                     Else
                                                         sNomColS = sNomColS & "" & x("FIELDNAME").ToString.Trim & ", "
@@ -174,10 +174,10 @@ Public Class CLS_BookVirtual
                                                         sCoord_Y = 0
                                                         sWhere1 += "and " & x("FIELDNAME").ToString.Trim & "= " & sIncludeCol & Chr(13)
                                                         sFxNomCol += "v" & x("FIELDNAME").ToString.Trim & ", "
-                                                        sUpdNomColAdd += "v" & x("FIELDNAME").ToString.Trim & "=:v" & x("FIELDNAME").ToString.Trim & ", "
+                                                        sUpdNomColAdd += "v" & x("FIELDNAME").ToString.Trim & "=@v" & x("FIELDNAME").ToString.Trim & ", "
                                                         sNomColIns += "" & x("FIELDNAME").ToString.Trim & ", "
-                                                        sUpdNomCol &= ":v" & x("FIELDNAME").ToString.Trim & ", "
-                                                        sNomColInsAdd += ":v" & x("FIELDNAME").ToString.Trim & " = :v" & x("FIELDNAME").ToString.Trim & ""
+                                                        sUpdNomCol &= "@v" & x("FIELDNAME").ToString.Trim & ", "
+                                                        sNomColInsAdd += "@v" & x("FIELDNAME").ToString.Trim & " = @v" & x("FIELDNAME").ToString.Trim & ""
                                                     End If
                                                 End If
 
@@ -187,7 +187,7 @@ Public Class CLS_BookVirtual
 
                                         sNomColS = Mid(sNomColS, 1, sNomColS.Length - 1)
                                         sFxNomCol = Mid(sFxNomCol, 1, sFxNomCol.Length - 1)
-                                        sNomColIns += Me.Book.Id & ",now()," & gUsuario.Iniciales & ""
+                                        sNomColIns += Me.Book.Id & ",GETDATE(),'" & gUsuario.Iniciales & "'"
                                         sUpdNomColAdd += ""
                                         sUpdNomCol = Mid(sUpdNomCol, 1, sUpdNomCol.Length - 1)
                                         sNomColInsAdd = Mid(sNomColInsAdd, 1, sNomColInsAdd.Length - 4)
@@ -238,7 +238,7 @@ Public Class CLS_BookVirtual
 
                                         If typeDB = "ORA" Then
                                             Dim strModified As String = Mid(sNomCol, 1, sNomCol.Length - 1)
-                                            sSql = sSql & String.Format(" USING (SELECT {0} FROM DUAL) SOURCE ON (", strModified, Me.Book.HeaderTableName) & Chr(13)
+                                            sSql = sSql & String.Format(" USING (SELECT {0}) SOURCE ON (", strModified, Me.Book.HeaderTableName) & Chr(13)
                                             sSql += ""
                                             sSql = sSql & "" & t.UServidor & "" & t.UDatabase & "" & strModified.Replace("v", String.Empty).Replace("", String.Empty) & "" & t.UUsuario & "" & t.UTable & ""
                                         End If
@@ -247,10 +247,10 @@ Public Class CLS_BookVirtual
                                         sSql += ""
                                         If typeDB = "SQL" Then
                                             sSql = sSql & "" & Me.Book.HeaderTableName & "" & sNomCol & ""
-                                            sSql = sSql & "" & sNomCol & "= " & String.Format("", Me.Book.Id) & ",now()," & gUsuario.Login & "" & t.UServidor & "" & t.UDatabase & "" & t.UTableSchema & "" & t.UTable & ""
+                                            sSql = sSql & "" & sNomCol & "= " & String.Format("", Me.Book.Id) & ",GETDATE()," & gUsuario.Login & "" & t.UServidor & "" & t.UDatabase & "" & t.UTableSchema & "" & t.UTable & ""
                                         Else
                                             sSql = sSql & "" & Me.Book.HeaderTableName & "" & sNomCol & ""
-                                            sSql = sSql & "" & sNomCol & "= " & String.Format("", Me.Book.Id) & ",now()," & gUsuario.Login & ""
+                                            sSql = sSql & "" & sNomCol & "= " & String.Format("", Me.Book.Id) & ",GETDATE()," & gUsuario.Login & ""
                                         End If
                                         sSql += ""
                                         sSql += Chr(13)
