@@ -235,7 +235,7 @@ Public Class CLS_Conf_TransfVirtual
 
     ''' <summary>
     ''' Builds a literal INSERT rather than a parameterised command. Text fields pass through
-    ''' Funciones.sqlEscape. UID is not listed, so its value comes from the table. Any failure is
+    ''' SqlQuote. UID is not listed, so its value comes from the table. Any failure is
     ''' rethrown as a plain Exception that carries only the message and no inner exception.
     ''' </summary>
     Public Function GetInsertScript() As String
