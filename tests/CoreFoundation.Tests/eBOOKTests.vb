@@ -1215,3 +1215,339 @@ Public Class TemplateTests
     End Sub
 
 End Class
+
+' issue 21: virtual books and file imports
+''' <summary>eBOOK/DataLayer: virtual books' sources and import settings, Excel files, header-detail imports, capture-field help links.</summary>
+<Collection("StandIn")>
+Public Class VirtualBookTests
+
+    Private ReadOnly Fixture As StandInFixture
+
+    Public Sub New(ByVal Fixture As StandInFixture)
+        Me.Fixture = Fixture
+    End Sub
+
+    Private Shared Function Exec(ByVal sql As String, ByVal ParamArray values() As Object) As Object
+        Using connection As New SqlConnection([GLOBAL].CONFIG.SystemConnectionString), command As New SqlCommand(sql, connection)
+            For i As Integer = 0 To values.Length - 1
+                command.Parameters.AddWithValue("@p" & i, If(values(i), DBNull.Value))
+            Next
+            connection.Open()
+            Return command.ExecuteScalar()
+        End Using
+    End Function
+
+    ' J61
+    <Fact>
+    Public Sub ConfTransfVirtual_InsertsReadsUpdatesFindsAndDeletesABooksSources()
+        Dim first As New CLS_Conf_TransfVirtual With {.UCve_bloq = 6101, .UServidor = "srv1", .UUsuario = "sa", .UPassword = "pw", .UDatabase = "Origen", .UTableSchema = "dbo", .UTable = "Clientes", .UKeyCol = "CLAVE", .UTabEquiv = "eq1", .UStoredProcedure = "usp_b", .UAvanceAct = 3, .UseFile = 1, .FileName = "C:\datos\o'neil.xls", .WorkSheet = "Hoja1", .Protocolo = "TCP", .Puerto = 1521, .Service_Name = "ORCL", .ProveedorBD = 1}
+        Dim firstId As Integer = first.Insert()
+        Dim secondId As Integer = New CLS_Conf_TransfVirtual With {.UCve_bloq = 6101, .UServidor = "srv2", .UTable = "Proveedores", .UKeyCol = "RFC", .UStoredProcedure = "usp_a"}.Insert()
+        Assert.True(firstId > 0 AndAlso secondId > firstId)
+
+        Dim read As New CLS_Conf_TransfVirtual(firstId)
+        Assert.Equal({"srv1", "Origen", "dbo", "Clientes", "CLAVE", "eq1", "usp_b", "C:\datos\o'neil.xls", "Hoja1", "TCP", "ORCL"},
+                     {read.UServidor, read.UDatabase, read.UTableSchema, read.UTable, read.UKeyCol, read.UTabEquiv, read.UStoredProcedure, read.FileName, read.WorkSheet, read.Protocolo, read.Service_Name})
+        Assert.Equal({6101, 3, 1, 1521, 1}, {read.UCve_bloq, read.UAvanceAct, read.UseFile, read.Puerto, read.ProveedorBD})
+
+        read.UServidor = "srv9"
+        read.Puerto = 1522
+        read.Update()
+        Assert.Equal("srv9", New CLS_Conf_TransfVirtual(firstId).UServidor)
+        Assert.Equal(1522, New CLS_Conf_TransfVirtual(firstId).Puerto)
+        Assert.Equal("srv2", New CLS_Conf_TransfVirtual(secondId).UServidor)
+
+        Dim both = CLS_Conf_TransfVirtual.findBy(New CLS_Conf_TransfVirtual With {.UCve_bloq = 6101})
+        Assert.Equal({secondId, firstId}, both.Select(Function(c) c.UId).ToArray())
+        Assert.Equal(firstId, Assert.Single(CLS_Conf_TransfVirtual.findBy(New CLS_Conf_TransfVirtual With {.UCve_bloq = 6101, .UStoredProcedure = "usp_b", .UTabEquiv = "eq1", .UTableSchema = "dbo"})).UId)
+        Assert.Null(CLS_Conf_TransfVirtual.findBy(New CLS_Conf_TransfVirtual With {.UCve_bloq = 6199}))
+
+        Exec("UPDATE MINETRA_CONF_TRANSF_VIRTUAL SET UVOLADMIN_PADRE = 6100 WHERE UID = @p0", secondId)
+        Assert.Equal(secondId, CLS_Conf_TransfVirtual.getObjectFromBookId(6100).UId)
+
+        first.Delete(firstId)
+        Assert.Equal(0, New CLS_Conf_TransfVirtual(firstId).UId)
+        Assert.Equal(secondId, Assert.Single(CLS_Conf_TransfVirtual.findBy(New CLS_Conf_TransfVirtual With {.UCve_bloq = 6101})).UId)
+    End Sub
+
+    ' J71
+    <Fact>
+    Public Sub FileVirtualConf_InsertsReadsUpdatesAndFindsAFilesColumns()
+        Dim imported As New Date(2026, 3, 1, 10, 30, 0)
+        Dim firstId As Integer = New CLS_FileVirtualConf With {.Cve_Bloq = 7101, .Id_Doc = 71, .Hoja_Trabajo = "Hoja1", .Des_Bloq = "Ventas", .Ult_Import = imported, .Ult_Archivo = "ventas.xls", .Inc_Col = "SI", .Nom_Col = "CLIENTE", .Tip_Col = "CHAR", .Key_Col = "SI", .Org_Col = "Cliente"}.Insert()
+        Dim secondId As Integer = New CLS_FileVirtualConf With {.Cve_Bloq = 7101, .Id_Doc = 71, .Hoja_Trabajo = "Hoja1", .Des_Bloq = "Ventas", .Inc_Col = "SI", .Nom_Col = "IMPORTE", .Tip_Col = "NUMERIC", .Key_Col = "NO", .Org_Col = "Importe"}.Insert()
+        Assert.True(firstId > 0 AndAlso secondId > firstId)
+
+        Dim read As New CLS_FileVirtualConf(firstId)
+        Assert.Equal({"Hoja1", "Ventas", "ventas.xls", "SI", "CLIENTE", "CHAR", "SI", "Cliente"}, {read.Hoja_Trabajo, read.Des_Bloq, read.Ult_Archivo, read.Inc_Col, read.Nom_Col, read.Tip_Col, read.Key_Col, read.Org_Col})
+        Assert.Equal(imported, read.Ult_Import)
+
+        read.Org_Col = "Cliente O'Neil"
+        read.Des_Bloq = "Ventas 2026"
+        Assert.Equal(1, read.Update())
+        Assert.Equal("Cliente O'Neil", New CLS_FileVirtualConf(firstId).Org_Col)
+        Assert.Equal(0, New CLS_FileVirtualConf With {.Id = 99999}.Update())
+
+        Assert.Equal(2, CLS_FileVirtualConf.FindBy(New CLS_FileVirtualConf With {.Cve_Bloq = 7101}).Count)
+        Assert.Equal(secondId, Assert.Single(CLS_FileVirtualConf.FindBy(New CLS_FileVirtualConf With {.Cve_Bloq = 7101, .Tip_Col = "NUMERIC", .Hoja_Trabajo = "Hoja1"})).Id)
+        Assert.Equal(firstId, Assert.Single(CLS_FileVirtualConf.FindBy(New CLS_FileVirtualConf With {.Org_Col = "Cliente O'Neil"})).Id)
+        Assert.Null(CLS_FileVirtualConf.FindBy(New CLS_FileVirtualConf With {.Cve_Bloq = 7199}))
+        Assert.Throws(Of Exception)(Function() CLS_FileVirtualConf.FindBy(Nothing))
+    End Sub
+
+    ' J68
+    <Fact>
+    Public Sub FileVirtualCnfData_SavesReadsAndReplacesTheImportSettings()
+        Dim conf As New CLS_FILE_VIRTUAL_CNF_DATA With {.bookCode = 6801, .templateCode = 68, .BookName = "Ventas", .WorkSheetName = "Hoja1", .lastFileImported = "ventas.xls",
+            .IncludeColumn = {"Y", "N", "Y"}, .ColumnName = {"CLIENTE", "NOTA", "IMPORTE"}, .OriginalName = {"Cliente", "Nota", "Importe"}, .ColumnType = {"CHAR", "CHAR", "NUMERIC"}, .KeyColumn = {"Y", "N", "N"}}
+        conf.saveConf()
+        conf.saveConf()
+
+        Dim read As New CLS_FILE_VIRTUAL_CNF_DATA(6801)
+        Assert.Equal({"Hoja1", "Ventas", "ventas.xls"}, {read.WorkSheetName, read.BookName, read.lastFileImported})
+        Assert.Equal(68, read.templateCode)
+        Assert.Equal({"CLIENTE", "NOTA", "IMPORTE"}, read.ColumnName)
+        Assert.Equal({"Cliente", "Nota", "Importe"}, read.OriginalName)
+        Assert.Equal({"CHAR", "CHAR", "NUMERIC"}, read.ColumnType)
+        Assert.Equal({"Y", "N", "N"}, read.KeyColumn)
+        Assert.Equal({0, 2}, read.ColumnCode)
+        Assert.Equal(3, New CLS_FILE_VIRTUAL_CNF_DATA(6801, 68, "Ventas").ColumnName.Length)
+
+        Dim info As DataTable = CLS_FILE_VIRTUAL_CNF_DATA.getConfigInfo(68)
+        Assert.Equal(3, info.Rows.Count)
+        Assert.Equal("Hoja1", info.Rows(0)("worksheet_name_tx"))
+
+        Dim replacement As New DataTable()
+        For Each column In {"WORKSHEET_NAME_TX", "IMPORT_FILE_TX", "INCLUDE_YN", "COLUMN_NAME_TX", "COLUMN_TYPE_TX"}
+            replacement.Columns.Add(column)
+        Next
+        replacement.Rows.Add("Hoja2", "compras.xls", "Y", "PROVEEDOR", "CHAR")
+        Assert.Equal(0, CLS_FILE_VIRTUAL_CNF_DATA.replaceConfigInfo(68, replacement))
+        Assert.Equal(1, CInt(Exec("SELECT COUNT(*) FROM SYS_DYNAMIC_IMPORT WHERE TEMPLATE_CODE_NU = 68")))
+        Assert.Equal("Hoja2|compras.xls|Y|PROVEEDOR|CHAR", Exec("SELECT WORKSHEET_NAME_TX + '|' + IMPORT_FILE_TX + '|' + INCLUDE_YN + '|' + COLUMN_NAME_TX + '|' + COLUMN_TYPE_TX FROM SYS_DYNAMIC_IMPORT WHERE TEMPLATE_CODE_NU = 68"))
+        Assert.Equal(-1, CLS_FILE_VIRTUAL_CNF_DATA.replaceConfigInfo(68, Nothing))
+    End Sub
+
+    ''' <summary>Writes a one-sheet workbook in the .xlsx format (cells as inline text, numbers as numbers) at path.</summary>
+    Friend Shared Sub WriteWorkbook(ByVal path As String, ByVal sheetName As String, ByVal rows As Object()())
+        Dim cells As New System.Text.StringBuilder()
+        For r As Integer = 0 To rows.Length - 1
+            cells.Append("<row r=""" & (r + 1) & """>")
+            For c As Integer = 0 To rows(r).Length - 1
+                Dim ref As String = ChrW(AscW("A"c) + c) & (r + 1)
+                If TypeOf rows(r)(c) Is String Then
+                    cells.Append("<c r=""" & ref & """ t=""inlineStr""><is><t>" & System.Security.SecurityElement.Escape(CStr(rows(r)(c))) & "</t></is></c>")
+                Else
+                    cells.Append("<c r=""" & ref & """><v>" & Convert.ToString(rows(r)(c), Globalization.CultureInfo.InvariantCulture) & "</v></c>")
+                End If
+            Next
+            cells.Append("</row>")
+        Next
+        Dim parts As New Dictionary(Of String, String) From {
+            {"[Content_Types].xml", "<?xml version=""1.0"" encoding=""UTF-8""?><Types xmlns=""http://schemas.openxmlformats.org/package/2006/content-types""><Default Extension=""rels"" ContentType=""application/vnd.openxmlformats-package.relationships+xml""/><Default Extension=""xml"" ContentType=""application/xml""/><Override PartName=""/xl/workbook.xml"" ContentType=""application/vnd.openxmlformats-officedocument.spreadsheetml.sheet.main+xml""/><Override PartName=""/xl/worksheets/sheet1.xml"" ContentType=""application/vnd.openxmlformats-officedocument.spreadsheetml.worksheet+xml""/></Types>"},
+            {"_rels/.rels", "<?xml version=""1.0"" encoding=""UTF-8""?><Relationships xmlns=""http://schemas.openxmlformats.org/package/2006/relationships""><Relationship Id=""rId1"" Type=""http://schemas.openxmlformats.org/officeDocument/2006/relationships/officeDocument"" Target=""xl/workbook.xml""/></Relationships>"},
+            {"xl/workbook.xml", "<?xml version=""1.0"" encoding=""UTF-8""?><workbook xmlns=""http://schemas.openxmlformats.org/spreadsheetml/2006/main"" xmlns:r=""http://schemas.openxmlformats.org/officeDocument/2006/relationships""><sheets><sheet name=""" & sheetName & """ sheetId=""1"" r:id=""rId1""/></sheets></workbook>"},
+            {"xl/_rels/workbook.xml.rels", "<?xml version=""1.0"" encoding=""UTF-8""?><Relationships xmlns=""http://schemas.openxmlformats.org/package/2006/relationships""><Relationship Id=""rId1"" Type=""http://schemas.openxmlformats.org/officeDocument/2006/relationships/worksheet"" Target=""worksheets/sheet1.xml""/></Relationships>"},
+            {"xl/worksheets/sheet1.xml", "<?xml version=""1.0"" encoding=""UTF-8""?><worksheet xmlns=""http://schemas.openxmlformats.org/spreadsheetml/2006/main""><sheetData>" & cells.ToString() & "</sheetData></worksheet>"}}
+        Using file As New IO.FileStream(path, IO.FileMode.Create), zip As New IO.Compression.ZipArchive(file, IO.Compression.ZipArchiveMode.Create)
+            For Each part In parts
+                Using writer As New IO.StreamWriter(zip.CreateEntry(part.Key).Open())
+                    writer.Write(part.Value)
+                End Using
+            Next
+        End Using
+    End Sub
+
+    ' J67
+    <Fact>
+    Public Sub ExcelSupportData_TellsWorkbooksFromOtherFiles()
+        Dim folder As String = IO.Path.Combine(Fixture.DataFolder, "j67")
+        IO.Directory.CreateDirectory(folder)
+        Dim workbook As String = IO.Path.Combine(folder, "ventas.xls")
+        WriteWorkbook(workbook, "Hoja1", {New Object() {"CLAVE", "IMPORTE"}, New Object() {"C-01", 10.5}})
+        IO.File.Copy(workbook, IO.Path.Combine(folder, "ventas.xlsx"))
+        Dim text As String = IO.Path.Combine(folder, "notas.xls")
+        IO.File.WriteAllText(text, "esto no es un libro")
+
+        Assert.True(CLS_EXCEL_SUPPORT_DATA.isValidExcelOrDbfFile(workbook))
+        Assert.False(CLS_EXCEL_SUPPORT_DATA.isValidExcelOrDbfFile(text))
+        Assert.False(CLS_EXCEL_SUPPORT_DATA.isValidExcelOrDbfFile(IO.Path.Combine(folder, "ventas.xlsx")))
+        Assert.False(CLS_EXCEL_SUPPORT_DATA.isValidExcelOrDbfFile(IO.Path.Combine(folder, "falta.xls")))
+        Assert.True(CLS_EXCEL_SUPPORT_DATA.isValidExcelOrDbfFile(IO.Path.Combine(folder, "clientes.DBF")))
+
+        Dim length As Long = -1
+        Assert.True(CLS_EXCEL_SUPPORT_DATA.ValidaArchivoExista(" " & text & " ", length))
+        Assert.Equal(New IO.FileInfo(text).Length, length)
+        Assert.False(CLS_EXCEL_SUPPORT_DATA.ValidaArchivoExista(IO.Path.Combine(folder, "falta.xls"), length))
+        Assert.Equal(0L, length)
+        Assert.True(CLS_EXCEL_SUPPORT_DATA.ValidaArchivoExista("", length))
+
+        Assert.Equal("O''Neil''s", CLS_EXCEL_SUPPORT_DATA.sqlEscape("O'Neil's"))
+    End Sub
+
+    ' J72
+    <Fact>
+    Public Sub HeaderDetailImport_KeepsItsSetupAndCopiesABookIntoAHeaderAndItsDetail()
+        Dim mapping = Function(kind As String, source As String, target As String) New CLS_HeaderDetailImportFieldConfiguration With {.ConfigType = kind, .SourceField = source, .TargetField = target}
+        Dim setup As New CLS_HEADERDETAIL_IMPORT With {.HeaderBook = 7201, .DetailBook = 7202, .ImportBook = 7203,
+            .FieldConfig = New List(Of CLS_HeaderDetailImportFieldConfiguration) From {mapping("FromSource", "CLAVE", "CLAVE"), mapping("AtSource", "IMPORTE", "IMPORTE")}}
+        setup.Id = setup.Insert()
+        Dim other As Integer = New CLS_HEADERDETAIL_IMPORT With {.HeaderBook = 7291, .DetailBook = 7292, .ImportBook = 7293, .FieldConfig = New List(Of CLS_HeaderDetailImportFieldConfiguration) From {mapping("FromSource", "A", "B")}}.Insert()
+        Assert.True(setup.Id > 0 AndAlso other > setup.Id)
+
+        Dim read As New CLS_HEADERDETAIL_IMPORT(setup.Id)
+        Assert.Equal({7201, 7202, 7203}, {read.HeaderBook, read.DetailBook, read.ImportBook})
+        Assert.Equal({"FromSource|CLAVE|CLAVE", "AtSource|IMPORTE|IMPORTE"}, read.FieldConfig.Select(Function(f) f.ConfigType & "|" & f.SourceField & "|" & f.TargetField).ToArray())
+        Assert.Equal(1, New CLS_HEADERDETAIL_IMPORT(other).FieldConfig.Count)
+
+        read.FieldConfig.Add(mapping("FromSource", "NOMBRE", "NOMBRE"))
+        read.FieldConfig.Add(mapping("JoinSource", "CLAVE", "CLAVE"))
+        read.Update()
+        Assert.Equal(4, New CLS_HEADERDETAIL_IMPORT(setup.Id).FieldConfig.Count)
+        Assert.Equal(setup.Id, Assert.Single(CLS_HEADERDETAIL_IMPORT.FindBy(New CLS_HEADERDETAIL_IMPORT With {.HeaderBook = 7201, .ImportBook = 7203})).Id)
+
+        ' The books: the header rows to import, the detail rows to import, and the book they go into.
+        Exec("CREATE TABLE hdi_Origen (Actualizb_BorradoId int NULL, CLAVE nvarchar(10), NOMBRE nvarchar(50))")
+        Exec("CREATE TABLE hdi_OrigenDet (Actualizb_BorradoId int NULL, CLAVE nvarchar(10), IMPORTE decimal(10,2))")
+        Exec("CREATE TABLE hdi_Destino (Id int IDENTITY(1,1) PRIMARY KEY, Actualizb_ImportacionId int NULL, Actualizb_Usuario nvarchar(50) NULL, Actualizb_BorradoId int NULL, CLAVE nvarchar(10), NOMBRE nvarchar(50))")
+        Exec("CREATE TABLE hdi_DestinoDet (Actualizb_RegistroId int, Actualizb_ImportacionId int, Actualizb_UsuarioOrigen nvarchar(50), Actualizb_Usuario nvarchar(50), IMPORTE decimal(10,2))")
+        Exec("INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET) VALUES (7201, 'hdiOrigen', 'hdi_Origen', NULL), (7202, 'hdiOrigenDet', 'hdi_OrigenDet', NULL), (7203, 'hdiDestino', 'hdi_Destino', 'hdi_DestinoDet')")
+        Exec("INSERT INTO Libro (Libro1Id, Nombre, Actualizb_BorradoId) VALUES (7203, 'hdiDestino', 1)")
+        Exec("INSERT INTO hdi_Origen (Actualizb_BorradoId, CLAVE, NOMBRE) VALUES (NULL, 'C-01', 'Acme'), (NULL, 'C-02', 'O''Neil'), (1, 'C-03', 'Borrado')")
+        Exec("INSERT INTO hdi_OrigenDet (Actualizb_BorradoId, CLAVE, IMPORTE) VALUES (NULL, 'C-01', 10), (NULL, 'C-02', 20), (NULL, 'C-02', 5), (1, 'C-01', 99)")
+        Dim signedIn = [GLOBAL].gUsuario
+        [GLOBAL].gUsuario = New Classes.CLS_USUARIO With {.Login = "ana", .Iniciales = "AN"}
+        Try
+            Dim import As New CLS_HEADERDETAIL_IMPORT(setup.Id)
+            import.UpdateBook(False)
+            import.UpdateBook(True)
+        Finally
+            [GLOBAL].gUsuario = signedIn
+        End Try
+        Dim headers As DataTable = DataAccess.SqlHelper.ExecuteDatatable("SELECT Id, CLAVE, NOMBRE, Actualizb_Usuario, Actualizb_ImportacionId FROM hdi_Destino ORDER BY CLAVE", [GLOBAL].CONFIG.SystemConnectionString)
+        Assert.Equal({"C-01 Acme ana 7203", "C-02 O'Neil ana 7203"}, headers.Rows.Cast(Of DataRow).Select(Function(r) r("CLAVE") & " " & r("NOMBRE") & " " & r("Actualizb_Usuario") & " " & r("Actualizb_ImportacionId")).ToArray())
+        Dim details As DataTable = DataAccess.SqlHelper.ExecuteDatatable("SELECT h.CLAVE, d.IMPORTE, d.Actualizb_UsuarioOrigen, d.Actualizb_ImportacionId FROM hdi_DestinoDet d JOIN hdi_Destino h ON h.Id = d.Actualizb_RegistroId ORDER BY d.IMPORTE", [GLOBAL].CONFIG.SystemConnectionString)
+        Assert.Equal({"C-02 5.00 ana 7203", "C-01 10.00 ana 7203", "C-02 20.00 ana 7203"}, details.Rows.Cast(Of DataRow).Select(Function(r) r("CLAVE") & " " & CDec(r("IMPORTE")).ToString("0.00", Globalization.CultureInfo.InvariantCulture) & " " & r("Actualizb_UsuarioOrigen") & " " & r("Actualizb_ImportacionId")).ToArray())
+        Assert.True(IsDBNull(Exec("SELECT Actualizb_BorradoId FROM Libro WHERE Libro1Id = 7203")))
+
+        read.DeleteLogic()
+        Assert.Null(CLS_HEADERDETAIL_IMPORT.FindBy(New CLS_HEADERDETAIL_IMPORT With {.HeaderBook = 7201}))
+        Assert.Equal(other, Assert.Single(CLS_HEADERDETAIL_IMPORT.FindBy(New CLS_HEADERDETAIL_IMPORT With {.ImportBook = 7293})).Id)
+        Assert.Throws(Of Exception)(Function() New CLS_HEADERDETAIL_IMPORT().UpdateBook(False))
+    End Sub
+
+    ' J73
+    <Fact>
+    Public Sub IdRelacional_LinksADocumentsCaptureFieldsToTheirHelpRows()
+        DataAccess.SqlHelper.ExecuteNonQuery(LORVAVEX.MINETRA.CoreFoundation.CHK_NET.DataLayer.ModGlobal.SPSaveRelationalCreateScript, [GLOBAL].CONFIG.SystemConnectionString)
+        DataAccess.SqlHelper.ExecuteNonQuery(LORVAVEX.MINETRA.CoreFoundation.CHK_NET.DataLayer.ModGlobal.SPUpdateRelationalCreateScript, [GLOBAL].CONFIG.SystemConnectionString)
+        Dim maestra As New CLS_MAESTRA()
+        ' The help book and its rows.
+        maestra.CreateTabEnc("ayClientes_Enc", 7301)
+        Exec("ALTER TABLE ayClientes_Enc ADD CLAVE NVARCHAR(20) NULL")
+        Exec("INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT) VALUES (7301, 'ayClientes', 'ayClientes_Enc')")
+        For Each key In {"C-01", "C-02"}
+            Functions.InsertinBook("ayClientes", New List(Of CLS_FieldValues) From {New CLS_FieldValues("CLAVE", key, ModEnums.FieldType.Texto)})
+        Next
+        Dim helpId As Integer = New CLS_HELP().Insert(New CLS_TabEstInfo With {.Code = "73", .Description = "Clientes", .TableName = "ayClientes_Enc", .Field1 = "CLAVE", .Header1 = "Clave"})
+        ' The capture book: its template binds CLIENTE and ENTREGA to the help.
+        Dim bookId As Integer = CInt(Exec("INSERT INTO CONF_BLOQ (Name, TemplateId, HeaderTableName) VALUES ('ayPedidos', 7300, 'ayPedidos_Enc'); SELECT SCOPE_IDENTITY()"))
+        maestra.CreateTabEnc("ayPedidos_Enc", bookId)
+        Exec("ALTER TABLE ayPedidos_Enc ADD CLIENTE NVARCHAR(20) NULL, ENTREGA NVARCHAR(20) NULL")
+        Exec("INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT) VALUES (@p0, 'ayPedidos', 'ayPedidos_Enc')", bookId)
+        Exec("INSERT INTO DOC_GRL (Cve_Doc, Tipo_Sec, Nom_Col, Tab_Bng) VALUES (7300, 'E', 'CLIENTE', @p0)", helpId)
+        Exec("INSERT INTO DOC_NUM (Cve_Doc, Tipo_Sec, Nom_Col, Tab_Bng) VALUES (7300, 'E', 'ENTREGA', @p0)", helpId)
+        Dim numDoc As Integer = Functions.InsertinBook("ayPedidos", New List(Of CLS_FieldValues) From {
+            New CLS_FieldValues("CLIENTE", "C-02", ModEnums.FieldType.Texto), New CLS_FieldValues("ENTREGA", "C-99", ModEnums.FieldType.Texto)})
+        Dim row As Integer = CInt(Exec("SELECT CVE_ENC FROM ayPedidos_Enc WHERE NUM_DOC = @p0", numDoc))
+        Dim client = Function(key As String) CInt(Exec("SELECT CVE_ENC FROM ayClientes_Enc WHERE CLAVE = @p0", key))
+
+        CLS_IDRELACIONAL.GUARDAR_(bookId, numDoc)
+        Dim link As CLS_IDRELACIONAL = Assert.Single(CLS_IDRELACIONAL.FindBy(New CLS_IDRELACIONAL With {.Cve_Bloq = bookId}))
+        Assert.Equal({"CLIENTE", "ayClientes_Enc", "CLAVE", "ayPedidos_Enc", "E"}, {link.Campo, link.Tab_Ayuda, link.Campo_Ayuda, link.Tab_Bloq, link.TipoSec})
+        Assert.Equal({client("C-02"), numDoc, row}, {link.Enc_DetAyuda, link.Num_Doc, link.Enc_Det})
+
+        Exec("UPDATE ayPedidos_Enc SET ENTREGA = 'C-01' WHERE CVE_ENC = @p0", row)
+        CLS_IDRELACIONAL.ACTUALIZAR_(bookId, numDoc, row)
+        Assert.Equal(2, CLS_IDRELACIONAL.FindBy(New CLS_IDRELACIONAL With {.Cve_Bloq = bookId}).Count)
+        Dim delivery As CLS_IDRELACIONAL = Assert.Single(CLS_IDRELACIONAL.FindBy(New CLS_IDRELACIONAL With {.Campo = "ENTREGA", .Tab_Ayuda = "ayClientes_Enc"}).Where(Function(l) l.Campo = "ENTREGA"))
+        Assert.Equal(client("C-01"), delivery.Enc_DetAyuda)
+        Assert.Equal(client("C-02"), Assert.Single(CLS_IDRELACIONAL.FindBy(New CLS_IDRELACIONAL With {.Campo = "CLIENTE"})).Enc_DetAyuda)
+        Assert.Equal(delivery.Id, New CLS_IDRELACIONAL(delivery.Id).Id)
+        Assert.Null(CLS_IDRELACIONAL.FindBy(New CLS_IDRELACIONAL()))
+        Assert.Throws(Of Exception)(Function() CLS_IDRELACIONAL.FindBy(Nothing))
+    End Sub
+
+    ' J54
+    <Fact>
+    Public Sub BookVirtual_ImportsAnExcelFileIntoTheBook_AndRunsItsProcedure()
+        Dim bookId As Integer = CInt(Exec("INSERT INTO CONF_BLOQ (Name, TemplateId, HeaderTableName, IsVirtualBook, Status) VALUES ('vtVentas', 5400, 'vtVentas_Enc', 1, 'ENABLED'); SELECT SCOPE_IDENTITY()"))
+        Exec("CREATE TABLE vtVentas_Enc (ihcodo int IDENTITY(1,1) PRIMARY KEY, ihstpr int NULL, CVE_BLOQ int NULL, USUARIO nvarchar(20) NULL, CLIENTE nvarchar(20) NULL, NOMBRE nvarchar(50) NULL, IMPORTE decimal(12,2) NULL)")
+        Dim file As String = IO.Path.Combine(Fixture.DataFolder, "vtventas.xls")
+        Call New CLS_Conf_TransfVirtual With {.UCve_bloq = bookId, .UKeyCol = "CLIENTE", .UseFile = 1, .FileName = file, .WorkSheet = "Ventas"}.Insert()
+        Call New CLS_FILE_VIRTUAL_CNF_DATA With {.bookCode = bookId, .templateCode = 5400, .BookName = "vtVentas", .WorkSheetName = "Ventas", .lastFileImported = file,
+            .IncludeColumn = {"Y", "Y", "Y"}, .ColumnName = {"CLIENTE", "NOMBRE", "IMPORTE"}, .OriginalName = {"Cliente", "Nombre", "Importe"}, .ColumnType = {"CHAR", "CHAR", "NUMERIC"}, .KeyColumn = {"Y", "N", "N"}}.saveConf()
+        Dim book As New CLS_BookVirtual(bookId)
+        Dim rows = Function() DataAccess.SqlHelper.ExecuteDatatable("SELECT ihcodo, CLIENTE, NOMBRE, IMPORTE, USUARIO, ihstpr FROM vtVentas_Enc ORDER BY CLIENTE", [GLOBAL].CONFIG.SystemConnectionString).Rows.Cast(Of DataRow).Select(Function(r) r("CLIENTE") & " " & r("NOMBRE") & " " & CDec(r("IMPORTE")).ToString("0.00", Globalization.CultureInfo.InvariantCulture) & " " & r("USUARIO") & " " & r("ihstpr")).ToArray()
+        Dim signedIn = [GLOBAL].gUsuario
+        [GLOBAL].gUsuario = New Classes.CLS_USUARIO With {.Login = "ana", .Iniciales = "AN"}
+        Try
+            VirtualBookTests.WriteWorkbook(file, "Ventas", {New Object() {"Cliente", "Nombre", "Importe"}, New Object() {"C-01", "Acme", 10.5}, New Object() {"C-02", "O'Neil", 20}, New Object() {"C-03", "Beta", 30}})
+            Assert.Equal(0, CLS_BookVirtual.UpdateFileVirtualBook(bookId, 1, book.KeyCols, New CLS_FILE_VIRTUAL_CNF_DATA(bookId)))
+            Assert.Equal({"C-01 Acme 10.50 AN 0", "C-02 O'Neil 20.00 AN 0", "C-03 Beta 30.00 AN 0"}, rows())
+            Dim firstKey As Object = Exec("SELECT ihcodo FROM vtVentas_Enc WHERE CLIENTE = 'C-02'")
+
+            VirtualBookTests.WriteWorkbook(file, "Ventas", {New Object() {"Cliente", "Nombre", "Importe"}, New Object() {"C-01", "Acme", 10.5}, New Object() {"C-02", "O'Neil", 25}, New Object() {"C-03", "Beta", 30}})
+            Assert.Equal(0, CLS_BookVirtual.UpdateFileVirtualBook(bookId, 1, book.KeyCols, New CLS_FILE_VIRTUAL_CNF_DATA(bookId)))
+            Assert.Equal({"C-01 Acme 10.50 AN 0", "C-02 O'Neil 25.00 AN 0", "C-03 Beta 30.00 AN 0"}, rows())
+            Assert.Equal(firstKey, Exec("SELECT ihcodo FROM vtVentas_Enc WHERE CLIENTE = 'C-02'"))
+
+            book.KeyCols(0).WorkSheet = "Compras"
+            Assert.Equal(-1, CLS_BookVirtual.UpdateFileVirtualBook(bookId, 1, book.KeyCols, New CLS_FILE_VIRTUAL_CNF_DATA(bookId)))
+        Finally
+            [GLOBAL].gUsuario = signedIn
+        End Try
+
+        Exec("CREATE TABLE vtCorridas (bloq int, periodo int)")
+        Exec("CREATE PROCEDURE usp_vtVentas @bloq int, @cperiodo int AS INSERT INTO vtCorridas (bloq, periodo) VALUES (@bloq, @cperiodo)")
+        Assert.Equal(0, CLS_BookVirtual.UpdateBookVirtual(bookId, 202603, "usp_vtVentas"))
+        Assert.Equal(202603, Exec("SELECT periodo FROM vtCorridas WHERE bloq = @p0", bookId))
+    End Sub
+
+    ' J53
+    <Fact>
+    Public Sub BookVirtual_CreatesAVirtualBookInOneTransaction()
+        Dim baseId As Integer = CInt(Exec("INSERT INTO CONF_BLOQ (Name, TemplateId, HeaderTableName, IsVirtualBook, Status) VALUES ('vtBase', 5300, 'vtBase_Enc', 1, 'ENABLED'); SELECT SCOPE_IDENTITY()"))
+        Call New CLS_Conf_TransfVirtual With {.UCve_bloq = baseId, .UKeyCol = "CLAVE", .UseFile = 1, .FileName = "clientes.xls", .WorkSheet = "Clientes"}.Insert()
+        Dim book As New CLS_BookVirtual(baseId)
+        book.Book.Name = "vtClientes"
+        book.Book.HeaderTableName = "vtClientes_Enc"
+        book.FieldConfigurations = New List(Of CLS_FileVirtualConf) From {
+            New CLS_FileVirtualConf With {.Hoja_Trabajo = "Clientes", .Inc_Col = "SI", .Nom_Col = "Clave", .Org_Col = "CLAVE", .Tip_Col = "CHAR", .Key_Col = "SI"},
+            New CLS_FileVirtualConf With {.Hoja_Trabajo = "Clientes", .Inc_Col = "SI", .Nom_Col = "Nombre", .Org_Col = "NOMBRE", .Tip_Col = "char"},
+            New CLS_FileVirtualConf With {.Hoja_Trabajo = "Clientes", .Inc_Col = "NO", .Nom_Col = "Nota", .Org_Col = "NOTA", .Tip_Col = "CHAR"}}
+
+        Dim templateId As Integer = book.CreateVirtualBook()
+        Assert.True(templateId > 0)
+        Dim bookId As Integer = CInt(Exec("SELECT ID_BLOQ FROM CONF_BLOQ WHERE Name = 'vtClientes'"))
+        Assert.Equal(templateId, Exec("SELECT TemplateId FROM CONF_BLOQ WHERE ID_BLOQ = @p0 AND IsVirtualBook = 1", bookId))
+        Assert.Equal("vtClientes", Exec("SELECT DESC_DOC FROM CONF_DOC WHERE CVE_DOC = @p0", templateId))
+        Assert.Equal("CLAVE", Assert.Single(CLS_Conf_TransfVirtual.findBy(New CLS_Conf_TransfVirtual With {.UCve_bloq = bookId})).UKeyCol)
+        Assert.Equal({"CLAVE", "NOMBRE", "NOTA"}, CLS_FileVirtualConf.FindBy(New CLS_FileVirtualConf With {.Cve_Bloq = bookId, .Id_Doc = templateId}).Select(Function(c) c.Org_Col).ToArray())
+        Dim fields As DataTable = DataAccess.SqlHelper.ExecuteDatatable("SELECT Nom_Col, Dato_Cve, Tipo_Sec FROM DOC_CVE WHERE Cve_Doc = " & templateId & " ORDER BY Idx_Tab", [GLOBAL].CONFIG.SystemConnectionString)
+        Assert.Equal({"CLAVE Clave E", "NOMBRE Nombre E"}, fields.Rows.Cast(Of DataRow).Select(Function(r) r(0) & " " & r(1) & " " & r(2)).ToArray())
+        Assert.Equal("vtClientes_Enc", Functions.GetHeaderTableName(bookId))
+        Exec("INSERT INTO vtClientes_Enc (ihstpr, CVE_BLOQ, USUARIO, CLAVE, NOMBRE) VALUES (0, @p0, 'AN', 'C-01', 'Acme')", bookId)
+
+        ' Its header table exists now, so a second creation fails and leaves nothing behind.
+        Assert.Throws(Of Exception)(Function() book.CreateVirtualBook())
+        Assert.Equal(1, CInt(Exec("SELECT COUNT(*) FROM CONF_BLOQ WHERE Name = 'vtClientes'")))
+        Assert.Equal(1, CInt(Exec("SELECT COUNT(*) FROM CONF_DOC WHERE DESC_DOC = 'vtClientes'")))
+        Assert.Throws(Of Exception)(Function() New CLS_BookVirtual(0))
+
+        Exec("INSERT INTO PROCNASA.sic_conf_tab (tnombre, tnom_tab) VALUES ('Clientes', 'vtClientes_Enc')")
+        Exec("INSERT INTO PROCNASA.sic_conf_tab (tnombre, tnom_tab) VALUES ('Base', 'vtBase_Enc')")
+        Assert.Equal({"Clientes vtClientes_Enc", "Base vtBase_Enc"}, book.GetSimpleHelpTable().Rows.Cast(Of DataRow).Select(Function(r) r("tnombre") & " " & r("tnom_tab")).ToArray())
+    End Sub
+
+End Class

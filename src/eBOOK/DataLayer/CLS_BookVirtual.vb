@@ -108,7 +108,7 @@ Public Class CLS_BookVirtual
 
                                 If dt2 IsNot Nothing Then
 
-                                    sProcHeader = "Create Or Replace Procedure " & Me.Book.HeaderTableName
+                                    sProcHeader = "Create Or Alter Procedure " & Me.Book.HeaderTableName
                                     For Each oKeyCol As CLS_Conf_TransfVirtual In Me.KeyCols
                                         sKeyCol = oKeyCol.UKeyCol
                                         If sKeyCol.Trim <> String.Empty Then
@@ -122,7 +122,7 @@ Public Class CLS_BookVirtual
                                                 If sTipoCol = eColType.NUM_STR Or sTipoCol = eColType.NUMERIC_STR Or sTipoCol = eColType.CHAR_STR Then
                                                     sWhere += " and h." & sKeyCol & "=v" & sKeyCol & ""
                                                 Else
-                                                    sWhere += " and h." & sKeyCol & "=:v" & sKeyCol & ""
+                                                    sWhere += " and h." & sKeyCol & "=@v" & sKeyCol & ""
                                                 End If
                                             Else
                                                 Console.WriteLine("No se encontro la columna")
@@ -166,7 +166,7 @@ Public Class CLS_BookVirtual
                                                             sUpdNomColAdd += " " & x("FIELDNAME").ToString.Trim & " = v" & x("FIELDNAME").ToString.Trim & ", "
                                                             sNomColIns += "v" & x("FIELDNAME").ToString.Trim & ", "
                                                             sUpdNomCol &= "v" & x("FIELDNAME").ToString.Trim & ", "
-                                                            sNomColInsAdd += " :v" & x("FIELDNAME").ToString.Trim & "" & x("FIELDNAME").ToString.Trim & ""
+                                                            sNomColInsAdd += " @v" & x("FIELDNAME").ToString.Trim & "" & x("FIELDNAME").ToString.Trim & ""
                                                         End If
                                                     Else
                                                         sNomColS = sNomColS & "" & x("FIELDNAME").ToString.Trim & ", "
@@ -174,10 +174,10 @@ Public Class CLS_BookVirtual
                                                         sCoord_Y = 0
                                                         sWhere1 += "and " & x("FIELDNAME").ToString.Trim & "= " & sIncludeCol & Chr(13)
                                                         sFxNomCol += "v" & x("FIELDNAME").ToString.Trim & ", "
-                                                        sUpdNomColAdd += "v" & x("FIELDNAME").ToString.Trim & "=:v" & x("FIELDNAME").ToString.Trim & ", "
+                                                        sUpdNomColAdd += "v" & x("FIELDNAME").ToString.Trim & "=@v" & x("FIELDNAME").ToString.Trim & ", "
                                                         sNomColIns += "" & x("FIELDNAME").ToString.Trim & ", "
-                                                        sUpdNomCol &= ":v" & x("FIELDNAME").ToString.Trim & ", "
-                                                        sNomColInsAdd += ":v" & x("FIELDNAME").ToString.Trim & " = :v" & x("FIELDNAME").ToString.Trim & ""
+                                                        sUpdNomCol &= "@v" & x("FIELDNAME").ToString.Trim & ", "
+                                                        sNomColInsAdd += "@v" & x("FIELDNAME").ToString.Trim & " = @v" & x("FIELDNAME").ToString.Trim & ""
                                                     End If
                                                 End If
 
@@ -187,7 +187,7 @@ Public Class CLS_BookVirtual
 
                                         sNomColS = Mid(sNomColS, 1, sNomColS.Length - 1)
                                         sFxNomCol = Mid(sFxNomCol, 1, sFxNomCol.Length - 1)
-                                        sNomColIns += Me.Book.Id & ",now()," & gUsuario.Iniciales & ""
+                                        sNomColIns += Me.Book.Id & ",GETDATE(),'" & gUsuario.Iniciales & "'"
                                         sUpdNomColAdd += ""
                                         sUpdNomCol = Mid(sUpdNomCol, 1, sUpdNomCol.Length - 1)
                                         sNomColInsAdd = Mid(sNomColInsAdd, 1, sNomColInsAdd.Length - 4)
@@ -238,7 +238,7 @@ Public Class CLS_BookVirtual
 
                                         If typeDB = "ORA" Then
                                             Dim strModified As String = Mid(sNomCol, 1, sNomCol.Length - 1)
-                                            sSql = sSql & String.Format(" USING (SELECT {0} FROM DUAL) SOURCE ON (", strModified, Me.Book.HeaderTableName) & Chr(13)
+                                            sSql = sSql & String.Format(" USING (SELECT {0}) SOURCE ON (", strModified, Me.Book.HeaderTableName) & Chr(13)
                                             sSql += ""
                                             sSql = sSql & "" & t.UServidor & "" & t.UDatabase & "" & strModified.Replace("v", String.Empty).Replace("", String.Empty) & "" & t.UUsuario & "" & t.UTable & ""
                                         End If
@@ -247,10 +247,10 @@ Public Class CLS_BookVirtual
                                         sSql += ""
                                         If typeDB = "SQL" Then
                                             sSql = sSql & "" & Me.Book.HeaderTableName & "" & sNomCol & ""
-                                            sSql = sSql & "" & sNomCol & "= " & String.Format("", Me.Book.Id) & ",now()," & gUsuario.Login & "" & t.UServidor & "" & t.UDatabase & "" & t.UTableSchema & "" & t.UTable & ""
+                                            sSql = sSql & "" & sNomCol & "= " & String.Format("", Me.Book.Id) & ",GETDATE()," & gUsuario.Login & "" & t.UServidor & "" & t.UDatabase & "" & t.UTableSchema & "" & t.UTable & ""
                                         Else
                                             sSql = sSql & "" & Me.Book.HeaderTableName & "" & sNomCol & ""
-                                            sSql = sSql & "" & sNomCol & "= " & String.Format("", Me.Book.Id) & ",now()," & gUsuario.Login & ""
+                                            sSql = sSql & "" & sNomCol & "= " & String.Format("", Me.Book.Id) & ",GETDATE()," & gUsuario.Login & ""
                                         End If
                                         sSql += ""
                                         sSql += Chr(13)
@@ -379,7 +379,7 @@ Public Class CLS_BookVirtual
             Using connection As New SqlConnection(CONFIG.SystemConnectionString)
                 connection.Open()
                 Dim tran As SqlTransaction = connection.BeginTransaction(IsolationLevel.ReadCommitted)
-                sqlHdr = (New CLS_CONF_DOC With {.Desc_Doc = Book.Name, .Estatus = "A"c}).GetInsertScript & ";"
+                sqlHdr = (New CLS_CONF_DOC With {.Desc_Doc = Book.Name, .Estatus = "A"c}).GetInsertScript & "; SELECT SCOPE_IDENTITY()"
 
                 Try
                     Using sqlCmd As New SqlCommand(sqlHdr, connection, tran)
@@ -632,7 +632,7 @@ Public Class CLS_BookVirtual
 
             End If
 
-            sSql = "Select * From " & Book.Book.HeaderTableName & " Where 1=0"
+            sSql = "Select * From " & Book.Book.HeaderTableName & " Where ihstpr = 0"
             dtHdr = SqlHelper.ExecuteDatatable(sSql, CONFIG.SystemConnectionString)
             Dim keys(keyCols.Length - 1) As String
             Dim colIndex(keyCols.Length - 1) As String
@@ -656,12 +656,12 @@ Public Class CLS_BookVirtual
                         Case eColType.DATE_STR
                         Case eColType.NUMERIC_STR
                     End Select
-                    SQLSET = SQLSET & "" & ColConf.ColumnName(iFor - 1) & ""
+                    SQLSET = SQLSET & ", " & ColConf.ColumnName(iFor - 1)
                 End If
             Next
 
-            sIncludeCol = "" & Book.Book.HeaderTableName & "" & SQLSET & "" & Book.Book.Id & "" & gUsuario.Iniciales & ""
-            sKey = "Update " & Book.Book.HeaderTableName & "" & gUsuario.Iniciales & ""
+            sIncludeCol = "Insert Into " & Book.Book.HeaderTableName & " (CVE_BLOQ, USUARIO" & SQLSET & ") Values (" & Book.Book.Id & ", '" & sqlEscape(gUsuario.Iniciales) & "'"
+            sKey = "Update " & Book.Book.HeaderTableName & " Set USUARIO = '" & sqlEscape(gUsuario.Iniciales) & "', "
             sSql = ""
 
             For iFor = 1 To dt.Rows.Count
@@ -673,7 +673,7 @@ Public Class CLS_BookVirtual
 
                 If GetVirtualKey(keys, col, dtHdr, keyValue) Then
                     sInclude = GetUpdData(dt.Rows(iFor - 1), ColConf)
-                    sSql += sKey & sInclude & " Where ihcodo = " & keyValue & ""
+                    sSql += sKey & sInclude & " Where ihcodo = " & keyValue & ";" & Chr(13)
                     Call AddVirPos(keyValue, KeyValFound)
                 Else
                     sInclude = GetData(dt.Rows(iFor - 1), ColConf)
@@ -689,8 +689,8 @@ Public Class CLS_BookVirtual
                 End If
             Next
 
-            sSql += "Update " & Book.Book.HeaderTableName & ""
-            sSql += "" & ADIFRegs & "" & Book.Book.Id & ""
+            sSql += "Update " & Book.Book.HeaderTableName & " Set ihstpr = 0"
+            sSql += " Where ihstpr Is Null And " & ADIFRegs & " > 0 And CVE_BLOQ = " & Book.Book.Id & ";"
             sSql += ""
             SqlHelper.ExecuteNonQuery(sSql, CONFIG.SystemConnectionString)
             Return 0
@@ -766,23 +766,23 @@ Public Class CLS_BookVirtual
                     tipoDato = fcnf.ColumnType(i - 1)
                     If tipoDato = eColType.CHAR_STR Then
                         If Not IsDBNull(DR(i - 1)) Then
-                            aux = aux & "" & CLS_EXCEL_SUPPORT_DATA.sqlEscape(CStr(DR(i - 1))) & "'"
+                            aux = aux & ", '" & CLS_EXCEL_SUPPORT_DATA.sqlEscape(CStr(DR(i - 1))) & "'"
                         Else
-                            aux = aux & ""
+                            aux = aux & ", NULL"
                         End If
                     End If
                     If tipoDato = eColType.NUM_STR Then
                         If Not IsDBNull(DR(i - 1)) Then
-                            aux = aux & "" & CLS_EXCEL_SUPPORT_DATA.sqlEscape(CStr(DR(i - 1))) & "'"
+                            aux = aux & ", '" & CLS_EXCEL_SUPPORT_DATA.sqlEscape(CStr(DR(i - 1))) & "'"
                         Else
-                            aux = aux & ""
+                            aux = aux & ", NULL"
                         End If
                     End If
                     If tipoDato = eColType.DATE_STR Then
                         bError = False
                         If Not IsDBNull(DR(i - 1)) Then
                             If IsDate(DR(i - 1)) Then
-                                sFecha = Format(DR(i - 1), "")
+                                sFecha = Format(DR(i - 1), "MM/dd/yyyy")
                             Else
                                 sFecha = CLS_EXCEL_SUPPORT_DATA.sqlEscape(CStr(DR(i - 1)))
                             End If
@@ -790,12 +790,12 @@ Public Class CLS_BookVirtual
                             sFecha = String.Empty
                         End If
                         If sFecha.Length > 0 Then
-                            nPos1 = InStr(sFecha, "")
+                            nPos1 = InStr(sFecha, "/")
                             If nPos1 <= 0 Then
                                 bError = True
                             Else
                                 sMes = sFecha.Substring(0, nPos1 - 1)
-                                nPos2 = InStr(nPos1 + 1, sFecha, "")
+                                nPos2 = InStr(nPos1 + 1, sFecha, "/")
                                 If nPos2 <= 0 Then
                                     bError = True
                                 Else
@@ -821,12 +821,12 @@ Public Class CLS_BookVirtual
                                 End If
                             End If
                             If Not bError Then
-                                aux = aux & "" & Format(dFecha, "") & "'"
+                                aux = aux & ", '" & Format(dFecha, "yyyyMMdd") & "'"
                             Else
-                                aux += ""
+                                aux += ", NULL"
                             End If
                         Else
-                            aux += ""
+                            aux += ", NULL"
                         End If
                     End If
                     If tipoDato = eColType.NUMERIC_STR Then
@@ -839,7 +839,7 @@ Public Class CLS_BookVirtual
                             Dim dValor As Double = CDbl(sValor)
                             aux += ", " & dValor
                         Else
-                            aux += ""
+                            aux += ", NULL"
                         End If
                     End If
                 End If
@@ -874,27 +874,27 @@ Public Class CLS_BookVirtual
                 Else
                     aux += ", "
                 End If
-                aux = aux & fcnf.ColumnName(i - 1) & ""
+                aux = aux & fcnf.ColumnName(i - 1) & " = "
                 tipoDato = fcnf.ColumnType(i - 1)
                 If tipoDato = eColType.CHAR_STR Then
                     If Not IsDBNull(DR(i - 1)) Then
                         aux = aux & "'" & CLS_EXCEL_SUPPORT_DATA.sqlEscape(CStr(DR(i - 1))) & "'"
                     Else
-                        aux += ""
+                        aux += "NULL"
                     End If
                 End If
                 If tipoDato = eColType.NUM_STR Then
                     If Not IsDBNull(DR(i - 1)) Then
                         aux = aux & "'" & CLS_EXCEL_SUPPORT_DATA.sqlEscape(CStr(DR(i - 1))) & "'"
                     Else
-                        aux += ""
+                        aux += "NULL"
                     End If
                 End If
                 If tipoDato = eColType.DATE_STR Then
                     bError = False
                     If Not IsDBNull(DR(i - 1)) Then
                         If IsDate(DR(i - 1)) Then
-                            sFecha = Format(DR(i - 1), "")
+                            sFecha = Format(DR(i - 1), "MM/dd/yyyy")
                         Else
                             sFecha = CLS_EXCEL_SUPPORT_DATA.sqlEscape(CStr(DR(i - 1)))
                         End If
@@ -902,12 +902,12 @@ Public Class CLS_BookVirtual
                         sFecha = String.Empty
                     End If
                     If sFecha.Length > 0 Then
-                        nPos1 = InStr(sFecha, "")
+                        nPos1 = InStr(sFecha, "/")
                         If nPos1 <= 0 Then
                             bError = True
                         Else
                             sMes = sFecha.Substring(0, nPos1 - 1)
-                            nPos2 = InStr(nPos1 + 1, sFecha, "")
+                            nPos2 = InStr(nPos1 + 1, sFecha, "/")
                             If nPos2 <= 0 Then
                                 bError = True
                             Else
@@ -933,12 +933,12 @@ Public Class CLS_BookVirtual
                             End If
                         End If
                         If Not bError Then
-                            aux = aux & "'" & Format(dFecha, "") & "'"
+                            aux = aux & "'" & Format(dFecha, "yyyyMMdd") & "'"
                         Else
-                            aux += ""
+                            aux += "NULL"
                         End If
                     Else
-                        aux += ""
+                        aux += "NULL"
                     End If
                 End If
                 If tipoDato = eColType.NUMERIC_STR Then
@@ -951,7 +951,7 @@ Public Class CLS_BookVirtual
                         Dim dValor As Double = CDbl(sValor)
                         aux &= CStr(dValor)
                     Else
-                        aux += ""
+                        aux += "NULL"
                     End If
                 End If
             End If
