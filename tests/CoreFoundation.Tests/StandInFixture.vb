@@ -65,3 +65,22 @@ End Class
 Public Class StandInCollection
     Implements ICollectionFixture(Of StandInFixture)
 End Class
+
+''' <summary>Statements the tests run directly on the stand-in.</summary>
+Public Module StandInSql
+    ''' <summary>Runs one statement with @p0, @p1... bound to the values; gives the first column of the first row.</summary>
+    Public Function ExecOn(cs As String, sql As String, ParamArray values() As Object) As Object
+        Using connection As New System.Data.SqlClient.SqlConnection(cs), command As New System.Data.SqlClient.SqlCommand(sql, connection)
+            For i As Integer = 0 To values.Length - 1
+                command.Parameters.AddWithValue("@p" & i, If(values(i), DBNull.Value))
+            Next
+            connection.Open()
+            Return command.ExecuteScalar()
+        End Using
+    End Function
+
+    ''' <summary>ExecOn the System database.</summary>
+    Public Function Exec(sql As String, ParamArray values() As Object) As Object
+        Return ExecOn([GLOBAL].CONFIG.SystemConnectionString, sql, values)
+    End Function
+End Module

@@ -21,17 +21,6 @@ Public Class eBOOKTests
         End Get
     End Property
 
-    ''' <summary>Runs one statement on the System database with @p0, @p1... bound to the values.</summary>
-    Private Function Exec(ByVal sql As String, ByVal ParamArray values() As Object) As Object
-        Using connection As New SqlConnection(SystemDb), command As New SqlCommand(sql, connection)
-            For i As Integer = 0 To values.Length - 1
-                command.Parameters.AddWithValue("@p" & i, If(values(i), DBNull.Value))
-            Next
-            connection.Open()
-            Return command.ExecuteScalar()
-        End Using
-    End Function
-
     ''' <summary>Registers a book in p_Bloques, as a configured system has it.</summary>
     Private Sub Register(ByVal bookId As Integer, ByVal bookName As String, ByVal headerTable As String, ByVal detailTable As String)
         Exec("INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET) VALUES (@p0, @p1, @p2, @p3)", bookId, bookName, headerTable, detailTable)
@@ -630,17 +619,6 @@ Public Class ReportTests
         Me.Fixture = Fixture
     End Sub
 
-    ''' <summary>Runs one statement on the System database with @p0, @p1... bound to the values.</summary>
-    Private Shared Function Exec(ByVal sql As String, ByVal ParamArray values() As Object) As Object
-        Using connection As New SqlConnection([GLOBAL].CONFIG.SystemConnectionString), command As New SqlCommand(sql, connection)
-            For i As Integer = 0 To values.Length - 1
-                command.Parameters.AddWithValue("@p" & i, If(values(i), DBNull.Value))
-            Next
-            connection.Open()
-            Return command.ExecuteScalar()
-        End Using
-    End Function
-
     ' J50
     <Fact>
     Public Sub BaseConfReportes_InsertsReadsUpdatesSearchesAndRetiresReports()
@@ -921,17 +899,6 @@ Public Class TemplateTests
 
     Public Sub New(ByVal Fixture As StandInFixture)
     End Sub
-
-    ''' <summary>Runs one statement on the System database with @p0, @p1... bound to the values.</summary>
-    Private Shared Function Exec(ByVal sql As String, ByVal ParamArray values() As Object) As Object
-        Using connection As New SqlConnection([GLOBAL].CONFIG.SystemConnectionString), command As New SqlCommand(sql, connection)
-            For i As Integer = 0 To values.Length - 1
-                command.Parameters.AddWithValue("@p" & i, If(values(i), DBNull.Value))
-            Next
-            connection.Open()
-            Return command.ExecuteScalar()
-        End Using
-    End Function
 
     Private Shared Function NewTemplate(ByVal description As String, Optional ByVal bookId As Integer = 0) As Integer
         Return New CLS_CONF_DOC With {.Desc_Doc = description, .Cve_Bloq = bookId}.Insert()
@@ -1226,16 +1193,6 @@ Public Class VirtualBookTests
     Public Sub New(ByVal Fixture As StandInFixture)
         Me.Fixture = Fixture
     End Sub
-
-    Private Shared Function Exec(ByVal sql As String, ByVal ParamArray values() As Object) As Object
-        Using connection As New SqlConnection([GLOBAL].CONFIG.SystemConnectionString), command As New SqlCommand(sql, connection)
-            For i As Integer = 0 To values.Length - 1
-                command.Parameters.AddWithValue("@p" & i, If(values(i), DBNull.Value))
-            Next
-            connection.Open()
-            Return command.ExecuteScalar()
-        End Using
-    End Function
 
     ' J61
     <Fact>
