@@ -224,7 +224,7 @@ Public Class BookDataTests
                 AddRow(byName.HeaderTable, "ds-dos")
                 byName.Update()
 
-                Assert.Equal(CLng(Exec("SELECT CVE_ENC FROM Documentos_Enc WHERE DESCRIPCION = 'ds-uno'")), CLng(first("ID")))
+                Assert.Equal(CLng(Exec("SELECT CVE_ENC FROM Documentos_Enc WHERE DESCRIPCION = 'ds-uno' AND ID = CVE_ENC")), CLng(first("ID")))
                 Assert.Equal(2, CInt(Exec("SELECT COUNT(*) FROM Documentos_Enc WHERE DESCRIPCION LIKE 'ds-%' AND USUARIO = 'editor' AND FHA_ALTA IS NOT NULL AND ACTIVO = 1 AND ID_GUID IS NOT NULL AND ID_BIBLIOTECA = " & bookId)))
 
                 Dim byId As New Datasets.CLS_BookDataset(bookId, "DESCRIPCION = 'ds-dos'")
@@ -266,43 +266,50 @@ Public Class BookDataTests
     ' J150
     <Fact>
     Public Sub BookDataAdapter_TransactionCommands_InsertReturnsTheNewId_UpdateAndDeleteByTheRowsId()
-        Exec("INSERT INTO Documentos_Enc (ID, DESCRIPCION) VALUES (150001, 'ad-borrar')")
-        Exec("INSERT INTO Documentos_Enc (ID, DESCRIPCION) VALUES (150002, 'ad-cambiar')")
-        Dim transaction As New DataAccess.CLS_SqlCommandWithTransaction([GLOBAL].CONFIG.SystemConnectionString)
-        Dim added As DataRow
-        Try
-        Dim adapter As New SqlDataAdapter(New SqlCommand("SELECT * FROM Documentos_Enc WHERE DESCRIPCION LIKE 'ad-%'", transaction.Connection, transaction.Transaction))
-        Using builder As New SqlCommandBuilder(adapter)
-            adapter.InsertCommand = Datasets.CLS_BookDataAdapter.GetBookInsertCommand(builder.GetInsertCommand(True), transaction)
-            adapter.UpdateCommand = Datasets.CLS_BookDataAdapter.GetBookUpdateCommand(builder.GetUpdateCommand(True), transaction)
-            adapter.DeleteCommand = Datasets.CLS_BookDataAdapter.GetBookDeleteCommand("Documentos_Enc", builder.GetDeleteCommand(True), transaction)
-        End Using
-        Dim table As New DataTable()
-        adapter.Fill(table)
-        table.Select("ID = 150001")(0).Delete()
-        table.Select("ID = 150002")(0)("DESCRIPCION") = "ad-cambiado"
-        added = AddRow(table, "ad-nuevo")
-        adapter.Update(table)
-        transaction.Transaction.Commit()
-        Finally
-            transaction.RollBackTransaction()
-        End Try
+        Dim added As New List(Of DataRow)
+        Dim changes As Action(Of DataTable)() = {
+            Sub(table) added.AddRange({AddRow(table, "ad-borrar"), AddRow(table, "ad-cambiar")}),
+            Sub(table)
+                table.Select("DESCRIPCION = 'ad-borrar'")(0).Delete()
+                table.Select("DESCRIPCION = 'ad-cambiar'")(0)("DESCRIPCION") = "ad-cambiado"
+                added.Add(AddRow(table, "ad-nuevo"))
+            End Sub}
+        For Each change In changes
+            Dim transaction As New DataAccess.CLS_SqlCommandWithTransaction([GLOBAL].CONFIG.SystemConnectionString)
+            Try
+                Dim adapter As New SqlDataAdapter(New SqlCommand("SELECT * FROM Documentos_Enc WHERE DESCRIPCION LIKE 'ad-%'", transaction.Connection, transaction.Transaction))
+                Using builder As New SqlCommandBuilder(adapter)
+                    adapter.InsertCommand = Datasets.CLS_BookDataAdapter.GetBookInsertCommand(builder.GetInsertCommand(True), transaction)
+                    adapter.UpdateCommand = Datasets.CLS_BookDataAdapter.GetBookUpdateCommand(builder.GetUpdateCommand(True), transaction)
+                    adapter.DeleteCommand = Datasets.CLS_BookDataAdapter.GetBookDeleteCommand("Documentos_Enc", builder.GetDeleteCommand(True), transaction)
+                End Using
+                Dim table As New DataTable()
+                adapter.Fill(table)
+                change(table)
+                adapter.Update(table)
+                transaction.Transaction.Commit()
+            Finally
+                transaction.RollBackTransaction()
+            End Try
+        Next
 
-        Assert.Equal(CLng(Exec("SELECT CVE_ENC FROM Documentos_Enc WHERE DESCRIPCION = 'ad-nuevo'")), CLng(added("ID")))
-        Assert.Equal(0, CInt(Exec("SELECT COUNT(*) FROM Documentos_Enc WHERE ID = 150001")))
-        Assert.Equal("ad-cambiado", Exec("SELECT DESCRIPCION FROM Documentos_Enc WHERE ID = 150002"))
+        Assert.Equal(CLng(Exec("SELECT CVE_ENC FROM Documentos_Enc WHERE DESCRIPCION = 'ad-nuevo'")), CLng(added(2)("ID")))
+        Assert.Equal(0, CInt(Exec("SELECT COUNT(*) FROM Documentos_Enc WHERE DESCRIPCION = 'ad-borrar'")))
+        Assert.Equal("ad-cambiado", Exec("SELECT DESCRIPCION FROM Documentos_Enc WHERE ID = " & CLng(added(1)("ID"))))
     End Sub
 
     <Fact>
     Public Sub BookDataset_DeletesARowByItsId()
-        Exec("INSERT INTO Documentos_Enc (ID, DESCRIPCION) VALUES (150003, 'ds-borrar')")
         SignedIn(New Classes.CLS_USUARIO With {.Login = "editor"},
             Sub()
+                Dim adding As New Datasets.CLS_BookDataset("Documentos")
+                AddRow(adding.HeaderTable, "ds-borrar")
+                adding.Update()
                 Dim dataset As New Datasets.CLS_BookDataset("Documentos", "DESCRIPCION = 'ds-borrar'")
                 Assert.Single(dataset.HeaderTable.Rows).Delete()
                 dataset.Update()
             End Sub)
-        Assert.Equal(0, CInt(Exec("SELECT COUNT(*) FROM Documentos_Enc WHERE ID = 150003")))
+        Assert.Equal(0, CInt(Exec("SELECT COUNT(*) FROM Documentos_Enc WHERE DESCRIPCION = 'ds-borrar'")))
     End Sub
 
     ' J55
@@ -828,7 +835,6 @@ Public Class ReportTests
     Public Sub WorkSpace_BuildsAndRebuildsItsTableFromAQuery_AndListsTheWorkspaceCatalogues()
         Exec("CREATE TABLE WS85_Ventas (Region NVARCHAR(20), Importe DECIMAL(12,2))")
         Exec("INSERT INTO WS85_Ventas (Region, Importe) VALUES ('Norte', 10), ('Sur', 5), ('Norte', 2.5)")
-        Exec("CREATE TABLE WS85 (Id INT)")
         Const query As String = "SELECT Region, SUM(Importe) AS Total FROM WS85_Ventas GROUP BY Region"
 
         CLS_WorkSpace.BuildTable(query, "WS85")
@@ -884,6 +890,11 @@ Public Class ReportTests
 
             Exec("INSERT INTO WS66_JP (Region, Producto, Importe, Cantidad) VALUES (2, 10, 9, 4)")
             sums = board.LoadSummatoriesFromStoredProcedure(levels)
+            Assert.Equal(10D, CDec(sums.Select("CLAVE = '210' AND VARIABLE = 'Importe'")(0)("TOTAL")))
+
+            ' Only DESCRIPCION levels: the steps still go into #LASTRES, and the sums come back.
+            sums = board.LoadSummatoriesFromStoredProcedure(New List(Of CLS_CONF_NIVEL) From {New CLS_CONF_NIVEL With {.Columna = "Region", .Tipo = "DESCRIPCION", .Orden = 1}, levels(1)})
+            Assert.Equal(7.5D, CDec(sums.Select("CLAVE = '110' AND VARIABLE = 'Importe'")(0)("TOTAL")))
             Assert.Equal(10D, CDec(sums.Select("CLAVE = '210' AND VARIABLE = 'Importe'")(0)("TOTAL")))
         Finally
             [GLOBAL].gUsuario = previousUser
@@ -994,6 +1005,7 @@ Public Class TemplateTests
         Assert.Equal(sales, level.IdTablero)
         Assert.Equal("Ventas de O'Neil", level.Col_Descri)
         Assert.Equal(" SUMA", level.Tipo)
+        Assert.Equal("A", level.Estatus)
         Assert.Equal(5701, level.Tablero)
         Assert.True(level.Ocultar)
         Assert.False(level.ShowPercentage)
@@ -1105,7 +1117,8 @@ Public Class TemplateTests
 
         Dim key As New CLS_TemplateFieldInfo With {.FieldType = "Container", .TemplateId = templateId, .SectionType = "E"c, .FieldName = "CLIENTE", .Description = "Cliente", .Coord_X = 5, .Coord_Y = 5, .TabIndex = 1}
         Dim amount As New CLS_Doc_Num03 With {.Tipo_Sec = "E"c, .Nombre = "IMPORTE", .Nom_Col = "IMPORTE", .Dato_Num = "Importe"}
-        Dim fields As New ArrayList From {key, amount, New CLS_Doc_Num03 With {.Tipo_Sec = "E"c, .Dato_Num = "Sin nombre"}}
+        Dim discount As New CLS_Doc_Num03 With {.Tipo_Sec = "E"c, .Nombre = "DESCUENTO", .Nom_Col = "DESC_PEDIDO", .Dato_Num = "Descuento"}
+        Dim fields As New ArrayList From {key, amount, discount, New CLS_Doc_Num03 With {.Tipo_Sec = "E"c, .Dato_Num = "Sin nombre"}}
         template.VerifyTemplateFields([GLOBAL].CONFIG.SystemConnectionString, fields)
         key.Description = "Cliente de O'Neil"
         key.Coord_Y = 25
@@ -1114,7 +1127,8 @@ Public Class TemplateTests
 
         Assert.Equal("Cliente de O'Neil", Exec("SELECT Dato_Cve FROM DOC_CVE WHERE Cve_Doc = @p0 AND Tipo_Sec = 'E' AND Nom_Col = 'CLIENTE' AND Coord_Y = 25", templateId))
         Assert.Equal(1, CInt(Exec("SELECT COUNT(*) FROM DOC_CVE WHERE Cve_Doc = @p0", templateId)))
-        Assert.Equal("Importe total", Assert.Single(CLS_Doc_Num03.FindBy(New CLS_Doc_Num03 With {.Cve_Doc = templateId})).Dato_Num)
+        Assert.Equal(1, CInt(Exec("SELECT COUNT(*) FROM DOC_NUM WHERE Cve_Doc = @p0 AND Nombre = 'DESCUENTO'", templateId)))
+        Assert.Equal("Importe total", Exec("SELECT Dato_Num FROM DOC_NUM WHERE Cve_Doc = @p0 AND Nombre = 'IMPORTE'", templateId))
 
         ' For the Checka module only fields not yet marked as updated there change: the numeric field was
         ' inserted marked, the key field not.
@@ -1122,7 +1136,7 @@ Public Class TemplateTests
         amount.Dato_Num = "Importe neto"
         template.VerifyTemplateFields([GLOBAL].CONFIG.SystemConnectionString, fields, True)
         Assert.Equal("Cliente final", Exec("SELECT Dato_Cve FROM DOC_CVE WHERE Cve_Doc = @p0", templateId))
-        Assert.Equal("Importe total", Assert.Single(CLS_Doc_Num03.FindBy(New CLS_Doc_Num03 With {.Cve_Doc = templateId})).Dato_Num)
+        Assert.Equal("Importe total", Exec("SELECT Dato_Num FROM DOC_NUM WHERE Cve_Doc = @p0 AND Nombre = 'IMPORTE'", templateId))
     End Sub
 
     <Fact>
@@ -1482,6 +1496,7 @@ Public Class VirtualBookTests
         book.FieldConfigurations = New List(Of CLS_FileVirtualConf) From {
             New CLS_FileVirtualConf With {.Hoja_Trabajo = "Clientes", .Inc_Col = "SI", .Nom_Col = "Clave", .Org_Col = "CLAVE", .Tip_Col = "CHAR", .Key_Col = "SI"},
             New CLS_FileVirtualConf With {.Hoja_Trabajo = "Clientes", .Inc_Col = "SI", .Nom_Col = "Nombre", .Org_Col = "NOMBRE", .Tip_Col = "char"},
+            New CLS_FileVirtualConf With {.Hoja_Trabajo = "Clientes", .Inc_Col = "SI", .Nom_Col = "Saldo", .Org_Col = "SALDO", .Tip_Col = "NUMERIC"},
             New CLS_FileVirtualConf With {.Hoja_Trabajo = "Clientes", .Inc_Col = "NO", .Nom_Col = "Nota", .Org_Col = "NOTA", .Tip_Col = "CHAR"}}
 
         Dim templateId As Integer = book.CreateVirtualBook()
@@ -1490,9 +1505,10 @@ Public Class VirtualBookTests
         Assert.Equal(templateId, Exec("SELECT TemplateId FROM CONF_BLOQ WHERE ID_BLOQ = @p0 AND IsVirtualBook = 1", bookId))
         Assert.Equal("vtClientes", Exec("SELECT DESC_DOC FROM CONF_DOC WHERE CVE_DOC = @p0", templateId))
         Assert.Equal("CLAVE", Assert.Single(CLS_Conf_TransfVirtual.findBy(New CLS_Conf_TransfVirtual With {.UCve_bloq = bookId})).UKeyCol)
-        Assert.Equal({"CLAVE", "NOMBRE", "NOTA"}, CLS_FileVirtualConf.FindBy(New CLS_FileVirtualConf With {.Cve_Bloq = bookId, .Id_Doc = templateId}).Select(Function(c) c.Org_Col).ToArray())
+        Assert.Equal({"CLAVE", "NOMBRE", "SALDO", "NOTA"}, CLS_FileVirtualConf.FindBy(New CLS_FileVirtualConf With {.Cve_Bloq = bookId, .Id_Doc = templateId}).Select(Function(c) c.Org_Col).ToArray())
         Dim fields As DataTable = DataAccess.SqlHelper.ExecuteDatatable("SELECT Nom_Col, Dato_Cve, Tipo_Sec FROM DOC_CVE WHERE Cve_Doc = " & templateId & " ORDER BY Idx_Tab", [GLOBAL].CONFIG.SystemConnectionString)
         Assert.Equal({"CLAVE Clave E", "NOMBRE Nombre E"}, fields.Rows.Cast(Of DataRow).Select(Function(r) r(0) & " " & r(1) & " " & r(2)).ToArray())
+        Assert.Equal("Saldo", Exec("SELECT Dato_Num FROM DOC_NUM WHERE Cve_Doc = @p0 AND Nom_Col = 'SALDO' AND Tipo_Sec = 'E'", templateId))
         Assert.Equal("vtClientes_Enc", Functions.GetHeaderTableName(bookId))
         Exec("INSERT INTO vtClientes_Enc (ihstpr, CVE_BLOQ, USUARIO, CLAVE, NOMBRE) VALUES (0, @p0, 'AN', 'C-01', 'Acme')", bookId)
 

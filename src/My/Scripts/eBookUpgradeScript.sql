@@ -206,6 +206,9 @@ IF OBJECT_ID('Documentos_Enc') IS NULL
 CREATE TABLE Documentos_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, USUARIO nvarchar(50), ULTIMOUSR nvarchar(50), ACTUALIZADO bit, NUMDOCPADRE numeric(9) DEFAULT (0), BLQPADRE numeric(9) DEFAULT (0), CONT_ENC int DEFAULT (1), Concatenado varchar(1000) NULL,
     ID bigint NULL, ID_BIBLIOTECA int NULL, ID_FUNCIONARIO int NULL, ID_REVISOR int NULL, ACTIVO int NULL, FECHA_CANCELACION datetime NULL, ID_GUID uniqueidentifier NULL, DESCRIPCION nvarchar(255) NULL)
 GO
+IF OBJECT_ID('TR_Documentos_Enc_ID') IS NULL
+EXEC ('CREATE TRIGGER TR_Documentos_Enc_ID ON Documentos_Enc AFTER INSERT AS UPDATE Documentos_Enc SET ID = CVE_ENC WHERE ID IS NULL')
+GO
 IF OBJECT_ID('Documentos_Det') IS NULL
 CREATE TABLE Documentos_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL,
     ir_doc_num_Doc int NULL, CODIGO_LORVAVEX int NULL, ID_GUID uniqueidentifier NULL, DESCRIPCION nvarchar(255) NULL)
@@ -750,6 +753,9 @@ CREATE TABLE eFact_GralConfig_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_
     ConservaNombreOriginal bit NULL, SeEnviaCC bit NULL, ValInterna bit NULL, ValidarSoloEnSAT bit NULL, IdSINFProject int NULL, CuentaPagoDefault nvarchar(50) NULL, ValListas bit NULL, FeedBackProcess bit NULL,
     SerieNCAnticipo int NULL, AppendTaxAlways bit NULL, GenericPDF bit NULL, idCxCProcesoDeContabilizacion int NULL, SeriePAGDefault int NULL, TipoPagoClientes nvarchar(50) NULL, CorreosPago nvarchar(MAX) NULL,
     PSECFDIconsultas int NULL, CuentasPropinas nvarchar(MAX) NULL)
+GO
+IF OBJECT_ID('TR_eFact_GralConfig_Enc_ID') IS NULL
+EXEC ('CREATE TRIGGER TR_eFact_GralConfig_Enc_ID ON eFact_GralConfig_Enc AFTER INSERT AS UPDATE eFact_GralConfig_Enc SET ID = CVE_ENC WHERE ID IS NULL')
 GO
 -- Book tbSerie (Facturak/CLS_SerieDAL): the invoice series, each in the voucher book BookId; 200-299 are
 -- the payment series.

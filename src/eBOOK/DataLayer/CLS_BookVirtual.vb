@@ -455,7 +455,7 @@ Public Class CLS_BookVirtual
                                                 dn.Nombre = c.Org_Col
                                                 dn.Plantilla = templateId
                                                 dn.Tipo_Sec = "E"c
-                                                toSave.AppendLine(dn.GetInsertScript)
+                                                toSave.AppendLine(CLS_Doc_Num03.InsertInto & dn.GetInsertScript)
                                         End Select
                                         coordY = coordY + 20
                                         If (coordY >= 300) Then

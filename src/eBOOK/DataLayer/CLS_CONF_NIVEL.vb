@@ -44,6 +44,7 @@ Public Class CLS_CONF_NIVEL
                     Col_Descri = dtr("col_descri").ToString.Trim
                     ' Only upper-cased, not trimmed, unlike Columna and Col_Descri.
                     Tipo = dtr("tipo").ToString.ToUpper
+                    Estatus = dtr("estatus").ToString.Trim
                     If (Not IsDBNull(dtr("orden"))) Then Orden = CInt(dtr("orden"))
                     If (Not IsDBNull(dtr("tablero"))) Then Tablero = CInt(dtr("tablero"))
                     ' CBool turns any nonzero number into True.

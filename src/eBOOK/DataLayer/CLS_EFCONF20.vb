@@ -666,10 +666,16 @@ Namespace eBook.DataLayer
                                 SQLPasos3.AppendLine()
                             Else
                                 SQLPasos2.AppendLine("-- Paso " & (Step_Index + 1))
+                                SQLPasos2.AppendLine("INSERT INTO #LASTRES (NIVEL, CLAVE)")
+                                SQLPasos2.AppendLine("SELECT " & (Step_Index + 1) & ", CONCAT(N'', " & Claves & ") FROM (")
                                 SQLPasos2.AppendLine(SQLQUERY2 + SQLSQLCMD.ToString())
+                                SQLPasos2.AppendLine(") AS P (" & Claves & ", " & Textos & ");")
                                 SQLPasos2.AppendLine()
                                 SQLPasos3.AppendLine("-- Paso " & (Step_Index + 1))
+                                SQLPasos3.AppendLine("INSERT INTO #LASTRES (NIVEL, CLAVE)")
+                                SQLPasos3.AppendLine("SELECT " & (Step_Index + 1) & ", CONCAT(N'', " & Claves & ") FROM (")
                                 SQLPasos3.AppendLine(SQLQUERY3 + SQLSQLCMD.ToString())
+                                SQLPasos3.AppendLine(") AS P (" & Claves & ", " & Textos & ");")
                                 SQLPasos3.AppendLine()
                             End If
 

@@ -39,8 +39,8 @@ Public Class CLS_WorkSpace
 
         Try
             SBuffer = New StringBuilder()
-            ' Eliminar la tabla 
-            SBuffer.AppendLine("DROP TABLE " & TableName & ";")
+            ' Eliminar la tabla si existe
+            SBuffer.AppendLine("IF OBJECT_ID('" & Replace(TableName, "'", "''") & "', 'U') IS NOT NULL DROP TABLE " & TableName & ";")
             ' Crear la tabla: una columna Id seguida de las columnas de la consulta; lo que
             ' precede al primer "SELECT" (p. ej. un WITH) queda delante
             SBuffer.AppendLine(Mid(SqlStatement.Trim.ToUpper, 1, InStr(SqlStatement.Trim.ToUpper, "SELECT") - 1) & "SELECT 0 AS Id, Q.* INTO " & TableName & " FROM (" & Mid(SqlStatement.Trim.ToUpper, InStr(SqlStatement.Trim.ToUpper, "SELECT")) & ") Q;")
