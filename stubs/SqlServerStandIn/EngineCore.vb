@@ -395,6 +395,9 @@ Namespace SqlServerStandIn
 
         Public Function FromNet(v As Object) As Object
             If NullOrDb(v) Then Return DBNull.Value
+            ' A decimal of scale 0 is a whole number, so text takes it without a decimal point, as SQL Server's does.
+            Dim whole As Long
+            If TypeOf v Is Decimal AndAlso Long.TryParse(CDec(v).ToString(CultureInfo.InvariantCulture), NumberStyles.AllowLeadingSign, CultureInfo.InvariantCulture, whole) Then Return whole
             Select Case True
                 Case TypeOf v Is String : Return v
                 Case TypeOf v Is Boolean : Return If(CBool(v), 1L, 0L)

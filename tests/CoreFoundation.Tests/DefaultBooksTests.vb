@@ -220,6 +220,7 @@ Public Class DefaultBooksIITests
         second.Description = "Negro"
         Assert.Equal(1, dao.Update(second))
         Assert.Equal(9.75D, dao.GetEntityObject(CLng(secondId)).Price)
+        Assert.Equal(9.75D, CDec(dao.GetSimpleHelpTable().Select("Clave = " & secondId)(0)("costo")))
         Assert.Equal("Negro", dao.GetEntityObject("P-02").Description)
 
         Assert.Equal({"P-01", "P-02"}, dao.FindByCodes(New List(Of String) From {"P-02", "P-01", "P-99"}).Select(Function(p) p.Code).ToArray())
@@ -254,6 +255,8 @@ Public Class DefaultBooksIITests
         Dim updated As CLS_ProductCategoryInfo = dao.GetEntityObject(secondId)
         Assert.Equal({"Bebidas calientes", "Cafe y te"}, {updated.Name, updated.Description})
         Assert.True(updated.IsActive)
+        Assert.Equal(secondId, Assert.Single(dao.FindBy(New CLS_ProductCategoryInfo With {.Code = "CAL", .ParentId = firstId})).Id)
+        Assert.Null(dao.FindBy(New CLS_ProductCategoryInfo With {.Code = "BEB", .ParentId = firstId}))
 
         Assert.Equal(1, dao.Delete(bookId, secondId))
         Assert.Null(dao.GetEntityObject(secondId))
@@ -267,10 +270,10 @@ Public Class DefaultBooksIITests
     Public Sub CompanyProfile_IsWrittenAndReadThroughBothClasses()
         Dim company As New CLS_CompanyDAO()
         Dim compania As New CLS_CompaniaDAO()
-        Dim id As Integer = company.Insert(New CLS_CompanyInfo With {.RFC = "AAA010101AAA", .RazonSocial = "Cafes del Sur", .Calle = "Reforma", .NoExterior = "12", .CodigoPostal = "44100", .Telefono1 = "555-0101", .Web = "cafes.example"})
+        Dim id As Integer = company.Insert(New CLS_CompanyInfo With {.RFC = "AAA010101AAA", .RazonSocial = "Cafes del Sur", .Calle = "Reforma", .NoExterior = "12", .CodigoPostal = "06600", .Telefono1 = "555-0101", .Web = "cafes.example"})
         Assert.Equal(id, company.GetDocumentNumber())
         Dim read As CLS_CompanyInfo = company.GetEntityObject()
-        Assert.Equal({"AAA010101AAA", "Cafes del Sur", "12", "555-0101"}, {read.RFC, read.RazonSocial, read.NoExterior, read.Telefono1})
+        Assert.Equal({"AAA010101AAA", "Cafes del Sur", "12", "555-0101", "06600"}, {read.RFC, read.RazonSocial, read.NoExterior, read.Telefono1, read.CodigoPostal})
 
         Dim info As CLS_CompaniaInfo = compania.GetCompaniaInfo()
         Assert.Equal(id, info.Id)
@@ -318,6 +321,7 @@ Public Class DefaultBooksIITests
         Assert.Equal({"1100", "1100"}, detalle.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("Nivel1"))).ToArray())
         Assert.Equal(2, dal.GetCuentasNivel8(New CLS_Conf_Bloq().GetBookId(CLS_CuentaContableDAL.BookName)).Rows.Count)
         Assert.Equal("BANCO SUR", Assert.Single(dal.GetCuentaByDescripcion("SUR").Rows.Cast(Of DataRow)())("Descripcion"))
+        Assert.Equal("1100-02", Assert.Single(dal.GetCuentasContablesExt("CveCtaContable", "Descripcion = 'BANCO SUR'").Rows.Cast(Of DataRow)())(0))
         Assert.True(dal.AltaCuentaBySCR("17, 18", "1100"))
         Assert.True(dal.AltaCuentaBySCR("18", "1100"))
         Assert.Equal(bancos, dal.GetCuentaInfo("1100-18").IdCuentaPadre)

@@ -1,5 +1,5 @@
 ' Stand-in for the maker's PROCNASA library: BusinessLayer.CLS_FileAccess, reading and writing local
-' files. A relative path is taken from the application's base directory.
+' files. A relative path is taken from the working directory, as .NET does.
 Imports System.IO
 
 Namespace BusinessLayer
@@ -14,7 +14,7 @@ Namespace BusinessLayer
                 Directory.CreateDirectory(Path.GetDirectoryName(mapped))
                 Return mapped
             End If
-            Return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, FilePath)
+            Return Path.GetFullPath(FilePath)
         End Function
 
         ''' <summary>The whole content of a file.</summary>

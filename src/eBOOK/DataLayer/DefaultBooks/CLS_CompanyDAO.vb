@@ -145,9 +145,7 @@ Public Class CLS_CompanyDAO
                     Values.Add(New CLS_FieldValues("RFC", .RFC, ModEnums.FieldType.Texto))
                     Values.Add(New CLS_FieldValues("Telefono1", .Telefono1, ModEnums.FieldType.Texto))
                     Values.Add(New CLS_FieldValues("Telefono2", .Telefono2, ModEnums.FieldType.Texto))
-                    ' CodigoPostal is the only field sent as Numero, although the property and the
-                    ' value read back are strings.
-                    Values.Add(New CLS_FieldValues("CodigoPostal", .CodigoPostal, ModEnums.FieldType.Numero))
+                    Values.Add(New CLS_FieldValues("CodigoPostal", .CodigoPostal, ModEnums.FieldType.Texto))
                     Values.Add(New CLS_FieldValues("Estado", .Estado, ModEnums.FieldType.Texto))
                     Values.Add(New CLS_FieldValues("Correo", .Correo, ModEnums.FieldType.Texto))
                     Values.Add(New CLS_FieldValues("Pais", .Pais, ModEnums.FieldType.Texto))
@@ -201,7 +199,7 @@ Public Class CLS_CompanyDAO
                     Values.Add(New CLS_FieldValues("RFC", .RFC, ModEnums.FieldType.Texto))
                     Values.Add(New CLS_FieldValues("Telefono1", .Telefono1, ModEnums.FieldType.Texto))
                     Values.Add(New CLS_FieldValues("Telefono2", .Telefono2, ModEnums.FieldType.Texto))
-                    Values.Add(New CLS_FieldValues("CodigoPostal", .CodigoPostal, ModEnums.FieldType.Numero))
+                    Values.Add(New CLS_FieldValues("CodigoPostal", .CodigoPostal, ModEnums.FieldType.Texto))
                     Values.Add(New CLS_FieldValues("Estado", .Estado, ModEnums.FieldType.Texto))
                     Values.Add(New CLS_FieldValues("Correo", .Correo, ModEnums.FieldType.Texto))
                     Values.Add(New CLS_FieldValues("Pais", .Pais, ModEnums.FieldType.Texto))

@@ -554,7 +554,7 @@ Namespace eBook.DataLayer.DefaultBooks
                 If Not String.IsNullOrEmpty(Filters.ToString) Then
                     Filters = String.Format(" WHERE {0}", Filters)
                 End If
-                Return SqlHelper.ExecuteDatatable(String.Format("SELECT {0} FROM {1} {2}", Fields.ToString, HeaderTableName, Filters), ConnectionString)
+                Return SqlHelper.ExecuteDatatable(String.Format("SELECT {0} FROM {1} {2}", Fields.ToString, eBOOK.DataLayer.Functions.GetHeaderTableName(BookName, ConnectionString), Filters), ConnectionString)
             Catch ex As Exception
                 Throw New Exception(String.Format("ERROR GET CUENTAS: {0}", ex.Message))
             End Try

@@ -155,7 +155,7 @@ Namespace eBOOK.DataLayer.DefaultBooks
                             If String.Compare(.Code, cat.Code, True) = 0 Then
                             Else
                                 If sb.ToString.Trim() <> String.Empty Then
-                                    sb.Append(ChrW(38))
+                                    sb.Append(" AND ")
                                 End If
                                 sb.AppendFormat("{0}='{1}'", "Code", Replace(.Code, "'", "''"))
                             End If
@@ -163,7 +163,7 @@ Namespace eBOOK.DataLayer.DefaultBooks
                             If String.Compare(.Description, cat.Description, True) = 0 Then
                             Else
                                 If sb.ToString.Trim() <> String.Empty Then
-                                    sb.Append(ChrW(38))
+                                    sb.Append(" AND ")
                                 End If
                                 sb.AppendFormat("{0}='{1}'", "Description", Replace(.Description, "'", "''"))
                             End If
@@ -171,7 +171,7 @@ Namespace eBOOK.DataLayer.DefaultBooks
                             If .Id = cat.Id Then
                             Else
                                 If sb.ToString.Trim() <> String.Empty Then
-                                    sb.Append(ChrW(38))
+                                    sb.Append(" AND ")
                                 End If
                                 sb.AppendFormat("{0}={1}", "CategoryId", .Id)
                             End If
@@ -179,7 +179,7 @@ Namespace eBOOK.DataLayer.DefaultBooks
                             If String.Compare(.Name, cat.Name, True) = 0 Then
                             Else
                                 If sb.ToString.Trim() <> String.Empty Then
-                                    sb.Append(ChrW(38))
+                                    sb.Append(" AND ")
                                 End If
                                 sb.AppendFormat("{0}='{1}'", "Nombre", Replace(.Name, "'", "''"))
                             End If
@@ -187,7 +187,7 @@ Namespace eBOOK.DataLayer.DefaultBooks
                             If .ParentId = cat.ParentId Then
                             Else
                                 If sb.ToString.Trim() <> String.Empty Then
-                                    sb.Append(ChrW(38))
+                                    sb.Append(" AND ")
                                 End If
                                 sb.AppendFormat("{0}={1}", "ParentCategoryId", .ParentId)
                             End If
@@ -205,7 +205,7 @@ Namespace eBOOK.DataLayer.DefaultBooks
                         If data IsNot Nothing AndAlso data.Rows.Count > 0 Then
                             Dim List As New List(Of eBook.EntityObjects.DefaultBooks.CLS_ProductCategoryInfo)
                             For Each row As DataRow In data.Rows
-                                If IsDBNull(row("UnidadId")) = False Then
+                                If IsDBNull(row("CategoryId")) = False Then
                                     List.Add(GetEntityObject(row))
                                 End If
                             Next

@@ -419,7 +419,7 @@ Namespace eBOOK.DataLayer.DefaultBooks
             Dim result As DataTable = Nothing
             Dim prductoHeaderName As String = GetHeaderTableName(BookName)
             If Not String.IsNullOrEmpty(prductoHeaderName) Then
-                Dim sql As String = String.Format("SELECT Id as Clave,{0} as Clave_Producto, {1} AS Descripcion,{2} as costo FROM {3} ", CODE, NAME, CATEGORY_ID, prductoHeaderName)
+                Dim sql As String = String.Format("SELECT Id as Clave,{0} as Clave_Producto, {1} AS Descripcion,{2} as costo FROM {3} ", CODE, NAME, PRICE, prductoHeaderName)
 
                 result = SqlHelper.ExecuteDatatable(sql, ConnectionString)
 
