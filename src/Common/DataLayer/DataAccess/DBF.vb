@@ -89,18 +89,19 @@ Public Class DBF
     ''' Note that the thrown exception contains the original exception message.</remarks>
     Public Shared Function ExecuteDataTable(Connection As OleDbConnection, Query As String, ByRef ProgressMaximum As Integer, ByRef ProgressValue As Integer) As DataTable
         Dim result As DataTable = Nothing
-        Dim datareader As OleDbDataReader
+        Dim datareader As OleDbDataReader = Nothing
         Dim schematable As DataTable
         Dim datatable As DataTable
         Dim dataRow As DataRow
         Try
 
-            ' The count query reuses everything from " FROM" onward. The search runs on an
+            ' The count query reuses everything from " FROM" onward, up to a final ORDER BY. The search runs on an
             ' upper-cased copy, so "from" in any letter case matches. For example, "SELECT * FROM
             ' T WHERE A=1" finds " FROM" at position 9 and yields "SELECT COUNT(*) FROM T WHERE
             ' A=1". Without " FROM" the position is 0, which Mid rejects, so the call fails before
             ' any rows are read.
-            Dim q As String = "SELECT COUNT(*)" & Mid(Query, InStr(Query.Trim.ToUpper, " FROM", CompareMethod.Binary))
+            Dim q As String = "SELECT COUNT(*)" & Mid(Query.Trim, InStr(Query.Trim.ToUpper, " FROM", CompareMethod.Binary))
+            If InStrRev(q.ToUpper, " ORDER BY", -1, CompareMethod.Binary) > 0 Then q = Left(q, InStrRev(q.ToUpper, " ORDER BY", -1, CompareMethod.Binary) - 1)
             ' ProgressMaximum is filled before the reader opens, so a caller watching it sees the
             ' total before any progress is counted.
             ProgressMaximum = ExecuteScalar(Connection, q)
@@ -137,6 +138,7 @@ Public Class DBF
             End Using
             result = datatable
         Catch ex As Exception
+            If datareader IsNot Nothing AndAlso Not datareader.IsClosed Then datareader.Close()
             Dim msg As String = $"Error in ExecuteDataTable -> {ex.Message}"
             Console.WriteLine(msg)
             Throw New Exception(msg)
@@ -230,6 +232,7 @@ Public Class DBF
                 ' not returned.
                 datareader = command.ExecuteReader()
                 resultTable = datareader.GetSchemaTable
+                datareader.Close()
             End Using
         Catch ex As Exception
             Dim msg As String = $"Error in GetSchemaTable -> {ex.Message}"
