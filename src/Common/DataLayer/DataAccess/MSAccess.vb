@@ -38,8 +38,12 @@ Public Class MSAccess
     ''' <returns>Connection string.</returns>
     Public Shared Function AccessConnectionString(MdbFile As String, Password As String) As String
         Try
-            ' The password is inserted into the connection string exactly as given.
-            Return $"Provider=Microsoft.JET.OLEDB.4.0;Data Source={MdbFile};Jet OLEDB:Database Password={Password};"
+            ' The file path and password are quoted as needed when they are added to the connection string.
+            Dim builder As New OleDbConnectionStringBuilder()
+            builder.Provider = "Microsoft.JET.OLEDB.4.0"
+            builder.DataSource = MdbFile
+            builder("Jet OLEDB:Database Password") = Password
+            Return builder.ConnectionString
         Catch ex As Exception
             Dim msg As String = $"Error in AccessConnectionString -> {ex.Message}"
             Console.WriteLine(msg)
@@ -202,7 +206,7 @@ Public Class MSAccess
     ''' Note that the thrown exception contains the original exception message.</remarks>
     Public Shared Function ExecuteDataTable(Connection As OleDbConnection, Query As String, ByRef ProgressMaximum As Integer, ByRef ProgressValue As Integer) As DataTable
         Dim result As DataTable = Nothing
-        Dim datareader As OleDbDataReader
+        Dim datareader As OleDbDataReader = Nothing
         Dim schematable As DataTable
         Dim datatable As DataTable
         Dim dataRow As DataRow
@@ -211,9 +215,10 @@ Public Class MSAccess
             ' ProgressMaximum and ProgressValue keep whatever the caller passed in. This also
             ' means a query without " FROM" is accepted here, unlike the dBASE version.
             Try
-                ' Everything from " FROM" onward is reused. For example, "SELECT A FROM T" gives
+                ' Everything from " FROM" onward is reused, up to a final ORDER BY. For example, "SELECT A FROM T" gives
                 ' "SELECT COUNT(*) FROM T".
-                Dim q As String = $"SELECT COUNT(*){Mid(Query, InStr(Query.Trim.ToUpper, " FROM", CompareMethod.Binary))}"
+                Dim q As String = $"SELECT COUNT(*){Mid(Query, InStr(Query.ToUpper, " FROM", CompareMethod.Binary))}"
+                If InStrRev(q.ToUpper, " ORDER BY", -1, CompareMethod.Binary) > 0 Then q = Left(q, InStrRev(q.ToUpper, " ORDER BY", -1, CompareMethod.Binary) - 1)
                 ProgressMaximum = ExecuteScalar(Connection, q)
                 ProgressValue = 0
             Catch ex As Exception
@@ -246,6 +251,7 @@ Public Class MSAccess
             End Using
             result = datatable
         Catch ex As Exception
+            If datareader IsNot Nothing AndAlso Not datareader.IsClosed Then datareader.Close()
             Dim msg As String = $"Error in ExecuteDataTable -> {ex.Message}"
             Console.WriteLine(msg)
             Throw New Exception(msg)
