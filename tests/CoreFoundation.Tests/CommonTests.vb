@@ -115,6 +115,10 @@ Public Class CommonTests
         Assert.Equal({"Lima", "Cusco"}, dt.Rows.Cast(Of DataRow).Select(Function(r) r("NOMBRE").ToString()).ToArray())
         Assert.Equal(3, Functions.GetDataTable(Nothing, "CIUDADES", Nothing, cs, value, max).Columns.Count)
         Assert.Equal(3, Functions.GetDataTable("SELECT * FROM CIUDADES", cs).Rows.Count)
+        ' A statement that starts on a new line and ends in ORDER BY is counted as a whole.
+        dt = Functions.GetDataTable(vbCrLf & "SELECT * FROM CIUDADES ORDER BY NOMBRE", cs, value, max)
+        Assert.Equal(3, max)
+        Assert.Equal("Cusco", dt.Rows(0)("NOMBRE"))
         Assert.Throws(Of Exception)(Function() Functions.GetDataTable("", cs))
     End Sub
 
@@ -159,18 +163,20 @@ Public Class CommonTests
     End Sub
 
     <Fact>
-    Public Sub WelraviaBitacora_WritesNothingWhenPassCantBeReached()
+    Public Sub WelraviaBitacora_WritesOnlyWhenWelraviaCanBeReached()
         Dim log As New Welravia.DataLayer.CLS_Bitacora
         Dim access = Welravia.EntityObjects.CLS_BitacoraInfo.eType.Access
         Dim before = CInt(SQLDisconectedSchema.ExecuteScalar("SELECT COUNT(*) FROM tbl_BITACORA", [GLOBAL].CONFIG.WelraviaConnectionString))
         Dim pass = [GLOBAL].CONFIG.PassConnectionString
         [GLOBAL].CONFIG.PassConnectionString = New System.Data.SqlClient.SqlConnectionStringBuilder(pass) With {.InitialCatalog = "PassQueNoExiste", .ConnectRetryCount = 0}.ConnectionString
         Try
-            Assert.Equal(0, log.PushBitacora(1, access, "Entrada", "CAJA-1"))
+            Assert.True(log.PushBitacora(1, access, "Entrada", "CAJA-1") > 0)
         Finally
             [GLOBAL].CONFIG.PassConnectionString = pass
         End Try
-        Assert.Equal(before, CInt(SQLDisconectedSchema.ExecuteScalar("SELECT COUNT(*) FROM tbl_BITACORA", [GLOBAL].CONFIG.WelraviaConnectionString)))
+        log.ConnectionString = New System.Data.SqlClient.SqlConnectionStringBuilder(log.ConnectionString) With {.InitialCatalog = "WelraviaQueNoExiste", .ConnectRetryCount = 0}.ConnectionString
+        Assert.Equal(0, log.PushBitacora(1, access, "Entrada", "CAJA-1"))
+        Assert.Equal(before + 1, CInt(SQLDisconectedSchema.ExecuteScalar("SELECT COUNT(*) FROM tbl_BITACORA", [GLOBAL].CONFIG.WelraviaConnectionString)))
     End Sub
 
     <Fact>

@@ -39,9 +39,9 @@ Namespace Common.DataLayer
             Return DataTable
         End Function
         Public Function GetDataTable(ByVal SQLStatement As String, ByVal ConnectionString As String, ByRef ProgressValue As Integer, ByRef ProgressMaximum As Integer) As DataTable
-            Dim DBConnection As SqlConnection
+            Dim DBConnection As SqlConnection = Nothing
             Dim DBCommand As SqlCommand
-            Dim DBDataReader As SqlDataReader
+            Dim DBDataReader As SqlDataReader = Nothing
             Dim SchemaTable As DataTable
             Dim DataTable As DataTable
             Dim RowBuffer As DataRow
@@ -56,8 +56,14 @@ Namespace Common.DataLayer
 
                     DBConnection.Open()
 
-                    DBCommand = New SqlCommand("SELECT COUNT(*) " & Mid(SQLStatement, InStr(SQLStatement.Trim.ToUpper, "FROM")), DBConnection)
-                    ProgressMaximum = CType(DBCommand.ExecuteScalar(), Integer)
+                    Try
+                        Dim CountSource As String = Mid(SQLStatement, InStr(SQLStatement.ToUpper, "FROM"))
+                        If InStrRev(CountSource.ToUpper, "ORDER BY") > 0 Then CountSource = CountSource.Substring(0, InStrRev(CountSource.ToUpper, "ORDER BY") - 1)
+                        DBCommand = New SqlCommand("SELECT COUNT(*) " & CountSource, DBConnection)
+                        ProgressMaximum = CType(DBCommand.ExecuteScalar(), Integer)
+                    Catch
+                        ProgressMaximum = 0
+                    End Try
                     ProgressValue = 0
 
                     DBCommand = New SqlCommand(SQLStatement, DBConnection)
@@ -103,15 +109,18 @@ Namespace Common.DataLayer
             Catch ex As Exception
                 Console.WriteLine("Exception: " & ex.Message)
                 Throw ex
+            Finally
+                If Not DBDataReader Is Nothing Then DBDataReader.Close()
+                If Not DBConnection Is Nothing Then DBConnection.Dispose()
             End Try
 
             Return GetDataTable
 
         End Function
         Public Function GetDataTable(ByVal SQLStatement As String, ByVal ConnectionString As String) As DataTable
-            Dim DBConnection As SqlConnection
+            Dim DBConnection As SqlConnection = Nothing
             Dim DBCommand As SqlCommand
-            Dim DBDataReader As SqlDataReader
+            Dim DBDataReader As SqlDataReader = Nothing
             Dim SchemaTable As DataTable
             Dim DataTable As DataTable
             Dim RowBuffer As DataRow
@@ -165,6 +174,9 @@ Namespace Common.DataLayer
             Catch ex As Exception
                 Console.WriteLine("Exception: " & ex.Message)
                 Throw ex
+            Finally
+                If Not DBDataReader Is Nothing Then DBDataReader.Close()
+                If Not DBConnection Is Nothing Then DBConnection.Dispose()
             End Try
 
             Return GetDataTable
@@ -290,7 +302,7 @@ Namespace Welravia.DataLayer
         ''' <remarks></remarks>
         Public Function PushBitacora(ByVal UserId As Integer, ByVal LogType As EntityObjects.CLS_BitacoraInfo.eType, ByVal LogMessage As String, ByVal StationName As String) As Integer
             Try
-                If PROCNASA.DataAccess.SqlHelper.VerifyDatabaseConnection(PROCNASA.GLOBAL.CONFIG.PassConnectionString) Then
+                If PROCNASA.DataAccess.SqlHelper.VerifyDatabaseConnection(ConnectionString) Then
                     Dim InsertQuery As New System.Text.StringBuilder("DECLARE @Identity INT")
                     With InsertQuery
                         .AppendLine()
