@@ -72,8 +72,8 @@ Public Class WelraviaConfigTests
     Public Sub J36_TaskListSteps_AddReadUpdateAndClear()
         Dim det As New CLS_TASKLIST_DET()
         For i = 1 To 3
-            det.Insert(New CLS_TaskItemInfo With {.TaskListId = 9036, .ItemId = i, .ItemOrder = i, .ItemDescription = "Paso " & i,
-                       .ItemTypeId = 2, .ItemParam = "x='" & i & "'", .NextItemSucc = i + 1, .EnabledStatus = 1})
+            Assert.Equal(1, det.Insert(New CLS_TaskItemInfo With {.TaskListId = 9036, .ItemId = i, .ItemOrder = i, .ItemDescription = "Paso " & i,
+                       .ItemTypeId = 2, .ItemParam = "x='" & i & "'", .NextItemSucc = i + 1, .EnabledStatus = 1}))
         Next
 
         Dim second = det.GetTaskListItem(9036, 2)
@@ -83,11 +83,12 @@ Public Class WelraviaConfigTests
 
         second.ItemDescription = "Paso dos"
         second.ExecutionStatus = 1
-        det.Update(second)
+        Assert.Equal(1, det.Update(second))
         Assert.Equal("Paso dos", det.GetTaskListItem(9036, 2).ItemDescription)
         Assert.Equal(3, det.FindBy(New CLS_TaskItemInfo With {.TaskListId = 9036}).Count)
         Assert.Equal(2, det.FindBy(New CLS_TaskItemInfo With {.TaskListId = 9036, .ExecutionStatus = 1}).Single().ItemOrder)
 
+        Assert.Equal(1, det.Delete(9036, 3))
         Assert.True(det.ClearItems(9036))
         Assert.Null(det.FindBy(New CLS_TaskItemInfo With {.TaskListId = 9036}))
         Assert.Null(det.GetTaskListItem(9036, 99))

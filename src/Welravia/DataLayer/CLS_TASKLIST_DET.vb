@@ -34,7 +34,7 @@ Namespace Welravia.DataLayer
             ' Last_Execution is not written here, so a new row gets whatever the table supplies
             ' for it. Text fields go through Funciones.sqlEscape; numeric fields are concatenated
             ' as they are.
-            Dim result As Integer = SqlHelper.ExecuteScalar( _
+            Dim result As Integer = SqlHelper.ExecuteNonQuery( _
              "INSERT INTO TASKLIST_DET(TaskList_id, Item_id, Item_description, Item_Type_Id " & _
              ", Item_param, Item_Order, Next_Item_Succ, Next_Item_Fail " & _
              ", Enabled_Status, Execution_Status, Input_Variables, Output_Variables)" & _
@@ -74,7 +74,7 @@ Namespace Welravia.DataLayer
             ' {0} and {5} appear both in SET and in WHERE. The row is found by the new TaskListId
             ' and ItemOrder, so a step cannot be moved to another list or order through this
             ' method. Last_Execution is left unchanged.
-            Dim result As Integer = SqlHelper.ExecuteScalar( _
+            Dim result As Integer = SqlHelper.ExecuteNonQuery( _
             String.Format("UPDATE TASKLIST_DET SET TaskList_id={0}, Item_id={1} " & _
             ",Item_description='{2}',Item_Type_Id={3}, Item_param='{4}' " & _
             ", Item_Order={5}, Next_Item_Succ={6}, Next_Item_Fail={7}, Enabled_Status ={8} " & _
@@ -98,7 +98,7 @@ Namespace Welravia.DataLayer
     Public Function Delete(ByVal TaskListId As Integer, ByVal ItemOrder As Integer) As Integer
       Try
         ' Same key as Update: deletes the single step at ItemOrder within the list.
-        Dim result As Integer = SqlHelper.ExecuteScalar( _
+        Dim result As Integer = SqlHelper.ExecuteNonQuery( _
           String.Format("DELETE FROM TASKLIST_DET  WHERE TaskList_id = {0} AND Item_Order = {1} ", TaskListId, ItemOrder), ConnectionString)
         Return result
       Catch ex As Exception
