@@ -249,7 +249,7 @@ Namespace eBOOK.DataLayer
                 If .Id <> otmod.Id Then sWhere &= " AND BW_REP_ID = " & .Id
                 If .Name <> otmod.Name Then sWhere &= " AND LOWER(BW_REP_NOMBRE) = LOWER('" & sqlEscape(.Name) & "')"
                 ' Partial match anywhere in the description.
-                If String.Compare(.Description, otmod.Description, True) <> 0 Then sWhere &= " AND LOWER(BW_REP_DESCRIPCION) LIKE '%" & (sqlEscape(.Description)) & "%'"
+                If String.Compare(.Description, otmod.Description, True) <> 0 Then sWhere &= " AND LOWER(BW_REP_DESCRIPCION) LIKE LOWER('%" & (sqlEscape(.Description)) & "%')"
                 If .ReportType <> otmod.ReportType Then sWhere &= " AND BW_REP_TIPOREP = '" & sqlEscape(.ReportType) & "'"
                 If .StoredProcedure <> otmod.StoredProcedure Then sWhere &= " AND BW_REP_SP = '" & sqlEscape(.StoredProcedure) & "'"
                 If .BookWorkSpaceId <> otmod.BookWorkSpaceId Then sWhere &= " AND BW_REP_BW_ID = " & .BookWorkSpaceId
@@ -284,7 +284,7 @@ Namespace eBOOK.DataLayer
             ' Compared ignoring case and surrounding spaces, so a name of only blanks adds no
             ' filter.
             If Report.Name.Trim.ToUpper <> otmod.Name.Trim.ToUpper Then sWhere &= " AND LOWER(BW_REP_NOMBRE) = LOWER('" & sqlEscape(Report.Name) & "')"
-            If String.Compare(Report.Description, otmod.Description, True) <> 0 Then sWhere &= " AND LOWER(BW_REP_DESCRIPCION) LIKE '%" & sqlEscape(Report.Description) & "%'"
+            If String.Compare(Report.Description, otmod.Description, True) <> 0 Then sWhere &= " AND LOWER(BW_REP_DESCRIPCION) LIKE LOWER('%" & sqlEscape(Report.Description) & "%')"
             If Report.ReportType <> otmod.ReportType Then sWhere &= " AND BW_REP_TIPOREP = '" & sqlEscape(Report.ReportType) & "'"
             If Report.StoredProcedure.Trim.ToUpper <> otmod.StoredProcedure.Trim.ToUpper Then sWhere &= " AND BW_REP_SP = '" & sqlEscape(Report.StoredProcedure) & "'"
 
