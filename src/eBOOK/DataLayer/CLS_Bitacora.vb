@@ -147,9 +147,9 @@ Namespace eBOOK.DataLayer
             Dim script As String = String.Empty
             Try
                 Dim UpdateScript As New StringBuilder
-                ' Unlike the insert, LogDate is formatted here with the default String.Format
-                ' conversion, so its text follows the current culture.
-                UpdateScript.Append(String.Format(p.a(-941414777), p.a(-941416102), Bitacora.LogDate))
+                ' As in the insert, LogDate is written with the same fixed format string, so its
+                ' text does not depend on the current culture.
+                UpdateScript.Append(String.Format(p.a(-941414777), p.a(-941416102), Format(Bitacora.LogDate, p.a(-941359363))))
                 UpdateScript.Append(String.Format(p.a(-941414657), p.a(-941416027), Funciones.sqlEscape(Bitacora.Message)))
                 UpdateScript.Append(String.Format(p.a(-941414657), p.a(-941416108), Bitacora.LogType))
                 UpdateScript.Append(String.Format(p.a(-941414657), p.a(-941384679), Bitacora.UserId))
