@@ -77,7 +77,7 @@ Namespace eBOOK.DataLayer
                 Dim headerTableName As String = Functions.GetHeaderTableName(BookId)
                 If Not String.IsNullOrEmpty(headerTableName) Then
                     Dim script As New StringBuilder
-                    script.AppendLine(String.Format(p.a(-941415234), headerTableName, BookId))
+                    script.AppendLine(String.Format(p.a(-941415234), headerTableName, DocumentId))
                     script.AppendLine(p.a(-941415175))
                     script.AppendLine(p.a(-941371205))
                     script.AppendLine(p.a(-941415223))
