@@ -115,6 +115,7 @@ Namespace eBOOK.DataLayer
                 "  where id = " & Id & "", LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
             Catch ex As Exception
                 Console.WriteLine("Error Updating Conf_Variables: " & ex.Message)
+                Throw ex
             End Try
         End Function
 
@@ -225,25 +226,25 @@ Namespace eBOOK.DataLayer
                             'TablaDato 
                             If Filter.TablaDato.Trim.ToUpper <> Variable.TablaDato.Trim.ToUpper Then
                                 If sql.Trim = String.Empty Then
-                                    sql = sql + " tabladato like '" & Variable.TablaDato.Replace("'", "''") & "'"
+                                    sql = sql + " tabladato like '" & Variable.TablaDato.Trim.Replace("'", "''") & "'"
                                 Else
-                                    sql = sql + " and tabladato like '" & Variable.TablaDato.Replace("'", "''") & "'"
+                                    sql = sql + " and tabladato like '" & Variable.TablaDato.Trim.Replace("'", "''") & "'"
                                 End If
                             End If
                             'Tipo_Dato 
                             If Filter.Tipo_Dato.Trim.ToUpper <> Variable.Tipo_Dato.Trim.ToUpper Then
                                 If sql.Trim = String.Empty Then
-                                    sql = sql + " tipo_dato like '" & Variable.Tipo_Dato.Replace("'", "''") & "'"
+                                    sql = sql + " tipo_dato like '" & Variable.Tipo_Dato.Trim.Replace("'", "''") & "'"
                                 Else
-                                    sql = sql + " and tipo_dato = '" & Variable.Tipo_Dato.Replace("'", "''") & "'"
+                                    sql = sql + " and tipo_dato like '" & Variable.Tipo_Dato.Trim.Replace("'", "''") & "'"
                                 End If
                             End If
                             'Variable 
                             If Filter.Variable.Trim.ToUpper <> Variable.Variable.Trim.ToUpper Then
                                 If sql.Trim = String.Empty Then
-                                    sql = sql + " variable like '" & Variable.Variable.Replace("'", "''") & "'"
+                                    sql = sql + " variable like '" & Variable.Variable.Trim.Replace("'", "''") & "'"
                                 Else
-                                    sql = sql + " and variable like '" & Variable.Variable.Replace("'", "''") & "'"
+                                    sql = sql + " and variable like '" & Variable.Variable.Trim.Replace("'", "''") & "'"
                                 End If
                             End If
                         End With
