@@ -1,4 +1,5 @@
 Imports System.Data.SqlClient
+Imports System.Globalization
 Imports LORVAVEX.PROCNASA.DataAccess
 Imports LORVAVEX.PROCNASA
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects
@@ -262,9 +263,9 @@ Public Class CLS_FileAttach
                         If SqlWhere.Trim = String.Empty Then
                             ' The date is written into a quoted literal and matched by equality,
                             ' so the time part must agree as well.
-                            SqlWhere &= String.Format(" [AttachDate] = '{0}' ", AttachFile.AttachDate)
+                            SqlWhere &= String.Format(CultureInfo.InvariantCulture, " [AttachDate] = '{0:yyyy-MM-ddTHH:mm:ss.fff}' ", AttachFile.AttachDate)
                         Else
-                            SqlWhere &= String.Format(" AND [AttachDate] = '{0}' ", AttachFile.AttachDate)
+                            SqlWhere &= String.Format(CultureInfo.InvariantCulture, " AND [AttachDate] = '{0:yyyy-MM-ddTHH:mm:ss.fff}' ", AttachFile.AttachDate)
                         End If
                     End If
                     ' Text fields are compared with the defaults ignoring case and outer spaces,
@@ -344,9 +345,9 @@ Public Class CLS_FileAttach
                     Dim SqlWhere As String = String.Empty
                     If AttachFile.AttachDate <> .AttachDate Then
                         If SqlWhere.Trim = String.Empty Then
-                            SqlWhere &= String.Format(" [AttachDate] = '{0}' ", AttachFile.AttachDate)
+                            SqlWhere &= String.Format(CultureInfo.InvariantCulture, " [AttachDate] = '{0:yyyy-MM-ddTHH:mm:ss.fff}' ", AttachFile.AttachDate)
                         Else
-                            SqlWhere &= String.Format(" AND [AttachDate] = '{0}' ", AttachFile.AttachDate)
+                            SqlWhere &= String.Format(CultureInfo.InvariantCulture, " AND [AttachDate] = '{0:yyyy-MM-ddTHH:mm:ss.fff}' ", AttachFile.AttachDate)
                         End If
                     End If
                     If AttachFile.ContentType.Trim.ToUpper <> .ContentType.Trim.ToUpper Then
