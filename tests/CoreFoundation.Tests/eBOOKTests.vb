@@ -1070,6 +1070,7 @@ Public Class TemplateTests
 
         Assert.Equal(1, first.Delete())
         Assert.Equal(secondId, Assert.Single(CLS_NOTAS_CAMPO.findBy(New CLS_NOTAS_CAMPO With {.Cve_Bloq = 7601})).Id)
+        Assert.Equal(1, New CLS_NOTAS_CAMPO(secondId).Delete())
         Assert.Null(CLS_NOTAS_CAMPO.findBy(Nothing))
     End Sub
 

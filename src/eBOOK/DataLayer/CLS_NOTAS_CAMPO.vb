@@ -130,7 +130,7 @@ Namespace eBook.DataLayer
 		Public Function Delete() As Integer
 			Try
 
-				Return SqlHelper.ExecuteScalar("DELETE FROM LORVAVEX.CAT_NOTAS_CAMPO WHERE Id = " & Me._Id & " SELECT @@ROWCOUNT FROM LORVAVEX.CAT_NOTAS_CAMPO", [GLOBAL].CONFIG.SystemConnectionString)
+				Return SqlHelper.ExecuteScalar("DELETE FROM LORVAVEX.CAT_NOTAS_CAMPO WHERE Id = " & Me._Id & " SELECT @@ROWCOUNT", [GLOBAL].CONFIG.SystemConnectionString)
 
 			Catch ex As Exception
 				System.Console.WriteLine("Error: " & ex.TargetSite.Name & vbCrLf & ex.Message)
@@ -166,6 +166,7 @@ Namespace eBook.DataLayer
 				End If
 			Catch ex As Exception
 				System.Console.WriteLine("Error: " & ex.TargetSite.Name & vbCrLf & ex.Message)
+				Throw
 			End Try
 		End Sub
 
