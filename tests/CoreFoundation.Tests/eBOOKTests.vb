@@ -733,6 +733,9 @@ Public Class ReportTests
         Assert.Equal(2, CLS_SessWorkSpace.FindBy(New CLS_SessWorkSpace With {.WsReport_Id = 79}).Count)
         Assert.Equal(id2, Assert.Single(CLS_SessWorkSpace.FindBy(New CLS_SessWorkSpace With {.User_Ini = "XYZ"})).Id)
         Assert.Throws(Of Exception)(Function() New CLS_SessWorkSpace(id2 + 1000))
+        ' A space that falls on the 2000-character split survives the round trip.
+        Dim spaced As String = New String("a"c, 1999) & " FROM b"
+        Assert.Equal(spaced, New CLS_SessWorkSpace(New CLS_SessWorkSpace With {.WsReport_Id = 80, .User_Ini = "ABC", .SqlStatement = spaced}.Insert()).SqlStatement)
     End Sub
 
     ' J60

@@ -52,13 +52,13 @@ Namespace eBOOK.DataLayer
                         .Aditional_Info1 = dr("Aditional_Info1").ToString.Trim
                         .Aditional_Info2 = dr("Aditional_Info2").ToString.Trim
                         .Aditional_Info3 = dr("Aditional_Info3").ToString.Trim
-                        ' Each slice is trimmed before joining, so spaces that fell at a
-                        ' 2000-character split point are not restored.
-                        .Chain = dr("Chain_1").ToString.Trim & dr("Chain_2").ToString.Trim & dr("Chain_3").ToString.Trim
+                        ' The slices are joined before trimming, so spaces that fell at a
+                        ' 2000-character split point are kept.
+                        .Chain = (dr("Chain_1").ToString & dr("Chain_2").ToString & dr("Chain_3").ToString).Trim
                         .Filter_Selection = dr("Filter_Selection").ToString.Trim
                         ' A NULL Id or WsReport_Id leaves the property at 0.
                         If Not IsDBNull(dr("Id")) Then .Id = dr("Id")
-                        .SqlStatement = dr("sqlsts_1").ToString.Trim & dr("sqlsts_2").ToString.Trim & dr("sqlsts_3").ToString.Trim
+                        .SqlStatement = (dr("sqlsts_1").ToString & dr("sqlsts_2").ToString & dr("sqlsts_3").ToString).Trim
                         .User_Ini = dr("User_Ini").ToString.Trim
                         If Not IsDBNull(dr("WsReport_Id")) Then Me.WsReport_Id = dr("WsReport_Id")
                     End With
