@@ -136,6 +136,7 @@ Inherits CLS_CONF_DOC
             End If
         Catch ex As Exception
             Console.WriteLine("ERROR: Function CLS_VIEWS.FindBy(ByVal View As CLS_VIEW) As CLS_VIEW() -> " & ex.TargetSite.Name & " = " & ex.Message)
+            Throw
         End Try
         Return result
     End Function
@@ -257,6 +258,7 @@ Inherits CLS_CONF_DOC
             End If
         Catch ex As Exception
             Console.WriteLine("ERROR: Shared Function CLS_VIEWS.SimpleHelp_FindBy(ByVal View As CLS_VIEW) As CLS_VIEW() -> " & ex.TargetSite.Name & " = " & ex.Message)
+            Throw
         End Try
         Return result
     End Function
