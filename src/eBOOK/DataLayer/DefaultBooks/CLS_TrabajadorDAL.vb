@@ -803,12 +803,11 @@ Public Class CLS_TrabajadorDAL
                             Dim Sql As New StringBuilder
                             With Sql
                                 ' SELECT INTO types each counter column as int from the literal 0.
-                                ' When a SUM of Amount or another non-integer column is stored
-                                ' here later, it is converted to int. A fractional part is
-                                ' dropped, and a total outside the int range raises an arithmetic
-                                ' overflow error. Fecha is typed datetime through
+                                ' Ingreso is typed money through CONVERT(money, 0), so the SUM of
+                                ' Amount stored there later keeps its cents and large totals.
+                                ' Fecha is typed datetime through
                                 ' CONVERT(datetime, NULL), so the later date comparisons work.
-                                .AppendLine(String.Format("SELECT Est.StatCode, Boton.Descripcion AS Concepto, CONVERT(datetime, NULL) AS Fecha, 0 AS Reservaciones, 0 AS Llegadas, 0 AS Salidas, 0 AS Canceladas, 0 AS NoShow, 0 AS Noches, 0 AS Adultos, 0 AS Menores, 0 AS Cuartos, 0 AS Ingreso, 0 AS ExecutiveId, 0 AS TrabajadorId INTO #TempEst FROM {0} Est INNER JOIN {1} Boton ON Est.StatCode=Boton.StatCode", EstadisticasTable, ConfigTabButton))
+                                .AppendLine(String.Format("SELECT Est.StatCode, Boton.Descripcion AS Concepto, CONVERT(datetime, NULL) AS Fecha, 0 AS Reservaciones, 0 AS Llegadas, 0 AS Salidas, 0 AS Canceladas, 0 AS NoShow, 0 AS Noches, 0 AS Adultos, 0 AS Menores, 0 AS Cuartos, CONVERT(money, 0) AS Ingreso, 0 AS ExecutiveId, 0 AS TrabajadorId INTO #TempEst FROM {0} Est INNER JOIN {1} Boton ON Est.StatCode=Boton.StatCode", EstadisticasTable, ConfigTabButton))
                                 .AppendLine(String.Format("WHERE Est.ExecutiveId IS NULL OR Est.ExecutiveId IN (SELECT Ejecutivo.Id FROM {0} Ejecutivo)", ExecutiveTable))
                                 ' Fecha is set to CloseDate on every row before any other update.
                                 ' The sums for Noches, Adultos, Menores, Cuartos, Ingreso and
@@ -830,10 +829,10 @@ Public Class CLS_TrabajadorDAL
                                 ' NULL too.
                                 .AppendLine(String.Format("UPDATE #TempEst SET ExecutiveId=(SELECT TOP 1 Res.ExecutiveId FROM {0} Res WHERE Res.StatCode=#TempEst.StatCode AND Res.DateIn=#TempEst.Fecha)", ReservationTable))
                                 .AppendLine(String.Format("IF OBJECT_ID('{0}') IS NULL RAISERROR('No existe la tabla {0}', 16, 1)", EstadisticasTable))
-                                ' Only StatCodes that have a statistics row for Stat1's HotelNo at
-                                ' HotelId are kept. With Stat1 = 12 and HotelId = 3, the subquery
-                                ' filters on "Est.HotelNo='12' AND Est.HotelID=3".
-                                .AppendLine(String.Format("DELETE FROM #TempEst WHERE StatCode NOT IN (SELECT Est.StatCode FROM {0} Est WHERE Est.{1} AND Est.HotelID={2})", EstadisticasTable, DateTemp, HotelId))
+                                ' Only StatCodes that have a statistics row for Stat1's HotelNo, or
+                                ' Stat2's when set, at HotelId are kept. With Stat1 = 12 and
+                                ' HotelId = 3, the subquery filters on "(Est.HotelNo='12') AND Est.HotelID=3".
+                                .AppendLine(String.Format("DELETE FROM #TempEst WHERE StatCode NOT IN (SELECT Est.StatCode FROM {0} Est WHERE (Est.{1}) AND Est.HotelID={2})", EstadisticasTable, SQLStat3.ToString(), HotelId))
                                 .AppendLine(String.Format("IF OBJECT_ID('{0}') IS NULL RAISERROR('No existe la tabla {0}', 16, 1)", ConfigTabButton))
                                 .AppendLine(String.Format("UPDATE #TempEst SET Concepto=Boton.Descripcion FROM {1} Boton WHERE Boton.StatCode=#TempEst.StatCode AND EXISTS (SELECT 1 FROM {0} Res WHERE Res.StatCode=#TempEst.StatCode)", ReservationTable, ConfigTabButton))
                                 .AppendLine(String.Format("UPDATE #TempEst SET TrabajadorId=(SELECT TOP 1 Trabajador.Id FROM {0} Trabajador WHERE Trabajador.ExecutiveId=#TempEst.ExecutiveId)", TrabajadorTable))
@@ -844,8 +843,8 @@ Public Class CLS_TrabajadorDAL
                                 .AppendLine("FROM #TempEst")
                                 .AppendLine(String.Format("WHERE (#TempEst.Fecha=CONVERT(datetime, '{1}', 103) OR EXISTS (SELECT 1 FROM {0} Res WHERE Res.StatCode=#TempEst.StatCode AND Res.XDeparture=CONVERT(datetime, '{1}', 103)))", ReservationTable, Format(CloseDate, "dd/MM/yyyy")))
                                 ' The final list holds only StatCodes with at least one
-                                ' reservation whose HotelNo equals HotelId.
-                                .AppendLine(String.Format("AND EXISTS (SELECT 1 FROM {0} Res WHERE Res.StatCode=#TempEst.StatCode AND Res.HotelNo={1})", ReservationTable, HotelId))
+                                ' reservation whose HotelNo equals Stat1's HotelNo, or Stat2's when set.
+                                .AppendLine(String.Format("AND EXISTS (SELECT 1 FROM {0} Res WHERE Res.StatCode=#TempEst.StatCode AND (Res.{1}))", ReservationTable, SQLStat3.ToString()))
                                 ' DROP TABLE ends the batch. #TempEst lives for the session, and
                                 ' SELECT INTO fails if the table already exists, so a second run
                                 ' on the same connection would break without it.
