@@ -304,11 +304,13 @@ Namespace eBOOK.DataLayer.DefaultBooks
                     ' and returns 0 at the end.
                     If TableName IsNot Nothing Then
                         If TableName.Trim() <> String.Empty Then
-                            ' Every statement gets this prefix, so each line declares the table,
-                            ' field and book id variables again.
+                            ' The prefix is written once at the start of the batch, so the table,
+                            ' field and book id variables are declared only once.
                             Dim sqlPrefix = String.Format("DECLARE @TableName SYSNAME = '{0}', @TableState05 SYSNAME = '{1}', @TableState03 SYSNAME = '{2}' " + vbCrLf + CLS_Book.MinetraVariables() +
                                                           "DECLARE @BookId INT = " + CLS_Book.MinetraWrite(CStr(New CLS_Conf_Bloq().GetBookId(BookName))) +
                                                           " " + vbCrLf + "SET NOCOUNT ON " + vbCrLf, TableName, NameField, CountryIdField)
+                            sql_SA.AppendLine(sqlPrefix)
+                            sqlPrefix = String.Empty
                             sql_SA.AppendLine(String.Format(sqlPrefix.ToString() + "INSERT INTO [STR] (Event) VALUES ({0})", sqlEscape("DISABLE INDEXES"), 1))
                             sql_SA.AppendLine(String.Format(sqlPrefix.ToString() + "INSERT INTO [STR] (Event) VALUES ({0})", sqlEscape("DISABLE KEYS"), 1))
                             sql_SA.AppendLine(String.Format(sqlPrefix.ToString() + "INSERT INTO [STR] (Event) VALUES ({0})", sqlEscape("DISABLE LOOKUP KEYS"), 1))
