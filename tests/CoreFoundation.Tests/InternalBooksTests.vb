@@ -147,8 +147,8 @@ Public Class InternalBooksITests
         Assert.Equal(1, dal.Update(read))
         Assert.Equal("Tesoreria", dal.GetEntityObjects(firstId).Seccion)
 
-        dal.Delete("o'brien")
-        dal.Delete("nadie")
+        Assert.Equal(1, dal.Delete("o'brien"))
+        Assert.Equal(0, dal.Delete("nadie"))
         Assert.Null(dal.GetEntityObjects(secondId))
         Assert.Equal({firstId}, dal.GetEntityObjects().Select(Function(u) u.Id).ToArray())
         Assert.Equal(1, dal.GetSimpleHelpTable().Rows.Count)

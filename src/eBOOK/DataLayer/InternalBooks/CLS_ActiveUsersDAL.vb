@@ -174,7 +174,7 @@ Public Class CLS_ActiveUsersDAL
                 ' A Nothing UserName becomes an empty string and matches rows with an empty name.
                 ' Doubling single quotes keeps a name like O'Neil as one literal ('O''Neil'). The
                 ' filter names the NOMBRE_USUARIO column directly.
-                Return CType(SqlHelper.ExecuteScalar(String.Format("DELETE FROM {0} WHERE NOMBRE_USUARIO = '{1}'", Me.MainBook, If(UserName, String.Empty).Replace("'", "''")), Me.ConnectionString, 0), Integer)
+                Return CType(SqlHelper.ExecuteScalar(String.Format("DELETE FROM {0} WHERE NOMBRE_USUARIO = '{1}'; SELECT @@ROWCOUNT", Me.MainBook, If(UserName, String.Empty).Replace("'", "''")), Me.ConnectionString, 0), Integer)
             End If
         Catch ex As Exception
             Throw New Exception(ex.Message)
