@@ -176,7 +176,7 @@ Public Class InternalBooksITests
         Assert.Equal("Cerrar el periodo", dal.GetEntityObject(activeId).Valor)
         Assert.Equal(2, dal.GetSimpleHelpTable().Rows.Count)
 
-        dal.Delete(inactiveId)
+        Assert.Equal(1, dal.Delete(inactiveId))
         Assert.Equal(1, dal.VerifyNewAlerts().Count)
     End Sub
 

@@ -322,10 +322,10 @@ Namespace eBOOK.DataLayer.InternalBooks
       header = BOOK.GetHeaderTableName(BookName)
 
       ' With no table name, nothing runs and 0 is returned, unlike the other methods, which throw.
-      ' The delete uses the global system connection string, not ConnectionString.
+      ' The delete uses ConnectionString, the same one the table name was resolved with.
       If Not String.IsNullOrEmpty(header) Then
 
-        Res = PROCNASA.DataAccess.SqlHelper.ExecuteScalar(String.Format("DELETE FROM {0} WHERE [{1}] = {2}", header, "Id", AvisoId), PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
+        Res = PROCNASA.DataAccess.SqlHelper.ExecuteScalar(String.Format("DELETE FROM {0} WHERE [{1}] = {2}; SELECT @@ROWCOUNT", header, "Id", AvisoId), ConnectionString)
 
       End If
 
