@@ -342,7 +342,7 @@ Public Class InternalBooksITests
         Assert.Equal(firstId, Assert.Single(dal.FindBy(New CLS_ContactDirectoryConfigInfo With {.Name = "Clientes nacionales"})).Id)
         Assert.Equal(2, dal.GetSimpleHelpTable().Rows.Count)
 
-        dal.Delete(secondId)
+        Assert.Equal(1, dal.Delete(secondId))
         Assert.Null(dal.GetDirectoryConfig(secondId))
         Assert.Equal(0, dal.GetId("PRV"))
     End Sub

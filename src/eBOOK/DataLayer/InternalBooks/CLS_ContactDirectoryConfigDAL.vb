@@ -105,9 +105,8 @@ Public Class CLS_ContactDirectoryConfigDAL
         Dim tabla As String = New CLS_MAESTRA() With {.ConnectionString = ConnectionString}.GetHeaderTableName(CLS_ContactDirectoryConfigConstants.BookName)
         If Not String.IsNullOrEmpty(tabla) Then
             Dim rows As Integer = 0
-            ' This runs on the global system connection string, not on the instance
-            ' ConnectionString.
-            rows = PROCNASA.DataAccess.SqlHelper.ExecuteScalar($"DELETE {tabla} WHERE {CONTACT_DIRECTORY_CONFIG_ID} = {ConfigurationID}", PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
+            ' This runs on the instance ConnectionString, the same one used for the table lookup.
+            rows = PROCNASA.DataAccess.SqlHelper.ExecuteScalar($"DELETE {tabla} WHERE {CONTACT_DIRECTORY_CONFIG_ID} = {ConfigurationID}; SELECT @@ROWCOUNT", ConnectionString)
             Return rows
         End If
     End Function
