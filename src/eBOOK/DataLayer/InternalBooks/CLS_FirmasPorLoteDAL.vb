@@ -55,6 +55,7 @@ Public Class CLS_FirmasPorLoteDAL
                 Return 0
             End If
         Catch
+            Throw
         End Try
     End Function
 
