@@ -516,6 +516,8 @@ Public Class InternalBooksITests
             Assert.Equal(11, dal.GetFolio("A"))
             Assert.Equal(11, CInt(DataAccess.SqlHelper.ExecuteScalar(dal.GetOrCreateFolioScript("A"), cs)))
             Assert.Equal(12, dal.GetFolio("A"))
+            dal.UpdateFol("A")
+            Assert.Equal(13, dal.GetFolio("A"))
             Assert.Equal(2, CInt(DataAccess.SqlHelper.ExecuteScalar("SELECT COUNT(*) FROM trazabilidad WHERE Serie = 'A' AND Usua = 'AN'", cs)))
 
             Dim polizaSerie As String = "select TOP 1 [Folio] from _matriculacontable where IdCapturaContable = 3 AND AñoProceso = 26 AND MesProceso = 04 "

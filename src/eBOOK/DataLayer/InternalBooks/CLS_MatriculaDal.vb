@@ -202,8 +202,8 @@ Namespace eBook.DataLayer.InternalBooks
             Try
                 Dim _Maestra As New CLS_MAESTRA With {.ConnectionString = Me.ConnectionString}
                 strTableName = _Maestra.GetHeaderTableName(BookName)
-                ' Raises nextfol by 2 (5 becomes 7) on every row with this serie.
-                Return CInt(DataAccess.SqlHelper.ExecuteScalar(String.Format("UPDATE {0} SET {1} = {2} + 2 WHERE {3}='{4}'", strTableName, "nextfol", "nextfol", "serie", Replace(Serie, "'", "''")), Me.ConnectionString))
+                ' Raises nextfol by 1 (5 becomes 6) on every row with this serie.
+                Return CInt(DataAccess.SqlHelper.ExecuteScalar(String.Format("UPDATE {0} SET {1} = {2} + 1 WHERE {3}='{4}'", strTableName, "nextfol", "nextfol", "serie", Replace(Serie, "'", "''")), Me.ConnectionString))
             Catch ex As Exception
                 Console.WriteLine(String.Format("NO SE PUDO ACTUALIZAR EL FOLIO: {0}", ex.Message))
                 Throw New Exception(ex.Message)
@@ -233,9 +233,9 @@ Namespace eBook.DataLayer.InternalBooks
                 sb.AppendLine(String.Format("SELECT @Folio = nextfol FROM {0} WHERE [serie] = '{1}'", strTableName, Replace(Serie, "'", "''")))
                 sb.AppendLine("IF @Folio IS NULL")
                 sb.AppendLine("BEGIN")
-                ' A new series starts at nextfol 2. The table name is written literally here, so
-                ' strTableName is not used in this statement.
-                sb.AppendLine(String.Format("INSERT INTO [dbo].[iMatriculaConfig] ([serie], [nextfol])VALUES('{1}', 2)", strTableName, Replace(Serie, "'", "''")))
+                ' A new series starts at nextfol 2. The row goes into the table resolved in
+                ' strTableName.
+                sb.AppendLine(String.Format("INSERT INTO {0} ([serie], [nextfol])VALUES('{1}', 2)", strTableName, Replace(Serie, "'", "''")))
                 sb.AppendLine(String.Format("SELECT @Folio = nextfol FROM {0} WHERE [serie] = '{1}'", strTableName, Replace(Serie, "'", "''")))
                 sb.AppendLine("END")
                 sb.AppendLine("")
