@@ -352,12 +352,14 @@ Namespace eBook.DataLayer.InternalBooks
                 Using sqlCon As New SqlConnection(ConnectionString)
                     sqlCon.Open()
                     Dim sqlTran As SqlTransaction = sqlCon.BeginTransaction(IsolationLevel.ReadCommitted)
+                    Dim blnExecuted As Boolean = False
                     Try
                         Using sqlCmd As New SqlCommand(Script.ToString, sqlCon, sqlTran)
                             sqlCmd.ExecuteNonQuery()
                         End Using
+                        blnExecuted = True
                     Finally
-                        If amount >= 0 Then
+                        If blnExecuted Then
                             sqlTran.Commit()
                         Else
                             sqlTran.Rollback()
@@ -369,6 +371,7 @@ Namespace eBook.DataLayer.InternalBooks
                     End Try
                 End Using
             End If
+            Return True
         End Function
 
         ''' <summary>
