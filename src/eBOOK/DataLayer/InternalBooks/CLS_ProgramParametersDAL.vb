@@ -456,7 +456,10 @@ Namespace eBook.DataLayer.InternalBooks
                 End If
 
             Catch ex As Exception
-
+                Dim exError As Exception = ex
+                Dim strErrMsg As String = String.Format(My.Resources.ERROR_MESSAGE, exError.Message)
+                Console.WriteLine(strErrMsg)
+                Throw New Exception(strErrMsg)
             End Try
 
             Return tbResult
