@@ -621,7 +621,7 @@ Public Class InternalBooksIITests
         Assert.Equal(13, updated.RedFilterId)
         Assert.Equal(secondId, Assert.Single(dal.FindBy(New CLS_SemaphoreConfigInfo With {.GreenFilterId = 21})).Id)
 
-        dal.Delete(secondId)
+        Assert.Equal(1, dal.Delete(secondId))
         Assert.Equal(0, dal.GetId("SEM2"))
     End Sub
 

@@ -263,7 +263,7 @@ Namespace eBOOK.DataLayer.InternalBooks
             }.GetHeaderTableName(BookName)
 
             If Not String.IsNullOrEmpty(headerTableName) Then
-                i = CType(SqlHelper.ExecuteScalar(String.Format("DELETE [{0}] WHERE [{1}] = {2}", headerTableName, "Id", ConfigurationID), [GLOBAL].CONFIG.SystemConnectionString), Int32)
+                i = CType(SqlHelper.ExecuteScalar(String.Format("DELETE [{0}] WHERE [{1}] = {2}; SELECT @@ROWCOUNT", headerTableName, "Id", ConfigurationID), ConnectionString), Int32)
             End If
             Return i
         End Function
