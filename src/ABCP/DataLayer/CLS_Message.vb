@@ -353,7 +353,7 @@ Namespace ABCP.DataLayer
 
         Public Function Delete(ByVal MessageId As Integer) As Integer
             Try
-                Dim Result As Integer = SqlHelper.ExecuteScalar(String.Format("Delete  From Consfnd_message Where messageid={0}", MessageId), ConnectionString)
+                Dim Result As Integer = SqlHelper.ExecuteScalar(String.Format("Delete  From Consfnd_message Where messageid={0}; SELECT @@ROWCOUNT", MessageId), ConnectionString)
                 Return Result
             Catch ex As Exception
                 Dim message As String = String.Format("Error en CLS_Message(Delete): {0}", ex.Message)
@@ -472,7 +472,7 @@ Namespace ABCP.DataLayer
         End Sub
         Public Function DeleteSendedMail(ByVal Id As Integer) As Integer
             Try
-                Dim Result As Integer = SqlHelper.ExecuteScalar(String.Format("Delete From Consfnd_message Where MessageId={0}", _
+                Dim Result As Integer = SqlHelper.ExecuteScalar(String.Format("Delete From Consfnd_message Where MessageId={0}; SELECT @@ROWCOUNT", _
                                                                    Id), ConnectionString)
                 Return Result
             Catch ex As Exception

@@ -58,7 +58,7 @@ Public Class CLS_EXEC02
         Try
             If Not ExeConfig Is Nothing Then
                 With ExeConfig
-                    Return CInt(LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.DataAccess.SQL.SQLDisconectedSchema.ExecuteScalar(String.Format("DELETE [RE0040] WHERE [ID_DE_OPCION]={0}", .Id), _ConnectionString))
+                    Return CInt(LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.DataAccess.SQL.SQLDisconectedSchema.ExecuteScalar(String.Format("DELETE [RE0040] WHERE [ID_DE_OPCION]={0}; SELECT @@ROWCOUNT", .Id), _ConnectionString))
                 End With
             Else
                 Throw New Exception("El Parametro ExeConfig no puede ser nulo.")

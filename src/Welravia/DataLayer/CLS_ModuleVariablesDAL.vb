@@ -61,7 +61,7 @@ Namespace Welravia.DataLayer
 		Public Function Delete(ByVal ModuleVarianlesInfo As CLS_ModuleVariablesInfo) As Integer
 			Dim Result As Integer
 			Try
-				Result = SqlHelper.ExecuteScalar("DELETE FROM MODULE_VARIABLES WHERE MODULE_NAME= " & Quoted(Funciones.sqlEscape(ModuleVarianlesInfo.ModuleName)) & " AND VARIABLE_NAME= " & Quoted(Funciones.sqlEscape(ModuleVarianlesInfo.VariableName)) & "", [GLOBAL].CONFIG.WelraviaConnectionString)
+				Result = SqlHelper.ExecuteScalar("DELETE FROM MODULE_VARIABLES WHERE MODULE_NAME= " & Quoted(Funciones.sqlEscape(ModuleVarianlesInfo.ModuleName)) & " AND VARIABLE_NAME= " & Quoted(Funciones.sqlEscape(ModuleVarianlesInfo.VariableName)) & "; SELECT @@ROWCOUNT", [GLOBAL].CONFIG.WelraviaConnectionString)
 				Return Result
 			Catch ex As Exception
 				Console.WriteLine("Error on " & ex.TargetSite.Name & " => " & ex.Message)

@@ -125,7 +125,7 @@ Namespace eBOOK.DataLayer
         ''' <remarks></remarks>
         Public Function Delete(BookId As Integer) As Integer
             Try
-                Dim id As Integer = PROCNASA.DataAccess.SqlHelper.ExecuteScalar("Delete from CONF_BLOQ where ID_BLOQ = " & BookId, Me.ConnectionString)
+                Dim id As Integer = PROCNASA.DataAccess.SqlHelper.ExecuteScalar("Delete from CONF_BLOQ where ID_BLOQ = " & BookId & "; SELECT @@ROWCOUNT", Me.ConnectionString)
                 Return id
 
             Catch ex As Exception

@@ -506,7 +506,7 @@ Public Class CLS_Conf_TransfVirtual
     ''' </summary>
     Public Function Delete(ByVal ID As Integer) As Integer
         Try
-            Dim resultado As Integer = SqlHelper.ExecuteScalar("DELETE FROM MINETRA_CONF_TRANSF_VIRTUAL WHERE UID=" & ID, [GLOBAL].CONFIG.SystemConnectionString)
+            Dim resultado As Integer = SqlHelper.ExecuteScalar("DELETE FROM MINETRA_CONF_TRANSF_VIRTUAL WHERE UID=" & ID & "; SELECT @@ROWCOUNT", [GLOBAL].CONFIG.SystemConnectionString)
             Return resultado
         Catch ex As Exception
             Console.WriteLine("Error al Actualizar los cambios en " & ex.TargetSite.Name & " : " & ex.Message) : Return -1

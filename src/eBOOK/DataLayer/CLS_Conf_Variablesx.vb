@@ -141,7 +141,7 @@ Namespace eBOOK.DataLayer
         ''' </summary>
         Public Function Delete() As Integer
             Try
-                Return LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.DataAccess.SQL.SQLDisconectedSchema.ExecuteScalar(GetDeleteScript & "", LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
+                Return LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.DataAccess.SQL.SQLDisconectedSchema.ExecuteScalar(GetDeleteScript & " SELECT @@ROWCOUNT", LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
             Catch ex As Exception
                 Dim msg As String = "Error Deleting Conf_Variables: " & ex.Message
                 Console.WriteLine(msg)

@@ -123,7 +123,7 @@ Namespace eBOOK.DataLayer
         ''' Removes the single row whose Id matches.
         ''' </summary>
         Public Function Delete(ByVal Id As Integer) As Integer
-            Dim _Id As Integer = Global.LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.DataAccess.SQL.SQLDisconectedSchema.ExecuteScalar(String.Format("DELETE minetra_report_field WHERE Id={0}", Id), ConnectionString)
+            Dim _Id As Integer = Global.LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.DataAccess.SQL.SQLDisconectedSchema.ExecuteScalar(String.Format("DELETE minetra_report_field WHERE Id={0}; SELECT @@ROWCOUNT", Id), ConnectionString)
 
             Return _Id
         End Function

@@ -351,8 +351,8 @@ Namespace eBook.DataLayer
                 Case Is <> String.Empty
                     ' When the registry returns no header table there is no Case Else, so nothing
                     ' is deleted and the function returns the Integer default of 0. This statement
-                    ' runs on CONFIG.SystemConnectionString, not on the ConnectionString property.
-                    Return SqlHelper.ExecuteScalar(String.Format("DELETE FROM [{0}] WHERE {1} = {2}", tblMaestra, Functions.PrimaryKey, ConfigurationID), CONFIG.SystemConnectionString)
+                    ' runs on the ConnectionString property, like the table lookup.
+                    Return SqlHelper.ExecuteScalar(String.Format("DELETE FROM [{0}] WHERE {1} = {2}; SELECT @@ROWCOUNT", tblMaestra, Functions.PrimaryKey, ConfigurationID), ConnectionString)
             End Select
         End Function
 
@@ -455,7 +455,7 @@ Namespace eBook.DataLayer
                     ' Detail rows are deleted by Functions.PrimaryKey, whereas
                     ' GetSubsetProcessList selects them by their ID column against the subset id.
                     ' With no detail table registered, nothing runs and 0 is returned.
-                    Return SqlHelper.ExecuteScalar(String.Format("DELETE FROM [{0}] WHERE " & Functions.PrimaryKey & " = {1}", tblMaestra, ProcessId), ConnectionString)
+                    Return SqlHelper.ExecuteScalar(String.Format("DELETE FROM [{0}] WHERE " & Functions.PrimaryKey & " = {1}; SELECT @@ROWCOUNT", tblMaestra, ProcessId), ConnectionString)
             End Select
 
         End Function

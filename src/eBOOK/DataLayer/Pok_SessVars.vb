@@ -229,7 +229,7 @@ Namespace eBOOK.DataLayer
         End Function
         Public Function Delete() As Integer
             Try
-                Return SqlHelper.ExecuteScalar("delete from bdg.dg_session_variables where session_id = " & Session_Id & " AND var_name = " & SqlQuote(Var_Name), CONFIG.SystemConnectionString)
+                Return SqlHelper.ExecuteScalar("delete from bdg.dg_session_variables where session_id = " & Session_Id & " AND var_name = " & SqlQuote(Var_Name) & "; SELECT @@ROWCOUNT", CONFIG.SystemConnectionString)
             Catch ex As Exception
                 Console.WriteLine("Error: " & ex.TargetSite.Name & " Message :" & ex.Message)
                 Return -1

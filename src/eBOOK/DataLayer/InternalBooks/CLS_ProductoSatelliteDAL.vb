@@ -228,7 +228,7 @@ Public Class CLS_ProductoSatelliteDAL
         Try
             Dim result As Integer
 
-            result = SqlHelper.ExecuteScalar($"DELETE FROM {TableName} WHERE ID={Id};", ConnectionString)
+            result = SqlHelper.ExecuteScalar($"DELETE FROM {TableName} WHERE ID={Id}; SELECT @@ROWCOUNT", ConnectionString)
 
             Return result
         Catch ex As Exception

@@ -169,7 +169,7 @@ Namespace eBook.DataLayer.InternalBooks
         Public Function Delete(ByVal ConfigurationID As Integer) As Integer
             Dim tableName As String = New LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.CLS_MAESTRA With {.ConnectionString = Me.ConnectionString}.GetHeaderTableName(BookName)
             If Not String.IsNullOrEmpty(tableName) Then
-                Return PROCNASA.DataAccess.SqlHelper.ExecuteScalar(String.Format("DELETE FROM {0}Inst Where {1}={2}", tableName, "Id", ConfigurationID), PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
+                Return PROCNASA.DataAccess.SqlHelper.ExecuteScalar(String.Format("DELETE FROM {0}Inst Where {1}={2}; SELECT @@ROWCOUNT", tableName, "Id", ConfigurationID), ConnectionString)
 
             End If
         End Function

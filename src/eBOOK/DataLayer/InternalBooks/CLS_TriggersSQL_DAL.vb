@@ -201,7 +201,7 @@ Public Class CLS_TriggersSQL_DAL
             Dim TableName = Functions.GetHeaderTableName(BookName)
 
             If Not String.IsNullOrEmpty(TableName) Then
-                Dim r = SqlHelper.ExecuteScalar($"Delete  {TableName} where Id={Id}", CONFIG.CONN_STRING_BOOK)
+                Dim r = SqlHelper.ExecuteScalar($"Delete  {TableName} where Id={Id}; SELECT @@ROWCOUNT", CONFIG.CONN_STRING_BOOK)
                 Result = CInt(r)
             Else
                 Throw New Exception($"No se ha Encontrado el TableName para el bookName - {BookName}")
