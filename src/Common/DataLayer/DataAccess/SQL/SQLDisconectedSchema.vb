@@ -12,13 +12,13 @@ Public Class SQLDisconectedSchema
     ''' <param name="SelectStatement">Sentencia SQL</param>
     ''' <param name="ConnectionString">Cadena de conexión SQL</param>
     Public Shared Function ExecuteDatatable(ByVal SelectStatement As String, ByVal ConnectionString As String) As DataTable
+        Dim ConnectionSQL As SqlClient.SqlConnection = Nothing
+        Dim SQLReader As SqlClient.SqlDataReader = Nothing
         Try
             If Not SelectStatement Is Nothing AndAlso SelectStatement.Trim <> String.Empty AndAlso Not ConnectionString Is Nothing AndAlso ConnectionString.Trim <> String.Empty Then
 
                 Dim dtbNewData As DataTable          'Tabla que almacena una fila de datos extraidas de la base de datos
                 Dim dtbSQLTableStructure As DataTable     'Tabla que almacena los datos a retornar (con todos los datos extraidos)
-                Dim ConnectionSQL As SqlClient.SqlConnection
-                Dim SQLReader As SqlClient.SqlDataReader
                 Dim SchemaTable As DataTable
                 Dim Row As DataRow
 
@@ -66,17 +66,20 @@ Public Class SQLDisconectedSchema
         Catch ex As Exception
             Console.WriteLine(String.Format("Error al ejecutar el SELECT: {0}", ex.Message))
             Throw New Exception(String.Format("Error al ejecutar el SELECT: {0}", ex.Message))
+        Finally
+            If Not SQLReader Is Nothing Then SQLReader.Close()
+            If Not ConnectionSQL Is Nothing Then ConnectionSQL.Dispose()
         End Try
     End Function
 
     Public Shared Function ExecuteDatatable(ByVal SelectStatement As String, ByVal ConnectionString As String, ByRef ProgressMaximum As Integer, ByRef ProgressValue As Integer) As DataTable
+        Dim ConnectionSQL As SqlClient.SqlConnection = Nothing
+        Dim SQLReader As SqlClient.SqlDataReader = Nothing
         Try
             If Not SelectStatement Is Nothing AndAlso SelectStatement.Trim <> String.Empty AndAlso Not ConnectionString Is Nothing AndAlso ConnectionString.Trim <> String.Empty Then
 
                 Dim dtbNewData As DataTable                      'Tabla que almacena una fila de datos extraidas de la base de datos
                 Dim dtbSQLTableStructure As DataTable            'Tabla que almacena los datos a retornar (con todos los datos extraidos)
-                Dim ConnectionSQL As SqlClient.SqlConnection
-                Dim SQLReader As SqlClient.SqlDataReader
                 Dim SchemaTable As DataTable
                 Dim SCMD As SqlClient.SqlCommand
                 Dim Row As DataRow
@@ -85,9 +88,15 @@ Public Class SQLDisconectedSchema
                 ConnectionSQL = New SqlClient.SqlConnection(ConnectionString)
                 ConnectionSQL.Open()
 
-                SCMD = New SqlClient.SqlCommand("SELECT COUNT(*) " & Mid(SelectStatement, InStr(SelectStatement.Trim.ToUpper, "FROM")), ConnectionSQL)
+                Try
+                    Dim CountSource As String = Mid(SelectStatement, InStr(SelectStatement.ToUpper, "FROM"))
+                    If InStrRev(CountSource.ToUpper, "ORDER BY") > 0 Then CountSource = CountSource.Substring(0, InStrRev(CountSource.ToUpper, "ORDER BY") - 1)
+                    SCMD = New SqlClient.SqlCommand("SELECT COUNT(*) " & CountSource, ConnectionSQL)
 
-                ProgressMaximum = CInt(SCMD.ExecuteScalar())
+                    ProgressMaximum = CInt(SCMD.ExecuteScalar())
+                Catch
+                    ProgressMaximum = 0
+                End Try
                 ProgressValue = 0
 
                 SCMD = New SqlClient.SqlCommand(SelectStatement, ConnectionSQL)
@@ -135,6 +144,9 @@ Public Class SQLDisconectedSchema
         Catch ex As Exception
             Console.WriteLine(String.Format("Error al ejecutar el SELECT: {0}", ex.Message))
             Throw New Exception(String.Format("Error al ejecutar el SELECT: {0}", ex.Message))
+        Finally
+            If Not SQLReader Is Nothing Then SQLReader.Close()
+            If Not ConnectionSQL Is Nothing Then ConnectionSQL.Dispose()
         End Try
     End Function
 
