@@ -147,8 +147,8 @@ Public Class InternalBooksITests
         Assert.Equal(1, dal.Update(read))
         Assert.Equal("Tesoreria", dal.GetEntityObjects(firstId).Seccion)
 
-        dal.Delete("o'brien")
-        dal.Delete("nadie")
+        Assert.Equal(1, dal.Delete("o'brien"))
+        Assert.Equal(0, dal.Delete("nadie"))
         Assert.Null(dal.GetEntityObjects(secondId))
         Assert.Equal({firstId}, dal.GetEntityObjects().Select(Function(u) u.Id).ToArray())
         Assert.Equal(1, dal.GetSimpleHelpTable().Rows.Count)
@@ -176,7 +176,7 @@ Public Class InternalBooksITests
         Assert.Equal("Cerrar el periodo", dal.GetEntityObject(activeId).Valor)
         Assert.Equal(2, dal.GetSimpleHelpTable().Rows.Count)
 
-        dal.Delete(inactiveId)
+        Assert.Equal(1, dal.Delete(inactiveId))
         Assert.Equal(1, dal.VerifyNewAlerts().Count)
     End Sub
 
@@ -342,7 +342,7 @@ Public Class InternalBooksITests
         Assert.Equal(firstId, Assert.Single(dal.FindBy(New CLS_ContactDirectoryConfigInfo With {.Name = "Clientes nacionales"})).Id)
         Assert.Equal(2, dal.GetSimpleHelpTable().Rows.Count)
 
-        dal.Delete(secondId)
+        Assert.Equal(1, dal.Delete(secondId))
         Assert.Null(dal.GetDirectoryConfig(secondId))
         Assert.Equal(0, dal.GetId("PRV"))
     End Sub
@@ -516,6 +516,8 @@ Public Class InternalBooksITests
             Assert.Equal(11, dal.GetFolio("A"))
             Assert.Equal(11, CInt(DataAccess.SqlHelper.ExecuteScalar(dal.GetOrCreateFolioScript("A"), cs)))
             Assert.Equal(12, dal.GetFolio("A"))
+            dal.UpdateFol("A")
+            Assert.Equal(13, dal.GetFolio("A"))
             Assert.Equal(2, CInt(DataAccess.SqlHelper.ExecuteScalar("SELECT COUNT(*) FROM trazabilidad WHERE Serie = 'A' AND Usua = 'AN'", cs)))
 
             Dim polizaSerie As String = "select TOP 1 [Folio] from _matriculacontable where IdCapturaContable = 3 AND AñoProceso = 26 AND MesProceso = 04 "
@@ -619,7 +621,7 @@ Public Class InternalBooksIITests
         Assert.Equal(13, updated.RedFilterId)
         Assert.Equal(secondId, Assert.Single(dal.FindBy(New CLS_SemaphoreConfigInfo With {.GreenFilterId = 21})).Id)
 
-        dal.Delete(secondId)
+        Assert.Equal(1, dal.Delete(secondId))
         Assert.Equal(0, dal.GetId("SEM2"))
     End Sub
 

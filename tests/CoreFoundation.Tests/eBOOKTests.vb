@@ -733,6 +733,9 @@ Public Class ReportTests
         Assert.Equal(2, CLS_SessWorkSpace.FindBy(New CLS_SessWorkSpace With {.WsReport_Id = 79}).Count)
         Assert.Equal(id2, Assert.Single(CLS_SessWorkSpace.FindBy(New CLS_SessWorkSpace With {.User_Ini = "XYZ"})).Id)
         Assert.Throws(Of Exception)(Function() New CLS_SessWorkSpace(id2 + 1000))
+        ' A space that falls on the 2000-character split survives the round trip.
+        Dim spaced As String = New String("a"c, 1999) & " FROM b"
+        Assert.Equal(spaced, New CLS_SessWorkSpace(New CLS_SessWorkSpace With {.WsReport_Id = 80, .User_Ini = "ABC", .SqlStatement = spaced}.Insert()).SqlStatement)
     End Sub
 
     ' J60
@@ -1070,6 +1073,7 @@ Public Class TemplateTests
 
         Assert.Equal(1, first.Delete())
         Assert.Equal(secondId, Assert.Single(CLS_NOTAS_CAMPO.findBy(New CLS_NOTAS_CAMPO With {.Cve_Bloq = 7601})).Id)
+        Assert.Equal(1, New CLS_NOTAS_CAMPO(secondId).Delete())
         Assert.Null(CLS_NOTAS_CAMPO.findBy(Nothing))
     End Sub
 
