@@ -1,4 +1,4 @@
-' Stand-in for Microsoft SQL Server (issue 15): the catalog view INFORMATION_SCHEMA.PARAMETERS, one row per
+' Stand-in for Microsoft SQL Server: the catalog view INFORMATION_SCHEMA.PARAMETERS, one row per
 ' parameter of each stored procedure and function, read from the module's definition.
 Imports System.Collections.Generic
 Imports System.Linq

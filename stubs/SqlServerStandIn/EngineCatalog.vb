@@ -374,7 +374,7 @@ Namespace SqlServerStandIn
                     For Each o In objs.Where(Function(x) CStr(x(2)) = "V")
                         rows.Add({catName, "dbo", o(1), o(4), "NONE", "NO"})
                     Next
-                Case "information_schema.parameters" ' issue 15
+                Case "information_schema.parameters"
                     defs = ParameterColumns : rows = ParameterRows(objs, catName)
                 Case Else
                     Throw New TsqlError(208, "Invalid object name '" & name & "'.")

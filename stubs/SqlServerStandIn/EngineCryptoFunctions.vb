@@ -8,7 +8,6 @@ Imports Mono.Data.Sqlite
 
 Namespace SqlServerStandIn
 
-    ' issue 10
     <SqliteFunction(Name:="tsql_encryptbypassphrase", Arguments:=2, FuncType:=FunctionType.Scalar)>
     Public Class EncryptByPassphraseFunction
         Inherits SqliteFunction

@@ -3,7 +3,6 @@
 
 Namespace SqlServerStandIn
 
-    ' issue 13
     Friend Module DatetimeClock
 
         ''' <summary>The time rounded to datetime's 1/300 s steps, then to the millisecond as SqlDateTime shows it.</summary>

@@ -162,7 +162,7 @@ Namespace SqlServerStandIn
             If p.Count = 1 Then
                 Return New Token(TK.Name, p(0)) With {.Sql = Q(p(0)), .Parts = {p(0)}, .Schema = If(p(0).StartsWith("#"), "temp", Nothing)}
             End If
-            If p.Count <= 3 AndAlso Columns(Nothing, p(0)) Is Nothing AndAlso Columns(Nothing, p(1)) IsNot Nothing Then Return ResolveParts(p.Skip(1).ToList(), t) ' schema.table[.column] (issue 11): one SQLite schema holds every schema's tables, as CREATE TABLE puts them
+            If p.Count <= 3 AndAlso Columns(Nothing, p(0)) Is Nothing AndAlso Columns(Nothing, p(1)) IsNot Nothing Then Return ResolveParts(p.Skip(1).ToList(), t) ' schema.table[.column]: one SQLite schema holds every schema's tables, as CREATE TABLE puts them
             Return New Token(TK.Name, p.Last()) With {.Sql = String.Join(".", p.Select(Function(x) Q(x))), .Parts = p.ToArray()}
         End Function
 
@@ -347,7 +347,7 @@ Namespace SqlServerStandIn
                     ' IN () is a syntax error on SQL Server (SQLite takes it as an empty list).
                     If inner.Count = 0 AndAlso L.Count > 0 AndAlso L.Last().IsWord("IN") Then Throw New TsqlError(102, "Incorrect syntax near ')'.", 15)
                     Dim sql = Seq(inner)
-                    If IsSetOperand(L, inner) Then L.Add(New Token(TK.Raw, Nothing) With {.Sql = "SELECT * FROM (" & sql & ")", .Inner = inner}) : i = j + 1 : Continue While ' issue 15
+                    If IsSetOperand(L, inner) Then L.Add(New Token(TK.Raw, Nothing) With {.Sql = "SELECT * FROM (" & sql & ")", .Inner = inner}) : i = j + 1 : Continue While
                     If ScalarSubquery(L, inner) Then sql = "CASE WHEN (SELECT COUNT(*) FROM (" & sql & ")) > 1 THEN tsql_many_rows() ELSE (" & sql & ") END"
                     L.Add(New Token(TK.Raw, Nothing) With {.Sql = "(" & sql & ")", .Inner = inner})
                     i = j + 1 : Continue While

@@ -1,4 +1,4 @@
-' issue 17: stand-in for Microsoft SQL Server's DML triggers. After an INSERT, UPDATE or DELETE on a
+' Stand-in for Microsoft SQL Server's DML triggers. After an INSERT, UPDATE or DELETE on a
 ' table, the AFTER/FOR triggers created on it for that action run, each in a scope of its own. An
 ' INSERT trigger sees the new rows as the table "inserted"; the "inserted"/"deleted" rows of UPDATE
 ' and DELETE are not kept here. A trigger does not fire itself again while it runs. Also: DML
@@ -93,7 +93,7 @@ Namespace SqlServerStandIn
         Private Shared ReadOnly AfterTableWords As String() = {"WHERE", "INNER", "LEFT", "RIGHT", "FULL", "CROSS", "JOIN", "ON", "ORDER", "GROUP", "HAVING", "UNION", "EXCEPT", "INTERSECT", "OPTION"}
 
         ''' <summary>
-        ''' issue 17: a catalog view named bare and without an alias (FROM sysobjects INNER JOIN sysusers
+        ''' A catalog view named bare and without an alias (FROM sysobjects INNER JOIN sysusers
         ''' ON sysobjects.uid = sysusers.uid) keeps its own name as the alias, so its columns can be
         ''' qualified by it.
         ''' </summary>

@@ -1,4 +1,4 @@
-' Stand-in for Microsoft SQL Server (issue 15): a parenthesised operand of UNION/EXCEPT/INTERSECT
+' Stand-in for Microsoft SQL Server: a parenthesised operand of UNION/EXCEPT/INTERSECT
 ' ("SELECT ... UNION (SELECT ...) ORDER BY x"), which SQLite's compound SELECT doesn't take, is read as
 ' SELECT * FROM (operand).
 Imports System.Collections.Generic

@@ -6,7 +6,6 @@ Imports System.Linq
 
 Namespace SqlServerStandIn
 
-    ' issue 10
     Partial Friend Class EngineSession
 
         ''' <summary>The UPDATE and DELETE triggers of the view, when its query is SELECT columns FROM one table [WHERE ...].</summary>

@@ -56,7 +56,7 @@ CREATE TABLE LOCKED_MAC (
     INFO_EQUIPO NVARCHAR(200) NULL
 )
 GO
--- issue 9: the corporate copy of the Welravia configuration (CLS_CONFIG99.GetConfigDbMinetra)
+-- The corporate copy of the Welravia configuration (CLS_CONFIG99.GetConfigDbMinetra)
 CREATE TABLE [Configuration] (
     Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
     ClientNme NVARCHAR(150) NULL,
@@ -88,7 +88,7 @@ CREATE TABLE [Configuration] (
     UserName NVARCHAR(50) NULL
 )
 GO
--- issue 17: satellite products of the installations (InternalBooks/CLS_ProductoSatelliteDAL), their
+-- Satellite products of the installations (InternalBooks/CLS_ProductoSatelliteDAL), their
 -- dates per installation, and the audit log it writes.
 CREATE TABLE ProductoSatelite (ID int NOT NULL, LicencingDirectory nvarchar(100) NULL, id_Proyecto nvarchar(50) NULL, LShortName nvarchar(100) NULL, Version nvarchar(50) NULL, Description nvarchar(255) NULL, URL nvarchar(255) NULL, EXEFile nvarchar(255) NULL, Icono nvarchar(255) NULL, ExpirationDate datetime NULL, InstallationDate datetime NULL, DateModified datetime NULL)
 GO
@@ -96,7 +96,7 @@ CREATE TABLE ProductosProyecto (id_ProductoSatelite int NOT NULL, id_Instalacion
 GO
 CREATE TABLE Bitacora (Id int IDENTITY(1,1) NOT NULL PRIMARY KEY, CreationDate datetime NULL, InstallationDate datetime NULL, DateModified datetime NULL, UserId nvarchar(50) NULL, LShortName nvarchar(100) NULL, NameTable nvarchar(128) NULL, RecordId nvarchar(50) NULL, Action nvarchar(50) NULL, Comments nvarchar(MAX) NULL)
 GO
--- issue 19: CHK_NET the local licence copy (CLS_LocalLicense.SaveDbMinetraLocal).
+-- CHK_NET the local licence copy (CLS_LocalLicense.SaveDbMinetraLocal).
 CREATE TABLE dbminetra_local (clientid NVARCHAR(100) NULL, clienttype NVARCHAR(50) NULL, expirationdate DATETIME NULL, islibrary BIT NULL, license_code NVARCHAR(100) NULL, license_id NVARCHAR(100) NULL, license_status NVARCHAR(50) NULL, license_type NVARCHAR(50) NULL, project_id INT NULL, projectname NVARCHAR(150) NULL, maxprojects INT NULL, maxusers INT NULL, productversion NVARCHAR(50) NULL)
 GO
 -- The project registry (CLS_Project): the connection fields of each module are stored encrypted.

@@ -187,6 +187,6 @@ CREATE TABLE LOCKED_MAC (
     INFO_EQUIPO NVARCHAR(200) NULL
 )
 GO
--- issue 19: CHK_NET the code of each user's corporate group (CLS_ProceduresDbDAL.AddCorpInfoColumn).
+-- CHK_NET the code of each user's corporate group (CLS_ProceduresDbDAL.AddCorpInfoColumn).
 IF COL_LENGTH('tbl_USUARIO', 'GRUPO_USUARIO') IS NULL ALTER TABLE tbl_USUARIO ADD GRUPO_USUARIO NVARCHAR(50) NULL
 GO

@@ -10,7 +10,7 @@ CREATE TABLE tbl_BITACORA (
     USUARIO INT NULL
 )
 GO
--- issue 9: Welravia configuration, product version, variables, option types, task lists
+-- Welravia configuration, product version, variables, option types, task lists
 CREATE TABLE welravia_version (
     ID_product_info INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
     welravia_version NVARCHAR(50) NULL
@@ -116,7 +116,7 @@ CREATE TABLE [Configuration] (
     UserName NVARCHAR(50) NULL
 )
 GO
--- issue 10: menus (NIVMEN00 and its access, permission and screen rows), menu options and their files, menu permissions, ribbon
+-- Menus (NIVMEN00 and its access, permission and screen rows), menu options and their files, menu permissions, ribbon
 CREATE TABLE NIVMEN00 (
     EstadoId INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
     ValorAsociadoId INT NULL,

@@ -13,7 +13,7 @@ CREATE TABLE tbl_BITACORA (
     USUARIO INT NULL
 )
 GO
--- issue 9: Welravia configuration, product version, variables, option types, task lists
+-- Welravia configuration, product version, variables, option types, task lists
 IF OBJECT_ID('welravia_version') IS NULL
 CREATE TABLE welravia_version (
     ID_product_info INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
@@ -127,7 +127,7 @@ CREATE TABLE [Configuration] (
     UserName NVARCHAR(50) NULL
 )
 GO
--- issue 10: menus (NIVMEN00 and its access, permission and screen rows), menu options and their files, menu permissions, ribbon
+-- Menus (NIVMEN00 and its access, permission and screen rows), menu options and their files, menu permissions, ribbon
 IF OBJECT_ID('NIVMEN00') IS NULL
 CREATE TABLE NIVMEN00 (
     EstadoId INT IDENTITY(1,1) NOT NULL PRIMARY KEY,

@@ -126,7 +126,7 @@ CREATE TABLE iSpecialEvent_Sist_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_
 GO
 ALTER TABLE iSpecialEvent_Sist_Det ADD Concatenado varchar(1000) NULL
 GO
--- issue 13: attachments, session variables, subsets and the document book
+-- Attachments, session variables, subsets and the document book
 -- Files attached to a record of a program section (eBOOK.DataLayer.CLS_FileAttach).
 CREATE TABLE FileAttach (
     Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
@@ -210,7 +210,7 @@ GO
 CREATE TABLE Documentos_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL,
     ir_doc_num_Doc int NULL, CODIGO_LORVAVEX int NULL, ID_GUID uniqueidentifier NULL, DESCRIPCION nvarchar(255) NULL)
 GO
--- issue 8: CRM and Front books (CRM/DataLayer, Front/DataLayer): catalogue rows and tables, laid out as
+-- CRM and Front books (CRM/DataLayer, Front/DataLayer): catalogue rows and tables, laid out as
 -- CLS_MAESTRA makes them; Id/icCliente carry the document number (eBOOK.DataLayer.Functions).
 INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
 VALUES ('CRM_Hotels', 'Hoteles (CRM)', 'ENABLED', 'False', 0, 0, 0, 0, 0, 'CRM_Hotels_Enc', 'CRM_Hotels_Det', GETDATE(), GETDATE())
@@ -302,7 +302,7 @@ CREATE TABLE iADM_Client_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ 
 GO
 CREATE TABLE iADM_Client_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
 GO
--- issue 8: default books and the activity states the CRM reports (CLS_BasicReportsDAL) read.
+-- Default books and the activity states the CRM reports (CLS_BasicReportsDAL) read.
 INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
 VALUES ('eActivity', 'Actividades', 'ENABLED', 'False', 0, 0, 0, 0, 0, 'eActivity_Enc', 'eActivity_Det', GETDATE(), GETDATE())
 GO
@@ -365,7 +365,7 @@ CREATE TABLE eContact_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numer
 GO
 CREATE TABLE MINETRA_ACTIVITIES_X_STATES (IDACTIVITY numeric(9) NULL, IDORGCOMPANY numeric(9) NULL, IDSTATUS numeric(9) NULL)
 GO
--- issue 16: InternalBooks I. Internal books registered in the catalogue with CLS_MAESTRA's layout; Id (the
+-- Internal books registered in the catalogue with CLS_MAESTRA's layout; Id (the
 -- name the classes read) is computed from NUM_DOC, the document number the book engine writes.
 INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
 VALUES ('eAccountingSystem', 'Sistemas contables', 'ENABLED', 'False', 0, 0, 1, 0, 0, 'eAccountingSystem_Enc', 'eAccountingSystem_Det', GETDATE(), GETDATE())
@@ -580,7 +580,7 @@ CREATE TABLE iTriggers (autoid int IDENTITY(1,1) NOT NULL PRIMARY KEY, ObjectTab
 GO
 CREATE TABLE trazabilidad (maestra nvarchar(100) NULL, Reg int NULL, Usua nvarchar(50) NULL, Fecha datetime NULL, Hora nvarchar(20) NULL, Accion nvarchar(50) NULL, Serie nvarchar(400) NULL, Anexo1 int NULL)
 GO
--- issue 18: Facturak
+-- Facturak
 -- Book eFact_GralConfig (Facturak/CLS_GeneralConfigDAL): the one row of the invoicing settings. Flags
 -- the code compares with 1 are int, those it takes as they come are bit; it also opens the book
 -- through Datasets/CLS_BookDataset, hence the ID, ID_BIBLIOTECA ... FECHA_CANCELACION columns.
@@ -638,7 +638,7 @@ CREATE TABLE Comprobante_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ 
     ID bigint NULL, BookId int NULL, BookName nvarchar(100) NULL, Consecutivo int NULL, Serie nvarchar(25) NULL, Folio nvarchar(40) NULL, RFCEmisor nvarchar(13) NULL, RFCReceptor nvarchar(13) NULL,
     FechaEmision datetime NULL, Total decimal(18,2) NULL, ContabilizadoIng int NULL, AnioProceso int NULL, MesProceso int NULL, ContabilizadoEgr int NULL)
 GO
--- issue 12: reports (BW_REPORTES, CONF_REPORTES), their questions and attachments, workspace sessions.
+-- Reports (BW_REPORTES, CONF_REPORTES), their questions and attachments, workspace sessions.
 CREATE TABLE BW_REPORTES (
     BW_REP_ID INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
     BW_REP_NOMBRE NVARCHAR(100) NOT NULL,
@@ -845,7 +845,7 @@ CREATE TABLE EFDT20 (
     COL_VAR NVARCHAR(100) NOT NULL
 )
 GO
--- issue 11: templates, their fields, help tables, views, notes, variables and level configuration.
+-- Templates, their fields, help tables, views, notes, variables and level configuration.
 -- Templates (CLS_CONF_DOC, CLS_Template): ESTATUS 'A' active, 'D' deleted by DeleteLogic.
 CREATE TABLE CONF_DOC (
     CVE_DOC INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
@@ -1083,7 +1083,7 @@ CREATE TABLE software_licenses.internationalization (
     position INT NULL
 )
 GO
--- issue 17: InternalBooks II. Internal books written through the book engine (catalogue rows, header
+-- Internal books written through the book engine (catalogue rows, header
 -- tables with CLS_MAESTRA's fixed fields); a book whose classes read or write an id column gets it
 -- numbered from NUM_DOC when the row is inserted.
 INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
@@ -1283,7 +1283,7 @@ CREATE VIEW iScheduleConfig_EncInst AS SELECT * FROM iScheduleConfig_Enc
 GO
 CREATE TABLE scheduledetailinst (idr numeric(9) NOT NULL)
 GO
--- issue 14: DefaultBooks I (eBOOK/DataLayer/DefaultBooks): countries, states, branches, visits, clients,
+-- Default books (eBOOK/DataLayer/DefaultBooks): countries, states, branches, visits, clients,
 -- workers, employees, end-user employees and the books their searches and reports join, laid out as
 -- CLS_MAESTRA makes them; the book writes the document number into the key columns (Functions.DocumentId).
 -- eCountry is reached by id (ModEnums.DefaultBooks.eCountry = 1000), so its catalogue row is given that id.
@@ -1422,7 +1422,7 @@ GO
 -- The client and worker searches join the status book by its Id.
 ALTER TABLE eStatus_Enc ADD Id numeric(9) NULL
 GO
--- issue 19: CHK_NET satellite programs (CLS_SatelliteDAL): serial key and expiry stored encrypted; SOFTWARE_INFO their installed versions.
+-- CHK_NET satellite programs (CLS_SatelliteDAL): serial key and expiry stored encrypted; SOFTWARE_INFO their installed versions.
 CREATE TABLE MINETRA_SATELLITES (PROGRAMCODE NVARCHAR(50) NOT NULL, SERIALKEY NVARCHAR(500) NULL, CREATIONDATE DATETIME NULL DEFAULT (GETDATE()), ISACTIVE BIT NULL DEFAULT (1), EXPIRATIONDATE NVARCHAR(500) NULL, VERSION NVARCHAR(50) NULL)
 GO
 CREATE TABLE SOFTWARE_INFO (PROGRAMCODE NVARCHAR(50) NOT NULL, VERSION NVARCHAR(50) NULL, LASTUPDATE DATETIME NULL)
@@ -1430,7 +1430,7 @@ GO
 -- The local licence record (CLS_LocalLicense): one row, every field encrypted.
 CREATE TABLE DBMINETRA_CLIENT_INFO (CLIENT_ID NVARCHAR(500) NULL, CLIENT_TYPE NVARCHAR(500) NULL, EXPIRATION_DATE NVARCHAR(500) NULL, IS_LIBRARY NVARCHAR(500) NULL, LAST_VERIFICATION NVARCHAR(500) NULL, LICENSE_CODE NVARCHAR(500) NULL, LICENSE_ID NVARCHAR(500) NULL, LICENSE_STATUS NVARCHAR(500) NULL, LICENSE_TYPE NVARCHAR(500) NULL, MAX_PROJECTS NVARCHAR(500) NULL, MAX_USERS NVARCHAR(500) NULL, PROD_VERSION NVARCHAR(500) NULL, PROJECT_ID NVARCHAR(500) NULL, PROJECT_NAME NVARCHAR(500) NULL)
 GO
--- issue 15: DefaultBooks II. Default books of sales and accounting, registered in the catalogue with
+-- Default books of sales and accounting, registered in the catalogue with
 -- CLS_MAESTRA's layout; the key column the classes read is computed from the document number.
 -- Products (CLS_ProductDAO): ID is the document number; CLS_ProductDAO's constants name the columns.
 INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
@@ -1581,7 +1581,7 @@ CREATE TABLE ePurchaseDetails_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BL
 GO
 CREATE VIEW eProductList AS SELECT ID AS Id, NAME, CODE FROM eProduct_Enc
 GO
--- issue 21: virtual books and file imports
+-- Virtual books and file imports
 -- Source of a virtual book (CLS_Conf_TransfVirtual): the server, database and table it is read from,
 -- or its file (FILENAME, WORKSHET), or its Oracle service (PROTOCOLO, PUERTO, SERVICE_NAME).
 CREATE TABLE MINETRA_CONF_TRANSF_VIRTUAL (UID int IDENTITY(1,1) NOT NULL PRIMARY KEY, UCVE_BLOQ int NULL, USERVIDOR nvarchar(128) NULL, UUSUARIO nvarchar(128) NULL, UPASSWORD nvarchar(128) NULL, UDATABASE nvarchar(128) NULL, UTABSCHEMA nvarchar(128) NULL, UTABLE nvarchar(128) NULL, UKEYCOL nvarchar(128) NULL, UTABEQUI nvarchar(128) NULL, USTOREDPRO nvarchar(128) NULL, UAVANCEACT int NULL, USEFILE int NULL, FILENAME nvarchar(500) NULL, WORKSHET nvarchar(128) NULL, PROTOCOLO nvarchar(20) NULL, PUERTO int NULL, SERVICE_NAME nvarchar(128) NULL, PROVEEDORBD int NULL, UVOLADMIN_PADRE int NULL)

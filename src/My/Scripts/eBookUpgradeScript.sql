@@ -114,7 +114,7 @@ GO
 IF OBJECT_ID('iSpecialEvent_Sist_Det') IS NULL
 CREATE TABLE iSpecialEvent_Sist_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
 GO
--- issue 13: attachments, session variables, subsets and the document book
+-- Attachments, session variables, subsets and the document book
 -- Files attached to a record of a program section (eBOOK.DataLayer.CLS_FileAttach).
 IF OBJECT_ID('FileAttach') IS NULL
 CREATE TABLE FileAttach (
@@ -213,7 +213,7 @@ IF OBJECT_ID('Documentos_Det') IS NULL
 CREATE TABLE Documentos_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL,
     ir_doc_num_Doc int NULL, CODIGO_LORVAVEX int NULL, ID_GUID uniqueidentifier NULL, DESCRIPCION nvarchar(255) NULL)
 GO
--- issue 8: CRM and Front books.
+-- CRM and Front books.
 IF NOT EXISTS (SELECT 1 FROM CONF_BLOQ WHERE Name = 'CRM_Hotels')
 INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
 VALUES ('CRM_Hotels', 'Hoteles (CRM)', 'ENABLED', 'False', 0, 0, 0, 0, 0, 'CRM_Hotels_Enc', 'CRM_Hotels_Det', GETDATE(), GETDATE())
@@ -340,7 +340,7 @@ GO
 IF OBJECT_ID('iADM_Client_Det') IS NULL
 CREATE TABLE iADM_Client_Det (idDet numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ numeric(9), CVE_ENC numeric(9), NUM_DOC numeric(9), FHA_ALTA datetime DEFAULT (getdate()), FHA_CAMBIO datetime, ACTUALIZADO bit, USUARIO char(20), CONT_DET int DEFAULT (1), Concatenado varchar(1000) NULL)
 GO
--- issue 8: default books and the activity states the CRM reports read.
+-- Default books and the activity states the CRM reports read.
 IF NOT EXISTS (SELECT 1 FROM CONF_BLOQ WHERE Name = 'eActivity')
 INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
 VALUES ('eActivity', 'Actividades', 'ENABLED', 'False', 0, 0, 0, 0, 0, 'eActivity_Enc', 'eActivity_Det', GETDATE(), GETDATE())
@@ -428,7 +428,7 @@ GO
 IF OBJECT_ID('MINETRA_ACTIVITIES_X_STATES') IS NULL
 CREATE TABLE MINETRA_ACTIVITIES_X_STATES (IDACTIVITY numeric(9) NULL, IDORGCOMPANY numeric(9) NULL, IDSTATUS numeric(9) NULL)
 GO
--- issue 16: InternalBooks I. Internal books registered in the catalogue with CLS_MAESTRA's layout; Id (the
+-- Internal books registered in the catalogue with CLS_MAESTRA's layout; Id (the
 -- name the classes read) is computed from NUM_DOC, the document number the book engine writes.
 IF NOT EXISTS (SELECT 1 FROM CONF_BLOQ WHERE Name = 'eAccountingSystem')
 INSERT INTO CONF_BLOQ (Name, Description, Status, IsMonthlyBook, IsVirtualBook, IsWorkSpace, IsInternalBook, IsExcelBook, IsForModule, HeaderTableName, DetailTableName, CreateDate, LastModification)
@@ -728,7 +728,7 @@ GO
 IF OBJECT_ID('trazabilidad') IS NULL
 CREATE TABLE trazabilidad (maestra nvarchar(100) NULL, Reg int NULL, Usua nvarchar(50) NULL, Fecha datetime NULL, Hora nvarchar(20) NULL, Accion nvarchar(50) NULL, Serie nvarchar(400) NULL, Anexo1 int NULL)
 GO
--- issue 18: Facturak
+-- Facturak
 -- Book eFact_GralConfig (Facturak/CLS_GeneralConfigDAL): the one row of the invoicing settings. Flags
 -- the code compares with 1 are int, those it takes as they come are bit; it also opens the book
 -- through Datasets/CLS_BookDataset, hence the ID, ID_BIBLIOTECA ... FECHA_CANCELACION columns.
@@ -799,7 +799,7 @@ CREATE TABLE Comprobante_Enc (CVE_ENC numeric(9) IDENTITY PRIMARY KEY, CVE_BLOQ 
     ID bigint NULL, BookId int NULL, BookName nvarchar(100) NULL, Consecutivo int NULL, Serie nvarchar(25) NULL, Folio nvarchar(40) NULL, RFCEmisor nvarchar(13) NULL, RFCReceptor nvarchar(13) NULL,
     FechaEmision datetime NULL, Total decimal(18,2) NULL, ContabilizadoIng int NULL, AnioProceso int NULL, MesProceso int NULL, ContabilizadoEgr int NULL)
 GO
--- issue 12: reports (BW_REPORTES, CONF_REPORTES), their questions and attachments, workspace sessions.
+-- Reports (BW_REPORTES, CONF_REPORTES), their questions and attachments, workspace sessions.
 IF OBJECT_ID('BW_REPORTES') IS NULL
 CREATE TABLE BW_REPORTES (
     BW_REP_ID INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
@@ -1026,7 +1026,7 @@ CREATE TABLE EFDT20 (
     COL_VAR NVARCHAR(100) NOT NULL
 )
 GO
--- issue 11: templates, their fields, help tables, views, notes, variables and level configuration.
+-- Templates, their fields, help tables, views, notes, variables and level configuration.
 -- Templates (CLS_CONF_DOC, CLS_Template): ESTATUS 'A' active, 'D' deleted by DeleteLogic.
 IF OBJECT_ID('CONF_DOC') IS NULL
 CREATE TABLE CONF_DOC (
@@ -1279,7 +1279,7 @@ CREATE TABLE software_licenses.internationalization (
     position INT NULL
 )
 GO
--- issue 17: InternalBooks II. Internal books written through the book engine (catalogue rows, header
+-- Internal books written through the book engine (catalogue rows, header
 -- tables with CLS_MAESTRA's fixed fields); a book whose classes read or write an id column gets it
 -- numbered from NUM_DOC when the row is inserted.
 IF NOT EXISTS (SELECT 1 FROM CONF_BLOQ WHERE Name = 'iPasosFlujoDeTrabajo')
@@ -1557,7 +1557,7 @@ GO
 IF OBJECT_ID('scheduledetailinst') IS NULL
 CREATE TABLE scheduledetailinst (idr numeric(9) NOT NULL)
 GO
--- issue 14: DefaultBooks I books.
+-- Default books (eBOOK/DataLayer/DefaultBooks).
 IF NOT EXISTS (SELECT 1 FROM CONF_BLOQ WHERE Name = 'eCountry')
 BEGIN
 SET IDENTITY_INSERT CONF_BLOQ ON
@@ -1747,7 +1747,7 @@ GO
 IF COL_LENGTH('eStatus_Enc', 'Id') IS NULL
 ALTER TABLE eStatus_Enc ADD Id numeric(9) NULL
 GO
--- issue 19: CHK_NET satellite programs (CLS_SatelliteDAL): serial key and expiry stored encrypted; SOFTWARE_INFO their installed versions.
+-- CHK_NET satellite programs (CLS_SatelliteDAL): serial key and expiry stored encrypted; SOFTWARE_INFO their installed versions.
 IF OBJECT_ID('MINETRA_SATELLITES') IS NULL
 CREATE TABLE MINETRA_SATELLITES (PROGRAMCODE NVARCHAR(50) NOT NULL, SERIALKEY NVARCHAR(500) NULL, CREATIONDATE DATETIME NULL DEFAULT (GETDATE()), ISACTIVE BIT NULL DEFAULT (1), EXPIRATIONDATE NVARCHAR(500) NULL, VERSION NVARCHAR(50) NULL)
 GO
@@ -1758,7 +1758,7 @@ GO
 IF OBJECT_ID('DBMINETRA_CLIENT_INFO') IS NULL
 CREATE TABLE DBMINETRA_CLIENT_INFO (CLIENT_ID NVARCHAR(500) NULL, CLIENT_TYPE NVARCHAR(500) NULL, EXPIRATION_DATE NVARCHAR(500) NULL, IS_LIBRARY NVARCHAR(500) NULL, LAST_VERIFICATION NVARCHAR(500) NULL, LICENSE_CODE NVARCHAR(500) NULL, LICENSE_ID NVARCHAR(500) NULL, LICENSE_STATUS NVARCHAR(500) NULL, LICENSE_TYPE NVARCHAR(500) NULL, MAX_PROJECTS NVARCHAR(500) NULL, MAX_USERS NVARCHAR(500) NULL, PROD_VERSION NVARCHAR(500) NULL, PROJECT_ID NVARCHAR(500) NULL, PROJECT_NAME NVARCHAR(500) NULL)
 GO
--- issue 15: DefaultBooks II. Default books of sales and accounting, registered in the catalogue with
+-- Default books of sales and accounting, registered in the catalogue with
 -- CLS_MAESTRA's layout; the key column the classes read is computed from the document number.
 -- Products (CLS_ProductDAO): ID is the document number; CLS_ProductDAO's constants name the columns.
 IF NOT EXISTS (SELECT 1 FROM CONF_BLOQ WHERE Name = 'eProduct')
@@ -1952,7 +1952,7 @@ GO
 IF OBJECT_ID('eProductList') IS NULL
 EXEC ('CREATE VIEW eProductList AS SELECT ID AS Id, NAME, CODE FROM eProduct_Enc')
 GO
--- issue 21: virtual books and file imports
+-- Virtual books and file imports
 IF OBJECT_ID('MINETRA_CONF_TRANSF_VIRTUAL') IS NULL
 CREATE TABLE MINETRA_CONF_TRANSF_VIRTUAL (UID int IDENTITY(1,1) NOT NULL PRIMARY KEY, UCVE_BLOQ int NULL, USERVIDOR nvarchar(128) NULL, UUSUARIO nvarchar(128) NULL, UPASSWORD nvarchar(128) NULL, UDATABASE nvarchar(128) NULL, UTABSCHEMA nvarchar(128) NULL, UTABLE nvarchar(128) NULL, UKEYCOL nvarchar(128) NULL, UTABEQUI nvarchar(128) NULL, USTOREDPRO nvarchar(128) NULL, UAVANCEACT int NULL, USEFILE int NULL, FILENAME nvarchar(500) NULL, WORKSHET nvarchar(128) NULL, PROTOCOLO nvarchar(20) NULL, PUERTO int NULL, SERVICE_NAME nvarchar(128) NULL, PROVEEDORBD int NULL, UVOLADMIN_PADRE int NULL)
 GO

@@ -8,7 +8,7 @@ Namespace BusinessLayer
 
         Private Shared Function FullPath(ByVal FilePath As String) As String
             If Path.IsPathRooted(FilePath) Then Return FilePath
-            ' issue 10: a Windows drive path (C:\Temp\x.txt) on a host without drives lands under the temporary folder (C/Temp/x.txt).
+            ' A Windows drive path (C:\Temp\x.txt) on a host without drives lands under the temporary folder (C/Temp/x.txt).
             If Path.DirectorySeparatorChar = "/"c AndAlso FilePath Like "[A-Za-z]:\*" Then
                 Dim mapped As String = Path.Combine(Path.GetTempPath(), FilePath.Substring(0, 1), FilePath.Substring(3).Replace("\"c, "/"c))
                 Directory.CreateDirectory(Path.GetDirectoryName(mapped))

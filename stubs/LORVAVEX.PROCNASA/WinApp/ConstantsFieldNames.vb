@@ -1,5 +1,5 @@
 ' Stand-in for the maker's PROCNASA library: WinApp.General.ConstantsFieldNames, names of the fields
-' every book row has (issue 16: CLS_MatriculaDal reads the id column by it).
+' every book row has (CLS_MatriculaDal reads the id column by it).
 Namespace WinApp.General
 
     Public NotInheritable Class ConstantsFieldNames
