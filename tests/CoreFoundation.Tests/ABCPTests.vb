@@ -4,7 +4,7 @@ Imports LORVAVEX.MINETRA.CoreFoundation.CHK_NET.DataLayer
 Imports LORVAVEX.PROCNASA
 Imports Xunit
 
-''' <summary>ABCP/: users, permissions, groups, messages, lock table and systems (J01-J09).</summary>
+''' <summary>ABCP/: users, permissions, groups, messages, lock table and systems.</summary>
 <Collection("StandIn")>
 Public Class ABCPTests
     Private ReadOnly Db As StandInFixture
@@ -39,9 +39,8 @@ Public Class ABCPTests
         Return DataAccess.SqlHelper.ExecuteScalar(sql, cs)
     End Function
 
-    ' J01
     <Fact>
-    Public Sub J01_Permission_InsertReadUpdateAndCreateSystemPermission()
+    Public Sub Permission_InsertReadUpdateAndCreateSystemPermission()
         Dim cs = FreshPass()
         Dim dal As New CLS_Permission(cs)
         Dim id1 = dal.Insert(New CLS_PermissionInfo With {.SystemId = 1, .Index = 0, .Description = "Ver reportes"})
@@ -71,9 +70,8 @@ Public Class ABCPTests
         Assert.Contains(Constantes.MessageObjectNullOrEmpty, ex.Message)
     End Sub
 
-    ' J02
     <Fact>
-    Public Sub J02_User_InsertReadUpdateFindAndHelpTable()
+    Public Sub User_InsertReadUpdateFindAndHelpTable()
         Dim dal As New CLS_User()
         Dim tag = Unique("u")
         Dim first = NewUser(tag & "a", tag.Substring(1, 4).ToUpper() & "A")
@@ -113,9 +111,8 @@ Public Class ABCPTests
         Assert.Contains("no puede ser nulo", ex.Message)
     End Sub
 
-    ' J03
     <Fact>
-    Public Sub J03_SuperUser_InsertBothWaysUpdateAndFind()
+    Public Sub SuperUser_InsertBothWaysUpdateAndFind()
         Dim dal As New CLS_SuperUser()
         Dim tag = Unique("s")
         Dim user As New CLS_SuperUserInfo With {.Login = tag & "a", .Initials = tag.ToUpper(), .Name = "Super A", .Password = "clave'1",
@@ -151,9 +148,8 @@ Public Class ABCPTests
         Assert.Contains("no puede ser nulo", ex.Message)
     End Sub
 
-    ' J04
     <Fact>
-    Public Sub J04_ProjectPermitGroup_ReadsPermitsPerGroupAndPerProject()
+    Public Sub ProjectPermitGroup_ReadsPermitsPerGroupAndPerProject()
         Dim cs = [GLOBAL].CONFIG_CORP.DbMinetraConnectionString
         Dim group = Unique("G'"), project = Unique("P")
         For Each row In {"'" & group.Replace("'", "''") & "', NULL, 'Reportes', 1, 1", "'" & group.Replace("'", "''") & "', NULL, 'Cierre', 2, 0",
@@ -174,9 +170,8 @@ Public Class ABCPTests
         Assert.Empty(dal.GetProjectPermissions("sin grupo"))
     End Sub
 
-    ' J05
     <Fact>
-    Public Sub J05_ProjectPermit_SavesAndReadsBackPerUser()
+    Public Sub ProjectPermit_SavesAndReadsBackPerUser()
         Dim dal As New CLS_ProjectPermit()
         Dim initials = Unique("O'")
         Assert.True(dal.SaveProjectPermitions(initials, New Hashtable From {{1, True}, {2, False}, {3, True}}))
@@ -197,9 +192,8 @@ Public Class ABCPTests
         Assert.Equal(("Cierre", False, 99), list(1))
     End Sub
 
-    ' J06
     <Fact>
-    Public Sub J06_RelGroupUser_InsertReadUpdateAndFind()
+    Public Sub RelGroupUser_InsertReadUpdateAndFind()
         Dim dal As New CLS_RelGroupUser()
         Dim groupId = UniqueNumber()
         Dim created = New Date(2024, 3, 25, 16, 40, 5)
@@ -224,9 +218,8 @@ Public Class ABCPTests
         Assert.Contains("Invalid Parameter", ex.Message)
     End Sub
 
-    ' J07
     <Fact>
-    Public Sub J07_Message_SendReadListMarkDeleteAndAgendaFlags()
+    Public Sub Message_SendReadListMarkDeleteAndAgendaFlags()
         Dim dal As New CLS_Message()
         Dim userId = UniqueNumber(), senderId = UniqueNumber()
         Dim longText = New String("a"c, 80) & New String("b"c, 80) & "fin'al"
@@ -285,9 +278,8 @@ Public Class ABCPTests
         Assert.Equal(4, dal.GetFlagsByUser(userId).Count)
     End Sub
 
-    ' J08
     <Fact>
-    Public Sub J08_LockTable_CountsFailedSignInsPerMac()
+    Public Sub LockTable_CountsFailedSignInsPerMac()
         Dim mac = Unique("AA-BB-")
         Assert.True(CLS_LockTable.ExitsTable())
         Assert.Equal(0, CLS_LockTable.GetLoginRetries(mac))
@@ -299,9 +291,8 @@ Public Class ABCPTests
         Assert.Equal(1, CInt(Scalar("SELECT COUNT(*) FROM LOCKED_MAC WHERE MAC = '" & mac & "'", [GLOBAL].CONFIG.PassConnectionString)))
     End Sub
 
-    ' J09
     <Fact>
-    Public Sub J09_System_InsertReadUpdate()
+    Public Sub System_InsertReadUpdate()
         Dim dal As New CLS_System()
         Dim code1 = Unique("SYS"), code2 = Unique("SYS")
         Dim id1 = dal.Insert(New CLS_SystemInfo With {.Code = code1, .Description = "Nómina", .WorkingPath = "C:\Nomina"})

@@ -17,7 +17,6 @@ Public Class CRMTests
         Me.Fixture = Fixture
     End Sub
 
-    ' J16
     <Fact>
     Public Sub Hotel_InsertsFindsUpdatesAndListsHotels()
         Dim firstId As Integer = CLS_HotelDAL.Insert(New CLS_HotelInfo With {.Code = "H01", .Name = "Hotel Mar", .Description = "Playa", .Server = "srv1", .Port = 1433, .StatType = "A"c, .EmailHotelAdministrator = "mar@hotel"})
@@ -46,7 +45,6 @@ Public Class CRMTests
         Assert.Equal("El objeto HotelConfig es invalido", Assert.Throws(Of Exception)(Function() CLS_HotelDAL.Update(New CLS_HotelInfo With {.Name = "Sin Id"})).Message)
     End Sub
 
-    ' J17
     <Fact>
     Public Sub ClientSubset_InsertsReadsUpdatesSearchesAndReportsSubsets()
         Dim firstId As Integer = CLS_ClientSubsetDAL.Insert(New CLS_ClientSubsetInfo With {.Nombre = "VIP", .Descripcion = "Clientes VIP", .Sentencia = "SELECT * FROM Clientes WHERE Vip = 1"})
@@ -77,7 +75,6 @@ Public Class CRMTests
         Assert.Equal({"1", "Cliente Uno"}, {CStr(row("BUS")), CStr(row("Cliente"))})
     End Sub
 
-    ' J19
     <Fact>
     Public Sub GeneralConfig_InsertsReadsAndUpdatesTheSettingsRow()
         Assert.Equal(0, CLS_GeneralConfigDAL.GetEntityObject().Id)
@@ -95,7 +92,6 @@ Public Class CRMTests
         Assert.Equal("Error: 'GeneralCfg' argument invalid.", Assert.Throws(Of Exception)(Function() CLS_GeneralConfigDAL.Update(Nothing)).Message)
     End Sub
 
-    ' J21
     <Fact>
     Public Sub CustomerAdditional_InsertsReadsUpdatesSearchesAndReportsPages()
         Dim firstId As Integer = CLS_CustomerAdditionalDAL.Insert(New CLS_CustomerAdditionalInfo With {.BookId = 21, .PageName = "Datos", .PageDescription = "Datos fiscales", .RelationFieldName = "RFC", .RelationType = 1, .ViewId = 3})
@@ -116,7 +112,6 @@ Public Class CRMTests
         Assert.Equal("Error al Insertar el Objeto. Error: [Objeto Nulo].", Assert.Throws(Of Exception)(Function() CLS_CustomerAdditionalDAL.Insert(Nothing)).Message)
     End Sub
 
-    ' J22
     <Fact>
     Public Sub HotelCompanyRelation_InsertsUpdatesAndFindsRelations()
         Dim firstId As Integer = CLS_HotelCompanyRelationDAL.Insert(New CLS_HotelCompanyRelationInfo With {.HotelId = 7, .CompanyId = 70, .CompanyCode = "E070"})
@@ -135,7 +130,7 @@ Public Class CRMTests
         Assert.Equal("Error: Invalid entity instance.", Assert.Throws(Of Exception)(Function() CLS_HotelCompanyRelationDAL.Update(New CLS_HotelCompanyRelationInfo With {.HotelId = 7})).Message)
     End Sub
 
-    ' J18: its books come from Front's settings, whose names are hidden strings; only its own argument check runs.
+    ' Its books come from Front's settings, whose names are hidden strings; only its own argument check runs.
     <Fact>
     Public Sub HotelCompany_RefusesAHotelIdOfZero()
         Assert.Equal("Error: Argument 'HotelId' can't be zero (0) or negative.", Assert.Throws(Of Exception)(Function() CLS_HotelCompanyDAL.GetLocalHotelCompanies(0)).Message)
@@ -152,7 +147,6 @@ Public Class CRMTests
         End Using
     End Sub
 
-    ' issue 14: J20, in the build now that DefaultBooks.State compiles
     <Fact>
     Public Sub BasicReports_ScriptsAndTheContactsViewRunOverTheCompanyBooks()
         For Each values As Object() In {New Object() {1, 1, "Activo"}, New Object() {2, 2, "Cerrado"}}

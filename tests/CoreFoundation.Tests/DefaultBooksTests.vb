@@ -16,7 +16,6 @@ Public Class DefaultBooksTests
         Me.Fixture = Fixture
     End Sub
 
-    ' J98
     <Fact>
     Public Sub Country_InsertsReadsUpdatesAndFindsCountriesThroughItsBookId()
         Dim spainId As Integer = New Country With {.Name04 = "España", .Abbreviation04 = "ES"}.Insert()
@@ -33,7 +32,6 @@ Public Class DefaultBooksTests
         Assert.Null(Country.FindBy(Nothing))
     End Sub
 
-    ' J103
     <Fact>
     Public Sub State_InsertsReadsUpdatesAndListsTheStatesOfACountry()
         Dim jaliscoId As Integer = New State With {.Name05 = "Jalisco", .Abbreviation05 = "JAL", .CountryId05 = 52}.Insert()
@@ -49,7 +47,6 @@ Public Class DefaultBooksTests
         Assert.Null(State.FindBy(Nothing))
     End Sub
 
-    ' J97
     <Fact>
     Public Sub Sucursal_InsertsReadsUpdatesAndFindsBranches()
         Dim centroId As Integer = New Sucursal With {.Nombre = "Centro", .Calle = "Juárez", .CP = 44100, .IdEstado = 14, .Telefono = "3312"}.Insert()
@@ -66,7 +63,6 @@ Public Class DefaultBooksTests
         Assert.Throws(Of Exception)(Function() New Sucursal(norteId + 100))
     End Sub
 
-    ' J88
     <Fact>
     Public Sub Visit_InsertsVisitsAndFindsThemByUserAndAddress()
         Dim firstId As Integer = New Visit With {.UserId07 = 7, .IpAddress07 = "10.0.0.1"}.Insert()
@@ -80,7 +76,6 @@ Public Class DefaultBooksTests
         Assert.Throws(Of Exception)(Function() Visit.FindBy(Nothing))
     End Sub
 
-    ' J102
     <Fact>
     Public Sub Client_InsertsReadsUpdatesChecksAndSearchesClients()
         Dim stateId As Integer = New State With {.Name05 = "Colima", .Abbreviation05 = "COL", .CountryId05 = 1}.Insert()
@@ -112,7 +107,6 @@ Public Class DefaultBooksTests
         Assert.Throws(Of Exception)(Function() dal.Insert(Nothing))
     End Sub
 
-    ' J91
     <Fact>
     Public Sub Trabajador_InsertsReadsUpdatesAndSearchesWorkers()
         Dim stateId As Integer = New State With {.Name05 = "Durango", .Abbreviation05 = "DGO", .CountryId05 = 1}.Insert()
@@ -136,7 +130,6 @@ Public Class DefaultBooksTests
         Assert.Throws(Of Exception)(Function() dal.GetTrabajador(luisId + 100))
     End Sub
 
-    ' J96
     <Fact>
     Public Sub Employee_InsertsReadsUpdatesAndChecksEmployees()
         Dim dal As New CLS_EmployeeDAL()
@@ -157,7 +150,6 @@ Public Class DefaultBooksTests
         Assert.Throws(Of Exception)(Function() dal.Insert(Nothing))
     End Sub
 
-    ' J90
     <Fact>
     Public Sub EndUserEmployee_InsertsReadsByIdAndLoginUpdatesAndReports()
         Dim countryId As Integer = New Country With {.Name04 = "México", .Abbreviation04 = "MX"}.Insert()
@@ -185,8 +177,7 @@ Public Class DefaultBooksTests
 
 End Class
 
-' issue 15
-''' <summary>DefaultBooks II: products, categories, company profile, chart of accounts, journal entries (J87, J89, J92-J95, J100).</summary>
+''' <summary>DefaultBooks: products, categories, company profile, chart of accounts, journal entries.</summary>
 <Collection("StandIn")>
 Public Class DefaultBooksIITests
 
@@ -200,7 +191,6 @@ Public Class DefaultBooksIITests
         Return DataAccess.SqlHelper.ExecuteScalar(Sql, [GLOBAL].CONFIG.SystemConnectionString)
     End Function
 
-    ' J87
     <Fact>
     Public Sub Product_InsertsReadsUpdatesAndFindsProductsByCode()
         Dim dao As New CLS_ProductDAO()
@@ -233,7 +223,6 @@ Public Class DefaultBooksIITests
         Assert.Equal({"Cafe|P-01", "Te O'Hara|P-02"}, report.Rows.Cast(Of DataRow)().Where(Function(r) CInt(r("Id")) >= firstId).Select(Function(r) r("NAME") & "|" & r("CODE")).ToArray())
     End Sub
 
-    ' J92
     <Fact>
     Public Sub ProductCategory_InsertsReadsUpdatesAndDeletesCategories_AlsoByBookId()
         Dim dao As New CLS_ProductCategoryDAO()
@@ -265,7 +254,6 @@ Public Class DefaultBooksIITests
         Assert.Throws(Of Exception)(Function() dao.Insert(Nothing))
     End Sub
 
-    ' J89, J95
     <Fact>
     Public Sub CompanyProfile_IsWrittenAndReadThroughBothClasses()
         Dim company As New CLS_CompanyDAO()
@@ -295,7 +283,6 @@ Public Class DefaultBooksIITests
         Assert.Throws(Of Exception)(Function() company.Insert(Nothing))
     End Sub
 
-    ' J93, J94
     <Fact>
     Public Sub ChartOfAccounts_InsertsReadsListsAndDeletesAccounts_AndItsLevelProcedureRuns()
         Dim dal As New CLS_CuentaContableDAL()
@@ -352,7 +339,6 @@ Public Class DefaultBooksIITests
         End Try
     End Sub
 
-    ' J100
     <Fact>
     Public Sub JournalEntry_IsSavedWithAFolio_AlsoInsideATransaction_AndChecked()
         AsUser(Sub()
@@ -384,7 +370,6 @@ Public Class DefaultBooksIITests
         End Sub)
     End Sub
 
-    ' J101
     <Fact>
     Public Sub Balances_TrialBalanceOfAPeriod_AndYearlyBalances_AreComputedFromTheEntries()
         AsUser(Sub()

@@ -15,7 +15,6 @@ Public Class InternalBooksTests
         Me.Fixture = Fixture
     End Sub
 
-    ' J114
     <Fact>
     Public Sub BookSpecialEvent_InsertsReadsUpdatesSearchesAndDeletesEvents()
         Dim first As New BookSpecialEventInfo With {.BookId = 114, .ViewId = 1, .EventTypeId = 2, .xBookDelegateName = "Libro.AlGuardar", .InParameters = "folio", .OutParameters = "total"}
@@ -57,8 +56,7 @@ Public Class InternalBooksTests
 
 End Class
 
-' issue 16
-''' <summary>InternalBooks I: the books that configure a system (J109-J113, J115-J116, J118-J129).</summary>
+''' <summary>InternalBooks: the books that configure a system.</summary>
 <Collection("StandIn")>
 Public Class InternalBooksITests
 
@@ -77,7 +75,6 @@ Public Class InternalBooksITests
         Return Functions.InsertinBook(Book, values)
     End Function
 
-    ' J109
     <Fact>
     Public Sub AccountingSystem_InsertsReadsUpdatesVerifiesCodesAndDeletes()
         Dim dal As New CLS_AccountingSystemDAL()
@@ -104,7 +101,6 @@ Public Class InternalBooksITests
         Assert.Equal({firstId}, dal.GetEntityObjects().Select(Function(a) a.Id).ToArray())
     End Sub
 
-    ' J118
     <Fact>
     Public Sub CatalogoConfig_InsertsReadsUpdatesVerifiesCodesAndDeletes()
         Dim dal As New CLS_CatalogoConfigDAL()
@@ -129,7 +125,6 @@ Public Class InternalBooksITests
         Assert.DoesNotContain(dal.GetEntityObject().Rows.Cast(Of DataRow)(), Function(r) CInt(r("Id")) = secondId)
     End Sub
 
-    ' J110
     <Fact>
     Public Sub ActiveUsers_InsertsReadsUpdatesAndDeletesByUserName()
         Dim dal As New CLS_ActiveUsersDAL()
@@ -154,7 +149,6 @@ Public Class InternalBooksITests
         Assert.Equal(1, dal.GetSimpleHelpTable().Rows.Count)
     End Sub
 
-    ' J111
     <Fact>
     Public Sub AlertasConfig_InsertsReadsUpdatesAndListsOnlyActiveAlerts()
         Dim dal As New CLS_AlertasConfigDAL()
@@ -180,7 +174,6 @@ Public Class InternalBooksITests
         Assert.Equal(1, dal.VerifyNewAlerts().Count)
     End Sub
 
-    ' J112, J113, J125, J126
     <Fact>
     Public Sub HelpLists_ReadTheRowsOfTheirBooks()
         AddRow("f_inf_label_list", "anio", 2024)
@@ -202,7 +195,6 @@ Public Class InternalBooksITests
         Assert.Equal({"A", "B"}, New CLS_ForumTopic().GetSimpleHelpTable().Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("group"))).ToArray())
     End Sub
 
-    ' J115
     <Fact>
     Public Sub BookTreeStructCfg_ShowsAndMovesATreeOfTwoFieldsOverABook()
         Dim catalogo As New CLS_CatalogoConfigDAL()
@@ -247,7 +239,6 @@ Public Class InternalBooksITests
         Assert.Null(dal.GetEntityObject(otherId))
     End Sub
 
-    ' J116
     <Fact>
     Public Sub BookTreeStructFields_InsertsReadsUpdatesAndFindsFields()
         Dim firstId As Integer = CLS_BookTreeStructFields.Insert(New CLS_BookTreeStructFieldInfo With {.TreeCfgId = 9001, .FieldName = "Clave", .FieldDescription = "Clave de la cuenta", .Order = 1})
@@ -261,7 +252,6 @@ Public Class InternalBooksITests
         Assert.Null(CLS_BookTreeStructFields.FindBy(New CLS_BookTreeStructFieldInfo With {.TreeCfgId = 9002}))
     End Sub
 
-    ' J119
     <Fact>
     Public Sub CicloDeFirmas_InsertsReadsUpdatesDeletesAndRunsItsTerminalProcess()
         Dim processId As Integer = AddRow("iProceso", "Clave", "FIN", "Descripción", "Cierre del ciclo")
@@ -296,7 +286,6 @@ Public Class InternalBooksITests
         Assert.Null(dal.GetEntityObject("CF2"))
     End Sub
 
-    ' J120
     <Fact>
     Public Sub ComplementaryTemplateControls_KeepTheirRelationsThroughAnUpdate()
         Dim dal As New CLS_ComplementaryTemplateControls()
@@ -320,7 +309,6 @@ Public Class InternalBooksITests
         Assert.Equal("O'Brien", Assert.Single(dal.FindBy(New CLS_ComplementaryTemplateControlInfo With {.ControlType = 7})).Caption)
     End Sub
 
-    ' J121
     <Fact>
     Public Sub ContactDirectoryConfig_ValidatesInsertsReadsUpdatesFindsAndDeletes()
         Dim dal As New CLS_ContactDirectoryConfigDAL()
@@ -347,7 +335,6 @@ Public Class InternalBooksITests
         Assert.Equal(0, dal.GetId("PRV"))
     End Sub
 
-    ' J122
     <Fact>
     Public Sub DatabaseConnection_StoresProfilesWhoseConnectionStringOpensTheServer()
         Dim firstId As Integer = CLS_DatabaseConnection.Insert(New CLS_DatabaseConnectionInfo With {.DatabaseType = CLS_DatabaseConnectionInfo.eDatabaseType.SQL_Server, .Server = Fixture.HostName, .Database = "eBook", .UserName = "sa", .Password = "standin", .ProgramName = "Nomina", .ProgramSectionName = "Calculo"})
@@ -371,7 +358,6 @@ Public Class InternalBooksITests
         Assert.Throws(Of Exception)(Function() CLS_DatabaseConnection.GetConnectionString(Nothing))
     End Sub
 
-    ' J123
     <Fact>
     Public Sub FirmaDelDocumento_FindsSignaturesByCycleDocumentAndGroup_AndAssemblesTriggerText()
         Dim dal As New CLS_FirmaDelDocumentoDAL()
@@ -413,7 +399,6 @@ Public Class InternalBooksITests
         Assert.False(dal.ExistsDefaultTrigger_Config(1))
     End Sub
 
-    ' J124
     <Fact>
     Public Sub FirmasPorLote_GivesTheNextFolioAndMarksDocumentsOfABatch()
         Dim dal As New CLS_FirmasPorLoteDAL()
@@ -448,7 +433,6 @@ Public Class InternalBooksITests
         Assert.Equal(firstId, CInt(Assert.Single(dal.GetSimpleHelpTable().Rows.Cast(Of DataRow)())("Id")))
     End Sub
 
-    ' J127
     <Fact>
     Public Sub IntegradorConfig_InsertsReadsUpdatesAndReports()
         Dim dal As New CLS_IntegradorConfigDAL()
@@ -472,7 +456,6 @@ Public Class InternalBooksITests
         Assert.Single(dal.GetViewTableIntegradorBook(bookId).Rows)
     End Sub
 
-    ' J128
     <Fact>
     Public Sub IntegradorPestanas_InsertsReadsUpdatesFindsAndReportsTabs()
         Dim dal As New CLS_IntegradorPestanasDAL()
@@ -495,7 +478,6 @@ Public Class InternalBooksITests
         Assert.Empty(dal.GetSimpleReportByIdConfig(501).Rows)
     End Sub
 
-    ' J129
     <Fact>
     Public Sub Matricula_GivesConsecutiveFolios_AndItsScriptReturnsTheFolioAsPolizaRunsIt()
         Dim dal As New CLS_MatriculaDal()
@@ -531,7 +513,7 @@ Public Class InternalBooksITests
 
 End Class
 
-' issue 17: InternalBooks II (workflow steps, posting configurations, parameters, satellite products,
+' InternalBooks (workflow steps, posting configurations, parameters, satellite products,
 ' schedules, traffic lights, template filters and pages, SQL triggers, file layouts).
 <Collection("StandIn")>
 Public Class InternalBooksIITests
@@ -555,7 +537,6 @@ Public Class InternalBooksIITests
         Return DataAccess.SqlHelper.ExecuteScalar(Sql, [GLOBAL].CONFIG.SystemConnectionString)
     End Function
 
-    ' J147-J149
     <Fact>
     Public Sub ELayout_OneLayoutWithTwoFieldsAndAValidation_ReadBackThroughAllThree()
         Dim layouts As New CLS_eLayoutConfig_DAL()
@@ -599,7 +580,6 @@ Public Class InternalBooksIITests
         Assert.Contains("Nulo", ex.Message)
     End Sub
 
-    ' J142
     <Fact>
     Public Sub SemaphoreConfig_InsertsReadsUpdatesFindsAndDeletes_WithItsFilterColours()
         Dim dal As New CLS_SemaphoreConfigDAL()
@@ -625,7 +605,6 @@ Public Class InternalBooksIITests
         Assert.Equal(0, dal.GetId("SEM2"))
     End Sub
 
-    ' J132
     <Fact>
     Public Sub Policy_InsertsReadsUpdates_AndGivesConsecutiveGroupFolios_AndKeepsAnActiveStatus()
         Dim dal As New CLS_PolicyDAL()
@@ -651,7 +630,6 @@ Public Class InternalBooksIITests
         Assert.Null(dal.GetPolicyInfo("NOEXISTE"))
     End Sub
 
-    ' J133
     <Fact>
     Public Sub PolicyFieldConfig_ReadsTheFieldsOfAConfiguration_UpdatesAndClearsThem()
         Dim dal As New CLS_PolicyFieldConfigDAL()
@@ -675,7 +653,6 @@ Public Class InternalBooksIITests
         Assert.Null(dal.GetFieldsConfiguration("0"))
     End Sub
 
-    ' J145
     <Fact>
     Public Sub TemplateHdrPage_TwoPagesOfATemplate_InsertReadUpdateAndFind()
         Dim firstId As Integer = CLS_Template_HDR_Page.Insert(New CLS_TemplateHeaderPageInfo With {.TemplateId = 145, .Name = "Generales", .Description = "Pagina 1", .Order = 1})
@@ -693,7 +670,6 @@ Public Class InternalBooksIITests
         Assert.Null(CLS_Template_HDR_Page.GetEntityObject(999999))
     End Sub
 
-    ' J138
     <Fact>
     Public Sub ProgramParameters_TheParametersOfAProcedure()
         Dim dal As New CLS_ProgramParametersDAL()
@@ -716,7 +692,6 @@ Public Class InternalBooksIITests
         Assert.Equal({dateId}, dal.GetEntityObjectsList(138).Select(Function(pp) pp.Id).ToArray())
     End Sub
 
-    ' J141
     <Fact>
     Public Sub ScheduleUserBookConfiguration_InsertsReadsAndUpdatesTheDisplaySettings()
         Dim dal As New CLS_ScheduleUserBookConfigurationDAL()
@@ -737,7 +712,6 @@ Public Class InternalBooksIITests
         Assert.Equal(15, read.Interval)
     End Sub
 
-    ' J131
     <Fact>
     Public Sub PasosFlujo_ACycleOfTwoStepsWithItsSignerGroups()
         Dim dal As New CLS_PasosFlujoDeTrabajoDAL()
@@ -773,7 +747,6 @@ Public Class InternalBooksIITests
         Assert.Null(dal.GetEntityObject_dt(signId))
     End Sub
 
-    ' J136
     <Fact>
     Public Sub ProductoSatellite_ProjectProducts_InsertReadUpdateVersionListAndDelete()
         Dim dal As New CLS_ProductoSatelliteDAL()
@@ -804,7 +777,6 @@ Public Class InternalBooksIITests
         Public Property Observacion As String
     End Class
 
-    ' J137
     <Fact>
     Public Sub ProductoSatellite_CentralProducts_InsertUpdateReadWithTheInstallationDates_AndTheAuditLog()
         Dim dal As New CLS_ProductoSatelliteDAL()
@@ -832,7 +804,6 @@ Public Class InternalBooksIITests
         Assert.Throws(Of Exception)(Function() dal.SaveBitacora(New Object()))
     End Sub
 
-    ' J139
     <Fact>
     Public Sub ScheduleAppointment_InsertsUpdatesAndListsAppointments()
         Dim agendaBook As Integer = CInt(SystemScalar("SELECT dbo.GetBookId('Agenda_Sistema')"))
@@ -873,7 +844,6 @@ Public Class InternalBooksIITests
         Assert.Null(appointments.GetEntityObject(callId))
     End Sub
 
-    ' J140
     <Fact>
     Public Sub ScheduleConfig_InsertsReadsUpdatesFinds_AndCreatesTheDetailView()
         Dim dal As New CLS_ScheduleConfigDAL()
@@ -902,7 +872,6 @@ Public Class InternalBooksIITests
         Assert.Equal(0, dal.GetId("SOPORTE"))
     End Sub
 
-    ' J144
     <Fact>
     Public Sub TemplateFilters_AFilterWithTwoDetails_InsertLoadUpdateAndFind()
         Dim filter As New CLS_TemplateFilters With {.TemplateId = 144, .FilterSelection = "CLIENTE = @CLIENTE AND FECHA >= @DESDE", .FilterDescription = "Ventas por cliente", .ModifiedQuery = True,
@@ -938,7 +907,6 @@ Public Class InternalBooksIITests
         Assert.Null(CLS_TemplateFilters.FindBy(New CLS_TemplateFilters With {.TemplateId = 999}))
     End Sub
 
-    ' J146
     <Fact>
     Public Sub TriggersSQL_DefinitionsAreKept_AndADeployedTriggerFiresOnAnInsert()
         Dim audit As New CLS_TriggersSQL_Info With {.Name = "trAuditaTriggers", .Code = "AUD", .Description = "Sin auditar", .BookNameTrigger = CLS_TriggersSQL_DAL.BookName, .IsTriggerInserted = 1,

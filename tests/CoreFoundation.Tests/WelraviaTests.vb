@@ -8,7 +8,6 @@ Imports LORVAVEX.MINETRA.CoreFoundation.Welravia.EntityObjects
 Imports LORVAVEX.PROCNASA
 Imports Xunit
 
-' issue 9
 ''' <summary>Welravia/: configuration, product version, module and session variables, option types, task lists.</summary>
 <Collection("StandIn")>
 Public Class WelraviaConfigTests
@@ -24,7 +23,7 @@ Public Class WelraviaConfigTests
     End Function
 
     <Fact>
-    Public Sub J34_ProductInfo_InsertsReadsAndUpdatesTheVersion()
+    Public Sub ProductInfo_InsertsReadsAndUpdatesTheVersion()
         Dim dal As New Welravia.DataLayer.CLS_ProductInfo With {.ConnectionString = NewWelraviaDatabase("WelVer")}
         Assert.Equal(String.Empty, dal.GetEntityObject().WelraviaVersion)
 
@@ -43,7 +42,7 @@ Public Class WelraviaConfigTests
     End Sub
 
     <Fact>
-    Public Sub J35_ModuleVariables_InsertUpdateFindByAndDelete()
+    Public Sub ModuleVariables_InsertUpdateFindByAndDelete()
         Dim created = New Date(2024, 3, 12, 10, 30, 0)
         Dim rate As New CLS_ModuleVariablesInfo With {.ModuleName = "SALES9", .VariableName = "RATE", .Description = "Tasa", .Type = "N", .CreateDate = created, .Mode = "A"}
         Dim name As New CLS_ModuleVariablesInfo With {.ModuleName = "SALES9", .VariableName = "NAME", .Description = "Cliente's", .Type = "T", .CreateDate = created, .Mode = "A"}
@@ -69,7 +68,7 @@ Public Class WelraviaConfigTests
     End Sub
 
     <Fact>
-    Public Sub J36_TaskListSteps_AddReadUpdateAndClear()
+    Public Sub TaskListSteps_AddReadUpdateAndClear()
         Dim det As New CLS_TASKLIST_DET()
         For i = 1 To 3
             Assert.Equal(1, det.Insert(New CLS_TaskItemInfo With {.TaskListId = 9036, .ItemId = i, .ItemOrder = i, .ItemDescription = "Paso " & i,
@@ -95,7 +94,7 @@ Public Class WelraviaConfigTests
     End Sub
 
     <Fact>
-    Public Sub J37_Config99_InsertGetUpdateTrainingOptionTypeAndCorporateCopy()
+    Public Sub Config99_InsertGetUpdateTrainingOptionTypeAndCorporateCopy()
         Dim cfg As New CLS_CONFIG99 With {.ConnectionString = NewWelraviaDatabase("WelCfg")}
         Dim logo As Byte() = {137, 80, 78, 71, 0, 255}
         Assert.Equal(1, cfg.Insert(New CLS_WelraviaConfigurationInfo With {
@@ -144,7 +143,7 @@ Public Class WelraviaConfigTests
     End Sub
 
     <Fact>
-    Public Sub J40_SessionVariables_InsertReadUpdateAndDelete()
+    Public Sub SessionVariables_InsertReadUpdateAndDelete()
         Dim box As New CLS_SESS_VARS_CAT With {.Module_Name = "POS9", .Var_Name = "CAJA", .Var_Desc = "Caja d'Or", .Var_Type = "S", .Create_Date = New Date(2024, 3, 12), .Var_Mode = "R"}
         Dim shift As New CLS_SESS_VARS_CAT With {.Module_Name = "POS9", .Var_Name = "TURNO", .Var_Desc = "Turno", .Var_Type = "N", .Var_Mode = "W"}
         Assert.NotEqual(-1, box.Insert())
@@ -164,7 +163,7 @@ Public Class WelraviaConfigTests
     End Sub
 
     <Fact>
-    Public Sub J44_TaskLists_InsertReadUpdateFindAndDelete()
+    Public Sub TaskLists_InsertReadUpdateFindAndDelete()
         Dim hdr As New CLS_TASKLIST_HDR()
         Dim closing = hdr.Insert(New CLS_TaskListInfo With {.Code = "TL9A", .Name = "Cierre diario", .Description = "Cierre", .EnabledStatus = True, .CreationUser = "ADM", .CurrentStep = 1})
         Dim backup = hdr.Insert(New CLS_TaskListInfo With {.Code = "TL9B", .Name = "Respaldo", .Description = "Copia", .CreationUser = "ADM", .IsSilenceMode = True})
@@ -200,7 +199,7 @@ Public Class WelraviaConfigTests
     End Sub
 
     <Fact>
-    Public Sub J45_TaskListLog_LogsARunAndFindsItByTaskListAndDate()
+    Public Sub TaskListLog_LogsARunAndFindsItByTaskListAndDate()
         Dim signedIn = [GLOBAL].gUsuario
         [GLOBAL].gUsuario = New Classes.CLS_USUARIO With {.Login = "admin", .Iniciales = "ADM"}
         Try
@@ -226,7 +225,7 @@ Public Class WelraviaConfigTests
     End Sub
 
     <Fact>
-    Public Sub J46_OptionTypes_InsertReadUpdateGetIdAndDelete()
+    Public Sub OptionTypes_InsertReadUpdateGetIdAndDelete()
         Dim exec As New CLS_EXEC02()
         Dim report = exec.Insert(New CLS_OptionTypeInfo With {.OptionType = "Reporte9", .Path = "C:\Apps\reporte.exe", .Icon = "rep.ico"})
         Dim query = exec.Insert(New CLS_OptionTypeInfo With {.OptionType = "Consulta9", .Path = "C:\Apps\consulta.exe", .Icon = "con.ico"})
@@ -247,8 +246,7 @@ Public Class WelraviaConfigTests
 
 End Class
 
-' issue 10
-''' <summary>Welravia/DataLayer: menus, menu options and their files, menu permissions, ribbon (J38, J39, J41-J43).</summary>
+''' <summary>Welravia/DataLayer: menus, menu options and their files, menu permissions, ribbon.</summary>
 <Collection("StandIn")>
 Public Class WelraviaMenuTests
     Private ReadOnly Db As StandInFixture
@@ -291,9 +289,8 @@ Public Class WelraviaMenuTests
         Return table.Rows.Cast(Of DataRow)().Select(Function(r) CInt(r(column))).ToArray()
     End Function
 
-    ' J38
     <Fact>
-    Public Sub J38_Ribbon_PageGroupItemsUpdateReadAndRemove()
+    Public Sub Ribbon_PageGroupItemsUpdateReadAndRemove()
         Dim cs = FreshWelravia()
         Dim dal As New CLS_RibbonConfiguration() With {.ConnectionString = cs}
         Dim code = Unique("P")
@@ -332,9 +329,8 @@ Public Class WelraviaMenuTests
         Assert.Equal(pageId, dal.RibbonGetElementById(pageId).Id)
     End Sub
 
-    ' J39
     <Fact>
-    Public Sub J39_MenuOption_CreateWithFileAndIconReadUpdateFindAndDelete()
+    Public Sub MenuOption_CreateWithFileAndIconReadUpdateFindAndDelete()
         Dim dal As New CLS_FILE01(FreshWelravia())
         Dim code = Unique("F")
         Dim icon = Bytes(300, 1)
@@ -377,9 +373,8 @@ Public Class WelraviaMenuTests
         Assert.Equal(-1, dal.Update(Nothing))
     End Sub
 
-    ' J41
     <Fact>
-    Public Sub J41_Menu_InsertReadUpdateFindAndExistProgramCode()
+    Public Sub Menu_InsertReadUpdateFindAndExistProgramCode()
         Dim dal As New CLS_NIVMEN00(FreshWelravia())
         Dim parentId = dal.Insert(NewMenu(0, "Catálogos", "V100"))
         Dim clientsId = dal.Insert(NewMenu(parentId, "Clientes", "V10001"))
@@ -409,9 +404,8 @@ Public Class WelraviaMenuTests
         Assert.Throws(Of Exception)(Function() dal.Delete(New CLS_MenuInfo))
     End Sub
 
-    ' J42
     <Fact>
-    Public Sub J42_Menu_CreateMenuItemWithOptionAndPermissionsTreeAndCleanups()
+    Public Sub Menu_CreateMenuItemWithOptionAndPermissionsTreeAndCleanups()
         Dim cs = FreshWelravia()
         Dim dal As New CLS_NIVMEN00(cs)
         Dim users As New CLS_User()
@@ -474,9 +468,8 @@ Public Class WelraviaMenuTests
         Assert.Equal({rootId}, Ids(dal.GetTreeMenuTable(), "EstadoId"))
     End Sub
 
-    ' J43
     <Fact>
-    Public Sub J43_MenuPermitions_SaveForUserPositionAndGroupAndReadAll()
+    Public Sub MenuPermitions_SaveForUserPositionAndGroupAndReadAll()
         Dim cs = FreshWelravia()
         Dim dal As New CLS_MenuPermitions(cs)
         Dim tag = Unique("").ToUpper()

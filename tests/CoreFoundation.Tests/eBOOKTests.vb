@@ -26,7 +26,6 @@ Public Class eBOOKTests
         Exec("INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET) VALUES (@p0, @p1, @p2, @p3)", bookId, bookName, headerTable, detailTable)
     End Sub
 
-    ' J59
     <Fact>
     Public Sub ConfBloq_RegistersReadsUpdatesAndSearchesABook()
         Dim confBloq As New CLS_Conf_Bloq()
@@ -97,7 +96,6 @@ Public Class eBOOKTests
         Assert.Equal(0, confBloq.GetBookId("eNoSuchBook"))
     End Sub
 
-    ' J74
     <Fact>
     Public Sub Maestra_LooksUpABooksTablesByNameAndById()
         Register(7401, "eLookup", "eLookup_Enc", "eLookup_Det")
@@ -113,7 +111,6 @@ Public Class eBOOKTests
         Assert.Null(maestra.GetHeaderTableName("eNoSuchBook"))
     End Sub
 
-    ' J75
     <Fact>
     Public Sub Maestra_CreatesABooksTablesAndRenamesItsHeaderTable()
         Dim maestra As New CLS_MAESTRA()
@@ -182,7 +179,6 @@ Public Class eBOOKTests
 
 End Class
 
-' issue 13
 ''' <summary>
 ''' eBOOK/DataLayer: a book's rows edited directly (Datasets/CLS_BookDataset and CLS_BookDataAdapter,
 ''' CLS_Book_Document), attachments, session variables, subsets and the book helpers.
@@ -213,7 +209,6 @@ Public Class BookDataTests
         Return row
     End Function
 
-    ' J151
     <Fact>
     Public Sub BookDataset_AddsAndChangesRowsAsTheSignedInUser_AndFillsByFilter()
         SignedIn(New Classes.CLS_USUARIO With {.Login = "editor"},
@@ -263,7 +258,6 @@ Public Class BookDataTests
             End Sub)
     End Sub
 
-    ' J150
     <Fact>
     Public Sub BookDataAdapter_TransactionCommands_InsertReturnsTheNewId_UpdateAndDeleteByTheRowsId()
         Dim added As New List(Of DataRow)
@@ -312,7 +306,6 @@ Public Class BookDataTests
         Assert.Equal(0, CInt(Exec("SELECT COUNT(*) FROM Documentos_Enc WHERE DESCRIPCION = 'ds-borrar'")))
     End Sub
 
-    ' J55
     <Fact>
     Public Sub BookDocument_LoadsADocumentsRows_AndUpdateReturnsTheNewRowsIdIntoIt()
         [GLOBAL].CONFIG.ID_DATABASEOBJECT = "ID_GUID"
@@ -333,7 +326,6 @@ Public Class BookDataTests
         Assert.Throws(Of Exception)(Function() New CLS_Book_Document("Documentos_NoExiste"))
     End Sub
 
-    ' J69
     <Fact>
     Public Sub FileAttach_AttachesReadsUpdatesFindsAndDeletesFilesOfARecord()
         Dim files As New CLS_FileAttach()
@@ -357,7 +349,6 @@ Public Class BookDataTests
         Assert.Throws(Of Exception)(Function() files.FindBy(Nothing, False))
     End Sub
 
-    ' J70
     <Fact>
     Public Sub FileFieldAttachment_AttachesAFileToAFieldOfARow_ReadsUpdatesAndDeletesIt()
         Dim dao As New CLS_FileFieldAttachmentDAO()
@@ -380,7 +371,6 @@ Public Class BookDataTests
         Assert.Contains("not valid", Assert.Throws(Of Exception)(Function() dao.Insert(Nothing)).Message)
     End Sub
 
-    ' J86
     <Fact>
     Public Sub SessionVariables_SavedReadUpdatedAndCleared()
         SignedIn(New Classes.CLS_USUARIO With {.Login = "sesion", .Iniciales = "SV"},
@@ -409,7 +399,6 @@ Public Class BookDataTests
             End Sub)
     End Sub
 
-    ' J80
     <Fact>
     Public Sub Subset_WithTwoProcesses_InsertedReadUpdated_AndItsProcessesDeleted()
         Dim subsets As New CLS_Subset()
@@ -443,7 +432,6 @@ Public Class BookDataTests
         Assert.Throws(Of Exception)(Function() subsets.Insert(Nothing))
     End Sub
 
-    ' J52
     <Fact>
     Public Sub Book_isReservedName_MatchesTheFixedFieldsOfABooksTables()
         Assert.True(CLS_Book.isReservedName(" num_doc "))
@@ -453,7 +441,6 @@ Public Class BookDataTests
 
 End Class
 
-' issue 18
 ''' <summary>eBOOK/DataLayer/Facturak: the invoicing settings, the invoice series and the vouchers waiting to be posted.</summary>
 <Collection("StandIn")>
 Public Class FacturakTests
@@ -487,7 +474,6 @@ Public Class FacturakTests
 
     Private Const SettingsColumns As String = "ID, CFDVersion, GenerarConFechaDeSistema, FechaContabilizacion, ModoAgenciasAuto, PSECFDI, CFDIEnProduccion, UserName, ValidateforWebService, AppendTaxAlways, GenericPDF, SeriePAGDefault, CuentaPagoDefault"
 
-    ' J106
     <Fact>
     Public Sub GeneralConfig_ReadsTheStoredSettingsRow_NullsAndZerosKeepWhatTheCallerHad()
         Dim dal As New Facturak.CLS_GeneralConfigDAL()
@@ -540,7 +526,6 @@ Public Class FacturakTests
         End Try
     End Sub
 
-    ' J106
     <Fact>
     Public Sub GeneralConfig_getTransaction_SeesAndUndoesItsOwnChange()
         Dim dal As New Facturak.CLS_GeneralConfigDAL()
@@ -569,7 +554,6 @@ Public Class FacturakTests
 
     Private Const SeriesColumns As String = "SerieId, BookId, IsActiva"
 
-    ' J107
     <Fact>
     Public Sub Operacion_GetComprobantesXContabilizar_GivesTheVouchersOfTheMonthWhoseIncomeIsPostedAndExpenseNot()
         Dim books As Integer() = EmptyVoucherBooks()
@@ -591,7 +575,6 @@ Public Class FacturakTests
         Assert.Equal(200D, CDec(payment("Total")))
     End Sub
 
-    ' J108
     <Fact>
     Public Sub Serie_GivesEachSeriesBookOnce_AndTheActivePaymentSeriesWithTheirBooksNames()
         Dim books As Integer() = EmptyVoucherBooks()
@@ -615,7 +598,6 @@ Public Class FacturakTests
 
 End Class
 
-' issue 12
 ''' <summary>eBOOK/DataLayer: reports (BW_REPORTES, CONF_REPORTES), their questions and procedures, dashboards and workspaces.</summary>
 <Collection("StandIn")>
 Public Class ReportTests
@@ -626,7 +608,6 @@ Public Class ReportTests
         Me.Fixture = Fixture
     End Sub
 
-    ' J50
     <Fact>
     Public Sub BaseConfReportes_InsertsReadsUpdatesSearchesAndRetiresReports()
         Dim dal As New CLS_BaseConf_ReportesDAL With {.ConnectionString = [GLOBAL].CONFIG.SystemConnectionString}
@@ -655,21 +636,20 @@ Public Class ReportTests
         Assert.Throws(Of Exception)(Function() dal.FindBy(Nothing))
     End Sub
 
-    ' J58
     <Fact>
     Public Sub ConfReportes_KeepsLongTextsWhole_AndSearchesUpdatesAndRetiresReports()
         Dim longText As String = New String("a"c, 4000) & New String("b"c, 4000) & "fin"
-        Dim first As New CLS_CONF_REPORTES With {.Nombre = "Cartera J58", .Cadena = longText, .SentenciaSql = "SELECT 58", .Basico = True, .StoredProc = "usp_RPT_CARTERA"}
+        Dim first As New CLS_CONF_REPORTES With {.Nombre = "Cartera 58", .Cadena = longText, .SentenciaSql = "SELECT 58", .Basico = True, .StoredProc = "usp_RPT_CARTERA"}
         first.Insert()
-        Dim second As New CLS_CONF_REPORTES With {.Nombre = "Cobranza J58", .SentenciaSql = "SELECT 59"}
+        Dim second As New CLS_CONF_REPORTES With {.Nombre = "Cobranza 58", .SentenciaSql = "SELECT 59"}
         second.Insert()
 
-        Dim id As Integer = CLS_CONF_REPORTES.GetId("Cartera J58")
+        Dim id As Integer = CLS_CONF_REPORTES.GetId("Cartera 58")
         Dim byId As New CLS_CONF_REPORTES(id)
         Assert.Equal(longText, byId.Cadena)
         Assert.Equal("SELECT 58", byId.SentenciaSql)
         Assert.Equal("usp_RPT_CARTERA", byId.StoredProc)
-        Assert.Equal(CLS_CONF_REPORTES.GetId("Cobranza J58"), New CLS_CONF_REPORTES("Cobranza J58").Id)
+        Assert.Equal(CLS_CONF_REPORTES.GetId("Cobranza 58"), New CLS_CONF_REPORTES("Cobranza 58").Id)
 
         byId.Tablero = 7
         byId.Update()
@@ -680,11 +660,10 @@ Public Class ReportTests
         Assert.True(byId.HasQuestion())
 
         byId.DeleteLogic()
-        Assert.Null(CLS_CONF_REPORTES.FindBy(New CLS_CONF_REPORTES With {.Nombre = "Cartera J58"}))
+        Assert.Null(CLS_CONF_REPORTES.FindBy(New CLS_CONF_REPORTES With {.Nombre = "Cartera 58"}))
         Assert.Null(CLS_CONF_REPORTES.FindBy(Nothing))
     End Sub
 
-    ' J78
     <Fact>
     Public Sub ReportQuestions_AddsReadsUpdatesAndDeletesTheQuestionsOfAReport()
         Dim dal As New CLS_ReportQuestionDAL()
@@ -713,7 +692,6 @@ Public Class ReportTests
         Assert.Throws(Of Exception)(Function() dal.GetVariable(ids(0)))
     End Sub
 
-    ' J79
     <Fact>
     Public Sub SessWorkSpace_SavesReadsUpdatesAndFindsSessions()
         Dim longChain As String = New String("c"c, 2000) & New String("d"c, 100)
@@ -738,7 +716,6 @@ Public Class ReportTests
         Assert.Equal(spaced, New CLS_SessWorkSpace(New CLS_SessWorkSpace With {.WsReport_Id = 80, .User_Ini = "ABC", .SqlStatement = spaced}.Insert()).SqlStatement)
     End Sub
 
-    ' J60
     <Fact>
     Public Sub ConfReportesDAL_RefusesBadNames_DeploysTheReportProcedureWithOneParameterPerQuestion_AndClearsQuestionsAndFiles()
         Dim dal As New CLS_Conf_ReportesDAL With {.ConnectionString = [GLOBAL].CONFIG.SystemConnectionString}
@@ -776,7 +753,6 @@ Public Class ReportTests
         Assert.Equal(0, dal.CleanReportFileAttach(report.Id))
     End Sub
 
-    ' J77
     <Fact>
     Public Sub Report_DeploysItsProcedureFromItsParameters_FindsReports_AndRefusesANameWhoseProcedureExists()
         Dim report As New CLS_Report With {.Nombre = "Inventario77", .SentenciaSql = "SELECT @Almacen + '|' + CAST(@LoteB AS varchar(10)) + '|' + CAST(@LoteA AS varchar(10)) + '|' + CONVERT(varchar(10), @ENDFecha, 120)"}
@@ -803,7 +779,6 @@ Public Class ReportTests
         Assert.Throws(Of Exception)(Function() New CLS_Report With {.Nombre = " "}.Insert())
     End Sub
 
-    ' J84
     <Fact>
     Public Sub WSMaxDetail_SavesReadsAndUpdatesTheDetailOfAWorkspace_ForAKnownUserOnly()
         Exec("INSERT INTO Gen_Usuarios (Codigo, Usuario_ID, Su_Login) VALUES ('U84', 84, 'mlopez')")
@@ -833,7 +808,6 @@ Public Class ReportTests
         End Try
     End Sub
 
-    ' J85
     <Fact>
     Public Sub WorkSpace_BuildsAndRebuildsItsTableFromAQuery_AndListsTheWorkspaceCatalogues()
         Exec("CREATE TABLE WS85_Ventas (Region NVARCHAR(20), Importe DECIMAL(12,2))")
@@ -864,7 +838,6 @@ Public Class ReportTests
         Assert.Equal("Ventas por region", CLS_WorkSpace.GetWorkSpacesAvailable().Rows(0)("WorkSpaceName"))
     End Sub
 
-    ' J66
     <Fact>
     Public Sub EFCONF20_GeneratesDeploysAndRunsItsDashboardProcedure_SummingTheWorkTableByLevels()
         Exec("INSERT INTO EFCONF20 (NOMBRE20, NOMREP20, CVEBLOQ20, DEPTO20, ESTATUS) VALUES ('Ventas66', 'EF66_CONF', 66, 3, 'A'), ('Compras66', 'EF66_CONF', 67, 4, 'A')")
@@ -907,7 +880,7 @@ Public Class ReportTests
 
 End Class
 
-' issue 11: templates, their fields, views, help tables, notes, variables and level configuration.
+' Templates, their fields, views, help tables, notes, variables and level configuration.
 <Collection("StandIn")>
 Public Class TemplateTests
 
@@ -918,7 +891,6 @@ Public Class TemplateTests
         Return New CLS_CONF_DOC With {.Desc_Doc = description, .Cve_Bloq = bookId}.Insert()
     End Function
 
-    ' J56
     <Fact>
     Public Sub ConfDoc_InsertsReadsUpdatesFindsAndDeletesLogicallyTemplates()
         Dim firstId As Integer = New CLS_CONF_DOC With {.Desc_Doc = "tFacturas O'Neil", .Reporte = "rFacturas", .Cve_Bloq = 5601, .Version = "1"}.Insert()
@@ -946,7 +918,6 @@ Public Class TemplateTests
         Assert.Null(CLS_CONF_DOC.FindBy(Nothing))
     End Sub
 
-    ' J65
     <Fact>
     Public Sub DocNum03_AddsReadsUpdatesFindsAndDeletesNumericFields()
         Dim templateId As Integer = NewTemplate("tNumericos")
@@ -978,7 +949,6 @@ Public Class TemplateTests
         Assert.Equal(ivaId, Assert.Single(CLS_Doc_Num03.FindBy(New CLS_Doc_Num03 With {.Cve_Doc = templateId})).Id_Num)
     End Sub
 
-    ' J83
     <Fact>
     Public Sub View_FindsListsAndNamesTheViewsOverATemplate()
         Dim templateId As Integer = NewTemplate("tVentas")
@@ -998,7 +968,6 @@ Public Class TemplateTests
         Assert.Equal(0, CLS_VIEW.GetViewId("vVentas anuladas"))
     End Sub
 
-    ' J57
     <Fact>
     Public Sub ConfNivel_ReadsALevelByIdAndFindsLevelsByExample()
         Dim sales As Integer = CInt(Exec("INSERT INTO t_cfg_nivel (columna, col_descri, tipo, orden, tablero, ocultar, ShowPercentage, estatus) VALUES ('C1', 'Ventas de O''Neil', ' suma', 1, 5701, 1, 0, 'A'); SELECT SCOPE_IDENTITY()"))
@@ -1020,7 +989,6 @@ Public Class TemplateTests
         Assert.Throws(Of Exception)(Function() CLS_CONF_NIVEL.FindBy(Nothing))
     End Sub
 
-    ' J81
     <Fact>
     Public Sub TabEst_InsertsReadsUpdatesAndFindsHelpTables_AndBindsABookField()
         Dim tabEst As New CLS_TAB_EST()
@@ -1053,7 +1021,6 @@ Public Class TemplateTests
         Assert.Throws(Of Exception)(Function() tabEst.GetBindingId("", "BookId", "Libro"))
     End Sub
 
-    ' J76
     <Fact>
     Public Sub NotasCampo_InsertsReadsUpdatesFindsAndDeletesFieldNotes()
         Dim firstId As Integer = New CLS_NOTAS_CAMPO With {.Cve_Bloq = 7601, .Num_Doc = 1, .Campo = "IMPORTE", .Tipo_Sec = "E"c, .Renglon = 0, .Nota = "Revisar con O'Neil"}.Insert()
@@ -1077,7 +1044,6 @@ Public Class TemplateTests
         Assert.Null(CLS_NOTAS_CAMPO.findBy(Nothing))
     End Sub
 
-    ' J62
     <Fact>
     Public Sub ConfVariables_InsertsReadsUpdatesFindsAndDeletesVariables()
         Dim variable As New CLS_Conf_Variablesx With {.Variable = "vCliente", .Descripcion = "Cliente de O'Neil", .Tipo_Dato = "C", .TablaDato = "TC_CLIENTES", .Campo = "CLAVE", .Comparativo = "=", .Id_Conf = 6201, .HelpId = 3}
@@ -1100,7 +1066,6 @@ Public Class TemplateTests
         Assert.Throws(Of Exception)(Function() New CLS_Conf_Variablesx(0))
     End Sub
 
-    ' J82
     <Fact>
     Public Sub Template_FillsItsBooksContentTables_AndKeepsItsKeyAndNumericFieldsInStep()
         Dim templateId As Integer = NewTemplate("tPedidos")
@@ -1156,7 +1121,6 @@ Public Class TemplateTests
         Assert.Contains("No se proporciono un objeto template", Assert.Throws(Of Exception)(Function() CLS_Template.FindBy(Nothing)).Message)
     End Sub
 
-    ' J47
     <Fact>
     Public Sub Help_ReadsAHelpTablesRowsFromItsBook_AndChecksAValueIsInIt()
         Dim maestra As New CLS_MAESTRA()
@@ -1183,7 +1147,6 @@ Public Class TemplateTests
         Assert.Throws(Of Exception)(Function() help.ChkifExistsinHelp(Nothing, "C-01"))
     End Sub
     
-    ' J48
     <Fact>
     Public Sub Notas_InsertsUpdatesAndReadsTheNotesOfADocument()
         Call New CLS_NOTAS With {.TabName = "eNotas_Enc", .Num_Doc = 1, .Nota = "Entregar a O'Neil"}.Insert()
@@ -1201,7 +1164,7 @@ Public Class TemplateTests
 
 End Class
 
-' issue 21: virtual books and file imports
+' Virtual books and file imports
 ''' <summary>eBOOK/DataLayer: virtual books' sources and import settings, Excel files, header-detail imports, capture-field help links.</summary>
 <Collection("StandIn")>
 Public Class VirtualBookTests
@@ -1212,7 +1175,6 @@ Public Class VirtualBookTests
         Me.Fixture = Fixture
     End Sub
 
-    ' J61
     <Fact>
     Public Sub ConfTransfVirtual_InsertsReadsUpdatesFindsAndDeletesABooksSources()
         Dim first As New CLS_Conf_TransfVirtual With {.UCve_bloq = 6101, .UServidor = "srv1", .UUsuario = "sa", .UPassword = "pw", .UDatabase = "Origen", .UTableSchema = "dbo", .UTable = "Clientes", .UKeyCol = "CLAVE", .UTabEquiv = "eq1", .UStoredProcedure = "usp_b", .UAvanceAct = 3, .UseFile = 1, .FileName = "C:\datos\o'neil.xls", .WorkSheet = "Hoja1", .Protocolo = "TCP", .Puerto = 1521, .Service_Name = "ORCL", .ProveedorBD = 1}
@@ -1245,7 +1207,6 @@ Public Class VirtualBookTests
         Assert.Equal(secondId, Assert.Single(CLS_Conf_TransfVirtual.findBy(New CLS_Conf_TransfVirtual With {.UCve_bloq = 6101})).UId)
     End Sub
 
-    ' J71
     <Fact>
     Public Sub FileVirtualConf_InsertsReadsUpdatesAndFindsAFilesColumns()
         Dim imported As New Date(2026, 3, 1, 10, 30, 0)
@@ -1270,7 +1231,6 @@ Public Class VirtualBookTests
         Assert.Throws(Of Exception)(Function() CLS_FileVirtualConf.FindBy(Nothing))
     End Sub
 
-    ' J68
     <Fact>
     Public Sub FileVirtualCnfData_SavesReadsAndReplacesTheImportSettings()
         Dim conf As New CLS_FILE_VIRTUAL_CNF_DATA With {.bookCode = 6801, .templateCode = 68, .BookName = "Ventas", .WorkSheetName = "Hoja1", .lastFileImported = "ventas.xls",
@@ -1333,10 +1293,9 @@ Public Class VirtualBookTests
         End Using
     End Sub
 
-    ' J67
     <Fact>
     Public Sub ExcelSupportData_TellsWorkbooksFromOtherFiles()
-        Dim folder As String = IO.Path.Combine(Fixture.DataFolder, "j67")
+        Dim folder As String = IO.Path.Combine(Fixture.DataFolder, "excel")
         IO.Directory.CreateDirectory(folder)
         Dim workbook As String = IO.Path.Combine(folder, "ventas.xls")
         WriteWorkbook(workbook, "Hoja1", {New Object() {"CLAVE", "IMPORTE"}, New Object() {"C-01", 10.5}})
@@ -1360,7 +1319,6 @@ Public Class VirtualBookTests
         Assert.Equal("O''Neil''s", CLS_EXCEL_SUPPORT_DATA.sqlEscape("O'Neil's"))
     End Sub
 
-    ' J72
     <Fact>
     Public Sub HeaderDetailImport_KeepsItsSetupAndCopiesABookIntoAHeaderAndItsDetail()
         Dim mapping = Function(kind As String, source As String, target As String) New CLS_HeaderDetailImportFieldConfiguration With {.ConfigType = kind, .SourceField = source, .TargetField = target}
@@ -1411,7 +1369,6 @@ Public Class VirtualBookTests
         Assert.Throws(Of Exception)(Function() New CLS_HEADERDETAIL_IMPORT().UpdateBook(False))
     End Sub
 
-    ' J73
     <Fact>
     Public Sub IdRelacional_LinksADocumentsCaptureFieldsToTheirHelpRows()
         DataAccess.SqlHelper.ExecuteNonQuery(LORVAVEX.MINETRA.CoreFoundation.CHK_NET.DataLayer.ModGlobal.SPSaveRelationalCreateScript, [GLOBAL].CONFIG.SystemConnectionString)
@@ -1453,7 +1410,6 @@ Public Class VirtualBookTests
         Assert.Throws(Of Exception)(Function() CLS_IDRELACIONAL.FindBy(Nothing))
     End Sub
 
-    ' J54
     <Fact>
     Public Sub BookVirtual_ImportsAnExcelFileIntoTheBook_AndRunsItsProcedure()
         Dim bookId As Integer = CInt(Exec("INSERT INTO CONF_BLOQ (Name, TemplateId, HeaderTableName, IsVirtualBook, Status) VALUES ('vtVentas', 5400, 'vtVentas_Enc', 1, 'ENABLED'); SELECT SCOPE_IDENTITY()"))
@@ -1489,7 +1445,6 @@ Public Class VirtualBookTests
         Assert.Equal(202603, Exec("SELECT periodo FROM vtCorridas WHERE bloq = @p0", bookId))
     End Sub
 
-    ' J53
     <Fact>
     Public Sub BookVirtual_CreatesAVirtualBookInOneTransaction()
         Dim baseId As Integer = CInt(Exec("INSERT INTO CONF_BLOQ (Name, TemplateId, HeaderTableName, IsVirtualBook, Status) VALUES ('vtBase', 5300, 'vtBase_Enc', 1, 'ENABLED'); SELECT SCOPE_IDENTITY()"))
