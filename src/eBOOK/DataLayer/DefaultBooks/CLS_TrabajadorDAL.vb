@@ -761,10 +761,8 @@ Public Class CLS_TrabajadorDAL
                     ' four names are used in the SQL as resolved.
                     If Not String.IsNullOrEmpty(TabConfTable) AndAlso Not String.IsNullOrEmpty(ReservationTable) Then
 
-                        Dim CodeStat1 As String
-                        Dim DateTemp As String
-                        Dim DateTrab As String
-                        Dim VarSql As String
+                        Dim HotelNo1 As String
+                        Dim HotelNo2 As String
                         Dim Stat1 As Object
                         Dim Stat2 As Object
 
@@ -784,20 +782,14 @@ Public Class CLS_TrabajadorDAL
                         ' No row, a NULL, a non-numeric value or a value of 0 or below for
                         ' StatCode1 ends in the exception below.
                         If Not Stat1 Is Nothing AndAlso IsNumeric(Stat1) AndAlso CInt(Stat1) > 0 Then
-                            CodeStat1 = String.Format("'{0}'", Stat1)
-                            VarSql = String.Empty
-                            If Not Stat2 Is Nothing AndAlso IsNumeric(Stat2) AndAlso CInt(Stat2) > 0 Then VarSql = String.Format("'{0}'", Stat2)
+                            HotelNo1 = String.Format("'{0}'", Stat1)
+                            HotelNo2 = String.Empty
+                            If Not Stat2 Is Nothing AndAlso IsNumeric(Stat2) AndAlso CInt(Stat2) > 0 Then HotelNo2 = String.Format("'{0}'", Stat2)
                             ' Only placeholder {1} appears in the pattern, so ReservationTable is
                             ' ignored. With Stat1 = 12 the result is "HotelNo='12'".
-                            DateTemp = String.Format("HotelNo={1}", ReservationTable, CodeStat1)
-                            DateTrab = String.Empty
-
-                            Dim SQlStat2 As New StringBuilder(String.Format(" AND ({0})", DateTemp))
-                            Dim SQLStat3 As New StringBuilder(String.Format("HotelNo={1}", ReservationTable, CodeStat1))
-                            If Not String.IsNullOrEmpty(VarSql) Then
-                                DateTrab = String.Format("HotelNo={1}", ReservationTable, VarSql)
-                                SQlStat2.Append(String.Format(" OR ({0})", DateTrab))
-                                SQLStat3.Append(String.Format(" OR HotelNo={1}", ReservationTable, VarSql))
+                            Dim HotelNoFilter As New StringBuilder(String.Format("HotelNo={1}", ReservationTable, HotelNo1))
+                            If Not String.IsNullOrEmpty(HotelNo2) Then
+                                HotelNoFilter.Append(String.Format(" OR HotelNo={1}", ReservationTable, HotelNo2))
                             End If
 
                             Dim Sql As New StringBuilder
@@ -832,7 +824,7 @@ Public Class CLS_TrabajadorDAL
                                 ' Only StatCodes that have a statistics row for Stat1's HotelNo, or
                                 ' Stat2's when set, at HotelId are kept. With Stat1 = 12 and
                                 ' HotelId = 3, the subquery filters on "(Est.HotelNo='12') AND Est.HotelID=3".
-                                .AppendLine(String.Format("DELETE FROM #TempEst WHERE StatCode NOT IN (SELECT Est.StatCode FROM {0} Est WHERE (Est.{1}) AND Est.HotelID={2})", EstadisticasTable, SQLStat3.ToString(), HotelId))
+                                .AppendLine(String.Format("DELETE FROM #TempEst WHERE StatCode NOT IN (SELECT Est.StatCode FROM {0} Est WHERE (Est.{1}) AND Est.HotelID={2})", EstadisticasTable, HotelNoFilter.ToString(), HotelId))
                                 .AppendLine(String.Format("IF OBJECT_ID('{0}') IS NULL RAISERROR('No existe la tabla {0}', 16, 1)", ConfigTabButton))
                                 .AppendLine(String.Format("UPDATE #TempEst SET Concepto=Boton.Descripcion FROM {1} Boton WHERE Boton.StatCode=#TempEst.StatCode AND EXISTS (SELECT 1 FROM {0} Res WHERE Res.StatCode=#TempEst.StatCode)", ReservationTable, ConfigTabButton))
                                 .AppendLine(String.Format("UPDATE #TempEst SET TrabajadorId=(SELECT TOP 1 Trabajador.Id FROM {0} Trabajador WHERE Trabajador.ExecutiveId=#TempEst.ExecutiveId)", TrabajadorTable))
@@ -844,7 +836,7 @@ Public Class CLS_TrabajadorDAL
                                 .AppendLine(String.Format("WHERE (#TempEst.Fecha=CONVERT(datetime, '{1}', 103) OR EXISTS (SELECT 1 FROM {0} Res WHERE Res.StatCode=#TempEst.StatCode AND Res.XDeparture=CONVERT(datetime, '{1}', 103)))", ReservationTable, Format(CloseDate, "dd/MM/yyyy")))
                                 ' The final list holds only StatCodes with at least one
                                 ' reservation whose HotelNo equals Stat1's HotelNo, or Stat2's when set.
-                                .AppendLine(String.Format("AND EXISTS (SELECT 1 FROM {0} Res WHERE Res.StatCode=#TempEst.StatCode AND (Res.{1}))", ReservationTable, SQLStat3.ToString()))
+                                .AppendLine(String.Format("AND EXISTS (SELECT 1 FROM {0} Res WHERE Res.StatCode=#TempEst.StatCode AND (Res.{1}))", ReservationTable, HotelNoFilter.ToString()))
                                 ' DROP TABLE ends the batch. #TempEst lives for the session, and
                                 ' SELECT INTO fails if the table already exists, so a second run
                                 ' on the same connection would break without it.
