@@ -70,7 +70,6 @@ Namespace eBook.DataLayer.InternalBooks
         ''' <remarks></remarks>
         Public Function GetEntityObjects(ByVal Row As DataRow) As CLS_ProgramParametersInfo
             Dim enProgramParametersInfo As CLS_ProgramParametersInfo = Nothing
-            Dim exErrorException As Exception
 
             Try
                 ' A Nothing row gives Nothing back instead of raising an error.
@@ -137,8 +136,7 @@ Namespace eBook.DataLayer.InternalBooks
                     enProgramParametersInfo = enProgramParametersInfoTmp
                 End If
             Catch ex As Exception
-                exErrorException = ex
-                Dim strErrMsg As String = String.Format(My.Resources.ERROR_MESSAGE, exErrorException.Message)
+                Dim strErrMsg As String = String.Format(My.Resources.ERROR_MESSAGE, ex.Message)
                 Console.WriteLine(strErrMsg)
                 Throw New Exception(strErrMsg)
             End Try
@@ -174,8 +172,7 @@ Namespace eBook.DataLayer.InternalBooks
                     End If
                 End If
             Catch ex As Exception
-                Dim exError As Exception = ex
-                Dim strErrMsg As String = String.Format(My.Resources.ERROR_MESSAGE, exError.Message)
+                Dim strErrMsg As String = String.Format(My.Resources.ERROR_MESSAGE, ex.Message)
                 Console.WriteLine(strErrMsg)
                 Throw New Exception(strErrMsg)
             End Try
@@ -212,8 +209,7 @@ Namespace eBook.DataLayer.InternalBooks
                     End If
                 End If
             Catch ex As Exception
-                Dim exError As Exception = ex
-                Dim strErrMsg As String = String.Format(My.Resources.ERROR_MESSAGE, exError.Message)
+                Dim strErrMsg As String = String.Format(My.Resources.ERROR_MESSAGE, ex.Message)
                 Console.WriteLine(strErrMsg)
                 Throw New Exception(strErrMsg)
             End Try
@@ -251,8 +247,7 @@ Namespace eBook.DataLayer.InternalBooks
                     Throw New Exception(String.Format(My.Resources.SQL_HEADERS_PROPERTY_MISSING, BookName))
                 End If
             Catch ex As Exception
-                Dim exError As Exception = ex
-                Dim strErrMsg As String = String.Format(My.Resources.ERROR_MESSAGE, exError.Message)
+                Dim strErrMsg As String = String.Format(My.Resources.ERROR_MESSAGE, ex.Message)
                 Console.WriteLine(strErrMsg)
                 Throw New Exception(strErrMsg)
             End Try
@@ -287,8 +282,7 @@ Namespace eBook.DataLayer.InternalBooks
                     Throw New Exception(String.Format(My.Resources.SQL_HEADERS_PROPERTY_MISSING, BookName))
                 End If
             Catch ex As Exception
-                Dim exError As Exception = ex
-                Dim strErrMsg As String = String.Format(My.Resources.ERROR_MESSAGE, exError.Message)
+                Dim strErrMsg As String = String.Format(My.Resources.ERROR_MESSAGE, ex.Message)
                 Console.WriteLine(strErrMsg)
                 Throw New Exception(strErrMsg)
             End Try
@@ -347,8 +341,7 @@ Namespace eBook.DataLayer.InternalBooks
 
                 End If
             Catch ex As Exception
-                Dim exError As Exception = ex
-                Dim strErrMsg As String = String.Format(My.Resources.ERROR_MESSAGE, exError.Message)
+                Dim strErrMsg As String = String.Format(My.Resources.ERROR_MESSAGE, ex.Message)
                 Console.WriteLine(strErrMsg)
                 Throw New Exception(strErrMsg)
             End Try
@@ -403,8 +396,7 @@ Namespace eBook.DataLayer.InternalBooks
                     intProgramParametersInfoUpdatedId = UpdateinBook(BookName, oListFields, Nothing, ProgramParametersInfo.Id)
                 End If
             Catch ex As Exception
-                Dim exError As Exception = ex
-                Dim strErrMsg As String = String.Format(My.Resources.ERROR_MESSAGE, exError.Message)
+                Dim strErrMsg As String = String.Format(My.Resources.ERROR_MESSAGE, ex.Message)
                 Console.WriteLine(strErrMsg)
                 Throw New Exception(strErrMsg)
             End Try
@@ -420,7 +412,6 @@ Namespace eBook.DataLayer.InternalBooks
         ''' <returns></returns>
         ''' <remarks></remarks>
         Public Function Delete(ByVal Id As Integer) As Integer
-            Dim exErrorException As Exception
 
             Try
                 If Not String.IsNullOrEmpty(_strTableName) Then
@@ -436,8 +427,7 @@ Namespace eBook.DataLayer.InternalBooks
                 End If
 
             Catch ex As Exception
-                exErrorException = ex
-                Dim strErrMsg As String = String.Format(My.Resources.ERROR_MESSAGE, exErrorException.Message)
+                Dim strErrMsg As String = String.Format(My.Resources.ERROR_MESSAGE, ex.Message)
                 Console.WriteLine(strErrMsg)
                 Throw New Exception(strErrMsg)
 
@@ -456,8 +446,7 @@ Namespace eBook.DataLayer.InternalBooks
                 End If
 
             Catch ex As Exception
-                Dim exError As Exception = ex
-                Dim strErrMsg As String = String.Format(My.Resources.ERROR_MESSAGE, exError.Message)
+                Dim strErrMsg As String = String.Format(My.Resources.ERROR_MESSAGE, ex.Message)
                 Console.WriteLine(strErrMsg)
                 Throw New Exception(strErrMsg)
             End Try
