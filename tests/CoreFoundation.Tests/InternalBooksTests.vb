@@ -742,6 +742,9 @@ Public Class InternalBooksIITests
         Assert.Null(dal.GetGruposUsuario("XXX", 131))
         Assert.True(dal.GetPermisoFirmaDigit(131, reviewGroup))
         Assert.False(dal.GetPermisoFirmaDigit(131, signGroup))
+        SystemScalar("CREATE TABLE Expedientes (Documento int, ciclo int, idCiclo int, ClavePaso nvarchar(50)); INSERT INTO Expedientes VALUES (500, 131, 131, 'REV')")
+        Assert.True(dal.ValidateDigitGruposUsuario(131, reviewGroup, 500))
+        Assert.False(dal.ValidateDigitGruposUsuario(131, signGroup, 500))
 
         Assert.Equal(1, dal.Delete(signId))
         Assert.Null(dal.GetEntityObject_dt(signId))
@@ -924,6 +927,10 @@ Public Class InternalBooksIITests
         ' Deployed again, the trigger is dropped and created anew.
         CLS_TriggersSQL_DAL.UpdateSQLBDD_Trigger(read)
         Assert.Contains("TRAUDITATRIGGERS", CLS_TriggersSQL_DAL.GetSimpleHelpTable_TriggersBDDSQL().Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("name")).ToUpperInvariant()))
+        ' A script that fails to compile leaves the deployed trigger in place.
+        Dim broken As CLS_TriggersSQL_Info = CLS_TriggersSQL_DAL.GetEntityObjects(auditId)
+        broken.TriggerScript = "PRINT 'Sin cerrar"
+        Assert.ThrowsAny(Of Exception)(Function() CLS_TriggersSQL_DAL.UpdateSQLBDD_Trigger(broken))
         Dim firedId As Integer = CLS_TriggersSQL_DAL.Insert(New CLS_TriggersSQL_Info With {.Name = "trNuevo", .Code = "NUEVO", .Description = "Sin auditar"})
         Assert.Equal("Auditado", CLS_TriggersSQL_DAL.GetEntityObjects(firedId).Description)
         Assert.Equal("Sin auditar", CLS_TriggersSQL_DAL.GetEntityObjects(auditId).Description)

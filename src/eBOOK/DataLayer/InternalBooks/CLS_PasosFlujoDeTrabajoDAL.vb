@@ -501,9 +501,9 @@ Namespace eBOOK.DataLayer.InternalBooks
             Try
                 ' Table names are written literally here and not resolved through
                 ' GetHeaderTableName. The join to grupos only lets rows with DigitalizaParaFirmar
-                ' = 1 through, and g.Id just has to exist. So any match yields True, and no match
-                ' leaves the scalar empty, which converts to False.
-                Dim _Valor As Boolean = SqlHelper.ExecuteScalar(String.Format("select TPD.DigitalizaParaFirmar from Expedientes E  join flujodepasos TPD  on e.ciclo = tpd.iDCiclo and e.ClavePaso = tpd.ClavePaso  inner join grupos g on TPD.DigitalizaParaFirmar = 1 where Documento = {0} and g.Id = {1} and E.idCiclo ={2}", IdDoc, IdGrupo, IdCiclo), ConnectionString)
+                ' = 1 through, for the group of the document's step. So any match yields True, and
+                ' no match leaves the scalar empty, which converts to False.
+                Dim _Valor As Boolean = SqlHelper.ExecuteScalar(String.Format("select TPD.DigitalizaParaFirmar from Expedientes E  join flujodepasos TPD  on e.ciclo = tpd.iDCiclo and e.ClavePaso = tpd.ClavePaso  inner join grupos g on g.ClavePaso = TPD.ClavePaso and TPD.DigitalizaParaFirmar = 1 where Documento = {0} and g.Id = {1} and E.idCiclo ={2}", IdDoc, IdGrupo, IdCiclo), ConnectionString)
 
                 Return _Valor
             Catch ex As Exception

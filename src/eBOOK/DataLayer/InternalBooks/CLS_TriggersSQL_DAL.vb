@@ -287,7 +287,7 @@ Public Class CLS_TriggersSQL_DAL
             Using myconexion As New SqlConnection(CONFIG.CONN_STRING_BOOK)
                 myconexion.Open()
                 Dim mytrancs As SqlTransaction = myconexion.BeginTransaction(IsolationLevel.ReadCommitted)
-                Dim recs As Integer = 0
+                Dim recs As Integer = -1
                 Try
                     If cadena2.StartsWith("DROP") Then
                         Using dropCMD As New SqlCommand(cadena2, myconexion, mytrancs)
