@@ -912,6 +912,15 @@ Public Class TemplateTests
 
         Assert.True(first.DeleteLogic())
         Assert.Equal(secondId, Assert.Single(CLS_CONF_DOC.FindBy(New CLS_CONF_DOC With {.Cve_Bloq = 5601})).Cve_Doc)
+        DataAccess.SqlHelper.ExecuteNonQuery("UPDATE CONF_DOC SET ULT_ACC = '20260325 10:30:00' WHERE CVE_DOC = " & secondId, [GLOBAL].CONFIG.SystemConnectionString)
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Try
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-MX")
+            Assert.Equal(secondId, Assert.Single(CLS_CONF_DOC.FindBy(New CLS_CONF_DOC With {.Ult_Acc = New Date(2026, 3, 25, 10, 30, 0)})).Cve_Doc)
+            Assert.Equal(secondId, Assert.Single(CLS_CONF_DOC.SimpleHelp_FindBy(New CLS_CONF_DOC With {.Ult_Acc = New Date(2026, 3, 25, 10, 30, 0)})).Cve_Doc)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
         Assert.Equal("D"c, New CLS_CONF_DOC(firstId).Estatus)
         Dim help As DataTable = CLS_CONF_DOC.GetSimpleHelpTable()
         Assert.Equal(1, help.Select("cve_doc = " & firstId).Length)

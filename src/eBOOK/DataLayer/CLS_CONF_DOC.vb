@@ -403,9 +403,9 @@ Namespace eBOOK.DataLayer
                     End If
                     If Template.Ult_Acc <> Predefinida.Ult_Acc Then
                         If SQLWhere.Trim = String.Empty Then
-                            SQLWhere = SQLWhere & "ult_acc = '" & Template.Ult_Acc & "'"
+                            SQLWhere = SQLWhere & "ult_acc = '" & Format(Template.Ult_Acc, "yyyyMMdd HH:mm:ss") & "'"
                         Else
-                            SQLWhere = SQLWhere & " and ult_acc = '" & Template.Ult_Acc & "'"
+                            SQLWhere = SQLWhere & " and ult_acc = '" & Format(Template.Ult_Acc, "yyyyMMdd HH:mm:ss") & "'"
                         End If
                     End If
                     If Template.Ult_Pasw.Trim.ToUpper <> Predefinida.Ult_Pasw.Trim.ToUpper Then
@@ -534,9 +534,9 @@ Namespace eBOOK.DataLayer
                     End If
                     If Template.Ult_Acc <> Predefinida.Ult_Acc Then
                         If SQLWhere.Trim = String.Empty Then
-                            SQLWhere = SQLWhere & "ult_acc = '" & Template.Ult_Acc & "'"
+                            SQLWhere = SQLWhere & "ult_acc = '" & Format(Template.Ult_Acc, "yyyyMMdd HH:mm:ss") & "'"
                         Else
-                            SQLWhere = SQLWhere & String.Format(" and ult_acc = '{0}'", Template.Ult_Acc)
+                            SQLWhere = SQLWhere & String.Format(" and ult_acc = '{0}'", Format(Template.Ult_Acc, "yyyyMMdd HH:mm:ss"))
                         End If
                     End If
                     If Template.Ult_Pasw.Trim.ToUpper <> Predefinida.Ult_Pasw.Trim.ToUpper Then
