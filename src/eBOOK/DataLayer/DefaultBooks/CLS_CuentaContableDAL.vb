@@ -433,17 +433,17 @@ Namespace eBook.DataLayer.DefaultBooks
 
                 For Each Row As DataRow In Rows
                     If Not HasDataSelected(Row) Then
-                        sb.AppendLine(String.Format(QUERY1, DetailTable, HeaderTable, Row("cveCtaContable").ToString.Trim))
-                        sb.AppendLine(String.Format(QUERY2, HeaderTable, Row("cveCtaContable").ToString.Trim))
+                        sb.AppendLine(String.Format(QUERY1, DetailTable, HeaderTable, Replace(Row("cveCtaContable").ToString.Trim, "'", "''")))
+                        sb.AppendLine(String.Format(QUERY2, HeaderTable, Replace(Row("cveCtaContable").ToString.Trim, "'", "''")))
                         SqlHelper.ExecuteNonQuery(sb.ToString, ConnectionString)
                     Else
-                        sb.AppendLine(String.Format("update eCatalogos.{0} set estatus = 0 where cta_cont = '{1}' and estatus = 1", HeaderTable, Row("cveCtaContable").ToString.Trim))
-                        sb.AppendLine(String.Format("insert into eCatalogos.{0} (cta_cont, estatus) values ('{1}', 1)", HeaderTable, Row("cveCtaContable").ToString.Trim))
+                        sb.AppendLine(String.Format("update eCatalogos.{0} set estatus = 0 where cta_cont = '{1}' and estatus = 1", HeaderTable, Replace(Row("cveCtaContable").ToString.Trim, "'", "''")))
+                        sb.AppendLine(String.Format("insert into eCatalogos.{0} (cta_cont, estatus) values ('{1}', 1)", HeaderTable, Replace(Row("cveCtaContable").ToString.Trim, "'", "''")))
                         sb.AppendLine("DECLARE  @idHeader AS bigint;")
                         sb.AppendLine("DECLARE @idDetalle as bigint")
                         sb.AppendLine("")
                         sb.AppendLine(String.Format("SET @idDetalle = (SELECT id FROM eCatalogos.eCuentaAjuste WHERE cveObjeto='{0}')", BookRelacionCuentaDepto))
-                        sb.AppendLine(String.Format("insert into eCatalogos.{0} (cta_cont, cveCtaAjuste, estatus) values ('{2}', {1}, 1)", HeaderTable, BookRelacionCuentaDepto, Row("cveCtaContable").ToString.Trim))
+                        sb.AppendLine(String.Format("insert into eCatalogos.{0} (cta_cont, cveCtaAjuste, estatus) values ('{2}', {1}, 1)", HeaderTable, BookRelacionCuentaDepto, Replace(Row("cveCtaContable").ToString.Trim, "'", "''")))
                         sb.AppendLine(String.Format("UPDATE eCatalogos.eCuentaAjuste SET estatus = 0 where cveObjeto='{0}'", BookRelacionCuentaDepto))
                         sb.AppendLine("")
                         sb.AppendLine("SET @idHeader = (Select max(id) from eCatalogos.eCuentaAjuste where cveCtaContable='85')")

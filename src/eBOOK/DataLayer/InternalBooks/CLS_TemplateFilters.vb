@@ -310,9 +310,9 @@ Public Class CLS_TemplateFilters
                         AndAlso fd.Operator.Trim <> String.Empty AndAlso fd.DefValue.Trim <> String.Empty Then
                             If fd.FieldBookType.Trim.ToUpper = "STRING" OrElse fd.FieldBookType.Trim.ToUpper = "NUMBER" Then
                                 If fd.Operator = "CONTAIN" Then
-                                    cadena = "UPPER(" & fd.FieldName & ") LIKE UPPER('%" & fd.DefValue & "%')"
+                                    cadena = "UPPER(" & fd.FieldName & ") LIKE UPPER('%" & Funciones.sqlEscape(fd.DefValue) & "%')"
                                 Else
-                                    cadena = "UPPER(" & fd.FieldName & ") " & fd.Operator & " '" & fd.DefValue & "'"
+                                    cadena = "UPPER(" & fd.FieldName & ") " & fd.Operator & " '" & Funciones.sqlEscape(fd.DefValue) & "'"
                                 End If
                             ElseIf fd.FieldBookType = "DATE" Then
                                 If IsDate(fd.DefValue) Then
