@@ -117,6 +117,7 @@ Partial Public Class CLS_Conf_ReportesDAL
             tx = cn.BeginTransaction(IsolationLevel.ReadCommitted)
         End If
 
+        ValidateReportNAME = -1
         Try
             Using cmd As New SqlClient.SqlCommand(sqlSTATEMENT.ToString, cn, tx)
                 cmd.ExecuteNonQuery()
