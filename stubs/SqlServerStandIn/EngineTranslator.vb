@@ -551,6 +551,7 @@ Namespace SqlServerStandIn
             Dim outItems As New List(Of Token)
             For n = 0 To items.Count - 1
                 Dim it = items(n)
+                If it.Count = 0 AndAlso items.Count > 1 Then Throw New TsqlError(102, "Incorrect syntax near ','.", 15)
                 If it.Count = 0 Then Continue For
                 If it.Count >= 3 AndAlso it(0).Kind = TK.Var AndAlso it(1).IsOp("=") Then
                     AssignVars.Add(it(0).Text)

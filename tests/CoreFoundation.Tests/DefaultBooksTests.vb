@@ -202,6 +202,8 @@ Public Class DefaultBooksIITests
         Assert.Equal({"Cafe", "P-01"}, {first.Name, first.Code})
         Assert.Equal({7, 1}, {first.CategoryId, first.AfectaExistencia})
         Assert.Equal(12.5D, first.Price)
+        Assert.Equal(2.5D, first.Descuento)
+        Assert.True(first.ValidaCtaContable)
         Dim second As CLS_ProductInfo = dao.GetEntityObject("P-02")
         Assert.Equal(secondId, second.Id)
         Assert.Equal("Te O'Hara", second.Name)

@@ -226,7 +226,14 @@ Public Class InternalBooksITests
         moves.Columns.Add("ParentField", GetType(Integer))
         moves.Columns.Add("RowId", GetType(Integer))
         moves.Rows.Add(cashId, banksId)
-        Assert.True(dal.UpdateTreeHierarchy(bookId, "IdCatalog", moves.Select()))
+        ' The moves run on the DAL's own database, whatever the global one is by then.
+        Dim system As String = [GLOBAL].CONFIG.SystemConnectionString
+        [GLOBAL].CONFIG.SystemConnectionString = [GLOBAL].CONFIG.PassConnectionString
+        Try
+            Assert.True(dal.UpdateTreeHierarchy(bookId, "IdCatalog", moves.Select()))
+        Finally
+            [GLOBAL].CONFIG.SystemConnectionString = system
+        End Try
         Assert.Equal(cashId, catalogo.GetEntityObject(banksId).IdCatalog)
         Assert.Equal(parentId, catalogo.GetEntityObject(cashId).IdCatalog)
 

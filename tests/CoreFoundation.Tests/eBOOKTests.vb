@@ -216,7 +216,7 @@ Public Class BookDataTests
                 Dim bookId As Integer = New CLS_Conf_Bloq().GetBookId("Documentos")
                 Dim byName As New Datasets.CLS_BookDataset("Documentos")
                 Dim first As DataRow = AddRow(byName.HeaderTable, "ds-uno")
-                AddRow(byName.HeaderTable, "ds-dos")
+                Assert.NotEqual(first("ID_GUID"), AddRow(byName.HeaderTable, "ds-dos")("ID_GUID"))
                 byName.Update()
 
                 Assert.Equal(CLng(Exec("SELECT CVE_ENC FROM Documentos_Enc WHERE DESCRIPCION = 'ds-uno' AND ID = CVE_ENC")), CLng(first("ID")))
@@ -320,6 +320,10 @@ Public Class BookDataTests
         row("ir_doc_num_Doc") = 5501
         row("DESCRIPCION") = "doc-nuevo"
         document.dtDocument.Rows.Add(row)
+        Dim other As DataRow = document.dtDocument.NewRow()
+        other("ir_doc_num_Doc") = 5501
+        document.dtDocument.Rows.Add(other)
+        Assert.NotEqual(row("ID_GUID"), other("ID_GUID"))
         document.Update(True)
 
         Assert.Equal(CInt(Exec("SELECT idDet FROM Documentos_Det WHERE DESCRIPCION = 'doc-nuevo' AND ir_doc_num_Doc = 5501 AND ID_GUID IS NOT NULL")), CInt(row("CODIGO_LORVAVEX")))
@@ -682,6 +686,7 @@ Public Class ReportTests
         Assert.True(dal.GetVariable(ids(1)).Obligatorio)
         Assert.Equal(3, dal.FindBy(New CLS_ReportQuestionInfo With {.ReportId = 78}).Count)
         Assert.Equal(ids(1), Assert.Single(dal.FindBy(New CLS_ReportQuestionInfo With {.FieldType = "SELECT", .HelpId = 5})).Id)
+        Assert.Equal(ids(1), Assert.Single(dal.FindBy(New CLS_ReportQuestionInfo With {.HelpId = 5, .ReportId = 78})).Id)
 
         read.FilterPrompt = "¿Desde cuándo?"
         Assert.Equal(1, dal.Update(read))
@@ -1154,6 +1159,13 @@ Public Class TemplateTests
         Assert.True(help.ChkifExistsinHelp(helpInfo, "C-01"))
         Assert.False(help.ChkifExistsinHelp(helpInfo, "C-09"))
         Assert.Throws(Of Exception)(Function() help.ChkifExistsinHelp(Nothing, "C-01"))
+
+        ' A master's relations: itself and the helps of its books, not an unrelated one.
+        Dim relation = Function(name As String) CInt(Exec("INSERT INTO MINETRA_TAB_EST (NAME) VALUES (@p0); SELECT SCOPE_IDENTITY()", name))
+        Dim master As Integer = relation("Maestro"), linked As Integer = relation("Ligado")
+        Call relation("Ajeno")
+        Exec("INSERT INTO MINETRA_TAB_BOOKS (ID_TAB_EST, ID_TABLA) VALUES (@p0, @p1)", linked, master)
+        Assert.Equal({master, linked}, help.GetBookRelations(master).Rows.Cast(Of DataRow).Select(Function(r) CInt(r("ID_TAB_EST"))).OrderBy(Function(i) i).ToArray())
     End Sub
     
     <Fact>
@@ -1210,6 +1222,14 @@ Public Class VirtualBookTests
 
         Exec("UPDATE MINETRA_CONF_TRANSF_VIRTUAL SET UVOLADMIN_PADRE = 6100 WHERE UID = @p0", secondId)
         Assert.Equal(secondId, CLS_Conf_TransfVirtual.getObjectFromBookId(6100).UId)
+
+        ' The procedure catalogue and its link to a book's source.
+        Exec("CREATE TABLE MINETRA_CAT_PROCEDIMIENTO (UID int IDENTITY(1,1) PRIMARY KEY, UPROCEDIMIENTO nvarchar(128) NULL)")
+        Exec("CREATE TABLE DQ_MINETRA_CONF_PROCEDURE (User_ID_Conf_Virtual int, User_ID_Procedimiento int, UCVE_BLOQ int)")
+        Exec("INSERT INTO MINETRA_CAT_PROCEDIMIENTO (UPROCEDIMIENTO) VALUES ('Cierre'), ('Apertura')")
+        Exec("INSERT INTO DQ_MINETRA_CONF_PROCEDURE VALUES (@p0, 1, 6101), (@p0, 2, 6199)", secondId)
+        Assert.Equal("srv2", Assert.Single(first.getConf_VirtualFromProcedure("Cierre").Rows)("USERVIDOR"))
+        Assert.Null(first.getConf_VirtualFromProcedure("Apertura"))
 
         first.Delete(firstId)
         Assert.Equal(0, New CLS_Conf_TransfVirtual(firstId).UId)
@@ -1353,7 +1373,8 @@ Public Class VirtualBookTests
         Exec("CREATE TABLE hdi_OrigenDet (Actualizb_BorradoId int NULL, CLAVE nvarchar(10), IMPORTE decimal(10,2))")
         Exec("CREATE TABLE hdi_Destino (Id int IDENTITY(1,1) PRIMARY KEY, Actualizb_ImportacionId int NULL, Actualizb_Usuario nvarchar(50) NULL, Actualizb_BorradoId int NULL, CLAVE nvarchar(10), NOMBRE nvarchar(50))")
         Exec("CREATE TABLE hdi_DestinoDet (Actualizb_RegistroId int, Actualizb_ImportacionId int, Actualizb_UsuarioOrigen nvarchar(50), Actualizb_Usuario nvarchar(50), IMPORTE decimal(10,2))")
-        Exec("INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET) VALUES (7201, 'hdiOrigen', 'hdi_Origen', NULL), (7202, 'hdiOrigenDet', 'hdi_OrigenDet', NULL), (7203, 'hdiDestino', 'hdi_Destino', 'hdi_DestinoDet')")
+        Exec("CREATE TABLE hdi_Solo (Id int IDENTITY(1,1) PRIMARY KEY, Actualizb_ImportacionId int NULL, Actualizb_Usuario nvarchar(50) NULL, Actualizb_BorradoId int NULL, CLAVE nvarchar(10))")
+        Exec("INSERT INTO p_Bloques (Cve_bloq, Nombre_bloq, NOMBRE_ALT, NOMBRE_DET) VALUES (7201, 'hdiOrigen', 'hdi_Origen', NULL), (7202, 'hdiOrigenDet', 'hdi_OrigenDet', NULL), (7203, 'hdiDestino', 'hdi_Destino', 'hdi_DestinoDet'), (7204, 'hdiSolo', 'hdi_Solo', NULL)")
         Exec("INSERT INTO Libro (Libro1Id, Nombre, Actualizb_BorradoId) VALUES (7203, 'hdiDestino', 1)")
         Exec("INSERT INTO hdi_Origen (Actualizb_BorradoId, CLAVE, NOMBRE) VALUES (NULL, 'C-01', 'Acme'), (NULL, 'C-02', 'O''Neil'), (1, 'C-03', 'Borrado')")
         Exec("INSERT INTO hdi_OrigenDet (Actualizb_BorradoId, CLAVE, IMPORTE) VALUES (NULL, 'C-01', 10), (NULL, 'C-02', 20), (NULL, 'C-02', 5), (1, 'C-01', 99)")
@@ -1363,6 +1384,8 @@ Public Class VirtualBookTests
             Dim import As New CLS_HEADERDETAIL_IMPORT(setup.Id)
             import.UpdateBook(False)
             import.UpdateBook(True)
+            ' A setup with no join field copies the header rows alone.
+            Call New CLS_HEADERDETAIL_IMPORT With {.HeaderBook = 7201, .DetailBook = 7202, .ImportBook = 7204, .FieldConfig = New List(Of CLS_HeaderDetailImportFieldConfiguration) From {mapping("FromSource", "CLAVE", "CLAVE")}}.UpdateBook(False)
         Finally
             [GLOBAL].gUsuario = signedIn
         End Try
@@ -1371,6 +1394,7 @@ Public Class VirtualBookTests
         Dim details As DataTable = DataAccess.SqlHelper.ExecuteDatatable("SELECT h.CLAVE, d.IMPORTE, d.Actualizb_UsuarioOrigen, d.Actualizb_ImportacionId FROM hdi_DestinoDet d JOIN hdi_Destino h ON h.Id = d.Actualizb_RegistroId ORDER BY d.IMPORTE", [GLOBAL].CONFIG.SystemConnectionString)
         Assert.Equal({"C-02 5.00 ana 7203", "C-01 10.00 ana 7203", "C-02 20.00 ana 7203"}, details.Rows.Cast(Of DataRow).Select(Function(r) r("CLAVE") & " " & CDec(r("IMPORTE")).ToString("0.00", Globalization.CultureInfo.InvariantCulture) & " " & r("Actualizb_UsuarioOrigen") & " " & r("Actualizb_ImportacionId")).ToArray())
         Assert.True(IsDBNull(Exec("SELECT Actualizb_BorradoId FROM Libro WHERE Libro1Id = 7203")))
+        Assert.Equal({"C-01", "C-02"}, DataAccess.SqlHelper.ExecuteDatatable("SELECT CLAVE FROM hdi_Solo ORDER BY CLAVE", [GLOBAL].CONFIG.SystemConnectionString).Rows.Cast(Of DataRow).Select(Function(r) CStr(r("CLAVE"))).ToArray())
 
         read.DeleteLogic()
         Assert.Null(CLS_HEADERDETAIL_IMPORT.FindBy(New CLS_HEADERDETAIL_IMPORT With {.HeaderBook = 7201}))

@@ -68,8 +68,8 @@ Public Class CLS_Project
             End If
 
             ' A freshly created database may not accept logins at once, so opening is retried
-            ' until it succeeds. There is no retry count or delay, so this blocks until an open
-            ' works.
+            ' once a second, ten times at most; the last failure is then shown like any other.
+            Dim attempts As Integer = 0
             While True
                 Try
                     connectionString.Open()
@@ -77,6 +77,9 @@ Public Class CLS_Project
                     Exit While
                 Catch ex As Exception
                     connectionString.Close()
+                    attempts += 1
+                    If attempts = 10 Then Throw
+                    Threading.Thread.Sleep(1000)
                 Finally
                     If connectionString.State = ConnectionState.Open Then
                         connectionString.Close()
@@ -140,6 +143,7 @@ Public Class CLS_Project
             'if winauth
             connectionString.ConnectionString = String.Format("Database={0};Server={1};Integrated Security=True;MultipleActiveResultSets=True", Database, Server)
 
+            Dim attempts As Integer = 0
             While True
                 Try
                     connectionString.Open()
@@ -147,6 +151,9 @@ Public Class CLS_Project
                     Exit While
                 Catch ex As Exception
                     connectionString.Close()
+                    attempts += 1
+                    If attempts = 10 Then Throw
+                    Threading.Thread.Sleep(1000)
                 Finally
                     If connectionString.State = ConnectionState.Open Then
                         connectionString.Close()

@@ -233,11 +233,11 @@ Public Class CLS_HELP
     End Function
 
     Public Function GetBookRelations(ByVal MasterBookId As Integer) As System.Data.DataTable
-        Dim sQuery As New System.Text.StringBuilder()
+        Dim sQuery As New System.Text.StringBuilder("SELECT * FROM MINETRA_TAB_EST ")
         sQuery.AppendLine(String.Format("WHERE EXISTS (SELECT * FROM MINETRA_TAB_EST c WHERE c.ID_TAB_DICT = (SELECT ID_TAB_DICT FROM MINETRA_TAB_EST WHERE ID_TAB_EST = {0}))", MasterBookId))
         sQuery.AppendLine("")
         sQuery.AppendLine(String.Format("OR ID_TAB_EST = {0}", MasterBookId))
-        sQuery.AppendLine("")
+        sQuery.AppendLine("UNION SELECT *")
         sQuery.AppendLine(String.Format("FROM MINETRA_TAB_EST WHERE ID_TAB_EST IN (SELECT ID_TAB_EST FROM MINETRA_TAB_BOOKS WHERE ID_TABLA = {0}) AND ID_FILTRO_PLANT IS NULL  OR ID_TAB_EST IN  (SELECT ID_PARENT FROM MINETRA_TAB_EST WHERE ID_TAB_EST IN (SELECT ID_TAB_EST FROM MINETRA_TAB_BOOKS WHERE ID_TABLA = {0}) AND ID_FILTRO_PLANT IS NULL)", MasterBookId))
         Return DataAccess.SqlHelper.ExecuteDatatable(sQuery.ToString, [GLOBAL].CONFIG.SystemConnectionString)
     End Function

@@ -356,9 +356,7 @@ Public Class CLS_BookVirtual
 
     Private Function FieldExists(ByVal genericColumn As String, ByVal dt As DataTable) As Boolean
         Try
-            Dim dr As DataRow()
-            dr = dt.Select("FIELDNAME = '" & genericColumn.Trim & "'", String.Empty, DataViewRowState.CurrentRows)
-            If dr.Length > 0 Then
+            If dt.Columns.Contains(genericColumn.Trim) Then
                 Return True
             Else
                 Return False

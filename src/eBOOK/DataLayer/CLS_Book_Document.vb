@@ -36,7 +36,7 @@ Public Class CLS_Book_Document
                 sqlfunctions.DataAdapter.FillSchema(Me.dtDocument, SchemaType.Mapped)
                 If Not Me.dtDocument Is Nothing Then
                     If Me.dtDocument.Columns.Contains(LORVAVEX.PROCNASA.GLOBAL.CONFIG.ID_DATABASEOBJECT) Then
-                        Me.dtDocument.Columns(LORVAVEX.PROCNASA.GLOBAL.CONFIG.ID_DATABASEOBJECT).DefaultValue = Guid.NewGuid
+                        AddHandler Me.dtDocument.TableNewRow, Sub(sender, e) e.Row(LORVAVEX.PROCNASA.GLOBAL.CONFIG.ID_DATABASEOBJECT) = Guid.NewGuid
                     End If
                 End If
             End If

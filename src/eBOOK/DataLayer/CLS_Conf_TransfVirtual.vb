@@ -432,7 +432,7 @@ Public Class CLS_Conf_TransfVirtual
     ''' </summary>
     Public Function getConf_VirtualFromProcedure(ByVal Procedure As String) As DataTable
         Dim sql As String = ""
-        sql &= "SELECT [CAT_CONF_TRANSF_VIRTUAL].* ,[CAT_PROCEDIMIENTO].*  "
+        sql &= "SELECT [MINETRA_CONF_TRANSF_VIRTUAL].* ,[MINETRA_CAT_PROCEDIMIENTO].*  "
         sql &= "From [DQ_MINETRA_CONF_PROCEDURE] inner join [MINETRA_CONF_TRANSF_VIRTUAL] "
         sql &= "ON [DQ_MINETRA_CONF_PROCEDURE].[User_ID_Conf_Virtual]=[MINETRA_CONF_TRANSF_VIRTUAL].[UID] "
         sql &= "inner join [MINETRA_CAT_PROCEDIMIENTO] "

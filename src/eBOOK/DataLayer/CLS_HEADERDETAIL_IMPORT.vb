@@ -317,7 +317,7 @@ Partial Public Class CLS_HEADERDETAIL_IMPORT
                 Next
 
                 ' Soft-deleted detail import rows are kept out of the join.
-                SourceReference = "(" & SourceReference & " and " & DetailImportBook & ".Actualizb_BorradoId is null)"
+                SourceReference = "(" & SourceReference & IIf(SourceReference = String.Empty, "", " and ") & DetailImportBook & ".Actualizb_BorradoId is null)"
                 ' If the header import table name cannot be resolved, nothing runs and 0 is
                 ' returned.
                 If HeaderImportBook IsNot Nothing AndAlso HeaderImportBook.Trim <> String.Empty Then
@@ -327,7 +327,7 @@ Partial Public Class CLS_HEADERDETAIL_IMPORT
                     ' import rows with the join columns and the FromSource columns. The header
                     ' insert then stamps each row with ImportBook and the current login. gUsuario
                     ' must be set here, because its Login is read without a null check.
-                    Script = IIf(TruncateTables, "truncate table " & HeaderDestinationBook & vbCrLf & "truncate table " & DetailDestinationBook & ";", String.Empty) & vbCrLf & "select " & TargetReference & ", " & Src & " into #Import from " & HeaderImportBook & " where Actualizb_BorradoId is null;" & vbCrLf & "set nocount on;" & vbCrLf & vbCrLf & "insert into " & HeaderDestinationBook & " (Actualizb_ImportacionId, Actualizb_Usuario, " & Upd & ")" & vbCrLf & "select " & Me.ImportBook & ", '" & sqlEscape(gUsuario.Login) & "', " & Src & " from #Import;" & vbCrLf & "update Libro set Actualizb_BorradoId = null where Libro1Id = " & Me.ImportBook & ";" & vbCrLf
+                    Script = IIf(TruncateTables, "truncate table " & HeaderDestinationBook & vbCrLf & "truncate table " & DetailDestinationBook & ";", String.Empty) & vbCrLf & "select " & TargetReference & IIf(TargetReference = String.Empty, "", ", ") & Src & " into #Import from " & HeaderImportBook & " where Actualizb_BorradoId is null;" & vbCrLf & "set nocount on;" & vbCrLf & vbCrLf & "insert into " & HeaderDestinationBook & " (Actualizb_ImportacionId, Actualizb_Usuario, " & Upd & ")" & vbCrLf & "select " & Me.ImportBook & ", '" & sqlEscape(gUsuario.Login) & "', " & Src & " from #Import;" & vbCrLf & "update Libro set Actualizb_BorradoId = null where Libro1Id = " & Me.ImportBook & ";" & vbCrLf
                     ' The detail insert is emitted only when at least one AtSource field exists.
                     ' Each detail row is linked to its destination header through the header's Id
                     ' and copies its import id and user. #Import is dropped in either case.

@@ -198,14 +198,11 @@ Namespace eBOOK.DataLayer
                         End If
                     End If
 
-                    ' When earlier conditions exist, REPORT_ID joins with OR. SQL binds AND
-                    ' tighter than OR, so "A AND B OR REPORT_ID=5" returns every row of report 5
-                    ' whatever A and B are. FIELD_ALIAS below behaves the same way.
                     If x.ReportId <> y.ReportId Then
                         If criteria.Trim() = String.Empty Then
                             criteria &= " AND REPORT_ID=" & x.ReportId
                         Else
-                            criteria &= " OR REPORT_ID=" & x.ReportId
+                            criteria &= " AND REPORT_ID=" & x.ReportId
                         End If
                     End If
 
@@ -229,7 +226,7 @@ Namespace eBOOK.DataLayer
                         If criteria.Trim() = String.Empty Then
                             criteria &= " AND FIELD_ALIAS='" & EscapeLiteral(x.FilterName) & "'"
                         Else
-                            criteria &= " OR FIELD_ALIAS='" & EscapeLiteral(x.FilterName) & "'"
+                            criteria &= " AND FIELD_ALIAS='" & EscapeLiteral(x.FilterName) & "'"
                         End If
                     End If
 

@@ -96,7 +96,7 @@ Public Class CLS_BookDataset
                 Me.HeaderTable.Columns(ID_REVISOR).DefaultValue = 0
                 Me.HeaderTable.Columns(ACTIVO).DefaultValue = 1
                 If HeaderTable.Columns.Contains(ID_GUID) Then
-                    Me.HeaderTable.Columns(ID_GUID).DefaultValue = System.Guid.NewGuid
+                    AddHandler Me.HeaderTable.TableNewRow, Sub(sender, e) e.Row(ID_GUID) = System.Guid.NewGuid
                 End If
             End Using
         Catch ex As Exception
@@ -137,7 +137,7 @@ Public Class CLS_BookDataset
                 Me.HeaderTable.Columns(ID_REVISOR).DefaultValue = 0
                 Me.HeaderTable.Columns(ACTIVO).DefaultValue = 1
                 If HeaderTable.Columns.Contains(ID_GUID) Then
-                    Me.HeaderTable.Columns(ID_GUID).DefaultValue = System.Guid.NewGuid
+                    AddHandler Me.HeaderTable.TableNewRow, Sub(sender, e) e.Row(ID_GUID) = System.Guid.NewGuid
                 End If
             End Using
         Catch ex As Exception

@@ -1222,7 +1222,7 @@ Namespace eBOOK.DataLayer.DefaultBooks
                 Dim Table_Header As New CLS_MAESTRA With {.ConnectionString = ConnectionString}
                 hed_par_co = Table_Header.GetHeaderTableName(BookName)
                 hed_fac_co = Table_Header.GetHeaderTableName(ConfigOptions.FR240010BookId)
-                hed_fac_det = Table_Header.GetHeaderTableName(TeamDAL.BookName)
+                hed_fac_det = Table_Header.GetDetailTableName(ConfigOptions.FR240010BookId)
                 Sb_Comando.AppendLine("SELECT *")
                 Sb_Comando.AppendLine("FROM (")
                 Sb_Comando.AppendLine("SELECT")

@@ -85,6 +85,8 @@ Namespace eBOOK.DataLayer.DefaultBooks
                         If Not IsDBNull(Row(AfectaExist)) Then .AfectaExistencia = Row(AfectaExist)
                         .ClaveProdServ = Row(CLAVE_PROD_SERV).ToString.Trim
                         .ClaveUnidad = Row(CLAVE_UNIDAD).ToString.Trim
+                        If Not IsDBNull(Row(DESCUENTO)) Then .Descuento = Row(DESCUENTO)
+                        If Not IsDBNull(Row(VALIDA_CTA_CONTABLE)) Then .ValidaCtaContable = Row(VALIDA_CTA_CONTABLE)
                     End With
 
                 Case Else

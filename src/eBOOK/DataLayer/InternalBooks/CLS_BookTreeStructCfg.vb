@@ -343,7 +343,7 @@ Public Class CLS_BookTreeStructCfg
                     Dim sUpdate As String = String.Format("UPDATE {0} SET {1} = @ParentField WHERE id = @RowId", sTbl, QuoteName(ParentFieldName))
 
                     Dim row As DataRow
-                    Using cn As New SqlConnection([GLOBAL].CONFIG.SystemConnectionString)
+                    Using cn As New SqlConnection(Me.ConnectionString)
                         cn.Open()
                         For Each row In Rows
                             Using cmd As New SqlCommand(sUpdate, cn)
